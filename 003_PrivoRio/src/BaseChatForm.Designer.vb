@@ -1,0 +1,2 @@
+Partial Class BaseChatForm
+End Class

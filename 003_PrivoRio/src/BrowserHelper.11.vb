@@ -1,0 +1,1063 @@
+Imports System.Net
+Imports System.Text.RegularExpressions
+Imports OM.Common
+
+Partial Public Class BrowserHelper
+
+    ''' <summary>
+    ''' Returns the assignee block for a plugin task in a group chat. The div is returned even when
+    ''' it is empty. Nothing is returned only when an exception has been logged.
+    ''' </summary>
+    Public Shared Function GetGroupChatPluginAssignee(xArg As ExtendsChatArgs) As String
+        Try
+            Dim html As String = String.Empty
+            Dim assigneeHtml As String = String.Empty
+            Dim pluginName As String = xArg.PluginName
+            ' An empty PluginName falls back to the name derived from the key. The same resolved
+            ' name then drives both the lookup and the "Meeting" check below.
+            If String.IsNullOrEmpty(pluginName) Then pluginName = PluginServices.GetPluginNameFromKey(xArg.Key)
+            ' Returns Nothing when no tab info exists. In that case the empty wrapper div is
+            ' returned.
+            Dim pInfo As OM.Plugin.PluginTabInfo = PluginServices.GetPluginTabInfo(pluginName, xArg.Key, False)
+            If pInfo IsNot Nothing Then
+                Dim assignee As String = String.Empty
+                Dim assigneeSrc As String = String.Empty
+                ' An id of zero or less means there is no assignee id to look up.
+                Dim assigneeId As Long = pInfo.Assignee
+                ' The stored AssigneeName is used directly for non-Meeting plugins and for
+                ' meetings with a RemoteServerID above zero. A local meeting, or any plugin with
+                ' an empty AssigneeName, goes to the id lookup instead.
+                If (pluginName <> "Meeting" OrElse
+                    pInfo.RemoteServerID > 0) AndAlso Not String.IsNullOrEmpty(pInfo.AssigneeName) Then
+                    assignee = pInfo.AssigneeName
+                    ' No user object is available here, so the photo path is resolved from the
+                    ' name alone.
+                    assigneeSrc = HtmlHelper.GetUserImagePathOnly(Nothing, assignee, False, False)
+                ElseIf assigneeId > 0 Then
+                    ' CInt narrows the Long id. An id above Integer.MaxValue throws
+                    ' OverflowException, which is caught below, so the method returns Nothing.
+                    Dim UserInfo As OM.User.LUser = UserCollection.GetUser(CInt(assigneeId))
+                    If UserInfo IsNot Nothing Then
+                        assignee = UserInfo.Name
+                        ' For a known local user, the name and photo come from the user record
+                        ' rather than from the stored AssigneeName.
+                        assigneeSrc = HtmlHelper.GetUserImagePathOnly(UserInfo, "", False, False)
+                    Else
+                        ' If the id is not in the local collection, the stored name is used. That
+                        ' name may be empty, in which case no image or name is emitted.
+                        assignee = pInfo.AssigneeName
+                        assigneeSrc = HtmlHelper.GetUserImagePathOnly(Nothing, assignee, False, False)
+                    End If
+                End If
+                ' Both values are HTML-encoded because the name becomes element text and the path
+                ' becomes an attribute value. Placeholder {1} is the image source and {0} is the
+                ' name, so the argument order must match.
+                If Not String.IsNullOrEmpty(assignee) Then assigneeHtml = String.Format("<img src=""{1}"" /> {0}", WebUtility.HtmlEncode(assignee), WebUtility.HtmlEncode(assigneeSrc))
+            End If
+            ' When there is no tab info or no assignee, this yields an empty div with the same
+            ' classes rather than Nothing.
+            Return String.Format("<div class='pull-left task-assignee'>{0}</div>", assigneeHtml)
+        Catch ex As Exception
+            Func.LogData(ex)
+        End Try
+        ' Reached only after an exception.
+        Return Nothing
+    End Function
+
+    ''' <summary>
+    ''' Returns the coloured status div, or an empty string when there is no status. Nothing is
+    ''' returned only after a logged exception.
+    ''' </summary>
+    Public Shared Function GetGroupChatPluginTaskStatus(xArg As ExtendsChatArgs) As String
+        Try
+            Dim html As String = String.Empty
+            Dim pluginName As String = xArg.PluginName
+            Dim taskStatus As String = ""
+            ' Uses the same key-based fallback as the assignee method, so both snippets resolve
+            ' the same tab info.
+            If String.IsNullOrEmpty(pluginName) Then pluginName = PluginServices.GetPluginNameFromKey(xArg.Key)
+            Dim pInfo As OM.Plugin.PluginTabInfo = PluginServices.GetPluginTabInfo(pluginName, xArg.Key, False)
+            If pInfo IsNot Nothing Then
+                ' taskStatus stays empty unless pInfo is non-null. The pInfo.TaskColor access
+                ' below depends on this and is never reached with a Nothing pInfo.
+                If Not String.IsNullOrEmpty(pInfo.TaskStatus) Then taskStatus = pInfo.TaskStatus
+            End If
+            ' The status text is translated before encoding, so the shown text is localised while
+            ' the stored value is unchanged. The key is placed in the element id as "gc_st_" plus
+            ' the key, giving each key its own element. TaskColor goes into the inline style, also
+            ' encoded. The placeholders are {0} text, {1} key and {2} colour.
+            If Not String.IsNullOrEmpty(taskStatus) Then html = String.Format("<div  id='gc_st_{1}' class='pull-right taskstatus-assignee show' style='color:{2}' >{0}</div>", WebUtility.HtmlEncode(Modcommon.ChangeLanguageForText(taskStatus)), WebUtility.HtmlEncode(Convert.ToString(xArg.Key)), WebUtility.HtmlEncode(Convert.ToString(pInfo.TaskColor)))
+            Return html
+        Catch ex As Exception
+            Func.LogData(ex)
+        End Try
+        Return Nothing
+    End Function
+
+    ''' <summary>
+    ''' Builds the shared stylesheet for the chat view as one string. The string is rebuilt on every
+    ''' call, so the two filter-tab colours reflect CHAT_NAME_HEADER at the moment of the call. A
+    ''' theme change appears only in CSS fetched after it.
+    ''' </summary>
+    Public Shared Function GetCommonCSS() As String
+        ' The element serves only as a holder for the text. Only its Value is returned, never its
+        ' XML form.
+        Dim xElement As New System.Xml.Linq.XElement("css")
+
+        ' Inside this VB literal, each doubled quote becomes one quote in the CSS, as in the
+        ' "Courier New" font family. Later rules deliberately override earlier ones, so moving
+        ' blocks changes the result. For example, the second .notify-banner sets padding-top 5px
+        ' with !important. The "Filter Tab at Top" block resets the ul.filter-tab margin-left from
+        ' 30px to 0. The "New Font and Size" block sets li padding-bottom to 3px instead of 4px.
+        ' Inactive filter tabs use the header colour at 0.7 opacity via ToRGB, while hover and
+        ' active tabs use the full colour via FromColor.
+        xElement.Add("
+.task-assignee {
+padding-right:10px;
+font-size: 15px;
+margin-top: 2px;
+}
+.task-assignee img{
+border-radius: 50%;
+width: 18px;
+height: 18px;
+vertical-align: text-top;
+}
+.taskstatus-assignee {
+padding-top:4px;
+font-size: 10px;
+}
+.au_topicons .ack-list img {
+width:auto;
+height:auto;
+cursor:pointer;
+}
+.au_topicons{
+left:-42px !important;
+z-index:10;
+}
+.au_topicons li{
+padding-top:5px !important;
+padding-bottom:5px !important;
+}
+.topmoreicons{
+padding:0px !important;
+}
+.badges{
+background-color: #6f6e6e;
+color: #fff;
+display: inline-block;
+padding: 3px;
+text-align: center;
+font-size:9px;
+position:absolute;
+right:0px;
+top:-5px;
+}
+.name-panel .name img{
+padding-right:5px;
+vertical-align: bottom;
+}
+/*** Task Notification ***/
+.notify-banner{
+/*font-family:lato;
+font-weight:bold;*/
+padding:20px 0px 0px 0px;
+margin-top:5px;
+font-weight:600;
+}
+.notify-banner.leave-banner {
+cursor:pointer;
+}
+.leave-banner img{
+vertical-align:sub;
+}
+.notify-header{
+color:#5B5B5D;
+}
+.notify-header img{
+vertical-align:sub;
+padding-right:5px;
+}
+.notify-detail{
+margin-left: 0px;
+border-left: solid 3px #2EA64A;
+margin-top: 0px;
+padding-left: 10px;
+/*cursor:pointer;*/
+}
+.white-space-pre{
+white-space:pre;
+line-height: 15px;
+}
+.notify-leave .notify-detail{
+cursor:default;
+}
+.notify-taskname{
+line-height:20px;
+cursor:pointer;
+}
+.notify-caption, .notify-project{
+color:#5B5B5D;
+margin-top:10px;
+}
+.clear-margin-top{
+margin-top:0px;
+}
+.notify-text{
+margin-top:4px;
+}
+.notify-text-bold{
+font-weight:700;
+margin-top: 6px;
+}
+.notify-caption-inline{
+display:inline-block;
+}
+.notify-text-inline{
+display:inline-block;
+padding-left:10px;
+}
+.extra-line-height{
+line-height:18px;
+}
+.notify-project {
+margin-top:12px;
+}
+.notify-project img{
+width:22px;
+height:22px;
+border-radius: 50%;
+vertical-align:middle;
+margin-right: 5px;
+}
+.notify-modifiedby{
+color: #5B5B5D;
+font-size:11px;
+padding-top:10px;
+font-style:italic;
+}
+.notify-text.notify-assignee{
+position:relative;
+padding-left:30px;
+height:25px;
+padding-top:5px;
+}
+.notify-text .middle{
+position:absolute;
+left:0px;
+top:0px;
+width:25px;
+height:25px;
+border-radius: 50%;
+}
+.notify-buttons{
+margin-top:20px;
+}
+.custom-theme .notify-task{
+background: rgba(255, 255, 255, 0.8);
+padding:10px 10px 10px 10px;
+/*border-radius:0px 0px 5px 5px;*/
+}
+.task-wf{
+position: relative;
+display:inline-block;
+top: 1px;
+left: 0px;
+width: 12px;
+height: 12px;
+overflow: hidden;
+margin-right:5px;
+}
+.task-wf img{
+position: absolute;
+}
+body.dark-theme .task-wf img{left: -13px;}
+.custom-theme .notify_container {
+background: rgba(255, 255, 255, 0.8);
+padding: 10px;
+margin-bottom:1px;
+}
+.custom-theme .notify-banner{
+background: rgba(255, 255, 255, 0.8);
+/*border-radius:5px 5px 0px 0px;*/
+padding:10px 10px 0px 10px;
+}
+.custom-theme .msg_time{
+color:#5B5B5D;
+}
+.msg_leftgc.task{
+/*padding:15px 0px;*/
+}
+.msg_leftgc .message-data-time{
+/*float:right;*/
+padding-top:2px;
+padding-left:10px;
+font-weight:normal;
+display: inline-block;
+float:none;
+}
+.msg_leftgc .message-data-name {
+padding-top:1px;
+/*float:right;*/
+padding-left:10px;
+font-size:11px;
+color:black;
+font-weight:normal;
+display: inline-block;
+float:none;
+}
+.notify-banner{
+padding-top:5px !important;
+margin-top:0px;
+clear:both;
+width:100%;
+}
+.notify_container{
+float:right;
+min-width:200px;
+}
+.notify_container.notify-context{
+/*float:none;*/
+float:left;
+width:90% !important;
+display: inline-block;
+position:relative;
+}
+.notify-context .react-message{
+top:6px;
+}
+.nobg{
+background-color:transparent;
+margin: 0px;
+width:100%;
+max-width:100%;
+padding: 5px 0px;
+}
+.notify-header .msg_time, .notify-taskname .msg_time{
+float: none;
+display: inline;
+padding-left: 20px;
+padding-top:2px;
+}
+.message.nobg{
+/*padding-top:10px;*/
+line-height: 13px;
+border:0px !important;
+padding: 20px 7px 20px 7px !important;
+}
+.custom-theme .message.nobg{
+padding: 20px 0px !important;
+}
+/*body.chat-style2 .message.nobg{
+padding:10px 7px 7px 7px;
+}*/
+.message.nobg .uphoto{
+top:15px;
+}
+.custom-theme .nobg .message-data {
+background: rgba(255, 255, 255, 0.8);
+display:block;
+float:left;
+padding:5px 0px 5px 10px;
+width:100%;
+}
+.hday-img{  
+vertical-align:-1px;
+}
+.leave-color {
+border-radius: 25px;
+width: 10px;
+height: 10px;
+padding-bottom: 0px;
+vertical-align: bottom;
+margin-right: 5px;
+display: inline-block;
+background-color: aquamarine;
+}
+.quick-leave-request .leave-color {
+margin-top: 2px;
+margin-right: 0px;
+vertical-align: baseline;
+}
+.leave-types{
+border:0px;
+background-color:#E6E6E6;
+cursor:pointer;
+opacity:0;
+}
+.leave-types-combo{
+display:inline-block;
+position:absolute;
+}
+.leave-types-combo .letype-absname{
+position:absolute;
+left: 5px;
+top:0px;
+}
+.letype-absarrow{
+position:absolute;
+right: 0px;
+top:6px;
+}
+.small{
+font-size:11px;
+}
+.hour-img{
+width:12px;
+height:12px;
+vertical-align:-1px;
+margin-right:5px;
+}
+.leave-notify{
+text-align:center;
+}
+.leave-notify .radius_box{
+text-align: left;
+padding: 8px 15px !important;
+cursor:pointer;
+}
+.custom-theme .leave-notify {
+background-color:transparent;
+}
+.leave-notify .msg_alertstatus{
+text-align:center;
+}
+.leave-notify .notify-text{
+display:inline-block;
+}
+/*** End Task Notification ***/
+/*** Video Conference ***/
+.vc_reply{
+cursor:default;
+border-left-color: #3892FF !important;
+background-color:transparent !important;
+}
+.vc_container{
+padding: 8px 10px 10px 10px;
+background-color: #E8F1FB;
+-webkit-border-radius: 0 6px 6px 0;
+border-radius: 0 6px 6px 0;
+box-sizing: border-box;
+}
+.vc_container:after{
+content: """";
+display: block;
+clear: both;
+}
+.vc_container img{
+float:left;
+width: 38px;
+height: 38px;
+margin-top: 2px;
+margin-right: 10px;
+}
+.vc_container .reply_name{
+display: block;
+font-size: 14px;
+font-weight: bold;
+color: #2A5C8A !important;
+padding-top: 0;
+margin-bottom: 4px;
+}
+.vc-lbox{
+float:left;
+}
+.vc-lbox + .vc-lbox{
+display: block;
+float: none;
+margin-left: 48px;
+overflow: hidden;
+}
+.vc_container .room-id{
+float: none;
+display: block;
+font-size: 13px;
+color: #6B7785;
+margin-bottom: 8px;
+line-height: 20px;
+}
+.vc_container .room-id-chip{
+display: inline-block;
+padding: 1px 8px;
+margin-left: 4px;
+background-color: #E4ECF3;
+color: #2A5C8A;
+font-family: Consolas, ""Courier New"", monospace;
+font-size: 13px;
+font-weight: bold;
+letter-spacing: 0.5px;
+-webkit-border-radius: 10px;
+border-radius: 10px;
+pointer-events: none;
+}
+.vc_message{
+float: none;
+display: block;
+}
+.vc_message a.vc_link{
+display: inline-block;
+padding: 5px 14px 5px 11px;
+background-color: #28A745;
+color: #FFFFFF !important;
+font-size: 12px;
+font-weight: bold;
+text-decoration: none;
+cursor: pointer;
+-webkit-border-radius: 14px;
+border-radius: 14px;
+line-height: 16px;
+}
+.vc_message a.vc_link:hover{
+background-color: #1F8A38;
+text-decoration: none;
+}
+.vc_message .vc_link_icon{
+display: inline-block;
+margin-right: 6px;
+font-size: 10px;
+line-height: 16px;
+vertical-align: top;
+pointer-events: none;
+}
+/*** End Video Conference ***/
+.user-notify{
+background: #dc3545;
+padding: 5px 10px;
+border-radius: 15px;
+color: #ffffff;
+clear: both;
+white-space: nowrap;
+position: fixed;
+left:50%;
+bottom:5px;
+transform: translate(-50%, 0%);
+display:none;
+}
+/**** Voip Notification ****/
+/*#voip-notification{
+left: 0px;
+right: 0px;
+bottom:0px;
+width: 100%;
+position: fixed;
+z-index: 1000;
+box-sizing: border-box;
+background-color:#007bff;
+padding:5px;
+display:none;
+}
+#voip-notification .uphoto img {
+border-radius: 50%;
+vertical-align: middle;
+}
+#voip-notification .uname{
+padding-left:10px;
+padding-top:4px;
+color:#ffffff;
+}
+#voip-notification .name {
+font-size: 12px;
+font-weight: bold;
+}
+#voip-notification .call-status{
+font-size: 11px;
+margin-top:4px;
+}
+#voip-notification .call-buttons{
+padding-top:7px;
+padding-right:10px;
+}
+#voip-notification .call-buttons img{
+margin-left:5px;
+cursor:pointer;
+}*/
+/**** End Voip Notification ****/
+/*** Groupchat vertical Users ***/
+.vertical-user-container{
+position:fixed;
+background: #F3F3F3;
+top:118px;
+bottom:0px;
+left:0px;
+padding-left:10px;
+padding-top:2px;
+padding-bottom:5px !important;
+min-width:180px;
+max-width:180px;
+display:none;
+overflow-y:auto;
+}
+.vertical-user-container.panel-pin{
+padding-top:38px;
+}
+.name-panel.top-left .tab-content-header .group{
+background: #F3F3F3;
+top:91px;
+left:0px;
+/*position:fixed;
+padding-left:10px;*/
+}
+.name-panel.top-left {
+/*min-height: 40px;*/
+}
+/*.panel-body-move{
+top:117px !important;
+}
+.panel-pin.panel-body-move{
+top:148px !important;
+}*/
+/*** End Groupchat vertical Users ***/
+.dfm_reply{
+border-left:solid 0px;
+}
+.df_reply{
+cursor:pointer;
+}
+.drive-img{
+position:relative;
+width:18px;
+height:18px;
+overflow:hidden;
+float:left;
+margin-right: 5px;
+}
+.drive-img img{
+position:absolute;
+left:0px;
+top:3px;
+}
+.admin-msg-alert{
+background-color:#F1F1F1;
+color:#0075DD;
+height: 30px;
+display:none;
+text-align: center;
+padding-top: 7px;
+position: fixed;
+bottom: 0px;
+right: 0px;
+left: 0px;
+}
+.admin-only .admin-msg-alert{
+display:block;
+-webkit-touch-callout: none;
+-webkit-user-select: none;
+-khtml-user-select: none;
+-moz-user-select: none;
+-ms-user-select: none;
+user-select: none;
+}
+.admin-only .panel-body{
+bottom:30px;
+}
+.quick-leave-request{
+position:fixed;
+bottom:0px;
+margin:0px;
+margin-left: auto;
+margin-right: auto;
+width:90%;
+left:5%;
+padding:10px;
+border-top-left-radius:15px;
+border-top-right-radius:15px;
+z-index:1000;
+}
+.quick-leave-request .notify-detail{
+border:0px;
+cursor:default;
+}
+.quick-leave-request .notify-banner{
+font-size:15px;
+font-weight:700;
+padding-left:10px;
+}
+.quick-leave-request .notify_container{
+padding:10px 0px !important;
+margin-bottom:0px;
+}
+.quick-leave-request, .quick-leave-request .notify-banner, .quick-leave-request .notify_container {
+background-color:#E6E6E6;
+}
+.quick-leave-request .notify-banner, .quick-leave-request .notify_container, .quick-leave-request  .notify-text{
+color:black !important;
+}
+.close-leave-request, .popup-leave-request{
+position:absolute;
+right:10px;
+top:12px;
+cursor:pointer;
+padding:5px;
+}
+.popup-leave-request{
+top: 11px;
+right: 30px;
+}
+.popup-leave-request img{
+width:10px;
+height:10px;
+}
+.comments-box{
+display:none;
+}
+.approver-comments{
+margin: 5px 0px;
+padding: 6px 12px;
+border-radius: 4px;
+background-color:#F4F4F4;
+border:0px;
+min-height: 30px;
+cursor:initial;
+line-height: 18px;
+}
+.approver-comments pre, .approver-comments div{
+margin: 0px;
+padding: 0px;
+border: 0px;
+border-image: none;
+font-size: 100%;
+vertical-align: baseline;
+}
+[contenteditable] {
+outline: transparent solid 0px;
+}
+.comments-arrow{
+color:#006AD5;
+}
+.comments-arrow:hover{
+text-decoration:underline;
+}
+.comments-arrow img{
+vertical-align:text-bottom;
+}
+.quote{
+font-size:30px;
+display:block;
+padding-top:5px;
+height:20px;
+}
+.quote-right{
+text-align:right;
+padding-top: 0px;
+padding-bottom: 5px;
+}
+.quote_message{
+max-height:none !important;
+padding:0px 10px;
+white-space: normal !important;
+}
+.quote_message_full{
+max-height:100%;
+}
+.quote-more{
+text-align:center;
+display:none;
+height:14px;
+}
+#au_seen-users-list .popover-header{
+display:none;
+}
+.group-pane #au_seen-users-list .popover-header{
+display:block;
+}
+#au_seen-users-list .popover-content{
+min-width: auto;
+}
+.group-pane #au_seen-users-list .popover-content{
+min-width: 120px;
+}
+.just-notify{
+margin: 0px auto;
+padding: 9px 15px;
+left: 50%;
+bottom: 6px;
+position: fixed;
+z-index: 1000;
+border-radius: 10px;
+background-color: #ffffff;
+color: #1a1d24;
+-ms-transform: translateX(-50%);
+-webkit-transform: translateX(-50%);
+transform: translateX(-50%);
+max-width:80%;
+display:none;
+-webkit-box-shadow: 0 6px 16px rgba(0,0,0,0.18), 0 1px 2px rgba(0,0,0,0.12);
+box-shadow: 0 6px 16px rgba(0,0,0,0.18), 0 1px 2px rgba(0,0,0,0.12);
+line-height: 18px;
+}
+body.dark-theme .just-notify{
+background-color: #2a2c31;
+color:#f2f2f2;
+-webkit-box-shadow: 0 6px 16px rgba(0,0,0,0.55), 0 1px 2px rgba(0,0,0,0.45);
+box-shadow: 0 6px 16px rgba(0,0,0,0.55), 0 1px 2px rgba(0,0,0,0.45);
+}
+/*** multi select checkbox ***/
+.ms-msg-panel{
+display:none !important;
+}
+.msc-container{
+position:relative;
+}
+.msc-container .custom-chkbox{
+display:none;
+position:absolute;
+left:-7px;
+top:6px;
+padding-left:0;
+}
+/* New pill-style checkbox for multi-select messages (scoped to .msc-container so poll checkboxes are unaffected) */
+.msc-container .custom-chkbox .chkbox-container{
+padding-left:0;
+margin-bottom:0;
+width:18px;
+height:18px;
+}
+.msc-container .custom-chkbox .checkmark{
+width:16px;
+height:16px;
+border-radius:50%;
+background-color:#ffffff;
+border:1.5px solid #b0b0b0;
+-webkit-transition: all .15s ease;
+transition: all .15s ease;
+}
+body.dark-theme .msc-container .custom-chkbox .checkmark{
+background-color:#222;
+border:1.5px solid #555;
+}
+.msc-container .custom-chkbox .chkbox-container:hover .checkmark{
+border-color:#2196F3;
+background-color:#e8f2fc;
+}
+body.dark-theme .msc-container .custom-chkbox .chkbox-container:hover .checkmark{
+border-color:#2196F3;
+background-color:#1e2a36;
+}
+.msc-container .custom-chkbox .chkbox-container input:checked ~ .checkmark,
+body.dark-theme .msc-container .custom-chkbox .chkbox-container input:checked ~ .checkmark{
+background-color:#2196F3;
+border:1.5px solid #2196F3;
+-webkit-box-shadow: 0 0 0 3px rgba(33,150,243,.22);
+box-shadow: 0 0 0 3px rgba(33,150,243,.22);
+}
+.msc-container .custom-chkbox .chkbox-container .checkmark:after{
+left:5px;
+top:2px;
+width:4px;
+height:9px;
+border:solid #fff;
+border-width:0 2px 2px 0;
+-webkit-transform: rotate(45deg);
+-ms-transform: rotate(45deg);
+transform: rotate(45deg);
+}
+.chat-pane.mselect-msg .msc-container .custom-chkbox, .chat-pane.mselect-msg .ms-msg-panel{
+display:block !important;
+}
+.ms-msg-panel .name{
+margin-top: 10px;
+}
+.chat-pane.mselect-msg .message{
+margin-left:20px;
+}
+.group-pane.mselect-msg .message{
+margin-left:65px;
+}
+.group-pane.mselect-msg .other-message .uphoto{
+left: -68px;
+}
+.ms-overlap{
+position:absolute;
+left:0px;
+right:-60px;
+top:0px;
+bottom:0px;
+z-index:10;
+display:none;
+}
+.chat-pane.mselect-msg .ms-overlap{
+display:block !important;
+}
+@media all and (min-width:1000px) {
+.group-pane.mselect-msg .my-message .uphoto{
+left: -68px;
+}
+}
+@media (max-width:1000px) {
+.my-message .ms-overlap{
+left:-60px;
+right:0px;
+}
+}
+.group-pane.mselect-msg .msc-container .custom-chkbox{
+left: 38px;
+}
+/*** end multi select checkbox ***/
+/*** Workflow ***/
+.workflow{
+position:absolute;
+right:3px;
+top:4px;
+width:12px;
+height:12px;
+overflow:hidden
+}
+.workflow img{
+position:absolute;
+}
+/*** End Workflow ***/
+/*** Obo ***/
+.msg-row {
+padding:5px 0px;
+border-bottom:solid 1px #FFF;
+}
+.msg-row .msg-time {
+color: #979797;
+padding-left: 0px;
+padding-top: 3px;
+font-size: 8pt;
+white-space:nowrap;
+overflow: hidden;
+text-overflow: ellipsis;
+width:200px;
+}
+/*** End Obo ***/
+/*** Chat Filter Tab ***/
+.filter-tab-containter{
+display: inline-block;
+}
+.filter-tab-containter ul.filter-tab {
+list-style: none;
+border-bottom: 0px solid #2F7FCF;
+margin-left: 30px;
+}
+.filter-tab-containter ul.filter-tab > li {
+display: inline-block;
+/*padding: 0px 2px 4px 2px;*/
+margin: 0px 8px;
+cursor: pointer;
+color:" & OM.Common.Modcommon.ToRGB(OM.Common.Template.CHAT_NAME_HEADER, "0.7") & ";
+padding: 2px 4px 4px 4px;
+margin-top:-2px;
+}
+.filter-tab-containter ul.filter-tab > li:hover, .filter-tab-containter ul.filter-tab > li.active {
+color:" & OM.Common.Modcommon.FromColor(OM.Common.Template.CHAT_NAME_HEADER) & ";
+}
+.filter-tab-containter ul.filter-tab > li.active {
+border-bottom: solid 2px #2F7FCF;
+font-weight: 600;
+}
+ul.filter-tab > li.new-chat{
+background-color: #FF6C00;
+color: white !important;
+font-weight: 600;
+}
+ul.filter-tab > li.my-new-chat {
+background-color: #0FA3B1;
+}
+.f_chat{
+position:relative;
+}
+.f_chat .tab-badge{
+left: -7px;
+top:5px;
+}
+li.f_allfiles img{
+vertical-align:middle;
+padding: 3px 5px 0px 5px;
+}
+.popover-expand-content{
+padding:4px 0px;
+}
+.popover-expand-content li{
+display:block;
+clear:both;
+float:none;
+padding: 3px 10px;
+cursor:pointer;
+}
+.popover-expand-content li:hover {
+background-color: #e6f0fa;
+}
+.popover-expand-content li.active{
+background-color:#428bca;
+color:#ffffff;
+}
+/*** End Chat Filter Tab ***/
+/*** Filter Tab at Top ***/
+.name-panel .name{
+float:left;
+width:50% !important;
+}
+@media all and (max-width:600px) {
+  .name-panel .name{
+  width:48% !important;
+  }
+}
+@media all and (max-width:500px) {
+  .name-panel .name{
+  width:43% !important;
+  }
+}
+@media all and (max-width:450px) {
+  .name-panel .name{
+  width:38% !important;
+  }
+}
+.chat-top-icons{
+position:relative !important;
+top:auto !important;
+right:auto !important;
+}
+.chat-top-icons, .filter-tab-containter{
+float:right;
+padding-top:5px;
+}
+.filter-tab-containter {
+padding-right:20px;
+}
+.filter-tab-containter ul.filter-tab{
+margin-left:0px;
+}
+.name-panel .status{
+clear:both;
+float:left;
+}
+.name-holder{
+width:100% !important;
+}
+.name-margin {
+margin-left: 45px !important;
+}
+.pane-gc-photo{
+position:absolute;
+}
+.name-panel-popup .tab-content-header {
+clear:both;
+}
+.panel-body-move .gallery-info {
+left: 180px;
+}
+.gallery-info .dashedline{
+margin-top: 0px;
+}
+/*** End Filter Tab at Top ***/
+/*** New Font and Size ***/
+.filter-tab-containter ul.filter-tab > li{
+padding-bottom:3px;
+}
+/*** End New Font and Size ***/
+.mention-user.disabled {
+cursor: default;
+pointer-events: none;
+text-decoration: none;
+}
+")
+
+        ' Value returns the plain concatenated text, not XML-escaped markup. Characters such as
+        ' ">" in child selectors therefore come back unchanged.
+        Return xElement.Value
+    End Function
+
+End Class

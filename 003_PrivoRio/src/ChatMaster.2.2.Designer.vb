@@ -1,0 +1,4 @@
+Partial Class ChatMaster
+    Inherits OM.Plugin.Details
+
+End Class

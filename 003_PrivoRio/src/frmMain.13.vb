@@ -1,0 +1,98 @@
+Imports NAudio
+Imports NAudio.CoreAudioApi
+Imports NAudio.Wave
+Imports OM
+Imports OM.Common
+Imports OM.Common.Imaging
+Imports OM.DragDrop
+Imports OM.DragDrop.Classes
+Imports OM.DragDrop.Core
+Imports OM.Helper
+Imports OM.OMDB
+Imports OM.OMDB.DTO
+Imports OM.Packet
+Imports OM.Packet.iq_version
+Imports OM.Packet.protocol
+Imports OM.Packet.protocol.client
+Imports OM.Packet.protocol.iq
+Imports OM.Packet.protocol.iq.message.offsetmessages
+Imports OM.Packet.protocol.iq.version
+Imports OM.Packet.protocol.stream
+Imports OM.Plugin
+Imports OM.User
+Imports Message = OM.Packet.protocol.client.Message
+Imports Action = OM.Packet.protocol.iq.myprofile.iq_request.Action
+
+Partial Public Class frmMain
+    Inherits frmResize
+    Implements IPluginHost
+    ''' <summary>
+    ''' Names the fields of the server's sign-in success reply. No member has an explicit value, so
+    ''' each equals its position from zero: CompanyID is 0, UserID is 1, AllowAIAssistants is 58.
+    ''' </summary>
+    Private Enum SuccessMessageDetail
+        CompanyID
+        UserID
+        UserKey
+        UserName
+        DisplayName
+        GroupName
+        Gender
+        Email
+        MobilePhone
+        PersonalMessage
+        Status
+        CompanyName
+        Role
+        BlockFile
+        VoiceServerIP
+        IdleMinutes
+        ChangePassword
+        ChangePhone
+        RemoteDesktop
+        VoiceChat
+        VideoChat
+        ConfidenticalMessage
+        DisplayMobileStatusOnline
+        ChangeProfilePicture
+        DisableSignout
+        ServerDate
+        ServerVersion
+        SaveFile
+        Buzz
+        PreviousGroupChatMessage
+        ServerLessCommunication
+        SaveLog
+        AcknowledgementMessage
+        CopyPasteMessage
+        CreateChatRoom
+        EditDeleteMessage
+        IPRange
+        NetworkID
+        HideUserProfile
+        DisplayAllUsersTab
+        ChatWindowBackground
+        SSLVoipServer
+        AudioRecord
+		DisableExit
+        IsSSLWebApi
+        WebApiPort
+        IsManagerForAll
+        LogAndFileStorageInLocal
+        DeviceID
+        AccessKey
+        Title
+        DonotFileAutoDownload
+        EditDeleteMinutes
+        DisablePersonalMessage
+        CustomDepartments
+        CreateGroupChat
+        ServerTimeZone
+        EnableWorkflow
+        ''' <summary>
+        ''' Add new members after this one. Inserting or reordering members shifts the number of
+        ''' every member below, so any stored or exchanged value would then name a different field.
+        ''' </summary>
+        AllowAIAssistants
+    End Enum
+End Class

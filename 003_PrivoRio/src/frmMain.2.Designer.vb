@@ -1,0 +1,4 @@
+Partial Class frmMain
+    Inherits PrivoRio.frmResize
+
+End Class

@@ -1,0 +1,56 @@
+Partial Class frmSettings
+    Inherits OM.Plugin.frmBorder
+
+    Friend WithEvents lblLS2 As System.Windows.Forms.Label
+    Friend WithEvents stcSettings As SplitContainerEx
+    Friend WithEvents pctPhoto As RoundedCornerPictureBox
+    Friend WithEvents lbldispPhoto As System.Windows.Forms.Label
+    Friend WithEvents lblClearPhoto As System.Windows.Forms.Label
+    Friend WithEvents lblChangePhoto As System.Windows.Forms.Label
+    Friend WithEvents ofdPhoto As System.Windows.Forms.OpenFileDialog
+    Friend WithEvents lblCustomGroup As System.Windows.Forms.Label
+    Friend WithEvents PnlCustomGroup As System.Windows.Forms.Panel
+    Friend WithEvents PnlleftSettings As System.Windows.Forms.Panel
+    Friend WithEvents PnlBorder As System.Windows.Forms.Panel
+    Friend WithEvents lblCustomGroup1 As System.Windows.Forms.Label
+    Friend WithEvents lblCustomGroup2 As System.Windows.Forms.Label
+    Friend WithEvents lblAddCusGroup As System.Windows.Forms.Label
+    Friend WithEvents lblPresetMsg1 As System.Windows.Forms.Label
+    Friend WithEvents lblPresetTitle As System.Windows.Forms.Label
+    Friend WithEvents lblPresetDelete As System.Windows.Forms.Label
+    Friend WithEvents lblPresetAdd As System.Windows.Forms.Label
+    Friend WithEvents lblChatTitle As System.Windows.Forms.Label
+    Friend WithEvents lblDisplayTitle As System.Windows.Forms.Label
+    Friend WithEvents lblFilterTitle As System.Windows.Forms.Label
+    Friend WithEvents lblEscapeTitle As System.Windows.Forms.Label
+    Friend WithEvents lblEscapeDelete As System.Windows.Forms.Label
+    Friend WithEvents lblEscapeAdd As System.Windows.Forms.Label
+    Friend WithEvents lblGeneralTitle As System.Windows.Forms.Label
+    Friend WithEvents lblLSTitle As System.Windows.Forms.Label
+    Friend WithEvents ColumnHeader4 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents cboWindowView As OM.Common.Roundedcombobox
+    Friend WithEvents chkBottom As System.Windows.Forms.CheckBox
+    Friend WithEvents cboChatHistory As OM.Common.Roundedcombobox
+    Friend WithEvents lblChatHistory1 As System.Windows.Forms.Label
+    Friend WithEvents PnlCustomStatus As System.Windows.Forms.Panel
+    Friend WithEvents txtReplyMsg As OM.Common.FlatRoundedTextBox
+    Friend WithEvents lblCus3 As System.Windows.Forms.Label
+    Friend WithEvents cboChat As OM.Common.Roundedcombobox
+    Friend WithEvents lblCus2 As System.Windows.Forms.Label
+    Friend WithEvents txtStatus As OM.Common.FlatRoundedTextBox
+    Friend WithEvents lblcus1 As System.Windows.Forms.Label
+    Friend WithEvents dgvStatus As System.Windows.Forms.DataGridView
+    Friend WithEvents lblCusDelete As System.Windows.Forms.Label
+    Friend WithEvents lblCusAdd As System.Windows.Forms.Label
+    Friend WithEvents lblCustomStatus As System.Windows.Forms.Label
+    Friend WithEvents lblCusStatus As System.Windows.Forms.Label
+    Friend WithEvents ToolTip1 As System.Windows.Forms.ToolTip
+    Friend WithEvents lblChatRooms As System.Windows.Forms.Label
+    Friend WithEvents PnlChatRooms As System.Windows.Forms.Panel
+    Friend WithEvents lblAddCRoom As System.Windows.Forms.Label
+    Friend WithEvents Label4 As System.Windows.Forms.Label
+    Friend WithEvents ColumnHeader3 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents lblCRoom1 As System.Windows.Forms.Label
+    Friend WithEvents lblvoicechat As System.Windows.Forms.Label
+    Friend WithEvents lblVideochat As System.Windows.Forms.Label
+End Class

@@ -1,0 +1,4 @@
+Partial Class frmUsers
+    Inherits System.Windows.Forms.Form
+
+End Class

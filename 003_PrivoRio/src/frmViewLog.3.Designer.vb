@@ -1,0 +1,4 @@
+Partial Class frmViewLog
+    Inherits OM.Plugin.frmBorder
+
+End Class

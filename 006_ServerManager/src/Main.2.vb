@@ -1,0 +1,5 @@
+Partial Public Class Main
+	Inherits Form
+
+
+End Class
