@@ -49,7 +49,7 @@ Public NotInheritable Class ChatScriptHelper
         Try
             _centralLog.ShowMoreLog()
         Catch ex As Exception
-            BELREDOR.Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 

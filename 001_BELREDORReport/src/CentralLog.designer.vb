@@ -25,7 +25,7 @@ Partial Class CentralLog
         Me.components = New System.ComponentModel.Container()
         Me.webLog = New System.Windows.Forms.WebBrowser()
         Me.pnlContent = New System.Windows.Forms.Panel()
-        Me.lblCLLoading = New BELREDOR.Report.LoadingPill()
+        Me.lblCLLoading = New OM.Common.LoadingPill()
         Me.lblCLFailure = New System.Windows.Forms.Label()
         Me.pnlBottom = New System.Windows.Forms.Panel()
         Me.Panel1 = New System.Windows.Forms.Panel()
@@ -45,10 +45,10 @@ Partial Class CentralLog
         Me.pnlTop = New System.Windows.Forms.Panel()
         Me.picImage = New System.Windows.Forms.PictureBox()
         Me.lblEmpty = New System.Windows.Forms.Label()
-        Me.lblBack = New BELREDOR.Report.LabelEx(Me.components)
-        Me.lblFilesOnly = New BELREDOR.Report.LabelEx(Me.components)
-        Me.lblRefresh = New BELREDOR.Report.LabelEx(Me.components)
-        Me.lblClose = New BELREDOR.Report.LabelEx(Me.components)
+        Me.lblBack = New OM.Common.LabelEx(Me.components)
+        Me.lblFilesOnly = New OM.Common.LabelEx(Me.components)
+        Me.lblRefresh = New OM.Common.LabelEx(Me.components)
+        Me.lblClose = New OM.Common.LabelEx(Me.components)
         Me.pnlContent.SuspendLayout()
         Me.pnlBottom.SuspendLayout()
         Me.Panel1.SuspendLayout()
@@ -88,7 +88,7 @@ Partial Class CentralLog
         'lblCLLoading
         '
         Me.lblCLLoading.Name = "lblCLLoading"
-        Me.lblCLLoading.Placement = BELREDOR.Report.LoadingPill.PillPlacement.Center
+        Me.lblCLLoading.Placement = OM.Common.LoadingPill.PillPlacement.Center
         Me.lblCLLoading.TabIndex = 75
         Me.lblCLLoading.Text = "Loading..."
         Me.lblCLLoading.Visible = False
@@ -370,7 +370,7 @@ Partial Class CentralLog
     Friend WithEvents pnlContent As System.Windows.Forms.Panel
     Friend WithEvents lblTitle As System.Windows.Forms.Label
     Friend WithEvents lblCLFailure As System.Windows.Forms.Label
-    Friend WithEvents lblCLLoading As LoadingPill
+    Friend WithEvents lblCLLoading As OM.Common.LoadingPill
     Friend WithEvents pnlBottom As System.Windows.Forms.Panel
     Friend WithEvents Panel1 As System.Windows.Forms.Panel
     Friend WithEvents lblSearchCount As System.Windows.Forms.Label
@@ -386,10 +386,10 @@ Partial Class CentralLog
     Friend WithEvents ToolStripSeparator2 As System.Windows.Forms.ToolStripSeparator
     Friend WithEvents mnuSelectAllViewLog As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents pnlTop As System.Windows.Forms.Panel
-    Friend WithEvents lblBack As BELREDOR.Report.LabelEx
-    Friend WithEvents lblClose As BELREDOR.Report.LabelEx
+    Friend WithEvents lblBack As OM.Common.LabelEx
+    Friend WithEvents lblClose As OM.Common.LabelEx
     Friend WithEvents picImage As System.Windows.Forms.PictureBox
     Friend WithEvents lblEmpty As System.Windows.Forms.Label
-    Friend WithEvents lblRefresh As BELREDOR.Report.LabelEx
-    Friend WithEvents lblFilesOnly As BELREDOR.Report.LabelEx
+    Friend WithEvents lblRefresh As OM.Common.LabelEx
+    Friend WithEvents lblFilesOnly As OM.Common.LabelEx
 End Class

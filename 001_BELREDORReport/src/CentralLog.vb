@@ -5,9 +5,9 @@ Imports System.IO
 Imports System.Linq
 Imports System.Windows.Forms
 Imports mshtml
-Imports BELREDOR.Common
-Imports BELREDOR.Packet
-Imports BELREDOR.User
+Imports OM.Common
+Imports OM.Packet
+Imports OM.User
 Imports System.Text.RegularExpressions
 
 Public Class CentralLog
@@ -438,7 +438,7 @@ Public Class CentralLog
     ''' </summary>
     Private Shared Function PageBackColor() As String
         If Template.IS_DARK_THEME Then
-            Return BELREDOR.Common.Modcommon.FromColor(Template.BACKGROUND_COLOR)
+            Return OM.Common.Modcommon.FromColor(Template.BACKGROUND_COLOR)
         End If
 
         Return "#FFFFFF"
@@ -522,7 +522,7 @@ Public Class CentralLog
                                                                                 & HtmlHelper.GetTooltipCSS() & vbNewLine _
                                                                                 & HtmlHelper.GetEmojiMenuCSS() & vbNewLine _
                                                                                 & HtmlHelper.GetSlimScrollBarCSS() & vbNewLine _
-                                                                                & BELREDOR.Common.HtmlHelper.GetChatLogDarkCSS()
+                                                                                & OM.Common.HtmlHelper.GetChatLogDarkCSS()
             head = webLog.Document.GetElementsByTagName("head").Item(0)
             script = webLog.Document.CreateElement("script")
             CType(script.DomElement, IHTMLScriptElement).text = HtmlHelper.GetJavascript() & vbNewLine _
@@ -1131,7 +1131,7 @@ Public Class CentralLog
     ''' </summary>
     Private Sub PrintLog()
         Try
-            webLog.Document.Title = BELREDOR.Common.Modcommon.PRODUCT_NAME
+            webLog.Document.Title = OM.Common.Modcommon.PRODUCT_NAME
             webLog.ShowPrintDialog()
 
             If Not _vLog Is Nothing Then
@@ -1152,7 +1152,7 @@ Public Class CentralLog
 
     Private Sub mnuPrint_Click(sender As System.Object, e As System.EventArgs) Handles mnuPrint.Click
         Try
-            webLog.Document.Title = BELREDOR.Common.Modcommon.PRODUCT_NAME
+            webLog.Document.Title = OM.Common.Modcommon.PRODUCT_NAME
             webLog.ShowPrintDialog()
         Catch ex As Exception
             LogData(ex)
@@ -1262,6 +1262,31 @@ Public Class CentralLog
                     webLog.Document.InvokeScript("updatereactmessage", {msgID, HtmlHelper.GetReactedEmojiHtml(msgID, reactedUserList, True)})
                 End If
             Next
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Downloaded logs and filter-user replies come in through the shared events; right clicks
+    ''' through the page's mousedown.
+    ''' </summary>
+    Private Sub AddHandlers()
+        Try
+            AddHandler EventHandlers.ReceivedReportLog, AddressOf OnReceivedReportLog
+            AddHandler EventHandlers.ReceivedFilterUser, AddressOf OnRaiseReceivedFilterUser
+            _htmlDocument = CType(webLog.Document.DomDocument, IHTMLDocument2)
+            AddHandler CType(_htmlDocument, HTMLDocumentEvents2_Event).onmousedown, AddressOf WebLog_mousedown
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+    Private Sub RemoveHandlers()
+        Try
+            RemoveHandler EventHandlers.ReceivedReportLog, AddressOf OnReceivedReportLog
+            RemoveHandler EventHandlers.ReceivedFilterUser, AddressOf OnRaiseReceivedFilterUser
+            If _htmlDocument IsNot Nothing Then RemoveHandler CType(_htmlDocument, HTMLDocumentEvents2_Event).onmousedown, AddressOf WebLog_mousedown
         Catch ex As Exception
             LogData(ex)
         End Try

@@ -1,20 +1,20 @@
 Imports System.IO
 Imports System.Globalization
-Imports BELREDOR.Packet.protocol.client
+Imports OM.Packet.protocol.client
 
 Public Class Actions
 
     Public Shared Sub RequestGroupsAndRooms()
         Try
             Dim msg As New Message() With {.Type = MessageType.plugin}
-            msg.From = BELREDOR.User.UserServices.GetCurrentUser().JKey
+            msg.From = OM.User.UserServices.GetCurrentUser().JKey
             msg.SetAttribute("mt", 5)
             msg.SetAttribute("cmd", 144)
             msg.SetAttribute("pluginid", ModCommon.PLUGIN_ID)
             msg.SetAttribute("mode", "GROUPS_ROOMS")
-            BELREDOR.User.UserServices.SendMessage(msg)
+            OM.User.UserServices.SendMessage(msg)
         Catch ex As Exception
-            BELREDOR.Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 
@@ -25,7 +25,7 @@ Public Class Actions
             End If
             EventHandlers.RaiseReceivedGroupsRooms(ModCommon.ToClassObject(Of ReportGroupsRooms)(msg.Body))
         Catch ex As Exception
-            BELREDOR.Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 
@@ -35,15 +35,15 @@ Public Class Actions
                 mode = ReportMode.CHAT_SUMMARY
             End If
             Dim msg As New Message() With {.Type = MessageType.plugin}
-            msg.From = BELREDOR.User.UserServices.GetCurrentUser().JKey
+            msg.From = OM.User.UserServices.GetCurrentUser().JKey
             msg.SetAttribute("mt", 5)
             msg.SetAttribute("cmd", 144)
             msg.SetAttribute("pluginid", ModCommon.PLUGIN_ID)
             msg.SetAttribute("mode", mode)
             msg.Body = ModCommon.ToObjectToString(summaryDetails)
-            BELREDOR.User.UserServices.SendMessage(msg)
+            OM.User.UserServices.SendMessage(msg)
         Catch ex As Exception
-            BELREDOR.Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 
@@ -55,14 +55,14 @@ Public Class Actions
             Dim summary As ChatSummaryDetails = ModCommon.ToClassObject(Of ChatSummaryDetails)(msg.Body)
             EventHandlers.RaiseReceivedChatLogSummary(mode, summary)
         Catch ex As Exception
-            BELREDOR.Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 
-    Public Shared Sub RequestDownloadLogs(toJid As BELREDOR.Packet.Jid, startDate As Date, endDate As Date)
+    Public Shared Sub RequestDownloadLogs(toJid As OM.Packet.Jid, startDate As Date, endDate As Date)
         Try
             Dim msg As New Message() With {.Type = MessageType.plugin}
-            msg.From = BELREDOR.User.UserServices.GetCurrentUser().JKey
+            msg.From = OM.User.UserServices.GetCurrentUser().JKey
             msg.To = toJid
             msg.SetAttribute("mt", 5)
             msg.SetAttribute("cmd", 90)
@@ -71,9 +71,9 @@ Public Class Actions
             msg.SetAttribute("sdate", startDate.ToString("yyyy-MM-01", CultureInfo.InvariantCulture))
             msg.SetAttribute("edate", endDate.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture))
             msg.SetAttribute("pluginid", ModCommon.PLUGIN_ID)
-            BELREDOR.User.UserServices.SendMessage(msg)
+            OM.User.UserServices.SendMessage(msg)
         Catch ex As Exception
-            BELREDOR.Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 
@@ -86,7 +86,7 @@ Public Class Actions
                 ModCommon.REPORT_MAIN_FORM.SetMeActive()
             End If
         Catch ex As Exception
-            BELREDOR.Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 
@@ -102,7 +102,7 @@ Public Class Actions
             Dim targetDir As String = String.Empty
             If Not String.IsNullOrEmpty(sourceDir) Then
                 targetDir = Path.Combine(ModCommon.GetCentralLogRootPath(), userName)
-                BELREDOR.Common.Func.CreateDir(targetDir)
+                OM.Common.Func.CreateDir(targetDir)
                 If Not Directory.Exists(sourceDir) Then
                     Return
                 End If
@@ -111,12 +111,12 @@ Public Class Actions
                     destFile = Path.Combine(targetDir, Path.GetFileName(sourceFile))
                     File.Copy(sourceFile, destFile)
                 Next
-                BELREDOR.Common.Func.DeleteDir(sourceDir)
-                BELREDOR.Common.Func.DeleteFile(String.Format("{0}.zip", sourceDir))
+                OM.Common.Func.DeleteDir(sourceDir)
+                OM.Common.Func.DeleteFile(String.Format("{0}.zip", sourceDir))
             End If
             EventHandlers.RaiseReceivedReportLog(userName, targetDir)
         Catch ex As Exception
-            BELREDOR.Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 
@@ -126,16 +126,16 @@ Public Class Actions
                 mode = ReportMode.DAILY_REPORT
             End If
             Dim msg As New Message() With {.Type = MessageType.plugin}
-            msg.From = BELREDOR.User.UserServices.GetCurrentUser().JKey
+            msg.From = OM.User.UserServices.GetCurrentUser().JKey
             msg.SetAttribute("mt", 5)
             msg.SetAttribute("cmd", 144)
             msg.SetAttribute("pluginid", ModCommon.PLUGIN_ID)
             msg.SetAttribute("mode", mode)
-            msg.SetAttribute("tz", BELREDOR.Common.Func.GetCurrentOffset())
+            msg.SetAttribute("tz", OM.Common.Func.GetCurrentOffset())
             msg.Body = ModCommon.ToObjectToString(dailySummary)
-            BELREDOR.User.UserServices.SendMessage(msg)
+            OM.User.UserServices.SendMessage(msg)
         Catch ex As Exception
-            BELREDOR.Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 
@@ -147,7 +147,7 @@ Public Class Actions
             Dim summary As DailySummaryDetails = ModCommon.ToClassObject(Of DailySummaryDetails)(msg.Body)
             EventHandlers.RaiseReceivedDailyReportSummary(mode, summary)
         Catch ex As Exception
-            BELREDOR.Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 

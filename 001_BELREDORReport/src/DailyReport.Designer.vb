@@ -35,8 +35,8 @@ Partial Class DailyReport
         Me.mnuViewLog = New System.Windows.Forms.ContextMenuStrip(Me.components)
         Me.ToolStripSeparator2 = New System.Windows.Forms.ToolStripSeparator()
         Me.ToolTip1 = New System.Windows.Forms.ToolTip(Me.components)
-        Me.lblExport = New LabelEx(Me.components)
-        Me.lblLoading = New BELREDOR.Report.LoadingPill()
+        Me.lblExport = New OM.Common.LabelEx(Me.components)
+        Me.lblLoading = New OM.Common.LoadingPill()
         Me.lblNoRecords = New BELREDOR.Report.ReportEmptyState()
         Me.btnGo = New OM.Common.RoundedLabel()
         Me.pnlUserSearch = New System.Windows.Forms.Panel()
@@ -542,9 +542,9 @@ Partial Class DailyReport
     Friend WithEvents mnuViewLog As System.Windows.Forms.ContextMenuStrip
     Friend WithEvents ToolStripSeparator2 As System.Windows.Forms.ToolStripSeparator
     Friend WithEvents ToolTip1 As System.Windows.Forms.ToolTip
-    Friend WithEvents lblLoading As LoadingPill
+    Friend WithEvents lblLoading As OM.Common.LoadingPill
     Friend WithEvents lblNoRecords As ReportEmptyState
-    Friend WithEvents lblExport As LabelEx
+    Friend WithEvents lblExport As OM.Common.LabelEx
     Friend WithEvents btnGo As OM.Common.RoundedLabel
     Friend WithEvents pnlUserSearch As Panel
     Friend WithEvents pnlStatus As Panel

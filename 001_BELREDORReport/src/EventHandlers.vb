@@ -1,5 +1,5 @@
-Imports BELREDOR.Packet
-Imports BELREDOR.Common
+Imports OM.Packet
+Imports OM.Common
 
 ''' <summary>
 ''' Application-wide notifications for report data. Because the events are Shared, a subscriber

@@ -2,8 +2,8 @@ Imports System.ComponentModel
 Imports System.Drawing
 Imports System.Reflection
 Imports System.Windows.Forms
-Imports BELREDOR.Common
-Imports BELREDOR.Common.PillDropDownLabel
+Imports OM.Common
+Imports OM.Common.PillDropDownLabel
 
 ''' <summary>
 ''' The hidden Roundedcombobox stays the source of the items and the selection. The pill only
@@ -358,7 +358,7 @@ Public Class PillFilter
       Dim maxW As Integer = 0
       For Each it As ToolStripItem In _menu.Items
         ' Size.Empty asks for the unconstrained width, including each item's Padding.
-        maxW = Math.Max(maxW, it.GetPreferredSize(Size.Empty).Width)
+        maxW = Math.Max(maxW, it.GetPreferredSize(Drawing.Size.Empty).Width)
       Next
 
       '--- maxW is the full drawn row width; add TRIM = Width - DisplayRectangle.Width so the

@@ -1,4 +1,4 @@
-Imports BELREDOR.Common
+Imports OM.Common
 Imports System.Drawing
 Imports System.Drawing.Drawing2D
 Imports System.Windows.Forms

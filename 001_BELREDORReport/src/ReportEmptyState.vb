@@ -48,7 +48,7 @@ Public Class ReportEmptyState
             Next
         Catch ex As System.Exception
             ' If enumerating families throws, the failure is logged and the bold fallback is used.
-            BELREDOR.Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
         Return New Font("Segoe UI", size, FontStyle.Bold)
     End Function
@@ -229,7 +229,7 @@ Public Class ReportEmptyState
         ' BackgroundColor is the grid area not covered by cells, which is what shows behind this
         ' control.
         If grid IsNot Nothing Then Return grid.BackgroundColor
-        Return BELREDOR.Common.Template.LEFT_BG_COLOR
+        Return OM.Common.Template.LEFT_BG_COLOR
     End Function
 
     Private Function HasDetail() As Boolean
@@ -308,7 +308,7 @@ Public Class ReportEmptyState
             Me.Bounds = New Rectangle(cx, cy, cw, ch)
             Invalidate()
         Catch ex As System.Exception
-            BELREDOR.Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 
@@ -367,7 +367,7 @@ Public Class ReportEmptyState
                 RaiseEvent ActionClick(Me, EventArgs.Empty)
             End If
         Catch ex As System.Exception
-            BELREDOR.Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 
@@ -379,10 +379,10 @@ Public Class ReportEmptyState
     Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
         Try
             Dim g As Graphics = e.Graphics
-            Dim accent As Color = BELREDOR.Common.Template.SELECT_BLUE_COLOR
+            Dim accent As Color = OM.Common.Template.SELECT_BLUE_COLOR
 
             ' Badge disc behind the glyph.
-            Dim rim As Color = ReportCardStyle.Blend(BackdropColor(), accent, If(BELREDOR.Common.Template.IS_DARK_THEME, 0.18F, 0.1F))
+            Dim rim As Color = ReportCardStyle.Blend(BackdropColor(), accent, If(OM.Common.Template.IS_DARK_THEME, 0.18F, 0.1F))
             ' The badge sits at the top, horizontally centred. The ellipse uses size-1 so its
             ' anti-aliased edge stays inside the 64px square.
             Dim badge As New Rectangle((Width - BADGE_SIZE) \ 2, 0, BADGE_SIZE, BADGE_SIZE)
@@ -426,7 +426,7 @@ Public Class ReportEmptyState
                 DrawAction(g, accent)
             End If
         Catch ex As System.Exception
-            BELREDOR.Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 

@@ -1,6 +1,6 @@
-Imports BELREDOR.Plugin
-Imports BELREDOR.Packet.protocol
-Imports BELREDOR.Common
+Imports OM.Plugin
+Imports OM.Packet.protocol
+Imports OM.Common
 ''' <summary>
 ''' Members with empty bodies do nothing, and the empty Functions return Nothing.
 ''' </summary>
@@ -21,7 +21,7 @@ Public Class ReportModule
     Public Sub Init(ByVal pluginHost As IPluginHost, ByVal pluginID As String, Optional ByVal arg1 As String = "", Optional ByVal arg2 As String = "") Implements Plugin.IModule.Init
         ModCommon.PLUGIN_HOST = pluginHost
         ModCommon.PLUGIN_ID = pluginID
-        BELREDOR.Common.ThemedCalendarDropDown.TextTranslator = AddressOf ModCommon.ChangeLanguageForText
+        OM.Common.ThemedCalendarDropDown.TextTranslator = AddressOf ModCommon.ChangeLanguageForText
     End Sub
     Public Sub Init(ByVal appDataPath As String, ByVal omDBPath As String, ByVal omLogDBPath As String, ByVal emojipath As String, ByVal savechatlog As Boolean, ByVal savelogclient As Boolean, ByVal tempAppdataPath As String, ByVal isEnableLogAndFileStorage As Boolean) Implements Plugin.IModule.Init
         Try

@@ -1,6 +1,6 @@
 Imports System.Text.RegularExpressions
 Imports System.Globalization
-Imports BELREDOR.Common
+Imports OM.Common
 Public Class StringHelper
     ''' <summary>
     ''' This cache is built lazily and is not synchronized.

@@ -437,14 +437,14 @@ Public Class ViewLog
                         Else
                             announcement = "Announcement From: " + WebUtility.HtmlEncode(fromName)
                         End If
-                        AppendChatLog("<div  class=""logfromname"">" & EmbedImageToHtmlImage(My.Resources.announcement, "ac1.png", "", "bottom") & "   " & announcement & "</div>")
+                        AppendChatLog("<div  class=""logfromname"">" & HtmlHelper.EmbedImageToHtmlImage(My.Resources.announcement, "ac1.png", "", "bottom") & "   " & announcement & "</div>")
                     Else
                         If isFromMe Then
                             announcement = "Mail To: " + WebUtility.HtmlEncode(toName)
                         Else
                             announcement = "Mail From: " + WebUtility.HtmlEncode(fromName)
                         End If
-                        AppendChatLog("<div  class=""logfromname"">" & EmbedImageToHtmlImage(My.Resources.emaill, "ac3.png", "", "bottom") & "   " & announcement & "</div>")
+                        AppendChatLog("<div  class=""logfromname"">" & HtmlHelper.EmbedImageToHtmlImage(My.Resources.emaill, "ac3.png", "", "bottom") & "   " & announcement & "</div>")
                     End If
                     AppendChatLog("<div class=""msg_time padding-top4"">" & chattime.ToFullDateTimeFormat & "</div>")
                 Else
@@ -580,7 +580,7 @@ Public Class ViewLog
 
                     If isNewRoom Then
                         If Not String.IsNullOrEmpty(roomName) Then roomName = roomName + ":  "
-                        AppendChatLog("<div id=""" & _clrbk & """><div  class=""logfromName"">" & EmbedImageToHtmlImage(My.Resources.hash_dark_20, "hash_dark_20.png", "", "middle") & "   " & WebUtility.HtmlEncode(roomName & chatUsers) & "</div></div><br>")
+                        AppendChatLog("<div id=""" & _clrbk & """><div  class=""logfromName"">" & HtmlHelper.EmbedImageToHtmlImage(My.Resources.hash_dark_20, "hash_dark_20.png", "", "middle") & "   " & WebUtility.HtmlEncode(roomName & chatUsers) & "</div></div><br>")
                         isNewRoom = False
                     End If
                 End If
@@ -949,6 +949,15 @@ Public Class ViewLog
             LogData(ex)
         End Try
     End Function
+
+    Private Sub ClearUsersAndRooms()
+        Try
+            _displayedUsers.Clear()
+            _displayedRooms.Clear()
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
 
     Public Function ClearDisplayedUsers()
         Try

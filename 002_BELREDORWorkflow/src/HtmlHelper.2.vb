@@ -282,5 +282,115 @@ function setcustomscrollbar(theme) {
             strsearch
     End Function
 
+    ''' <summary>The rome date and time picker (it carries its own moment.js), shipped in Scripts.</summary>
+    Private Shared Function GetRomeJS() As String
+        Return ReadScript("rome.min.js")
+    End Function
+
+    ''' <summary>
+    ''' Helpers both pages call: text through the host's language table, class lookup for IE
+    ''' versions without getElementsByClassName, and the body classes the host sets (theme,
+    ''' manager, ie9).
+    ''' </summary>
+    Private Shared Function GetCommonJs() As String
+        Dim xjscript As New XElement(XName.Get("string", ""))
+        xjscript.Add(New XCData("
+function changelanguage(text) {
+  try {
+    return window.external.ChangeLanguage(text);
+  } catch (e) {
+    return text;
+  }
+}
+function getElementsByClassName(node, classname) {
+  if (node.getElementsByClassName) return node.getElementsByClassName(classname);
+  var result = [];
+  var re = new RegExp('(^| )' + classname + '( |$)');
+  var els = node.getElementsByTagName('*');
+  for (var i = 0; i < els.length; i++) {
+    if (re.test(els[i].className)) result.push(els[i]);
+  }
+  return result;
+}
+function setbodyclassname(classname) {
+  document.body.className = classname;
+}
+"))
+        Return xjscript.Value
+    End Function
+
+    ''' <summary>
+    ''' The user / room / department pickers (OMUSERSEARCH). Typing asks the host
+    ''' (SearchFollowerUser), which fills the suggestion list through addfollowersearchusertolist;
+    ''' a pick adds a chip before the input. getfollowers gives the chips as "id||type" joined by
+    ''' commas ("12||", "General||C", "Sales||D"), the form the host reads back.
+    ''' </summary>
+    Private Shared Function GetSearchUserJS() As String
+        Dim xjscript As New XElement(XName.Get("string", ""))
+        xjscript.Add(New XCData("
+var OMUSERSEARCHINSTANCES = {};
+function OMUSERSEARCH(options) {
+  var self = this;
+  self.input = options.input;
+  self.suffix = options.suffix;
+  self.filtertype = options.filtertype;
+  self.issingleuser = options.issingleuser === true;
+  OMUSERSEARCHINSTANCES[self.suffix] = self;
+  self.getfollowers = function () {
+    var items = getElementsByClassName(document.getElementById('ui-users' + self.suffix), 'follower');
+    var ids = [];
+    for (var i = 0; i < items.length; i++) {
+      ids.push(items[i].getAttribute('uid') + '||' + items[i].getAttribute('utype'));
+    }
+    return ids.join(',');
+  };
+  self.input.onkeyup = function () {
+    window.external.SearchFollowerUser(self.input.value, self.getfollowers(), self.suffix, self.filtertype);
+  };
+}
+function clearfolloweruserlist(suffix) {
+  var list = document.getElementById('follower-search-list' + suffix);
+  list.innerHTML = '';
+  list.style.display = 'none';
+}
+function addfollowersearchusertolist(name, id, img, type, suffix) {
+  var list = document.getElementById('follower-search-list' + suffix);
+  var div = document.createElement('div');
+  div.className = 'user-list';
+  div.innerHTML = ""<img class='circle-photo' src='"" + img + ""' /><span class='user-name'></span>"";
+  div.getElementsByTagName('span')[0].appendChild(document.createTextNode(name));
+  div.onclick = function () {
+    addfollowertolist(name, id, img, type, suffix);
+    var search = OMUSERSEARCHINSTANCES[suffix];
+    search.input.value = '';
+    clearfolloweruserlist(suffix);
+    search.input.focus();
+  };
+  list.appendChild(div);
+  list.style.display = 'block';
+}
+function addfollowertolist(name, id, img, type, suffix) {
+  var search = OMUSERSEARCHINSTANCES[suffix];
+  if (search && search.issingleuser) clearfollowers(suffix);
+  var ul = document.getElementById('ui-users' + suffix);
+  var li = document.createElement('li');
+  li.className = 'follower';
+  li.setAttribute('uid', id);
+  li.setAttribute('utype', type);
+  li.innerHTML = ""<img class='circle-photo' src='"" + img + ""' /><span class='user-name'></span><span class='close-followers'>&times;</span>"";
+  li.getElementsByTagName('span')[0].appendChild(document.createTextNode(name));
+  li.getElementsByTagName('span')[1].onclick = function () { ul.removeChild(li); };
+  ul.insertBefore(li, document.getElementById('fsearch' + suffix).parentNode);
+}
+function clearfollowers(suffix) {
+  var ul = document.getElementById('ui-users' + suffix);
+  var items = getElementsByClassName(ul, 'follower');
+  for (var i = items.length - 1; i >= 0; i--) {
+    ul.removeChild(items[i]);
+  }
+}
+"))
+        Return xjscript.Value
+    End Function
 
 End Class

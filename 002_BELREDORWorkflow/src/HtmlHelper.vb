@@ -452,9 +452,9 @@ background-color: #0d71bb !important;
         ' The colours are read from Template at call time, so the result reflects the settings
         ' only as they were at the moment of the call. TEMPLATE_COLOR_INDEX must be a valid first
         ' index of TEMPLATE_COLORS. Column 0 holds the colour used for the page background.
-        Dim themeColor As String = Modcommon.FromColor(Template.TEMPLATE_COLORS(Template.TEMPLATE_COLOR_INDEX, 0))
-        Dim headerForeColor As String = Modcommon.FromColor(Template.HEADER_FORE_COLOR)
-        Dim leftMenuColor As String = Modcommon.FromColor(Template.LEFT_MENU_COLOR)
+        Dim themeColor As String = OM.Common.Modcommon.FromColor(Template.TEMPLATE_COLORS(Template.TEMPLATE_COLOR_INDEX, 0))
+        Dim headerForeColor As String = OM.Common.Modcommon.FromColor(Template.HEADER_FORE_COLOR)
+        Dim leftMenuColor As String = OM.Common.Modcommon.FromColor(Template.LEFT_MENU_COLOR)
         ' The embedded expressions are inserted as text and unescaped again by Value, so each
         ' colour string appears in the CSS exactly as FromColor returned it.
         Dim fn = <style>
@@ -860,9 +860,9 @@ z-index: 0;
     ''' their background. This is what hides the timeline line behind them.
     ''' </summary>
     Public Shared Function GetAddThemeCSS() As String
-        Dim themeColor As String = Modcommon.FromColor(Template.TEMPLATE_COLORS(Template.TEMPLATE_COLOR_INDEX, 0))
-        Dim headerForeColor As String = Modcommon.FromColor(Template.HEADER_FORE_COLOR)
-        Dim leftMenuColor As String = Modcommon.FromColor(Template.LEFT_MENU_COLOR)
+        Dim themeColor As String = OM.Common.Modcommon.FromColor(Template.TEMPLATE_COLORS(Template.TEMPLATE_COLOR_INDEX, 0))
+        Dim headerForeColor As String = OM.Common.Modcommon.FromColor(Template.HEADER_FORE_COLOR)
+        Dim leftMenuColor As String = OM.Common.Modcommon.FromColor(Template.LEFT_MENU_COLOR)
         Dim fn = <style>
 body.dark-theme{
 background:<%= themeColor %>;
@@ -917,6 +917,33 @@ border-color:#3c3c3c;
 }
 </style>
         Return fn.Value()
+    End Function
+
+    ''' <summary>Bootstrap 4 (the page's class names: form-inline, ml-2, float-right...), shipped in Scripts.</summary>
+    Public Shared Function GetBootstrapCSS() As String
+        Return ReadScript("bootstrap.min.css")
+    End Function
+
+    ''' <summary>The rome date and time picker's own styles, shipped in Scripts.</summary>
+    Public Shared Function GetRomeCss() As String
+        Return ReadScript("rome.min.css")
+    End Function
+
+    ''' <summary>The pickers' colours in the dark theme; added with the page's theme sheet.</summary>
+    Public Shared Function GetRomeDarkThemeCss() As String
+        If Not Template.IS_DARK_THEME Then Return String.Empty
+        Return String.Format(".rd-container{{background-color:{0};color:{1};border-color:{2};}}" & vbCrLf &
+                             ".rd-time-selected,.rd-day-selected,.rd-time-option:hover,.rd-day-body:hover{{background-color:{2};color:{1};}}" & vbCrLf &
+                             ".rd-day-prev-month,.rd-day-next-month,.rd-day-disabled{{color:{3};}}",
+                             OM.Common.Modcommon.FromColor(Template.BACKGROUND_COLOR), OM.Common.Modcommon.FromColor(Template.FORE_COLOR),
+                             OM.Common.Modcommon.FromColor(Template.ACTIVE_BORDER_COLOR), OM.Common.Modcommon.FromColor(Template.EDIT_BORDER_COLOR))
+    End Function
+
+    ''' <summary>A file of Scripts, embedded in the plug-in under its own name.</summary>
+    Private Shared Function ReadScript(fileName As String) As String
+        Using stream = GetType(HtmlHelper).Assembly.GetManifestResourceStream(fileName), reader As New IO.StreamReader(stream)
+            Return reader.ReadToEnd()
+        End Using
     End Function
 
 End Class

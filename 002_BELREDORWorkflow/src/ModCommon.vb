@@ -1,9 +1,9 @@
 Imports System.Globalization
 Imports Newtonsoft.Json
-Imports BELREDOR.Plugin
-Imports BELREDOR.Common
-Imports BELREDOR.User
-Imports BELREDOR.OMDB
+Imports OM.Plugin
+Imports OM.Common
+Imports OM.User
+Imports OM.OMDB
 
 Module ModCommon
     Public PLUGIN_HOST As IPluginHost

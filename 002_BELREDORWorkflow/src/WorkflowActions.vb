@@ -1,11 +1,11 @@
 Imports System.Text
 Imports System.Threading
 Imports Newtonsoft.Json
-Imports BELREDOR.Common
-Imports BELREDOR.Plugin
-Imports BELREDOR.User
-Imports BELREDOR.Packet.protocol.client
-Imports BELREDOR.Packet.protocol
+Imports OM.Common
+Imports OM.Plugin
+Imports OM.User
+Imports OM.Packet.protocol.client
+Imports OM.Packet.protocol
 
 Public Class WorkflowActions
 
@@ -155,7 +155,7 @@ Public Class WorkflowActions
             msg.Type = CType(4, MessageType)
             ' A fresh id is generated unless the caller supplies one, and the response is matched
             ' against that id.
-            If String.IsNullOrEmpty(messageID) Then messageID = BELREDOR.Plugin.Func.GetUniqueAlphaNumericID()
+            If String.IsNullOrEmpty(messageID) Then messageID = OM.Common.Func.GetUniqueAlphaNumericID()
             msg.Id = messageID
             msg.SetAttribute("mt", 5)
             ' 148 is the same cmd value that ProcessMessage routes to ProcessSyncWorkflow for
@@ -433,8 +433,8 @@ Public Class WorkflowActions
         Try
             Dim workflowList As New List(Of OTWorkflowArgs)
             Dim workflowInfo As OTWorkflowArgs
-            For Each workflow In workflows
-                workflowInfo = ParseSingleWorkflow(workflow)
+            For Each wf In workflows
+                workflowInfo = ParseSingleWorkflow(wf)
                 workflowList.Add(workflowInfo)
             Next
 
@@ -484,7 +484,7 @@ Public Class WorkflowActions
             Dim error_message As String = String.Empty
             ' The success attribute passed in is overwritten here; only the "success" field in the
             ' body decides the result.
-            isSuccess = BELREDOR.Common.Func.CStrToBoolean(successMessage)
+            isSuccess = OM.Common.Func.CStrToBoolean(successMessage)
             If (Not isSuccess) Then error_message = TaskActions.GetVal(workflowResponse, "message")
             WorkflowEventHandlers.RaiseTestApiWorkflowResult(isSuccess, error_message)
         Catch err As Exception
@@ -508,7 +508,7 @@ Public Class WorkflowActions
                 startDate = GetConvertedDates(calSettings, CShort(repeat), startDate)
             End If
 
-            scheduleText.Append(BELREDOR.Plugin.Func.ConvertExpandDisplayLeaveDate(startDate.Date, isLightDisplay))
+            scheduleText.Append(OM.Common.Func.ConvertExpandDisplayLeaveDate(startDate.Date, isLightDisplay))
             ' A time is shown only when it is not exactly midnight.
             If (startDate.Hour > 0 OrElse startDate.Minute > 0) Then scheduleText.AppendFormat(" at {0}", TaskActions.DisplayRomeTimeFormat(startDate))
 

@@ -246,6 +246,39 @@ Public Class WorkflowList
         End Try
     End Function
 
+    ''' <summary>
+    ''' Theme, sync status, add and delete replies, synced rows (My tab), the All tab's rows and
+    ''' the page's right click.
+    ''' </summary>
+    Private Sub AddHandlers()
+        Try
+            AddHandler Template.OnThemeChange, AddressOf OnThemeChange
+            AddHandler WorkflowEventHandlers.UpdateSyncStatus, AddressOf OnUpdateSyncStatus
+            AddHandler WorkflowEventHandlers.AddResponse, AddressOf OnAddResponse
+            AddHandler WorkflowEventHandlers.DeletedWorkflows, AddressOf OnDeletedWorkflows
+            AddHandler WorkflowEventHandlers.ReloadWorkflows, AddressOf AddWorkflows
+            AddHandler WorkflowEventHandlers.LoadAllUserWorkflows, AddressOf OnLoadAllUserWorkflowsFromServer
+            _htmlDocument = CType(webWorkflow.Document.DomDocument, mshtml.IHTMLDocument2)
+            AddHandler CType(_htmlDocument, mshtml.HTMLDocumentEvents2_Event).onmousedown, AddressOf WebBrowser_mousedown
+        Catch ex As Exception
+            Func.LogData(ex)
+        End Try
+    End Sub
+
+    Private Sub RemoveHandlers()
+        Try
+            RemoveHandler Template.OnThemeChange, AddressOf OnThemeChange
+            RemoveHandler WorkflowEventHandlers.UpdateSyncStatus, AddressOf OnUpdateSyncStatus
+            RemoveHandler WorkflowEventHandlers.AddResponse, AddressOf OnAddResponse
+            RemoveHandler WorkflowEventHandlers.DeletedWorkflows, AddressOf OnDeletedWorkflows
+            RemoveHandler WorkflowEventHandlers.ReloadWorkflows, AddressOf AddWorkflows
+            RemoveHandler WorkflowEventHandlers.LoadAllUserWorkflows, AddressOf OnLoadAllUserWorkflowsFromServer
+            If _htmlDocument IsNot Nothing Then RemoveHandler CType(_htmlDocument, mshtml.HTMLDocumentEvents2_Event).onmousedown, AddressOf WebBrowser_mousedown
+        Catch ex As Exception
+            Func.LogData(ex)
+        End Try
+    End Sub
+
     Private Sub OnThemeChange()
         Try
             ' Events can still arrive after the form is disposed. The handlers are detached on the

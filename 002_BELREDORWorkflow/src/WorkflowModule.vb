@@ -1,6 +1,6 @@
 Imports System.Globalization
 Imports Newtonsoft.Json
-Imports BELREDOR.Packet.protocol
+Imports OM.Packet.protocol
 
 ''' <summary>
 ''' Plug-in entry point; every host callback logs its own exceptions instead of letting them reach

@@ -1,7 +1,7 @@
 Imports System.Windows.Forms
-Imports BELREDOR.Common
-Imports BELREDOR.Plugin
-Imports BELREDOR.User
+Imports OM.Common
+Imports OM.Plugin
+Imports OM.User
 
 ''' <summary>
 ''' Exposed to COM so the workflow HTML pages can call these public members from script. Every

@@ -47,7 +47,7 @@ Partial Friend NotInheritable Class Actions
 
             If Not String.IsNullOrEmpty(sourceFrom) Then m.SetAttribute("sourcefrom", sourceFrom)
 
-            Dim log = PrivoRio.Modcommon.OMLOGDB.GetLogMessage(PrivoRio.Modcommon.OMLOGDB.CTableName(createdTime), 0, hash)
+            Dim log = OM.Common.Modcommon.OMLOGDB.GetLogMessage(OM.Common.Modcommon.OMLOGDB.CTableName(createdTime), 0, hash)
             ' A positive RemoteServerID adds the remote server id and the sender's display name.
             If log IsNot Nothing AndAlso log.RemoteServerID > 0 Then
                 m.SetAttribute("rsid", log.RemoteServerID.Value)
@@ -60,7 +60,7 @@ Partial Friend NotInheritable Class Actions
 
 
         Catch ex As Exception
-            Common.Func.LogData("*** Error in SendLateFileRequest:  ", ex)
+            OM.Common.Func.LogData("*** Error in SendLateFileRequest:  ", ex)
         End Try
     End Sub
 
@@ -105,7 +105,7 @@ Partial Friend NotInheritable Class Actions
 
 
         Catch ex As Exception
-            Common.Func.LogData("*** Error in SendLateFileRequest: ", ex)
+            OM.Common.Func.LogData("*** Error in SendLateFileRequest: ", ex)
         End Try
     End Sub
 
@@ -162,7 +162,7 @@ Partial Friend NotInheritable Class Actions
                     ' Base names over 50 characters carry a postfix so the transfer can match the
                     ' trimmed name.
                     If IO.Path.GetFileNameWithoutExtension(fileName).Length > 50 Then
-                        postFix = Common.Func.GetPostAppendOfTrimFileName(fileName)
+                        postFix = OM.Common.Func.GetPostAppendOfTrimFileName(fileName)
                     End If
                 End If
             Else
@@ -183,12 +183,12 @@ Partial Friend NotInheritable Class Actions
                         ' through its JSON details, using that file's hash and the table for its
                         ' own date.
                         If String.IsNullOrEmpty(filesAttachedPath) Then
-                            Dim jsonData = PrivoRio.HtmlHelper.GetJsonReplyMessageDetails(msg.Message)
+                            Dim jsonData = OM.Common.HtmlHelper.GetJsonReplyMessageDetails(msg.Message)
                             Dim msgid As String = body
-                            Dim tblNameCTable = PrivoRio.Modcommon.OMLOGDB.CTableName(dt)
+                            Dim tblNameCTable = OM.Common.Modcommon.OMLOGDB.CTableName(dt)
                             If jsonData IsNot Nothing Then
                                 msgid = jsonData.FileHash
-                                tblNameCTable = PrivoRio.Modcommon.OMLOGDB.CTableName(OM.Common.Modcommon.ConvertDateString(jsonData.Date))
+                                tblNameCTable = OM.Common.Modcommon.OMLOGDB.CTableName(OM.Common.Modcommon.ConvertDateString(jsonData.Date))
                             End If
 
                             msg = OMLOGDB.GetLogMessage(tblNameCTable, senderID, msgid)
@@ -224,7 +224,7 @@ Partial Friend NotInheritable Class Actions
             ' it.
             If canSend AndAlso Not isPlugin AndAlso Not isRidAttr Then
                 If IsFileSmallerThanSent(attachedFile, msg.FileSize) Then
-                    Common.Func.LogData(String.Format("DownloadFile skipped, file is smaller than sent ({0}): {1}", msg.FileSize, attachedFile))
+                    OM.Common.Func.LogData(String.Format("DownloadFile skipped, file is smaller than sent ({0}): {1}", msg.FileSize, attachedFile))
                     canSend = False
                 End If
             End If
@@ -280,7 +280,7 @@ Partial Friend NotInheritable Class Actions
                 SendDownloadFileResponse(m.To, m.From, hash, result, pluginID, body, fileName, dt, mailtype, sessionID, chatroomKey)
             End If
         Catch ex As Exception
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 
@@ -298,7 +298,7 @@ Partial Friend NotInheritable Class Actions
             If actualBytes < 0 Then Return False
             Return actualBytes < expectedBytes
         Catch ex As Exception
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
         Return False
     End Function
@@ -360,8 +360,8 @@ Partial Friend NotInheritable Class Actions
             ofpath = IO.Path.GetFileName(filePath).ToLower
             nameCounted = RegexHelper.CountFileName(ofpath)
             ofname = GetOldReducedFile(ofpath).ToLower
-            fname = Common.Func.GetTrimFileName(ofpath).ToLower
-            validName = Common.Func.GetTrimFileName(ofpath, x).ToLower
+            fname = OM.Common.Func.GetTrimFileName(ofpath).ToLower
+            validName = OM.Common.Func.GetTrimFileName(ofpath, x).ToLower
 
             If ofpath.Equals(fileName) OrElse nameCounterCount.Equals(ofpath) OrElse ofname = fileName OrElse fname = fileName OrElse validName = fileName OrElse nameCounted = nameCounterCount Then
                 result = True : validFilePath = filePath
@@ -434,7 +434,7 @@ Partial Friend NotInheritable Class Actions
 
 
         Catch ex As Exception
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 
@@ -522,7 +522,7 @@ Partial Friend NotInheritable Class Actions
             End If
 
         Catch ex As Exception
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 
@@ -545,7 +545,7 @@ Partial Friend NotInheritable Class Actions
             OM.User.UserServices.RaiseEvent_OnStatusChange(OM.User.UserServices.GetCurrentUser())
 
         Catch ex As Exception
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 #End Region
@@ -562,7 +562,7 @@ Partial Friend NotInheritable Class Actions
                 CType(Util.MailForms.Item(key), OM.Plugin.Details).RaiseDoggleSpellCheck()
             Next
         Catch ex As Exception
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 
@@ -576,7 +576,7 @@ Partial Friend NotInheritable Class Actions
             message.SetAttribute("cmd", CommandType.GroupChat)
             ExClient.Client().Send(message)
         Catch ex As Exception
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 
@@ -618,7 +618,7 @@ Partial Friend NotInheritable Class Actions
             Next
 
         Catch ex As Exception
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 
@@ -648,7 +648,7 @@ Partial Friend NotInheritable Class Actions
             ExClient.Client().Send(presence)
 
         Catch ex As Exception
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 End Class

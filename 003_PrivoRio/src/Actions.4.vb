@@ -2,7 +2,6 @@ Imports System.Collections.Generic
 Imports System.Linq
 Imports System.Xml.Linq
 Imports OM
-Imports System.Windows.Forms
 Imports OM.Packet
 Imports OM.Packet.protocol.client
 Imports OM.SQL
@@ -459,7 +458,7 @@ Partial Friend NotInheritable Class Actions
                     Case MessageType.Chat, MessageType.Offline
                         ' For Chat and Offline, the typer is found by user id from the message
                         ' key.
-                        Dim typingUser As OM.User.User = OM.User.UserCollection.GetUser(UserID(details.Key))
+                        Dim typingUser As OM.User.UserInfo = OM.User.UserCollection.GetUser(UserID(details.Key))
 
                         ' Our own typing, sent from another session, is not shown.
                         If UserID(msg.From) = ExClient.Client().UserId Then Exit Sub

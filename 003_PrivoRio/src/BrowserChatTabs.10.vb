@@ -19,7 +19,7 @@ Partial Public Class BrowserChatTabs
     ''' or hides their loading indicators. A key of '' selects the view-log path, where the element
     ''' is looked up by lastmessageid alone through document.getElementById.
     ''' </summary>
-    Public Function GetTopLoadImageJS() As String
+    Public Function GetTopLoadImageJS() As String Implements IChatTabs.GetTopLoadImageJS
         ' The script calls getelementbyquery, getgalleryelementbyquery and getElementsByClassName,
         ' so the page must define them before any of these functions run. Element ids use fixed
         ' prefixes: 'overlay_' + key for the chat body, 'gallery_' + key for the gallery and 'e_'
@@ -241,7 +241,7 @@ function hideloadimage(key) {
     ''' <summary>
     ''' A Nothing xArg does nothing. Script errors are logged, not thrown.
     ''' </summary>
-    Public Sub ScrollToBottom(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs)
+    Public Sub ScrollToBottom(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs) Implements IChatTabs.ScrollToBottom
         Try
             If xArg Is Nothing Then
             Else
@@ -256,7 +256,7 @@ function hideloadimage(key) {
     ''' <summary>
     ''' Any failure here, including a Nothing xArg, is only logged.
     ''' </summary>
-    Public Sub ScrollToTop(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs)
+    Public Sub ScrollToTop(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs) Implements IChatTabs.ScrollToTop
         Try
             cForm.webChat.Document.InvokeScript("scrolltotop", New String() {String.Format("cb_{0}", xArg.Key)})
         Catch ex As Exception
@@ -268,7 +268,7 @@ function hideloadimage(key) {
     ''' Returns an empty Rectangle when the arg, the document or the element is missing, and also
     ''' after a logged exception.
     ''' </summary>
-    Public Function GetBodyScrollRectangle(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs) As Rectangle
+    Public Function GetBodyScrollRectangle(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs) As Rectangle Implements IChatTabs.GetBodyScrollRectangle
         Try
             Dim bElement As HtmlElement, scrollRectangle As Rectangle
             If xArg IsNot Nothing _
@@ -288,7 +288,7 @@ function hideloadimage(key) {
     ''' No Try here, so a Nothing xArg or document raises to the caller. A missing element gives an
     ''' empty Rectangle.
     ''' </summary>
-    Public Function GetBodyClientRectangle(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs) As Rectangle
+    Public Function GetBodyClientRectangle(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs) As Rectangle Implements IChatTabs.GetBodyClientRectangle
         Dim bElement As HtmlElement = cForm.webChat.Document.GetElementById(String.Format("cb_{0}", xArg.Key))
         If bElement IsNot Nothing Then
             GetBodyClientRectangle = bElement.ClientRectangle
@@ -299,7 +299,7 @@ function hideloadimage(key) {
         Me.IBROWSER_WINDOW_VIEW.CloseChat(cForm, xArg, isEscape, False)
     End Sub
 
-    Public Sub AddControlsHandler(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs)
+    Public Sub AddControlsHandler(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs) Implements IChatTabs.AddControlsHandler
     End Sub
 
     ''' <summary>
@@ -323,7 +323,7 @@ function hideloadimage(key) {
     ''' <summary>
     ''' Same check by bare key. An empty or Nothing key returns False.
     ''' </summary>
-    Public Function IsActiveChatKey(ByVal key As String) As Boolean
+    Public Function IsActiveChatKey(ByVal key As String) As Boolean Implements IChatTabs.IsActiveChatKey
         Try
             Dim cForm As ChatMaster
             If String.IsNullOrEmpty(key) Then
@@ -338,7 +338,7 @@ function hideloadimage(key) {
         End Try
     End Function
 
-    Public Function IsTabExists() As Boolean
+    Public Function IsTabExists() As Boolean Implements IChatTabs.IsTabExists
         Return BrowserChatCollection.GetChatsCount() > 0
     End Function
 
@@ -346,7 +346,7 @@ function hideloadimage(key) {
     ''' The update runs later on the chat form's thread through BeginInvoke, so the caller does not
     ''' wait for it. Nothing is queued when no chat is open.
     ''' </summary>
-    Public Sub SetChatRoomPhotoOnChat(ByVal roomkey As String, ByVal img As Image, ByVal path As String)
+    Public Sub SetChatRoomPhotoOnChat(ByVal roomkey As String, ByVal img As Image, ByVal path As String) Implements IChatTabs.SetChatRoomPhotoOnChat
         Try
             Dim bchats As BrowserChat() = BrowserChatCollection.GetChats()
             If bchats Is Nothing OrElse bchats.Count = 0 Then
@@ -383,7 +383,7 @@ function hideloadimage(key) {
     ''' Runs on the chat form's thread through BeginInvoke. The script key is "u_" plus the id, so
     ''' user 42 becomes "u_42" with photo file "Image_42.jpg".
     ''' </summary>
-    Public Sub SetUserPhotoOnChat(ByVal userID As Int32, ByVal img As Image)
+    Public Sub SetUserPhotoOnChat(ByVal userID As Int32, ByVal img As Image) Implements IChatTabs.SetUserPhotoOnChat
         Try
             Dim bchats As BrowserChat() = BrowserChatCollection.GetChats()
             If bchats Is Nothing OrElse bchats.Count = 0 Then
@@ -422,7 +422,7 @@ function hideloadimage(key) {
     ''' <summary>
     ''' Returns an empty string when no chat form exists.
     ''' </summary>
-    Public Function GetActiveChatKey() As String
+    Public Function GetActiveChatKey() As String Implements IChatTabs.GetActiveChatKey
         Try
             Dim chatKey As String = String.Empty
             Dim cf As ChatMaster = GetChatForm()
@@ -435,7 +435,7 @@ function hideloadimage(key) {
         End Try
     End Function
 
-    Public Sub ChangeToInActiveTabColor(ByVal key As String)
+    Public Sub ChangeToInActiveTabColor(ByVal key As String) Implements IChatTabs.ChangeToInActiveTabColor
         Try
             ' Option Strict is off, so the 0 is converted and reaches the script as the string
             ' "0".
@@ -598,7 +598,7 @@ function hideloadimage(key) {
     ''' The chat list is copied before ClearAll empties the collection. The copy is what gets
     ''' reopened, each chat as its own window.
     ''' </summary>
-    Public Sub ReloadSeparateChildForms()
+    Public Sub ReloadSeparateChildForms() Implements IChatTabs.ReloadSeparateChildForms
         Try
             Dim chats As BrowserChat() = BrowserChatCollection.GetChats()
             Dim chatRoom As ChatRoom
@@ -638,7 +638,7 @@ function hideloadimage(key) {
     ''' <summary>
     ''' Same as ReloadSeparateChildForms, except that the plugin panel is emptied first.
     ''' </summary>
-    Public Sub LoadSeparateChildForms()
+    Public Sub LoadSeparateChildForms() Implements IChatTabs.LoadSeparateChildForms
         Try
             Dim chats As BrowserChat() = BrowserChatCollection.GetChats()
             Dim chatRoom As ChatRoom
@@ -681,7 +681,7 @@ function hideloadimage(key) {
     ''' The chat list is copied before ClearAll, and every chat is reopened as a tab in its original
     ''' order.
     ''' </summary>
-    Public Sub LoadTabbedChildForms()
+    Public Sub LoadTabbedChildForms() Implements IChatTabs.LoadTabbedChildForms
         Try
             Dim chats As BrowserChat() = BrowserChatCollection.GetChats()
             If chats IsNot Nothing AndAlso chats.Count > 0 Then
@@ -723,7 +723,7 @@ function hideloadimage(key) {
         End Try
     End Sub
 
-    Public Sub RefreshActivePluginAfterViewSwitch()
+    Public Sub RefreshActivePluginAfterViewSwitch() Implements IChatTabs.RefreshActivePluginAfterViewSwitch
         Try
             ToDoIntervalTask.Add("RefreshActivePluginViewSwitch", AddressOf DoRefreshActivePluginAfterViewSwitch, 1)
         Catch ex As Exception
@@ -771,7 +771,7 @@ function hideloadimage(key) {
     ''' Same reopening as LoadTabbedChildForms, except that plugins always go through OpenPlugin and
     ''' no plugin refresh is queued afterwards.
     ''' </summary>
-    Public Sub ReloadTabbedChildForms()
+    Public Sub ReloadTabbedChildForms() Implements IChatTabs.ReloadTabbedChildForms
         Try
             Dim chats As BrowserChat() = BrowserChatCollection.GetChats()
             If chats IsNot Nothing AndAlso chats.Count > 0 Then

@@ -73,7 +73,7 @@ Partial Public Class BrowserChatTabs
         End Try
     End Sub
 
-    Public Sub SetRecentOpenedChatUsers()
+    Public Sub SetRecentOpenedChatUsers() Implements IChatTabs.SetRecentOpenedChatUsers
         Try
             Dim bArray = BrowserChatCollection.GetChats()
 
@@ -149,7 +149,7 @@ Partial Public Class BrowserChatTabs
         End Try
     End Sub
 
-    Public Sub UpdateAckIcon(cForm As ChatMaster, xArg As ExtendsChatArgs)
+    Public Sub UpdateAckIcon(cForm As ChatMaster, xArg As ExtendsChatArgs) Implements IChatTabs.UpdateAckIcon
         Try
             ' The receipt icon is shown when the key is in the unread acknowledgement
             ' collection.
@@ -164,7 +164,7 @@ Partial Public Class BrowserChatTabs
         UpdateAckIcon(cForm, xArg)
     End Sub
 
-    Public Sub ChangeChatKey(u As LUser, newJKey As OM.Packet.Jid)
+    Public Sub ChangeChatKey(u As LUser, newJKey As OM.Packet.Jid) Implements IChatTabs.ChangeChatKey
         Try
             Dim oldKey = u.Key
             Dim newKey = newJKey.Bare
@@ -231,7 +231,7 @@ Partial Public Class BrowserChatTabs
         End Try
     End Function
 
-    Public Sub RemoveBrowserChatCollection(chatKey As String)
+    Public Sub RemoveBrowserChatCollection(chatKey As String) Implements IChatTabs.RemoveBrowserChatCollection
         Try
             BrowserChatCollection.Remove(chatKey)
         Catch ex As Exception
@@ -284,7 +284,7 @@ Partial Public Class BrowserChatTabs
         End Try
     End Function
 
-    Public Function GetDivCount(cForm As ChatMaster, xArg As ExtendsChatArgs) As Short
+    Public Function GetDivCount(cForm As ChatMaster, xArg As ExtendsChatArgs) As Short Implements IChatTabs.GetDivCount
         Try
             ' The script result is converted to Short. If the call throws, 0 is returned after
             ' logging.
@@ -294,7 +294,7 @@ Partial Public Class BrowserChatTabs
         End Try
     End Function
 
-    Public Function GetDivElementByIndex(cForm As ChatMaster, xArg As ExtendsChatArgs, indx As Short) As HtmlElement
+    Public Function GetDivElementByIndex(cForm As ChatMaster, xArg As ExtendsChatArgs, indx As Short) As HtmlElement Implements IChatTabs.GetDivElementByIndex
         Try
             ' The script returns the element's id rather than the element, so it is then
             ' looked up by id. An index with no div gives Nothing.
@@ -308,7 +308,7 @@ Partial Public Class BrowserChatTabs
         End Try
     End Function
 
-    Public Function GetClassNameDivCount(cForm As ChatMaster, xArg As ExtendsChatArgs, className As String) As Short
+    Public Function GetClassNameDivCount(cForm As ChatMaster, xArg As ExtendsChatArgs, className As String) As Short Implements IChatTabs.GetClassNameDivCount
         Try
             Return cForm.webChat.Document.InvokeScript("getclassnamedivcount", {xArg.Key, className})
         Catch ex As Exception
@@ -316,7 +316,7 @@ Partial Public Class BrowserChatTabs
         End Try
     End Function
 
-    Public Function GetClassNameDivElementByIndex(cForm As ChatMaster, xArg As ExtendsChatArgs, className As String, indx As Short) As HtmlElement
+    Public Function GetClassNameDivElementByIndex(cForm As ChatMaster, xArg As ExtendsChatArgs, className As String, indx As Short) As HtmlElement Implements IChatTabs.GetClassNameDivElementByIndex
         Try
             ' Works like GetDivElementByIndex, restricted to divs of the given class.
             Dim divID As String = cForm.webChat.Document.InvokeScript("getclassnamediv", {xArg.Key, className, CStr(indx)})
@@ -337,7 +337,7 @@ Partial Public Class BrowserChatTabs
         End Try
     End Function
 
-    Public Function GetGalleryDocumentBody(cForm As ChatMaster, xArg As ExtendsChatArgs) As HtmlElement
+    Public Function GetGalleryDocumentBody(cForm As ChatMaster, xArg As ExtendsChatArgs) As HtmlElement Implements IChatTabs.GetGalleryDocumentBody
         Try
             Return cForm.webChat.Document.GetElementById(String.Format("gallery_{0}", xArg.Key))
         Catch ex As Exception
@@ -345,15 +345,15 @@ Partial Public Class BrowserChatTabs
         End Try
     End Function
 
-    Public Function GetCompactViewWebTabCSS() As String
+    Public Function GetCompactViewWebTabCSS() As String Implements IChatTabs.GetCompactViewWebTabCSS
         Return IBROWSER_WINDOW_VIEW.GetCompactViewWebTabCSS()
     End Function
 
-    Public Function GetBubbleViewWebTabCSS() As String
+    Public Function GetBubbleViewWebTabCSS() As String Implements IChatTabs.GetBubbleViewWebTabCSS
         Return IBROWSER_WINDOW_VIEW.GetBubbleViewWebTabCSS()
     End Function
 
-    Public Sub ShowDetailForm(cForm As ChatMaster, xArg As ExtendsChatArgs)
+    Public Sub ShowDetailForm(cForm As ChatMaster, xArg As ExtendsChatArgs) Implements IChatTabs.ShowDetailForm
         Try
         Catch ex As Exception
             Func.LogData(ex)
@@ -577,7 +577,7 @@ Partial Public Class BrowserChatTabs
         IBROWSER_WINDOW_VIEW.EditDetailScreen(oldKey, frm)
     End Sub
 
-    Public Function GetTabPagesCount() As Short
+    Public Function GetTabPagesCount() As Short Implements IChatTabs.GetTabPagesCount
         ' This counts every collection entry, plugins included.
         Return BrowserChatCollection.GetChatsCount()
     End Function

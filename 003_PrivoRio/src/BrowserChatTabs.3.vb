@@ -8,7 +8,7 @@ Partial Public Class BrowserChatTabs
     ''' are appended. Every call embeds all icons again, because nothing here is cached between
     ''' calls.
     ''' </summary>
-    Public Function GetChatTabsCSS() As String
+    Public Function GetChatTabsCSS() As String Implements IChatTabs.GetChatTabsCSS
         ' This path goes inside url("...") in the .new-message rule, so it must not contain a
         ' double quote. The other icons below sit inside single quotes instead.
         Dim notificationImg As String = HtmlHelper.EmbedImageToSourcePath(My.Resources.message_notification, "message_notification.gif")

@@ -12,7 +12,7 @@ Partial Public Class BrowserChatTabs
     ''' On any exception it logs and returns Nothing, because the function ends without a Return, so
     ''' callers must accept a null string.
     ''' </summary>
-    Public Function GetOverlayCSS() As String
+    Public Function GetOverlayCSS() As String Implements IChatTabs.GetOverlayCSS
 
         Try
 

@@ -4,7 +4,6 @@ Imports OM.Packet.protocol
 Imports OM.Packet.protocol.client
 Imports OM.OMDB.DTO
 Imports OM.User
-Imports System.Windows.Forms
 
 
 Partial Public Class BrowserChatTabs
@@ -15,7 +14,7 @@ Partial Public Class BrowserChatTabs
     ''' user chats get a status class. Plugin chats and user chats with no ToUser add nothing. Any
     ''' exception is logged and not rethrown.
     ''' </summary>
-    Public Sub AddWebChatTab(cMaster As ChatMaster, xArg As ExtendsChatArgs, isActive As Boolean)
+    Public Sub AddWebChatTab(cMaster As ChatMaster, xArg As ExtendsChatArgs, isActive As Boolean) Implements IChatTabs.AddWebChatTab
         Dim addUserIDs As String
         Dim removeUserIDs As String
         Dim memberJSArray As Int16
@@ -99,7 +98,7 @@ Partial Public Class BrowserChatTabs
 
 #Region "Web Browser Common Handlers and Events"
 
-    Public Sub AppendHtml(cMaster As ChatMaster, key As String, msg As String)
+    Public Sub AppendHtml(cMaster As ChatMaster, key As String, msg As String) Implements IChatTabs.AppendHtml
         Try
             ' These append helpers skip the call once the form's browser is disposed, rather than
             ' let the script call fail.
@@ -110,7 +109,7 @@ Partial Public Class BrowserChatTabs
         End Try
     End Sub
 
-    Public Sub AppendGalleryHtml(cMaster As ChatMaster, key As String, msg As String)
+    Public Sub AppendGalleryHtml(cMaster As ChatMaster, key As String, msg As String) Implements IChatTabs.AppendGalleryHtml
         Try
             If cMaster.IsWebBrowserDisposed(True) Then Return
             cMaster.webChat.Document.InvokeScript("appendgalleryhtml", {key, msg})
@@ -119,7 +118,7 @@ Partial Public Class BrowserChatTabs
         End Try
     End Sub
 
-    Public Sub AppendGalleryHtmlEnd(cMaster As ChatMaster, key As String, msg As String)
+    Public Sub AppendGalleryHtmlEnd(cMaster As ChatMaster, key As String, msg As String) Implements IChatTabs.AppendGalleryHtmlEnd
         Try
             If cMaster.IsWebBrowserDisposed(True) Then Return
             cMaster.webChat.Document.InvokeScript("appendgalleryhtmlend", {key, msg})
@@ -128,10 +127,10 @@ Partial Public Class BrowserChatTabs
         End Try
     End Sub
 
-    Public Sub ShowHidePhoto(cMaster As ChatMaster)
+    Public Sub ShowHidePhoto(cMaster As ChatMaster) Implements IChatTabs.ShowHidePhoto
     End Sub
 
-    Public Sub ClearBody(cMaster As ChatMaster, xArg As ExtendsChatArgs)
+    Public Sub ClearBody(cMaster As ChatMaster, xArg As ExtendsChatArgs) Implements IChatTabs.ClearBody
         Try
             If cMaster.IsWebBrowserDisposed(True) Then Return
             cMaster.webChat.Document.InvokeScript("clearbody", {xArg.Key})
@@ -140,7 +139,7 @@ Partial Public Class BrowserChatTabs
         End Try
     End Sub
 
-    Public Sub GalleryClearBody(cMaster As ChatMaster, xArg As ExtendsChatArgs)
+    Public Sub GalleryClearBody(cMaster As ChatMaster, xArg As ExtendsChatArgs) Implements IChatTabs.GalleryClearBody
         Try
             If cMaster.IsWebBrowserDisposed(True) Then Return
             cMaster.webChat.Document.InvokeScript("galleryclearbody", {xArg.Key})
@@ -149,7 +148,7 @@ Partial Public Class BrowserChatTabs
         End Try
     End Sub
 
-    Public Sub InsertTopLoadingImage(cMaster As ChatMaster, key As String, img As String)
+    Public Sub InsertTopLoadingImage(cMaster As ChatMaster, key As String, img As String) Implements IChatTabs.InsertTopLoadingImage
         Try
 
 
@@ -160,7 +159,7 @@ Partial Public Class BrowserChatTabs
         End Try
     End Sub
 
-    Public Sub InsertHtml(cMaster As ChatMaster, key As String, msg As String)
+    Public Sub InsertHtml(cMaster As ChatMaster, key As String, msg As String) Implements IChatTabs.InsertHtml
         Try
             cMaster.webChat.Document.InvokeScript("inserthtml", {key, msg})
         Catch ex As Exception
@@ -168,7 +167,7 @@ Partial Public Class BrowserChatTabs
         End Try
     End Sub
 
-    Public Sub InsertGalleryHtml(cMaster As ChatMaster, key As String, msg As String)
+    Public Sub InsertGalleryHtml(cMaster As ChatMaster, key As String, msg As String) Implements IChatTabs.InsertGalleryHtml
         Try
             cMaster.webChat.Document.InvokeScript("insertgalleryhtml", {key, msg})
         Catch ex As Exception
@@ -182,7 +181,7 @@ Partial Public Class BrowserChatTabs
     ''' Opens or focuses the one-to-one chat with U and returns its form. The search arguments make
     ''' the chat jump to a stored message. Returns Nothing if an exception is logged.
     ''' </summary>
-    Public Function OpenChatWindow(U As LUser, Optional isOpen As Boolean = True, Optional isBlink As Boolean = False, Optional SearchMessageDate As String = "", Optional SearchMessageId As String = "", Optional SearchMessage As String = "") As ChatMaster
+    Public Function OpenChatWindow(U As LUser, Optional isOpen As Boolean = True, Optional isBlink As Boolean = False, Optional SearchMessageDate As String = "", Optional SearchMessageId As String = "", Optional SearchMessage As String = "") As ChatMaster Implements IChatTabs.OpenChatWindow
         Try
             Dim ch As BrowserChat = BrowserChatCollection.GetChat(U.Key)
             Dim isNewChat As Boolean
@@ -319,7 +318,7 @@ Partial Public Class BrowserChatTabs
     ''' blinks instead of becoming active. Returns Nothing when U is Nothing or an exception is
     ''' logged.
     ''' </summary>
-    Public Function OpenChatWindow(U As LUser, msg As Message, Optional isNewChat As Boolean = True, Optional isTryToChat As Boolean = False, Optional autoSend As Boolean = False, Optional Open As Boolean = False, Optional Notes As Boolean = False, Optional AlertOnStatus As Boolean = False, Optional isBlink As Boolean = False) As ChatMaster
+    Public Function OpenChatWindow(U As LUser, msg As Message, Optional isNewChat As Boolean = True, Optional isTryToChat As Boolean = False, Optional autoSend As Boolean = False, Optional Open As Boolean = False, Optional Notes As Boolean = False, Optional AlertOnStatus As Boolean = False, Optional isBlink As Boolean = False) As ChatMaster Implements IChatTabs.OpenChatWindow
         Try
             If U Is Nothing Then
                 OpenChatWindow = Nothing : Exit Function
@@ -428,7 +427,7 @@ Partial Public Class BrowserChatTabs
     ''' </summary>
     Public Function OpenChatRoom(cRoom As ChatRoom, Optional msg As Message = Nothing, Optional isBlinkWindow As Boolean = False,
                                  Optional isOpen As Boolean = False, Optional SearchMessageDate As String = "",
-                                 Optional SearchMessageId As String = "", Optional SearchMessage As String = "", Optional noScrolling As Boolean = False) As ChatMaster
+                                 Optional SearchMessageId As String = "", Optional SearchMessage As String = "", Optional noScrolling As Boolean = False) As ChatMaster Implements IChatTabs.OpenChatRoom
         Try
 
 
@@ -570,7 +569,7 @@ Partial Public Class BrowserChatTabs
                                     amOwner, isRSSingleChat, 0)
     End Function
 
-    Public Function OpenGroupChat(roomK As Jid, toUserKeys As Jid(), msg As Message, Optional amOwner As Boolean = False) As ChatMaster
+    Public Function OpenGroupChat(roomK As Jid, toUserKeys As Jid(), msg As Message, Optional amOwner As Boolean = False) As ChatMaster Implements IChatTabs.OpenGroupChat
         Try
             ' The room is opened first so its form and args exist before users are invited. msg is
             ' sent after all invites.

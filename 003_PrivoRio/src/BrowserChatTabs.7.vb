@@ -303,11 +303,11 @@ Partial Public Class BrowserChatTabs
         End Try
     End Sub
 
-    Public Sub ClearWebChat()
+    Public Sub ClearWebChat() Implements IChatTabs.ClearWebChat
         IBROWSER_WINDOW_VIEW.ClearWebChat()
     End Sub
 
-    Public Function GetGalleryFirstMessageDiv(ByVal cMaster As ChatMaster, ByVal xArg As ExtendsChatArgs) As HtmlElement
+    Public Function GetGalleryFirstMessageDiv(ByVal cMaster As ChatMaster, ByVal xArg As ExtendsChatArgs) As HtmlElement Implements IChatTabs.GetGalleryFirstMessageDiv
         Try
             Dim BODY As HtmlElement = Modcommon.ICHAT_TABS.GetGalleryDocumentBody(cMaster, xArg)
             Dim eleList As HtmlElementCollection
@@ -332,7 +332,7 @@ Partial Public Class BrowserChatTabs
         Return Nothing
     End Function
 
-    Public Function GetFirstMessageDiv(ByVal cMaster As ChatMaster, ByVal xArg As ExtendsChatArgs) As HtmlElement
+    Public Function GetFirstMessageDiv(ByVal cMaster As ChatMaster, ByVal xArg As ExtendsChatArgs) As HtmlElement Implements IChatTabs.GetFirstMessageDiv
         Try
             Dim BODY As HtmlElement = Modcommon.ICHAT_TABS.GetDocumentBody(cMaster, xArg)
             Dim eleList As HtmlElementCollection
@@ -460,14 +460,14 @@ Partial Public Class BrowserChatTabs
         End Try
 
     End Function
-    Public Function GetExtendsArg(ByVal cKey As String) As ExtendsChatArgs
+    Public Function GetExtendsArg(ByVal cKey As String) As ExtendsChatArgs Implements IChatTabs.GetExtendsArg
         Dim cMaster As ChatMaster = Modcommon.GetChatForm(cKey)
         Return GetExtendsArg(cMaster, cKey)
     End Function
     Public Sub RemoveFormFromCollection(ByVal cMaster As ChatMaster, ByVal xArg As ExtendsChatArgs) Implements IChatTabs.RemoveFormFromCollection
         IBROWSER_WINDOW_VIEW.RemoveFormFromCollection(cMaster, xArg)
     End Sub
-    Public Sub ChatRoomUserStatusChange(ByVal cMaster As ChatMaster, ByVal xArg As ExtendsChatArgs, ByVal u As OM.User.UserInfo)
+    Public Sub ChatRoomUserStatusChange(ByVal cMaster As ChatMaster, ByVal xArg As ExtendsChatArgs, ByVal u As OM.User.UserInfo) Implements IChatTabs.ChatRoomUserStatusChange
         Try
             BrowserHelper.ChangeUserStatus(cMaster, u, OM.User.UserStatus.None, Nothing)
 
@@ -489,7 +489,7 @@ Partial Public Class BrowserChatTabs
             OM.Common.Func.LogData(ex)
         End Try
     End Sub
-    Public Sub InviteVideoforGC(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs, ByVal toUserKey As Jid)
+    Public Sub InviteVideoforGC(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs, ByVal toUserKey As Jid) Implements IChatTabs.InviteVideoforGC
         Try
             Dim x As New protocol.client.Message
             ' A voice invitation takes precedence, and video is sent only when the voice tag is
@@ -534,7 +534,7 @@ Partial Public Class BrowserChatTabs
             OM.Common.Func.LogData(ex)
         End Try
     End Sub
-    Public Sub ProcessPresence(cForm As ChatMaster, xArg As ExtendsChatArgs, pres As protocol.client.Presence)
+    Public Sub ProcessPresence(cForm As ChatMaster, xArg As ExtendsChatArgs, pres As protocol.client.Presence) Implements IChatTabs.ProcessPresence
         Try
             Dim j As Jid = pres.From
             Dim handle As String = j.Bare

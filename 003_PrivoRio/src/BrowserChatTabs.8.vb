@@ -67,7 +67,7 @@ Partial Public Class BrowserChatTabs
     ''' Adds only names not yet listed on the page, so a repeated list adds no rows and stores
     ''' nothing twice. The owner is matched by display name, and ownerID 0 marks no one.
     ''' </summary>
-    Public Sub ProcessGroupChatUsers(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs, aUsers As String(), Optional ownerID As Int64 = 0, Optional isRSSingleChat As Boolean = False, Optional remoteServerID As Int64 = 0)
+    Public Sub ProcessGroupChatUsers(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs, aUsers As String(), Optional ownerID As Int64 = 0, Optional isRSSingleChat As Boolean = False, Optional remoteServerID As Int64 = 0) Implements IChatTabs.ProcessGroupChatUsers
         Try
             Dim GCUser As New Generic.List(Of GroupChatUser)
             Dim userInfo As LUser
@@ -126,7 +126,7 @@ Partial Public Class BrowserChatTabs
         End Try
     End Sub
 
-    Public Sub ProcessGroupChatUsers(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs, ByVal m As Message)
+    Public Sub ProcessGroupChatUsers(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs, ByVal m As Message) Implements IChatTabs.ProcessGroupChatUsers
         Try
             Dim ownerID As Int64
             Dim isRSSingleChat As Boolean, remoteServerID As Int64
@@ -157,7 +157,7 @@ Partial Public Class BrowserChatTabs
         End Try
     End Sub
 
-    Public Sub ChangeGroupChatTitle(cForm As ChatMaster, xArg As ExtendsChatArgs)
+    Public Sub ChangeGroupChatTitle(cForm As ChatMaster, xArg As ExtendsChatArgs) Implements IChatTabs.ChangeGroupChatTitle
         Try
             ' Only ad-hoc group chats get a generated title. Rooms and plugin chats keep
             ' theirs. A remote-server single chat uses the other member's name, and an empty
@@ -182,7 +182,7 @@ Partial Public Class BrowserChatTabs
     ''' <summary>
     ''' Returns Nothing when building fails. The error is logged.
     ''' </summary>
-    Public Function CreateTitle(cForm As ChatMaster, xArg As ExtendsChatArgs, count As Integer) As String
+    Public Function CreateTitle(cForm As ChatMaster, xArg As ExtendsChatArgs, count As Integer) As String Implements IChatTabs.CreateTitle
         Dim rs As String
         Try
             rs = BrowserHelper.CreateTitle(GetGroupChatUsers(cForm, xArg), count)
@@ -194,7 +194,7 @@ Partial Public Class BrowserChatTabs
 
 #End Region
 
-    Public Sub GroupChatFormClosed(cForm As ChatMaster, xArg As ExtendsChatArgs)
+    Public Sub GroupChatFormClosed(cForm As ChatMaster, xArg As ExtendsChatArgs) Implements IChatTabs.GroupChatFormClosed
         Try
             If xArg.Key Is Nothing Then
                 Exit Sub
@@ -289,7 +289,7 @@ Partial Public Class BrowserChatTabs
     End Sub
 
     'Disable send message
-    Public Sub GroupChatDisableSend(cForm As ChatMaster, xArg As ExtendsChatArgs)
+    Public Sub GroupChatDisableSend(cForm As ChatMaster, xArg As ExtendsChatArgs) Implements IChatTabs.GroupChatDisableSend
         Try
             ' Early exit covers: no arg, an inactive tab in the default view, or a plugin chat
             ' not yet exited. Both inner branches enable the box. None of them disables it. A
@@ -415,14 +415,14 @@ Partial Public Class BrowserChatTabs
     ''' <summary>
     ''' There is no Try here. A missing document or a conversion error reaches the caller.
     ''' </summary>
-    Public Function CheckBodyChat(cForm As ChatMaster, chatkey As String) As Boolean
+    Public Function CheckBodyChat(cForm As ChatMaster, chatkey As String) As Boolean Implements IChatTabs.CheckBodyChat
         Return cForm.webChat.Document.InvokeScript("checkbodychat", {chatkey})
     End Function
 
     ''' <summary>
     ''' Returns -1 when the form or arg is missing, or when the script fails.
     ''' </summary>
-    Public Function FindGroupUserIndex(cForm As ChatMaster, xArg As ExtendsChatArgs, name As String) As Integer
+    Public Function FindGroupUserIndex(cForm As ChatMaster, xArg As ExtendsChatArgs, name As String) As Integer Implements IChatTabs.FindGroupUserIndex
         Try
             If Not xArg Is Nothing AndAlso Not cForm Is Nothing Then
                 Return cForm.webChat.Document.InvokeScript("finduserrowingroup", {xArg.Key, StringHelper.EscapeSingleQuotesOnly(name)})
@@ -441,7 +441,7 @@ Partial Public Class BrowserChatTabs
     ''' shown. Example: Right 1200, ctlW 200, panel 300 wide gives X = 690. Errors are
     ''' swallowed, and the point set so far is returned (0,0 by default).
     ''' </summary>
-    Public Function GetChatToolLocation(cForm As ChatMaster, xArg As ExtendsChatArgs, ctlW As Short, ctlH As Short) As Point
+    Public Function GetChatToolLocation(cForm As ChatMaster, xArg As ExtendsChatArgs, ctlW As Short, ctlH As Short) As Point Implements IChatTabs.GetChatToolLocation
         Dim p As New Point
         Try
             p.X = cForm.Right - ctlW - 10
@@ -464,12 +464,12 @@ Partial Public Class BrowserChatTabs
         Return p
     End Function
 
-    Public Sub ShowHistoryMenu(cForm As ChatMaster, xArg As ExtendsChatArgs)
+    Public Sub ShowHistoryMenu(cForm As ChatMaster, xArg As ExtendsChatArgs) Implements IChatTabs.ShowHistoryMenu
         IBROWSER_WINDOW_VIEW.ShowHistoryMenu(cForm, xArg)
     End Sub
 
     'Show AddMenu.
-    Public Sub ShowAddUserMenu(cForm As ChatMaster, xArg As ExtendsChatArgs)
+    Public Sub ShowAddUserMenu(cForm As ChatMaster, xArg As ExtendsChatArgs) Implements IChatTabs.ShowAddUserMenu
         Try
             Dim UL As System.Windows.Forms.HtmlElement = cForm.webChat.Document.GetElementById("cti_" & xArg.Key)
             If UL Is Nothing Then Exit Sub
@@ -490,7 +490,7 @@ Partial Public Class BrowserChatTabs
     End Sub
 
     'Adduser for chatroom
-    Public Sub AddChatRoomUsers(cForm As ChatMaster, xArg As ExtendsChatArgs)
+    Public Sub AddChatRoomUsers(cForm As ChatMaster, xArg As ExtendsChatArgs) Implements IChatTabs.AddChatRoomUsers
         ' The whole member list is rebuilt from the database through clearaddgroupuser.
         ' showadduser must come after GetGroupUsersHtml, because ShowManage is set while that
         ' HTML is built. When ChatRoomID is 0, V and H stay Nothing.

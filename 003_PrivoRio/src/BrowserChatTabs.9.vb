@@ -2,10 +2,10 @@ Imports OM.Common
 Imports OM.OMDB.DTO
 
 Partial Public Class BrowserChatTabs
-	Inherits IChatTabs
+	Implements IChatTabs
 
 	'Browser & Tab Related Methods
-	Public Overrides Sub AddChatRoomUser(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs, ByVal U As LUser, Optional ByVal role As String = "", Optional ByVal rowIndex As Integer = -1)
+	Public Sub AddChatRoomUser(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs, ByVal U As LUser, Optional ByVal role As String = "", Optional ByVal rowIndex As Integer = -1) Implements IChatTabs.AddChatRoomUser
 		Try
 			' Members added here are always added as non-owners, under U.Name.
 			AddUserInGroup(cForm, xArg, U, U.Name, False)
@@ -14,21 +14,21 @@ Partial Public Class BrowserChatTabs
 		End Try
 	End Sub
 
-	Public Overrides Sub SetTotalMembers(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs)
+	Public Sub SetTotalMembers(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs) Implements IChatTabs.SetTotalMembers
 		Try
 		Catch ex As Exception
 			OM.Common.Func.LogData(ex)
 		End Try
 	End Sub
 
-	Public Overrides Sub ChangeUserNameList(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs)
+	Public Sub ChangeUserNameList(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs) Implements IChatTabs.ChangeUserNameList
 		Try
 		Catch ex As Exception
 			OM.Common.Func.LogData(ex)
 		End Try
 	End Sub
 
-	Public Overrides Sub ChangeNotificationImage(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs)
+	Public Sub ChangeNotificationImage(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs) Implements IChatTabs.ChangeNotificationImage
 		Try
 			Dim onsrc = HtmlHelper.EmbedImageToSourcePath(GetResourceImage("Notifyon2", "Notifyon3"), GetTemplateValue("Notifyon2.png", "Notifyon3.png"))
 			Dim offsrc = HtmlHelper.EmbedImageToSourcePath(GetResourceImage("Notifyoff2", "Notifyoff3"), GetTemplateValue("Notifyoff2.png", "Notifyoff3.png"))
@@ -54,7 +54,7 @@ Partial Public Class BrowserChatTabs
 		End Try
 	End Sub
 
-	Public Overrides Sub ChangeSnoozeImage(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs)
+	Public Sub ChangeSnoozeImage(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs) Implements IChatTabs.ChangeSnoozeImage
 		Try
 
 			Dim onsrc = HtmlHelper.EmbedImageToSourcePath(GetResourceImage("snooze_16", "snooze_16_2"), GetTemplateValue("snooze_16_11.png", "snooze_16_12.png"))
@@ -75,7 +75,7 @@ Partial Public Class BrowserChatTabs
 	End Sub
 
 
-	Public Overrides Sub ChangeGroupChatNotification(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs, ByVal val As Boolean, Optional ByVal sendToServer As Boolean = True)
+	Public Sub ChangeGroupChatNotification(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs, ByVal val As Boolean, Optional ByVal sendToServer As Boolean = True) Implements IChatTabs.ChangeGroupChatNotification
 		Try
 			' The shared group-chat state is updated first because the image and alert text below
 			' read xArg.IsNotification.
@@ -93,7 +93,7 @@ Partial Public Class BrowserChatTabs
 		End Try
 	End Sub
 
-	Public Overrides Sub ChangeGroupChatSnooze(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs, ByVal val As Boolean, Optional ByVal sendToServer As Boolean = True)
+	Public Sub ChangeGroupChatSnooze(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs, ByVal val As Boolean, Optional ByVal sendToServer As Boolean = True) Implements IChatTabs.ChangeGroupChatSnooze
 		Try
 			' The flag is set before the snooze collection and image are updated, since both read
 			' it.
@@ -118,7 +118,7 @@ Partial Public Class BrowserChatTabs
 		End Try
 	End Sub
 
-	Public Overrides Sub GroupChatExit(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs)
+	Public Sub GroupChatExit(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs) Implements IChatTabs.GroupChatExit
 		Try
 			' The exit is recorded in the log database before leaving and closing the tab, so it
 			' is kept even if a later step throws.
@@ -133,11 +133,11 @@ Partial Public Class BrowserChatTabs
 	''' <summary>
 	''' this function is not used currently. written to remind me, that this ability of leaving chatroom will never exist in om web, because there is no chatroom loggedoutuser available for web
 	''' </summary>
-	Public Overrides Sub RemoveUser(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs, Optional ByVal rindex As Integer = -1)
+	Public Sub RemoveUser(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs, Optional ByVal rindex As Integer = -1) Implements IChatTabs.RemoveUser
 	End Sub
 
 	'Use for Group chat or ChatRoom
-	Public Overrides Function CheckChatIsEmpty(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs) As Boolean
+	Public Function CheckChatIsEmpty(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs) As Boolean Implements IChatTabs.CheckChatIsEmpty
 		Try
 			Dim elem = cForm.webChat.Document.GetElementById(String.Format("overlay_{0}", xArg.Key))
 			If elem IsNot Nothing Then
@@ -150,14 +150,14 @@ Partial Public Class BrowserChatTabs
 		End Try
 	End Function
 
-	Public Overrides Sub ChangeBGColor(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs, ByVal clr As Color)
+	Public Sub ChangeBGColor(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs, ByVal clr As Color) Implements IChatTabs.ChangeBGColor
 	End Sub
 
-	Public Overrides Function GetGroupUserCount(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs) As Integer
+	Public Function GetGroupUserCount(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs) As Integer Implements IChatTabs.GetGroupUserCount
 		Return GetUserCountInGroup(cForm, xArg)
 	End Function
 
-	Public Overrides Sub UserJoinedVideoChat(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs, ByVal name As String)
+	Public Sub UserJoinedVideoChat(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs, ByVal name As String) Implements IChatTabs.UserJoinedVideoChat
 		Try
 			Dim s1 = HtmlHelper.EmbedImageToSourcePath(My.Resources.video_chat_small5, "video_chat_small5.png")
 			Dim s2 = HtmlHelper.EmbedImageToSourcePath(My.Resources.video_10_small, "video_chat_small10.png")
@@ -168,7 +168,7 @@ Partial Public Class BrowserChatTabs
 		End Try
 	End Sub
 
-	Public Overrides Sub UserJoinedVoiceChat(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs, ByVal name As String)
+	Public Sub UserJoinedVoiceChat(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs, ByVal name As String) Implements IChatTabs.UserJoinedVoiceChat
 		Try
 			Dim s1 = HtmlHelper.EmbedImageToSourcePath(My.Resources.voice_chat_small5, "voice_chat_small5.png")
 			Dim s2 = HtmlHelper.EmbedImageToSourcePath(My.Resources.voice_chat_small10, "voice_chat_small100.png")
@@ -179,7 +179,7 @@ Partial Public Class BrowserChatTabs
 		End Try
 	End Sub
 
-	Public Overrides Sub UserLeftVoicechat(ByVal cForm As ChatMaster, xArg As ExtendsChatArgs, ByVal name As String)
+	Public Sub UserLeftVoicechat(ByVal cForm As ChatMaster, xArg As ExtendsChatArgs, ByVal name As String) Implements IChatTabs.UserLeftVoicechat
 		Dim s1, s2 As String
 		Try
 			' Member status icons exist only in group chats and chat rooms, so one-to-one chats
@@ -213,7 +213,7 @@ Partial Public Class BrowserChatTabs
 		End Try
 	End Sub
 
-	Public Overrides Sub UserLeftVideochat(ByVal cForm As ChatMaster, xArg As ExtendsChatArgs, ByVal name As String)
+	Public Sub UserLeftVideochat(ByVal cForm As ChatMaster, xArg As ExtendsChatArgs, ByVal name As String) Implements IChatTabs.UserLeftVideochat
 		Dim s1, s2 As String
 		Try
 			If (Not xArg.IsGroupChat AndAlso Not xArg.IsChatRoom) Then
@@ -242,7 +242,7 @@ Partial Public Class BrowserChatTabs
 		End Try
 	End Sub
 
-	Public Overrides Sub AddCallRequsers(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs)
+	Public Sub AddCallRequsers(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs) Implements IChatTabs.AddCallRequsers
 		Try
 			xArg.CallRequsers.Clear()
 			Dim uarray = GetGroupChatUsers(cForm, xArg)
@@ -258,7 +258,7 @@ Partial Public Class BrowserChatTabs
 		End Try
 	End Sub
 
-	Public Overrides Sub RemoveVoiceChatIcon(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs)
+	Public Sub RemoveVoiceChatIcon(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs) Implements IChatTabs.RemoveVoiceChatIcon
 		Try
 			If (Not xArg.IsGroupChat AndAlso Not xArg.IsChatRoom) Then
 				Return
@@ -280,7 +280,7 @@ Partial Public Class BrowserChatTabs
 	''' Returns False when the page has no member list, when nothing could be listed, or on an
 	''' exception. The server call is still made when both lists are empty.
 	''' </summary>
-	Public Overrides Function SendGroupChatUsers(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs, Optional ByVal groupChatUsers As System.Collections.Generic.List(Of OM.OMDB.DTO.GroupChatUser) = Nothing) As Boolean
+	Public Function SendGroupChatUsers(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs, Optional ByVal groupChatUsers As System.Collections.Generic.List(Of OM.OMDB.DTO.GroupChatUser) = Nothing) As Boolean Implements IChatTabs.SendGroupChatUsers
 		Dim uname As String
 		Dim ownerID As Long
 		Try
@@ -363,10 +363,10 @@ Partial Public Class BrowserChatTabs
 		End Try
 	End Function
 
-	Public Overrides Sub AddUserToGrid(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs, ByVal displayName As String)
+	Public Sub AddUserToGrid(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs, ByVal displayName As String) Implements IChatTabs.AddUserToGrid
 	End Sub
 
-	Public Overrides Sub CloseChatRoomForm(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs)
+	Public Sub CloseChatRoomForm(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs) Implements IChatTabs.CloseChatRoomForm
 		Try
 			IBROWSER_WINDOW_VIEW.CloseChat(cForm, xArg, False, False)
 		Catch ex As Exception
@@ -374,7 +374,7 @@ Partial Public Class BrowserChatTabs
 		End Try
 	End Sub
 
-	Public Overrides Sub ChangeCurrentUserStatusInGroupChat()
+	Public Sub ChangeCurrentUserStatusInGroupChat() Implements IChatTabs.ChangeCurrentUserStatusInGroupChat
 		IBROWSER_WINDOW_VIEW.ChangeCurrentUserStatusInGroupChat()
 	End Sub
 
@@ -384,7 +384,7 @@ Partial Public Class BrowserChatTabs
 	''' is Nothing when the script returns nothing or throws, and ownerID stays unchanged when no
 	''' owner is found.
 	''' </summary>
-	Public Overrides Function GetGroupChatUsers(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs, Optional ByRef ownerID As Long = 0) As String()
+	Public Function GetGroupChatUsers(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs, Optional ByRef ownerID As Long = 0) As String() Implements IChatTabs.GetGroupChatUsers
 		Dim array As String()
 		Try
 			Dim groupChatUsers As String = CStr(cForm.webChat.Document.InvokeScript("getgroupchatusers", New String() {xArg.Key}))
@@ -408,7 +408,7 @@ Partial Public Class BrowserChatTabs
 		End Try
 	End Function
 
-	Public Overrides Sub ChangeChatTabStatus(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs, ByVal u As OM.User.UserInfo)
+	Public Sub ChangeChatTabStatus(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs, ByVal u As OM.User.UserInfo) Implements IChatTabs.ChangeChatTabStatus
 		Try
 			ChatRoomUserStatusChange(cForm, xArg, u)
 		Catch ex As Exception
@@ -416,7 +416,7 @@ Partial Public Class BrowserChatTabs
 		End Try
 	End Sub
 
-	Public Overrides Sub ChangeActiveTab(ByVal key As String, Optional ByVal arrange As Boolean = True, Optional ByVal arrowclick As Boolean = False)
+	Public Sub ChangeActiveTab(ByVal key As String, Optional ByVal arrange As Boolean = True, Optional ByVal arrowclick As Boolean = False) Implements IChatTabs.ChangeActiveTab
 		Try
 			Dim cForm = GetChatForm(key)
 
@@ -436,27 +436,27 @@ Partial Public Class BrowserChatTabs
 		End Try
 	End Sub
 
-	Public Overrides Sub AlertNewMessage(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs, ByVal msg As OM.Packet.protocol.client.Message, ByVal key As String, Optional ByVal isFile As Boolean = False)
+	Public Sub AlertNewMessage(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs, ByVal msg As OM.Packet.protocol.client.Message, ByVal key As String, Optional ByVal isFile As Boolean = False) Implements IChatTabs.AlertNewMessage
 		IBROWSER_WINDOW_VIEW.AlertNewMessage(cForm, xArg, msg, key, isFile)
 	End Sub
 
-	Public Overrides Function GetScrollJs() As String
+	Public Function GetScrollJs() As String Implements IChatTabs.GetScrollJs
 		Return OM.Common.ChatGuiHelper.GetScrollJs()
 	End Function
 
-	Public Overrides Function GetBodyScrollTop(cForm As ChatMaster, xArg As ExtendsChatArgs) As Long
+	Public Function GetBodyScrollTop(cForm As ChatMaster, xArg As ExtendsChatArgs) As Long Implements IChatTabs.GetBodyScrollTop
 		Return GetBodyScrollRectangle(cForm, xArg).Top
 	End Function
 
-	Public Overrides Function GetBodyScrollBottom(cForm As ChatMaster, xArg As ExtendsChatArgs) As Long
+	Public Function GetBodyScrollBottom(cForm As ChatMaster, xArg As ExtendsChatArgs) As Long Implements IChatTabs.GetBodyScrollBottom
 		Return GetBodyScrollRectangle(cForm, xArg).Bottom
 	End Function
 
-	Public Overrides Sub UpdateUnreadMessageToAllChats(ByVal messageIDs As System.Collections.Generic.List(Of String))
+	Public Sub UpdateUnreadMessageToAllChats(ByVal messageIDs As System.Collections.Generic.List(Of String)) Implements IChatTabs.UpdateUnreadMessageToAllChats
 		IBROWSER_WINDOW_VIEW.UpdateUnreadMessageToAllChats(messageIDs)
 	End Sub
 
-	Public Overrides Sub ScrollToElement(cForm As ChatMaster, xArg As ExtendsChatArgs, elem As System.Windows.Forms.HtmlElement, Optional ByVal increaseHeight As Short = 0)
+	Public Sub ScrollToElement(cForm As ChatMaster, xArg As ExtendsChatArgs, elem As System.Windows.Forms.HtmlElement, Optional ByVal increaseHeight As Short = 0) Implements IChatTabs.ScrollToElement
 		Try
 			' The scroll script is called only once the document has a body with elements, because
 			' calling into an unloaded page fails.
@@ -474,7 +474,7 @@ Partial Public Class BrowserChatTabs
 	''' happens only when position is 'fixed': with a total width of 800, min widths of 100 and a
 	''' splitter size of 5, xoffs is clamped to 100..695, and panel2 gets width 800 - xoffs.
 	''' </summary>
-	Public Overrides Function GetSplitPanelJS() As String
+	Public Function GetSplitPanelJS() As String Implements IChatTabs.GetSplitPanelJS
 		Dim strjs = <string><![CDATA[
        var splitter;// = document.getElementById('ginfo-splitter');
 function splitterinit(spt, p1, p2, ap1, ap2, ap3, orientation, position) {

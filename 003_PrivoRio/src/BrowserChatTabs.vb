@@ -13,7 +13,7 @@ Partial Public Class BrowserChatTabs
         Init()
     End Sub
 
-    Public Sub Init()
+    Public Sub Init() Implements IChatTabs.Init
         ' True picks the tabbed view, otherwise pop-up windows; calling Init again replaces
         ' the current view.
         If Modcommon.DEFAULTVIEW Then

@@ -15,7 +15,7 @@ Partial Public Class BubbleChatView
     Public Function GetGalleryHistoryChat(chatForm As ChatMaster, xArg As ExtendsChatArgs, sameUser As Boolean, chattime As DateTime, userID As Long, type As String,
                                    toName As String, fromName As String, Optional msg As String = "", Optional msgID As String = "", Optional filestr As String = "", Optional isUnread As Boolean = False, Optional isEdit? As Boolean = False, Optional isApiNotify? As Boolean = False, Optional apiColor As String = "", Optional apiTitle As String = "", Optional isDelivered? As Boolean = False, Optional isServerDelivered? As Boolean = False, Optional isVoicecall? As Boolean = False, Optional isGroupChatSubject As Boolean = False, Optional fileName As String = "", Optional isRightSideNotify As Boolean = False, Optional msgformat As String = "",
                                    Optional replyMessageID As String = "", Optional fileAttachedPath As String = "", Optional isAcknowledgement? As Boolean = False, Optional ackUsers As String = "", Optional isAcknowledged? As Boolean = False, Optional ByRef jMessage As JsonMessage = Nothing, Optional isPluginFile As Boolean = False,
-                                   Optional fileDescription As String = "", Optional isHtml As Boolean = False, Optional remoteServerID As Long = 0, Optional votedUsers As String = "") As String
+                                   Optional fileDescription As String = "", Optional isHtml As Boolean = False, Optional remoteServerID As Long = 0, Optional votedUsers As String = "") As String Implements IChatView.GetGalleryHistoryChat
         Dim RTLSideClass As Boolean
         Dim msgbuffer As String = String.Empty
         Dim finalText As String
@@ -393,20 +393,20 @@ Partial Public Class BubbleChatView
         Return GetNameHtml(displayName, dt, userColor, "")
     End Function
 
-    Public Function GetToUserDisplaynameHTML(displayName As String, dt As DateTime, Optional userColor As String = "") As String
+    Public Function GetToUserDisplaynameHTML(displayName As String, dt As DateTime, Optional userColor As String = "") As String Implements IChatView.GetToUserDisplaynameHTML
         Return GetNameHtml(displayName, dt, userColor, "")
     End Function
 
-    Public Function GetToUserDisplaynameHTML(myName As String, displayName As String, dt As DateTime, Optional userColor As String = "") As String
+    Public Function GetToUserDisplaynameHTML(myName As String, displayName As String, dt As DateTime, Optional userColor As String = "") As String Implements IChatView.GetToUserDisplaynameHTML
         Return GetNameHtml(myName, displayName, dt, userColor, "")
     End Function
 
-    Public Function GetVoiceMessage(content As String, receivedDate As DateTime) As String
+    Public Function GetVoiceMessage(content As String, receivedDate As DateTime) As String Implements IChatView.GetVoiceMessage
         ' The content is inserted without encoding and is also passed to GetCallImage.
         Return "<div class=""msg_alertstatus_main""><div class='radius_box'>" & GetCallImage(content) & "<span class=""msg_alertstatus"">" & content & "</span></div><div id=""newmsg""  class=""message-data-time alert_time"">" & ToFullDateTimeFormat(receivedDate) & "</div></div>"
     End Function
 
-    Public Function GetNotificationMessage(bgID As String, content As String, receivedDate As DateTime) As String
+    Public Function GetNotificationMessage(bgID As String, content As String, receivedDate As DateTime) As String Implements IChatView.GetNotificationMessage
         ' The id attribute is written only when bgID is given, so an empty bgID gives a div
         ' without an id.
         If Not String.IsNullOrEmpty(bgID) Then bgID = $"id='{bgID}'"

@@ -24,11 +24,11 @@ Partial Public Class BubbleChatView
         Return div + GetMessageHTML(Nothing, fromName, replyMessage + content + forwardMessage, messageID, "bullet" + editbullet + fileBullet, "", readImg, sameUser, dt, "", False, "", isstarredmsg, "", "", fileDescription, displayNameHtml, forwardimg, "", type, False, "", reactedUsers) + "</div>"
     End Function
 
-    Public Function GetViewlogGroupchatDisplayname(ByVal bgID As String, ByVal logo As String, ByVal users As String) As String
+    Public Function GetViewlogGroupchatDisplayname(ByVal bgID As String, ByVal logo As String, ByVal users As String) As String Implements IChatView.GetViewlogGroupchatDisplayname
         Return "<div id=""" + bgID + """><div  class=""logfromName"">" + logo + "   " + users + "</div></div><br />"
     End Function
 
-    Public Function GetViewlogGroupchatRightSideMessage(ByVal bgID As String, ByVal content As String, ByVal fromName As String, ByVal dt As Date) As String
+    Public Function GetViewlogGroupchatRightSideMessage(ByVal bgID As String, ByVal content As String, ByVal fromName As String, ByVal dt As Date) As String Implements IChatView.GetViewlogGroupchatRightSideMessage
         Return BrowserHelper.GetRightSideHtml(content, IsTaskMsg(content), dt, fromName, bgID)
     End Function
 

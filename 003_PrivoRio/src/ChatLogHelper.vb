@@ -68,7 +68,7 @@ Public Class ChatLogHelper
 #If DEBUG Then
             Throw
 #End If
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 
@@ -87,7 +87,7 @@ Public Class ChatLogHelper
         Try
             _aLastMessageID = Modcommon.OMLOGDB.GetLastMessageID(Modcommon.OFFLINE_FILE_LIST.ToArray)
         Catch ex As Exception
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 
@@ -95,7 +95,7 @@ Public Class ChatLogHelper
         Try
             _aLastMessageID = Nothing
         Catch ex As Exception
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 
@@ -116,7 +116,7 @@ Public Class ChatLogHelper
             If dtoUserLog.IsFile AndAlso dtoUserLog.ReplyMessageID = "5" AndAlso
                 String.IsNullOrEmpty(dtoUserLog.FilePath) AndAlso
                 Not Modcommon.OFFLINE_FILE_LIST.Contains(dtoUserLog.MessageID) AndAlso
-                DateDiff(DateInterval.Day, Common.Modcommon.ToDateTime(dtoUserLog.CreatedTime).Date, Now.Date) <= 7 AndAlso
+                DateDiff(DateInterval.Day, OM.Common.Modcommon.ToDateTime(dtoUserLog.CreatedTime).Date, Now.Date) <= 7 AndAlso
                 If(dtoUserLog.Type = "R", True, If(Not String.IsNullOrEmpty(dtoUserLog.GroupChatKey), False, dtoUserLog.UserID = ExClient.Client.UserId)) Then
 
                 ' The lock is needed because TakeAutoDownloadWorkflowFile uses the same list.
@@ -130,7 +130,7 @@ Public Class ChatLogHelper
 #If DEBUG Then
             Throw
 #End If
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 
@@ -147,7 +147,7 @@ Public Class ChatLogHelper
 #If DEBUG Then
             Throw
 #End If
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Function
 
@@ -159,7 +159,7 @@ Public Class ChatLogHelper
                 SaveMessage(m)
             End If
         Catch ex As Exception
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 
@@ -182,7 +182,7 @@ Public Class ChatLogHelper
                 SaveMessage(m)
             End If
         Catch ex As Exception
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 
@@ -200,7 +200,7 @@ Public Class ChatLogHelper
                 Return CShort(_elementQueue.Count)
             End If
         Catch ex As Exception
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Function
 
@@ -213,7 +213,7 @@ Public Class ChatLogHelper
             ' AddQueueAndCheck.
             _totLogs = Nothing
         Catch ex As Exception
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 
@@ -245,7 +245,7 @@ Public Class ChatLogHelper
         Try
             ProcessQueue()
         Catch ex As Exception
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 
@@ -255,7 +255,7 @@ Public Class ChatLogHelper
             ' fields without locks.
             ThreadPool.QueueUserWorkItem(AddressOf ProcessQueue)
         Catch ex As Exception
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 
@@ -448,7 +448,7 @@ Public Class ChatLogHelper
             _isDoneOpenChats = True
             ClearNewChats()
         Catch ex As Exception
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 
@@ -465,7 +465,7 @@ Public Class ChatLogHelper
                 Next
             End If
         Catch ex As Exception
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Function
 
@@ -496,7 +496,7 @@ Public Class ChatLogHelper
                 unSeenLogs.RemoveAll(Function(m) editMessageIDs.Contains(m.MessageID))
             End If
         Catch ex As Exception
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Function
 
@@ -523,7 +523,7 @@ Public Class ChatLogHelper
                 _serverDeletedMessageIDs = Nothing
             End If
         Catch ex As Exception
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 
@@ -537,7 +537,7 @@ Public Class ChatLogHelper
             Dim lastTbName As String = String.Empty
             Dim sb As New Text.StringBuilder
             For Each l In unSeenLogs
-                tbName = Modcommon.OMLOGDB.CTableName(Common.Modcommon.ToDateTime(l.CreatedTime))
+                tbName = Modcommon.OMLOGDB.CTableName(OM.Common.Modcommon.ToDateTime(l.CreatedTime))
 
                 If Not String.IsNullOrEmpty(lastTbName) AndAlso tbName <> lastTbName Then
                     sb.Remove(sb.Length - 1, 1)
@@ -554,7 +554,7 @@ Public Class ChatLogHelper
                 sb.Clear()
             End If
         Catch ex As Exception
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 
@@ -578,7 +578,7 @@ Public Class ChatLogHelper
             End If
             ClearValues()
         Catch ex As Exception
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 
@@ -604,7 +604,7 @@ Public Class ChatLogHelper
                 End If
             End If
         Catch ex As Exception
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 
@@ -731,7 +731,7 @@ Public Class ChatLogHelper
             End If
             ClearQueue()
         Catch ex As Exception
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 
@@ -751,7 +751,7 @@ Public Class ChatLogHelper
             End If
             OM.OMDB.SyncMessageLog.DeleteFile()
         Catch ex As Exception
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 
@@ -765,7 +765,7 @@ Public Class ChatLogHelper
 
             Modcommon.OMLOGDB.InsertUserLogTable(log.TableName, Actions.ParseLogToDTOLog(log))
         Catch ex As Exception
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 
@@ -793,7 +793,7 @@ Public Class ChatLogHelper
                 Return dtologIDs
             End If
         Catch ex As Exception
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Function
 
@@ -823,7 +823,7 @@ Public Class ChatLogHelper
                 _serverEmojiLogs.AddRange((From c In reactLogs Where missingReactMsgs.Contains(c.MessageID)).ToArray)
             End If
         Catch ex As Exception
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 
@@ -837,7 +837,7 @@ Public Class ChatLogHelper
                 _serverEmojiLogs.RemoveAll(Function(u) u.GroupChatKey = roomKey)
             End If
         Catch ex As Exception
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 
@@ -865,7 +865,7 @@ Public Class ChatLogHelper
             Next
             Return unDeletedLogs
         Catch ex As Exception
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Function
 
@@ -878,7 +878,7 @@ Public Class ChatLogHelper
             _userLogs.Add(uLog)
             _newLogAdded = True
         Catch ex As Exception
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 
@@ -895,7 +895,7 @@ Public Class ChatLogHelper
                 Return lst
             End If
         Catch ex As Exception
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Function
 
@@ -924,7 +924,7 @@ Public Class ChatLogHelper
                 ' messageCount includes deletion edits.
                 If dtologIDs IsNot Nothing AndAlso dtologIDs.Count > 0 Then
                     lastMessageID = dtologIDs(0).MessageID
-                    lastMessageDate = Common.Modcommon.ToDateTime(dtologIDs(0).CreatedTime)
+                    lastMessageDate = OM.Common.Modcommon.ToDateTime(dtologIDs(0).CreatedTime)
                     messageCount = dtologIDs.Count
                 End If
 
@@ -937,7 +937,7 @@ Public Class ChatLogHelper
                 Return dtologIDs
             End If
         Catch ex As Exception
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Function
 End Class

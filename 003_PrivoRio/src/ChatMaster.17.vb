@@ -5,7 +5,7 @@ Imports System.Timers
 Imports OM.Packet
 Imports OM.Packet.protocol
 Imports TheArtOfDev.HtmlRenderer.WinForms
-Imports PrivoRio.OM.Common.Modcommon
+Imports OM.Common.Modcommon
 Imports Eml
 Imports System.ComponentModel
 Imports PrivoRio.PrivoRio

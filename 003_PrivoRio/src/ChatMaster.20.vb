@@ -337,7 +337,7 @@ Partial Public Class ChatMaster
                     Else
                         hider = HideRDProView(key, True)
                     End If
-                    BELREDOR.RDPro.RdProSessions.Host(key).Start(xArg, allowControl)
+                    SendRDProOffer(xArg, BELREDOR.RDPro.RdProSessions.StartHost(key, allowControl), allowControl)
 
                     ShowRDProStatus(Modcommon.ChangeLanguageForText("Preparing your screen for sharing..."))
                 End Sub, _
@@ -604,7 +604,7 @@ Partial Public Class ChatMaster
                                        Dim peerStartedViewing As Boolean = _
                                            ((msg.HasAttribute("B") OrElse msg.HasAttribute("A")) AndAlso String.IsNullOrEmpty(msg.GetAttribute("F"))) OrElse _
                                            (msg.HasAttribute("C") AndAlso String.IsNullOrEmpty(msg.GetAttribute("F")) AndAlso RDProDirTag(xArg.Key, BELREDOR.RDPro.RdProRole.Host).Equals("H"c))
-                                       If peerStartedViewing AndAlso BELREDOR.RDPro.RdProSessions.IsHostActive(xArg.Key) Then
+                                       If peerStartedViewing AndAlso BELREDOR.RDPro.RdProSessions.IsHosting(xArg.Key) Then
                                            EndRDProCallingUi(xArg.Key)
                                        End If
                                        If BELREDOR.RDPro.RdProSessions.DispatchSignal(msg, xArg.Key) Then Exit Sub
@@ -631,7 +631,7 @@ Partial Public Class ChatMaster
                                            Dim reqDetailPre As String = msg.GetAttribute("FR")
                                            Dim devConsAt As String = If(BELREDOR.RDPro.RdProSessions.IsConnectionDeviceActive(xArg.Key), BELREDOR.RDPro.RdProSession.DevConsentPhasesCsv, "")
                                            Dim hostTagPre As String = RDProDirTag(xArg.Key, BELREDOR.RDPro.RdProRole.Host)
-                                           OM.Common.Func.LogData("OnRDProSignal GUARD for " & xArg.Key & ": C=" & If(String.IsNullOrEmpty(rejected), "none", rejected) & " F=" & If(String.IsNullOrEmpty(reqReason), "", reqReason) & " FR=" & If(String.IsNullOrEmpty(reqDetailPre), "", reqDetailPre) & " P=" & If(msg.HasAttribute("P"), "1", "") & " pending_connection=" & If(BELREDOR.RDPro.RdProSessions.IsPending(xArg.Key), "1", "") & " dev_consents=" & devConsAt & " req_hostTag=" & hostTagPre & " A_viewer_active=" & If(BELREDOR.RDPro.RdProSessions.IsViewerActive(xArg.Key), "1", "") & " B_ready_for_direct=" & If(BELREDOR.RDPro.RdProSessions.IsReadyForDirectConnection(xArg.Key), "1", ""))
+                                           OM.Common.Func.LogData("OnRDProSignal GUARD for " & xArg.Key & ": C=" & If(String.IsNullOrEmpty(rejected), "none", rejected) & " F=" & If(String.IsNullOrEmpty(reqReason), "", reqReason) & " FR=" & If(String.IsNullOrEmpty(reqDetailPre), "", reqDetailPre) & " P=" & If(msg.HasAttribute("P"), "1", "") & " pending_connection=" & If(BELREDOR.RDPro.RdProSessions.IsPending(xArg.Key), "1", "") & " dev_consents=" & devConsAt & " req_hostTag=" & hostTagPre & " A_viewer_active=" & If(BELREDOR.RDPro.RdProSessions.IsViewing(xArg.Key), "1", "") & " B_ready_for_direct=" & If(BELREDOR.RDPro.RdProSessions.IsReadyForDirectConnection(xArg.Key), "1", ""))
                                            ' A cancel while tagged H is always dropped. The inner
                                            ' check only adds a log line when a connection is being
                                            ' built.
@@ -720,13 +720,10 @@ Partial Public Class ChatMaster
                                                Dim rdProPort As Integer = 0
                                                ' An unparsable or missing port stays 0.
                                                Integer.TryParse(msg.GetAttribute("port"), rdProPort)
-                                               BELREDOR.RDPro.RdProSessions.StartAccess( _
-                                                   xArg.Key, _
-                                                   msg.GetAttribute("ip"), _
-                                                   rdProPort, _
-                                                   rdProPin, _
-                                                   msg.GetAttribute("fp"), msg.GetAttribute("cand"), _
-                                                   BuildRDProFields(msg))
+                                               StartRDProViewerConnect(xArg, New RdProPendingViewOffer() With {
+                                                   .Ip = msg.GetAttribute("ip"), .Port = rdProPort, .Pin = rdProPin,
+                                                   .Fingerprint = msg.GetAttribute("fp"), .Candidates = msg.GetAttribute("cand"),
+                                                   .AllowControl = msg.GetAttribute("B").Equals("1"), .Sender = sendername})
 
                                            End If
                                        ElseIf msg.HasAttribute("R") AndAlso msg.GetAttribute("R").Equals("1") AndAlso RDProDirTag(xArg.Key, BELREDOR.RDPro.RdProRole.Host).Equals("H"c) Then

@@ -96,6 +96,7 @@ Partial Public Class ChatMaster
 
 #End Region
 
+#If False Then ' repeats of members built from ChatMaster.26.vb
 #Region "Chatr_Master_tools"
 
     Public Sub DisplayChatToolIcons(xArg As ExtendsChatArgs, Optional addmuteicon As Boolean = False)
@@ -684,4 +685,5 @@ Partial Public Class ChatMaster
         End Try
     End Sub
 
+#End If
 End Class

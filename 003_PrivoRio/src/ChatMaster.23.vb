@@ -412,7 +412,7 @@ Partial Public Class ChatMaster
             Dim groupInfo As RdHostInfo = Nothing
             RunRDProInBackground("host.start (group share)",
                 Sub()
-                    groupInfo = RdProSessions.StartHostSession(roomKey)
+                    groupInfo = RdProSessions.StartGroupHost(roomKey, allowControl)
                 End Sub,
                 Sub()
                     ' By the time the start finishes, the user may have stopped this share or

@@ -209,7 +209,7 @@ Partial Public Class ChatMaster
             Dim offerGroup As String = group
             RunRDProInBackground("viewer.connect (group)",
                 Sub()
-                    RdProSessions.AttachViewer(offerGroup, rel, offerIp, offerPort, offerPin, viewOnly, viewerCandidates, offerHostName)
+                    RdProSessions.StartViewer(offerGroup, offerIp, offerPort, offerPin, viewOnly, viewerCandidates, isGroup:=True, windowTitle:=offerHostName)
                 End Sub,
                 Sub()
                     ' The viewer is watching the room's stream now.

@@ -275,7 +275,7 @@ Partial Public Class ChatMaster
     End Sub
 #End Region
 
-    Public Sub ChangeSealImage(ByVal xArg As OM.ExtendsChatArgs)
+    Public Sub ChangeSealImage(ByVal xArg As ExtendsChatArgs)
 
         Try
             ' picSeal belongs to the current send target, so other tabs' arguments are ignored.

@@ -16,9 +16,6 @@ Imports OM.Plugin
 Partial Public Class ChatMaster
     Inherits OM.Plugin.Details
 
-    Public Declare Sub mouse_event Lib "user32.dll" (
-        ByVal dwFlags As UInt32, ByVal dx As UInt32,
-       ByVal dy As UInt32, ByVal cButtons As UInt32, ByVal dwExtraInfo As UInt32)
 
 
     Private Sub InitSendBoxSlimScrollBar()

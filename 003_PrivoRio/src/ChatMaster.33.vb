@@ -41,12 +41,6 @@ Partial Public Class ChatMaster
         End Try
     End Sub
 
-    Private Declare Function CreateCaret Lib "user32.dll" _
-(ByVal hWnd As IntPtr, ByVal hBitmap As IntPtr, ByVal nWidth As Integer, ByVal nHeight As Integer) As Boolean
-
-    Private Declare Function ShowCaret Lib "user32.dll" _
-        (ByVal hWnd As IntPtr) As Boolean
-
 #Region "Gallery MenuEvents"
 
     Public Sub mnuallclick()

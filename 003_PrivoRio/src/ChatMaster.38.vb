@@ -350,7 +350,7 @@ Partial Public Class ChatMaster
 
             Dim video As RdProVideo = c.Video
             ThreadPool.QueueUserWorkItem(Sub()
-                                             Dim ok As Boolean = video.ConnectAndWait(c.Pin, callerCand, RdProVoice.Timeout)
+                                             Dim ok As Boolean = video.AddPeerCandidates(callerCand)
                                              If Not ok Then
                                                  P2PVideoLog("caller P2P failed key=" & xArg.Key & " reason=" & video.EndReason)
                                                  If Not c.LocalEnd Then c.Fallback()
@@ -423,9 +423,11 @@ Partial Public Class ChatMaster
             xArg.RDV = Nothing
 
             ThreadPool.QueueUserWorkItem(Sub()
-                                             Dim ok As Boolean = c.Video.ConnectHostAndWait(caller.Pin, caller.Candidates, RdProVoice.Timeout)
+                                             c.Video = RdProVideo.StartCallee(key, caller.Pin, caller.Candidates, opt)
+                                             Dim ok As Boolean = c.Video IsNot Nothing
+                                             If ok Then c.Video.Tag = c
                                              If Not ok Then
-                                                 P2PVideoLog("callee P2P failed key=" & key & " reason=" & c.Video.EndReason)
+                                                 P2PVideoLog("callee P2P failed key=" & key)
                                                  If Not c.LocalEnd Then c.Fallback()
                                              End If
                                          End Sub)

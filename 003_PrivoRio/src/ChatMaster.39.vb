@@ -449,7 +449,7 @@ Partial Public Class ChatMaster
             If _mvHooked Then Return
             _mvHooked = True
         End SyncLock
-        AddHandler BELREDOR.RDPro.RdProMobileVideo.MobileVideoEvent, AddressOf OnMobileVideoEvent
+        AddHandler BELREDOR.RDPro.RdProVideo.VideoEvent, AddressOf OnMobileVideoEvent
     End Sub
 
     Private Shared Function GetMobileVideo(key As String) As MobileVideoCall
@@ -473,8 +473,8 @@ Partial Public Class ChatMaster
         Return Nothing
     End Function
 
-    Private Shared Function MobileVideoOptionsFor(name As String) As BELREDOR.RDPro.RdProMobileVideoOptions
-        Dim opts As New BELREDOR.RDPro.RdProMobileVideoOptions()
+    Private Shared Function MobileVideoOptionsFor(name As String) As BELREDOR.RDPro.RdProVideoOptions
+        Dim opts As New BELREDOR.RDPro.RdProVideoOptions()
         Try
             ' An empty name gives the title "Video Call", otherwise "Video Call - " followed by
             ' the name.

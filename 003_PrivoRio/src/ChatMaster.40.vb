@@ -386,7 +386,7 @@ Public Partial Class ChatMaster : Inherits OM.Plugin.Details
         Public Pin As String
         Public Candidates As String
         Public CallerCandidates As String
-        Public Video As BELREDOR.RDPro.RdProMobileVideo
+        Public Video As BELREDOR.RDPro.RdProVideo
         Public Connected As Boolean
         Public LocalEnd As Boolean
         Public Accepted As Boolean
@@ -396,14 +396,14 @@ Public Partial Class ChatMaster : Inherits OM.Plugin.Details
     End Class
 
     ' One peer row in a peer-to-peer room video call.
-    Private NotInheritable Class P2PVideoRoomPeer
+    Friend NotInheritable Class P2PVideoRoomPeer
         Public Name As String
         Public Connected As Boolean
         Public WeOffered As Boolean
         Public Answered As Boolean
     End Class
 
-    Private NotInheritable Class P2PVideoRoomCall
+    Friend NotInheritable Class P2PVideoRoomCall
         Public Key As String          '  RoomVoiceCallKey registry key
         Public Channel As String      '  P2PVoiceChannelKey for this room
         Public RoomJid As Jid        '  focus/peer address (bare jid in a DM)

@@ -31,7 +31,7 @@ Partial Public Class ChatMaster
     End Function
     Public Shared Sub StartMobileVideoCall(key As String)
         Try
-            If Not RdProMobileVideo.Enabled Then Return
+            If Not RdProVideo.Enabled Then Return
             If String.IsNullOrEmpty(key) Then Return
             If Modcommon.VOICECALL OrElse Modcommon.VIDEOCALL OrElse Modcommon.CALLREQUEST Then
                 MobileVideoLog("start refused - a call is already active key=" & key)
@@ -116,7 +116,7 @@ Partial Public Class ChatMaster
     End Sub
     Private Shared Sub HandleMobileVideoCallOnUi(msg As OM.Packet.protocol.client.Message)
         Try
-            If Not RdProMobileVideo.Enabled Then Return
+            If Not RdProVideo.Enabled Then Return
             If msg Is Nothing OrElse msg.From Is Nothing OrElse msg.Type <> OM.Packet.protocol.client.MessageType.chat Then Return
             If Modcommon.UserID(msg.From) = ExClient.Client().UserId Then Return
             If msg.SelectSingleElement("delay") IsNot Nothing Then Return
@@ -205,18 +205,18 @@ Partial Public Class ChatMaster
     Private Shared Sub ShowMobileVideoIncoming(key As String, name As String, id As String)
         MobileVideoLog("incoming alert pending key=" & key & " id=" & id & " name=" & name)
     End Sub
-    Private Shared Sub OnMobileVideoEvent(sender As RdProMobileVideo, name As String, params As JObject)
+    Private Shared Sub OnMobileVideoEvent(sender As RdProVideo, name As String, params As JObject)
         Dim c = TryCast(sender.Tag, MobileVideoCall)
         If c Is Nothing Then Return
 
         Select Case name
-            Case "call.connected"
+            Case "vcall.connected"
                 MobileVideoLog("connected key=" & c.Key)
                 RunP2PVoiceOnUi(Sub() MarkMobileVideoConnected(c.Key))
-            Case "call.ended"
+            Case "vcall.ended"
                 Dim r = sender.EndReason, w = sender.Connected
                 RunP2PVoiceOnUi(Sub() OnMobileVideoEnded(c, r, w))
-            Case "call.muted"
+            Case "vcall.muted"
                 Dim muted = False
                 Try : If params IsNot Nothing AndAlso params("muted") IsNot Nothing Then muted = params("muted").ToObject(Of Boolean)()
                 Catch : End Try

@@ -4,13 +4,13 @@ Imports System.ComponentModel
 Imports mshtml
 Imports OM.Packet
 Imports OM.User
-Imports OM.IPlugin
+Imports OM.Plugin
 Imports System.Net.Http
 Imports System.Net.Http.Headers
 Imports Newtonsoft.Json
 Imports NAudio.Wave
 Imports System.Threading
-Imports PrivoRio.OM.Common
+Imports OM.Common
 Imports OM.OMDB
 Imports OM.ChatCommands
 
@@ -99,12 +99,8 @@ Partial Public Class ChatMaster : Inherits OM.Plugin.Details
     Friend WithEvents mnuViewPhoto As ToolStripMenuItem
     Friend WithEvents mnuViewProfile As ToolStripMenuItem
 
-    Public ChatScript As ChatScriptHelper
 
-    Private _defaultlang As String
     Private isHtml As Boolean
-    Private userloglistcount As Integer
-    Private _isPresetMsg As Boolean
     Private _isEmojiMessage As Boolean
     Private _isimprovereply_selectedtext As Boolean
     Private lblOboStop As Label
@@ -237,17 +233,11 @@ Partial Public Class ChatMaster : Inherits OM.Plugin.Details
     <System.Runtime.InteropServices.DllImport("winmm.dll", EntryPoint:="mciSendString")>
     Private Shared Function mciSendString(ByVal command As String, ByVal buffer As String, ByVal bufferSize As Integer, ByVal hwndCallback As IntPtr) As Integer
     End Function
-    Private Filez As String
     Private outputMp3File As String
-    Private isrecording As Boolean
 
 
-    Private MOUSEEVENTF_LEFTDOWN As Integer
-    Private MOUSEEVENTF_LEFTUP As Integer
 
 
-    Private Promptalternate As String
-    Private Promptreply As String
 
 
     Private _messageStatusIcon As String
@@ -260,13 +250,9 @@ Partial Public Class ChatMaster : Inherits OM.Plugin.Details
     Const VolumeMultiplier As Single = 1
 
     Private _htmlDocument As IHTMLDocument2
-    Public ExtendsArgs As ExtendsChatArgs
-    Private sendmousedown As Boolean
-    Private isfiledrop As Boolean
     Public dropFiles As String()
     Public _sendKey As Jid
     Private _sendBoxKey As String
-    Public Chatwindow As String
     ''' <summary>
     ''' System.Timers.Timer raises Elapsed on a thread-pool thread unless SynchronizingObject is
     ''' set, so handlers of these timers must marshal to the UI thread before touching controls or
@@ -297,7 +283,6 @@ Partial Public Class ChatMaster : Inherits OM.Plugin.Details
     Private _caretTimer As System.Windows.Forms.Timer
     Private _emoji As Emoji
     Private _req As Requestvideo
-    Private _sendLostfocus As Boolean
     Private _loopingSound As IPlaySound
     Private _replyControl As ReplyMessage
     Private _isTextSearch As Boolean
@@ -313,10 +298,6 @@ Partial Public Class ChatMaster : Inherits OM.Plugin.Details
     ''' <summary>
     ''' Int16, so the same 32767 ceiling and OverflowException apply to both intervals.
     ''' </summary>
-    Private _chatInterval As Int16
-    Private _chatStatusShowingInterval As Int16
-    Private _nextFind As Boolean
-    Public _chatBackColor As System.Drawing.Color
 
     ''' <summary>
     ''' to detect whether alert for available is to be shown
@@ -325,7 +306,6 @@ Partial Public Class ChatMaster : Inherits OM.Plugin.Details
     Private _AlertOnStatus As Boolean
 
     Private _iChatArgType As IChatCommandArgType()
-    Private _chatCommand As String
 
     Private _validCommand As Boolean
     Protected _chatRoomID As Long
@@ -334,7 +314,6 @@ Partial Public Class ChatMaster : Inherits OM.Plugin.Details
     ''' <summary>
     ''' Short is Int16, so the count is limited to 32767.
     ''' </summary>
-    Private _noOfMessage As Short
     ''' <summary>
     ''' To indicate image scrolling is complete
     ''' </summary>
@@ -353,9 +332,7 @@ Partial Public Class ChatMaster : Inherits OM.Plugin.Details
     Private _buzzleft As Integer
     Private _loadPrevMessageKey As String
 
-    Private _prevChatType As String
     Private _shortCutUsers As UserInfo()
-    Private _shortCutUsersKey As String
 
 
     Private _isDoubleClicked As Boolean
@@ -365,7 +342,6 @@ Partial Public Class ChatMaster : Inherits OM.Plugin.Details
     ''' </summary>
     Private _doubleClickTime As Date
     Private _mousePosition As Point
-    Private _waterMarkText As String
 
 
     ''' <summary>
@@ -383,6 +359,5 @@ Partial Public Class ChatMaster : Inherits OM.Plugin.Details
     ''' being ReadOnly, it can only be set in a declaration or constructor and cannot be swapped
     ''' afterwards.
     ''' </summary>
-    Private ReadOnly _lock As Object
 
 End Class

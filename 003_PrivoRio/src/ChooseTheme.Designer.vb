@@ -23,9 +23,9 @@ Partial Class ChooseTheme
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Me.components = New System.ComponentModel.Container()
-        Me.webTheme = New PrivoRio.WebBrowserEx()
+        Me.webTheme = New OM.Common.WebBrowserEx()
         Me.PanelEx1 = New PrivoRio.PanelEx()
-        Me.lblTitle = New PrivoRio.DragLabel()
+        Me.lblTitle = New OM.Common.DragLabel()
         Me.lblClose = New System.Windows.Forms.Label()
         Me.ToolTip1 = New System.Windows.Forms.ToolTip(Me.components)
         Me.PanelEx1.SuspendLayout()
@@ -92,9 +92,9 @@ Partial Class ChooseTheme
         Me.ResumeLayout(False)
 
     End Sub
-    Friend WithEvents webTheme As PrivoRio.WebBrowserEx
+    Friend WithEvents webTheme As OM.Common.WebBrowserEx
     Friend WithEvents PanelEx1 As PrivoRio.PanelEx
     Friend WithEvents lblClose As System.Windows.Forms.Label
-    Friend WithEvents lblTitle As PrivoRio.DragLabel
+    Friend WithEvents lblTitle As OM.Common.DragLabel
     Friend WithEvents ToolTip1 As System.Windows.Forms.ToolTip
 End Class

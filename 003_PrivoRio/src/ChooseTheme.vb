@@ -1,5 +1,5 @@
 Imports OM.Common
-Imports PrivoRio.Modcommon
+Imports OM.Common.Modcommon
 
 ''' <summary>
 ''' Dialog for choosing or clearing the conversation background image. Its buttons live in an HTML

@@ -20,7 +20,6 @@ Friend NotInheritable Class Constants
     Public Const CONFERENCE As String = "conference."
     Public Const GROUP_FILE As String = "@groupfile."
     Public Const PRIVORIO As String = "PrivoRio"
-    Public Const PRIVORIO As String = "PRIVORIO"
     Public Const MESSENGER As String = "MESSENGER"
     Public Const CHAT_ROOM As String = "chatroom"
     Public Const CHAT_ROOM_NAME As String = "chatroomname"

@@ -23,7 +23,7 @@ Partial Class CreateViewPoll
     <System.Diagnostics.DebuggerStepThrough()>
     Private Sub InitializeComponent()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(CreateViewPoll))
-        Me.webPoll = New PrivoRio.WebBrowserEx()
+        Me.webPoll = New OM.Common.WebBrowserEx()
         Me.pnlTitlebar.SuspendLayout()
         Me.SuspendLayout()
         '

@@ -23,7 +23,7 @@ Partial Class CustomBackground
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Me.PanelEx1 = New PanelEx()
-        Me.lblBGTitle = New DragLabel()
+        Me.lblBGTitle = New OM.Common.DragLabel()
         Me.lblBGClose = New System.Windows.Forms.Label()
         Me.webTheme = New WebBrowserEx()
         Me.PanelEx1.SuspendLayout()
@@ -99,7 +99,7 @@ Partial Class CustomBackground
     End Sub
 
     Friend WithEvents PanelEx1 As PanelEx
-    Friend WithEvents lblBGTitle As DragLabel
+    Friend WithEvents lblBGTitle As OM.Common.DragLabel
     Friend WithEvents lblBGClose As System.Windows.Forms.Label
     Friend WithEvents webTheme As WebBrowserEx
 End Class

@@ -30,7 +30,7 @@ Partial Public Class DefaultChatView
                                    Optional isAcknowledged As Boolean? = False, Optional ByRef jMessage As JsonMessage = Nothing,
                                    Optional isPluginFile As Boolean = False, Optional fileDescription As String = "",
                                    Optional isHtml As Boolean = False, Optional fileMode As String = "",
-                                   Optional remoteServerID As Long = 0, Optional reactedUsers As String = "", Optional votedUsers As String = "") As String
+                                   Optional remoteServerID As Long = 0, Optional reactedUsers As String = "", Optional votedUsers As String = "") As String Implements IChatView.GetHistoryChat
 
         Dim builddata As String = String.Empty
 

@@ -9,7 +9,7 @@ Partial Public Class DefaultChatView
 
     Function GetGroupchatIncomingMessage(chatForm As ChatMaster, xArg As ExtendsChatArgs, messageID As String, sameUser As Boolean, displayName As String, receivedDate As DateTime, _
                                          bulletStyle As String, readImg As String, textStyle As String, content As String, Optional replyMessage As String = "", _
-                                         Optional forwardMessage As String = "", Optional ackMessage As String = "", Optional isRTLLanguage As Boolean = False, Optional fileDescription As String = "", Optional customCss As String = "", Optional replyMessageID As String = "") As String
+                                         Optional forwardMessage As String = "", Optional ackMessage As String = "", Optional isRTLLanguage As Boolean = False, Optional fileDescription As String = "", Optional customCss As String = "", Optional replyMessageID As String = "") As String Implements IChatView.GetGroupchatIncomingMessage
 
         Dim ackActions As String = String.Empty
         Dim hAction As String = String.Empty
@@ -81,7 +81,7 @@ Partial Public Class DefaultChatView
 
     Function GetGroupchatOutgoingMessage(chatForm As ChatMaster, xArg As ExtendsChatArgs, messageID As String, sameUser As Boolean, displayName As String, sentDate As DateTime, _
                                          bulletStyle As String, readImg As String, textStyle As String, content As String, Optional replyMessage As String = "", _
-                                         Optional ackMessage As String = "", Optional isRTLLanguage As Boolean = False, Optional fileDescription As String = "", Optional customCss As String = "", Optional replyMessageID As String = "") As String
+                                         Optional ackMessage As String = "", Optional isRTLLanguage As Boolean = False, Optional fileDescription As String = "", Optional customCss As String = "", Optional replyMessageID As String = "") As String Implements IChatView.GetGroupchatOutgoingMessage
         ' The invariant culture keeps the attribute's format fixed whatever the system culture is.
         ' For example, 14:05 becomes "02:05 PM".
         Dim dt As String = " dt='" & sentDate.ToString("hh:mm tt", System.Globalization.CultureInfo.InvariantCulture) & "' "

@@ -3,7 +3,7 @@ Imports OM.Common
 Partial Public Class DefaultChatView
     Implements IChatView
 
-    Public Function ShowCURDMenu(chatForm As ChatMaster, pEvtObj As mshtml.IHTMLEventObj, ByRef messageID As String, ByRef isPinMessage As Boolean) As Boolean
+    Public Function ShowCURDMenu(chatForm As ChatMaster, pEvtObj As mshtml.IHTMLEventObj, ByRef messageID As String, ByRef isPinMessage As Boolean) As Boolean Implements IChatView.ShowCURDMenu
         Try
 
             Dim activeElement As mshtml.IHTMLElement = pEvtObj.srcElement

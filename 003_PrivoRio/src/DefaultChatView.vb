@@ -84,7 +84,7 @@ Partial Public Class DefaultChatView
         Return BrowserHelper.GetAckImg(cssClass)
     End Function
 
-    Public Function GetAckButton(xArg As ExtendsChatArgs, messageID As String, tableName As String) As Object
+    Public Function GetAckButton(xArg As ExtendsChatArgs, messageID As String, tableName As String) As Object Implements IChatView.GetAckButton
         Dim key As String = String.Empty
         If xArg IsNot Nothing Then
             key = xArg.Key

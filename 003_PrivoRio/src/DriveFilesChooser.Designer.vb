@@ -22,7 +22,7 @@ Partial Class DriveFilesChooser
     'Do not modify it using the code editor.
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
-        Me.webDriveFile = New PrivoRio.WebBrowserEx()
+        Me.webDriveFile = New OM.Common.WebBrowserEx()
         Me.SuspendLayout()
         '
         'webDriveFile

@@ -1,6 +1,6 @@
 Imports OM.Packet
 Imports OM.Packet.protocol.client
-Imports PrivoRio.Modcommon
+Imports OM.Common.Modcommon
 
 ''' <summary>
 ''' Per-conversation state for one open chat tab: history paging position, reply and edit drafts,

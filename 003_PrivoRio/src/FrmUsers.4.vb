@@ -53,7 +53,7 @@ Partial Public Class frmUsers
                     End Select
                 End If
             Catch ex As Exception
-                Common.Func.LogData("LoadCurrentUser1", ex)
+                OM.Common.Func.LogData("LoadCurrentUser1", ex)
             End Try
 
             frmMain.lblUsername.Text = ExClient.Client().Displayname
@@ -112,7 +112,7 @@ Partial Public Class frmUsers
                 Modcommon.OMDB.SaveSettingstoDB("cboIdle", Modcommon.IDLE_MIN)
             End If
         Catch ex As Exception
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 
@@ -127,7 +127,7 @@ Partial Public Class frmUsers
                 ' without the separator throws on values(1), and the Catch logs it after
                 ' _PauseNotifyTime is already set, leaving no menu checked and no timer started.
                 Dim values() As String = Split(pauseValue, TXTSEPARATOR)
-                _PauseNotifyTime = Common.Modcommon.ToDateTime(values(0))
+                _PauseNotifyTime = OM.Common.Modcommon.ToDateTime(values(0))
 
                 ' A pause whose end has already passed is cleared and not restored. Times before
                 ' 1900 do not count as passed and fall through to restore the pause.
@@ -163,7 +163,7 @@ Partial Public Class frmUsers
                 StartPauseNotificationsTimer()
             End If
         Catch ex As Exception
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 
@@ -186,7 +186,7 @@ Partial Public Class frmUsers
                 Hideuserstable.PrimaryKey = columns
             End If
         Catch ex As Exception
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 
@@ -194,7 +194,7 @@ Partial Public Class frmUsers
         Try
             HIDE_PHOTO = UserSettings.GetDisplayOptions.HidePhoto
         Catch ex As Exception
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 
@@ -209,7 +209,7 @@ Partial Public Class frmUsers
             dgvFilterUsers.Columns.Insert(0, tc)
             dgvFilterUsers.Sort(dgvFilterUsers.Columns(0), System.ComponentModel.ListSortDirection.Ascending)
         Catch ex As Exception
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 
@@ -242,7 +242,7 @@ Partial Public Class frmUsers
                 RemoveColumninGrid(0)
             End If
         Catch ex As Exception
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 #End Region
@@ -263,7 +263,7 @@ Partial Public Class frmUsers
             group.UsersListCount = 0
             GroupCollection.Add(groupName, group)
         Catch ex As Exception
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 
@@ -284,7 +284,7 @@ Partial Public Class frmUsers
             AddUserGroup("AI ChatF")
             AddUserGroup("GroupsF")
         Catch ex As Exception
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 
@@ -306,7 +306,7 @@ Partial Public Class frmUsers
             End If
 
         Catch ex As Exception
-            Common.Func.LogData("DeleteChatRoomInGrid", ex)
+            OM.Common.Func.LogData("DeleteChatRoomInGrid", ex)
         End Try
     End Sub
 
@@ -316,7 +316,7 @@ Partial Public Class frmUsers
 
             UpdateCellValue(ruser.Key)
         Catch ex As Exception
-            Common.Func.LogData("ChangeUserDetailfromServer", ex)
+            OM.Common.Func.LogData("ChangeUserDetailfromServer", ex)
         End Try
     End Sub
 
@@ -325,7 +325,7 @@ Partial Public Class frmUsers
                                        Optional leavechatroom As Boolean = True, Optional AdminOnlyChat As Boolean = True, Optional ByVal photokey As String = "")
         Try
             Dim keyname As String = ""
-            Dim rcitem As OM.User.RecentInfo
+            Dim rcitem As RecentInfo
             Dim rowcount As Integer = dgvUsers.Rows.Count
 
             ' The recent entry is updated only if one exists, and only then is the name
@@ -343,7 +343,7 @@ Partial Public Class frmUsers
                 If Not RoomProfileHelper.ProfileExists(photokey) Then
                     rcitem.cellImg = My.Resources.c_hash
                 Else
-                    rcitem.cellImg = Common.Modcommon.CropToCircle(Common.Modcommon.ImageFromFile(IO.Path.Combine(Modcommon.CHATROOM_PHOTO_SMALL_PATH, photokey), False, False), 21)
+                    rcitem.cellImg = OM.Common.Modcommon.CropToCircle(OM.Common.Modcommon.ImageFromFile(IO.Path.Combine(Modcommon.CHATROOM_PHOTO_SMALL_PATH, photokey), False, False), 21)
                 End If
             End If
             ' The table row is replaced even when no recent entry exists.
@@ -358,7 +358,7 @@ Partial Public Class frmUsers
                 SortGrid()
             End If
         Catch ex As Exception
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 
@@ -377,7 +377,7 @@ Partial Public Class frmUsers
             If Not RoomProfileHelper.ProfileExists(photokey) Then
                 img = My.Resources.c_hash
             Else
-                img = Common.Modcommon.CropToCircle(Common.Modcommon.ImageFromFile(IO.Path.Combine(Modcommon.CHATROOM_PHOTO_SMALL_PATH, photokey), False, False), 21)
+                img = OM.Common.Modcommon.CropToCircle(OM.Common.Modcommon.ImageFromFile(IO.Path.Combine(Modcommon.CHATROOM_PHOTO_SMALL_PATH, photokey), False, False), 21)
             End If
 
             dgvFilterUsers.Rows(newrowcount).Height = 54
@@ -407,7 +407,7 @@ Partial Public Class frmUsers
             ChangeFilterChatRoomsCount(newrowcount)
             SortFilterGrid()
         Catch ex As Exception
-            Common.Func.LogData("AddChatRoomsToGrid", ex)
+            OM.Common.Func.LogData("AddChatRoomsToGrid", ex)
         End Try
     End Sub
 
@@ -444,7 +444,7 @@ Partial Public Class frmUsers
             ChangeFilterCustomGroupsCount(newrowcount)
             SortFilterGrid()
         Catch ex As Exception
-            Common.Func.LogData("AddChatRoomsToGrid", ex)
+            OM.Common.Func.LogData("AddChatRoomsToGrid", ex)
         End Try
     End Sub
 
@@ -474,7 +474,7 @@ Partial Public Class frmUsers
 
                 ' Checked again because the fetch may not produce the file.
                 If IO.File.Exists(imgFile1) Then
-                    img = Common.Modcommon.CropToCircle(Common.Modcommon.ImageFromFile(IO.Path.Combine(TEMP_AI_CHAT_PATH, providerFileName), False, False), 21)
+                    img = OM.Common.Modcommon.CropToCircle(OM.Common.Modcommon.ImageFromFile(IO.Path.Combine(TEMP_AI_CHAT_PATH, providerFileName), False, False), 21)
                 End If
             End If
 
@@ -504,7 +504,7 @@ Partial Public Class frmUsers
             If g IsNot Nothing Then g.UsersListCount += 1
             ChangeFilterAIChatsCount(newrowcount)
         Catch ex As Exception
-            Common.Func.LogData("AddFilterAIChatsToGrid", ex)
+            OM.Common.Func.LogData("AddFilterAIChatsToGrid", ex)
         End Try
     End Sub
 
@@ -549,7 +549,7 @@ Partial Public Class frmUsers
             Next
             SortFilterGrid()
         Catch ex As Exception
-            Common.Func.LogData("AddFilterDepartmentsToGrid", ex)
+            OM.Common.Func.LogData("AddFilterDepartmentsToGrid", ex)
         End Try
     End Sub
 
@@ -568,7 +568,7 @@ Partial Public Class frmUsers
             ' The search grid is hidden first so the new room appears in the main list.
             If dgvFilterUsers.Visible Then HideFilterUsers()
 
-            Dim rcitem As New OM.User.RecentInfo
+            Dim rcitem As New RecentInfo
 
             rcitem.LeaveChatroom = leavechatroom
             rcitem.chatroomUserscount = userscount
@@ -576,7 +576,7 @@ Partial Public Class frmUsers
             If Not RoomProfileHelper.ProfileExists(photokey) Then
                 rcitem.cellImg = My.Resources.c_hash
             Else
-                rcitem.cellImg = Common.Modcommon.CropToCircle(Common.Modcommon.ImageFromFile(IO.Path.Combine(Modcommon.CHATROOM_PHOTO_SMALL_PATH, photokey), False, False), 21)
+                rcitem.cellImg = OM.Common.Modcommon.CropToCircle(OM.Common.Modcommon.ImageFromFile(IO.Path.Combine(Modcommon.CHATROOM_PHOTO_SMALL_PATH, photokey), False, False), 21)
             End If
 
             chatroomname = HttpHtmlDecode(chatroomname)
@@ -596,7 +596,7 @@ Partial Public Class frmUsers
             If doSort Then SortGrid()
 
         Catch ex As Exception
-            Common.Func.LogData("AddChatRoomsToGrid", ex)
+            OM.Common.Func.LogData("AddChatRoomsToGrid", ex)
         End Try
     End Sub
 
@@ -612,14 +612,14 @@ Partial Public Class frmUsers
                 InitializeUserGrid()
             End If
 
-            Dim rcitem As New OM.User.RecentInfo
+            Dim rcitem As New RecentInfo
 
             rcitem.ChatRoomID = cid
 
             If Not RoomProfileHelper.ProfileExists(photokey) Then
                 rcitem.cellImg = My.Resources.c_hash
             Else
-                rcitem.cellImg = Common.Modcommon.CropToCircle(Common.Modcommon.ImageFromFile(IO.Path.Combine(Modcommon.CHATROOM_PHOTO_SMALL_PATH, photokey), False, False), 21)
+                rcitem.cellImg = OM.Common.Modcommon.CropToCircle(OM.Common.Modcommon.ImageFromFile(IO.Path.Combine(Modcommon.CHATROOM_PHOTO_SMALL_PATH, photokey), False, False), 21)
             End If
 
             chatroomname = HttpHtmlDecode(chatroomname)
@@ -635,7 +635,7 @@ Partial Public Class frmUsers
             AddUserToDataTable(chatroomname, "CU", OM.User.UserStatus.Available, chatroomKey, "Chat Rooms", cid, customgroupname, True, False, False, 0)
 
         Catch ex As Exception
-            Common.Func.LogData("AddFavoriteChatRoomsToGrid", ex)
+            OM.Common.Func.LogData("AddFavoriteChatRoomsToGrid", ex)
         End Try
     End Sub
 

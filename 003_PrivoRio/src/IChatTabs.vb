@@ -166,6 +166,16 @@ Public Interface IChatTabs
                              ByVal xArg As ExtendsChatArgs,
                              ByVal m As OM.Packet.protocol.client.Message)
 
+    Sub ProcessGroupChatUsers(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs, aUsers As String(), Optional ownerID As Int64 = 0, Optional isRSSingleChat As Boolean = False, Optional remoteServerID As Int64 = 0)
+
+    Function AddPlugin(key As String, pluginFrm As OM.Plugin.Details) As BrowserChat
+
+    Sub OpenPlugin(key As String, pluginFrm As OM.Plugin.Details, Optional isBlink As Boolean = False)
+
+    Function GetChatTab(u As LUser) As Object
+
+    Function GetChatTab(xArg As ExtendsChatArgs) As Object
+
     Sub ChangeGroupChatTitle(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs)
 
     Function CreateTitle(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs, ByVal count As Integer) As String

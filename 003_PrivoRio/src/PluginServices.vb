@@ -287,7 +287,7 @@ NotInheritable Class PluginServices
                 Dim t As String = m.GetType().ToString()
                 ' The module is only checked for presence. The message itself goes through
                 ' MessageGrabber once, and Return stops after the first matching module.
-                If t = "OM.Task.TaskModule" OrElse t = "OM.Reminders.ReminderModule" OrElse t = "OM.Report.ReportModule" Then
+                If t = "OM.Task.TaskModule" OrElse t = "OM.Reminders.ReminderModule" OrElse t = "BELREDOR.Report.ReportModule" Then
                     Dim pID As String
                     Select Case pluginName
                         Case "Meeting"
@@ -355,7 +355,7 @@ NotInheritable Class PluginServices
                 pName = "OM.OutputTime.OutputTimeModule"
                 sPluginName = "Output Time"
             Case "Obo"
-                pName = "OM.Obo.OboModule"
+                pName = "BELREDOR.Obo.OboModule"
                 sPluginName = "Obo"
         End Select
 

@@ -38,7 +38,7 @@ Partial Class UserProperties
         Me.pnlVersionArea = New System.Windows.Forms.Panel()
         Me.lblVersionInfo = New System.Windows.Forms.Label()
         Me.PnlStatusHistory = New System.Windows.Forms.Panel()
-        Me.pnlStatusCard = New PrivoRio.RoundedBorderPanel()
+        Me.pnlStatusCard = New OM.Common.RoundedPanel()
         Me.lblLoading = New System.Windows.Forms.Label()
         Me.lblDateHeader = New System.Windows.Forms.Label()
         Me.pnlStatusScroll = New OM.Common.SlimScrollPanel()

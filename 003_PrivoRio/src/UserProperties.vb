@@ -11,7 +11,7 @@ Partial Public Class UserProperties
     Friend WithEvents pnlStatusHeader As Panel
     Friend WithEvents pnlDropdownRow As Panel
     Friend WithEvents pnlCustomTabs As Panel
-    Friend WithEvents pnlStatusCard As RoundedBorderPanel
+    Friend WithEvents pnlStatusCard As OM.Common.RoundedPanel
     Friend WithEvents pnlStatusScroll As SlimScrollPanel
     Friend WithEvents pnlLeft As Panel
     Friend WithEvents pnlPhotoArea As Panel

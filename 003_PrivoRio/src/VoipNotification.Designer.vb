@@ -22,7 +22,7 @@ Partial Class VoipNotification
     'Do not modify it using the code editor.
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
-        Me.webNotification = New PrivoRio.WebBrowserEx()
+        Me.webNotification = New OM.Common.WebBrowserEx()
         Me.SuspendLayout()
         '
         'webNotification
@@ -49,5 +49,5 @@ Partial Class VoipNotification
         Me.ResumeLayout(False)
 
     End Sub
-    Friend WithEvents webNotification As PrivoRio.WebBrowserEx
+    Friend WithEvents webNotification As OM.Common.WebBrowserEx
 End Class

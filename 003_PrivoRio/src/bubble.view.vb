@@ -77,7 +77,7 @@ Partial Public Class BubbleChatView
     End Function
 
 
-    Function GetBubbleBulletMessage(Optional messageID As String = "", Optional bulletClass As String = "", Optional bulletStyle As String = "", Optional readImg As String = "", Optional bubbleParentClass As String = "", Optional isChatRoom As Boolean = False, Optional msgDt As DateTime = Nothing, Optional chatKey As String = "", Optional displayName As String = "", Optional isGroupChat As Boolean = False) As Object
+    Function GetBubbleBulletMessage(Optional messageID As String = "", Optional bulletClass As String = "", Optional bulletStyle As String = "", Optional readImg As String = "", Optional bubbleParentClass As String = "", Optional isChatRoom As Boolean = False, Optional msgDt As DateTime = Nothing, Optional chatKey As String = "", Optional displayName As String = "", Optional isGroupChat As Boolean = False) As Object Implements IChatView.GetBubbleBulletMessage
         Dim extraAttr As String = String.Empty
         ' The bullet opens the seen-by list only for the current user's own messages, and only in
         ' chat rooms or one-to-one chats.
@@ -95,7 +95,7 @@ Partial Public Class BubbleChatView
         Return $"<div id='be_{messageID}' class='bubble-emotion {bubbleParentClass}' {extraAttr}><span id='b_{messageID}'  class='bullet {bulletClass}' style='{bulletStyle}'>{readImg}</span></div>"
     End Function
 
-    Function GetAckBubbleBulletMessage(xArg As ExtendsChatArgs, Optional messageID As String = "", Optional ackImg As String = "", Optional dt As DateTime = Nothing, Optional className As String = "", Optional isGroupChat As Boolean = False, Optional displayName As String = "", Optional ackUsers As String = "") As Object
+    Function GetAckBubbleBulletMessage(xArg As ExtendsChatArgs, Optional messageID As String = "", Optional ackImg As String = "", Optional dt As DateTime = Nothing, Optional className As String = "", Optional isGroupChat As Boolean = False, Optional displayName As String = "", Optional ackUsers As String = "") As Object Implements IChatView.GetAckBubbleBulletMessage
         ' Converts the message date to its log table name and calls the overload that takes
         ' tableName.
         Return GetAckBubbleBulletMessage(xArg, messageID, ackImg, OMLOGDB.CTableName(dt), className, isGroupChat, displayName, ackUsers)
@@ -180,7 +180,7 @@ Partial Public Class BubbleChatView
         Return $" <span id='a_{messageID}' class='ack-status {className}' {ackClick} style='{displayAckStyle}' title='{mouseOverText}'>{ackImg}</span>{ackHtml}"
     End Function
 
-    Function GetAckButton(xArg As ExtendsChatArgs, messageID As String, tableName As String) As Object
+    Function GetAckButton(xArg As ExtendsChatArgs, messageID As String, tableName As String) As Object Implements IChatView.GetAckButton
         Dim key As String = String.Empty
         If xArg IsNot Nothing Then key = xArg.Key
         ' The click passes the chat key, message id and log table name to sendacknowledgement.
@@ -189,11 +189,11 @@ Partial Public Class BubbleChatView
     End Function
 
     Function GetAckBulletMessage(xArg As ExtendsChatArgs, messageID As String, ackImg As String, tableName As String, Optional className As String = "", Optional isGroupChat As Boolean = False, Optional displayName As String = "",
-                                   Optional ackUsers As String = "") As Object
+                                   Optional ackUsers As String = "") As Object Implements IChatView.GetAckBulletMessage
         Return String.Empty
     End Function
 
-    Function GetBulletMessage(messageID As String, readImg As String, bulletClass As String, Optional bulletStyle As String = "", Optional isChatRoom As Boolean = False, Optional msgDt As DateTime = Nothing, Optional chatKey As String = "", Optional displayName As String = "", Optional isGroupChat As Boolean = False) As String Implements IChatView.GetBulletMessage
+    Function GetBulletMessage(messageID As String, readImg As String, bulletClass As String, Optional bulletStyle As String = "", Optional isChatRoom As Boolean = False, Optional msgDt As DateTime = #1/1/1900#, Optional chatKey As String = "", Optional displayName As String = "", Optional isGroupChat As Boolean = False) As String Implements IChatView.GetBulletMessage
 
     End Function
 

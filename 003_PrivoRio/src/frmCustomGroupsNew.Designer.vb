@@ -39,7 +39,7 @@ Partial Class frmCustomGroupsNew
         Me.mnuremoveadmin = New System.Windows.Forms.ToolStripMenuItem()
         Me.pnlCenter = New PrivoRio.PanelEx()
         Me.lblUsersCount = New OM.Common.RoundedLabel()
-        Me.pnlSelectedUsers = New PrivoRio.RoundedBorderPanel()
+        Me.pnlSelectedUsers = New OM.Common.RoundedPanel()
         Me.SearchUserBox = New OM.Common.UserSelectionTextBox()
         Me.lblSelectedUsers = New System.Windows.Forms.Label()
         Me.pnlBottom = New PrivoRio.PanelEx()
@@ -516,7 +516,7 @@ Partial Class frmCustomGroupsNew
     Friend WithEvents pnlCenter As PrivoRio.PanelEx
     Friend WithEvents SearchUserBox As OM.Common.UserSelectionTextBox
     Friend WithEvents lblSelectedUsers As System.Windows.Forms.Label
-    Friend WithEvents pnlSelectedUsers As PrivoRio.RoundedBorderPanel
+    Friend WithEvents pnlSelectedUsers As OM.Common.RoundedPanel
     Friend WithEvents lblUsersCount As OM.Common.RoundedLabel
     Friend WithEvents pctPhoto As System.Windows.Forms.PictureBox
     Friend WithEvents lblClearPhoto As OM.Common.RoundedLabel

@@ -496,7 +496,7 @@ Public Class frmCustomGroupsNew
             ' stays open.
             If String.IsNullOrEmpty(m.Body) Then 'success
 
-                Dim settingsScreen = frmMain.GetSettingsScreen
+                Dim settingsScreen As frmSettings = frmMain.GetSettingsScreen
 
                 If settingsScreen IsNot Nothing Then
                     ' The edited group's old item is removed and a new one is built from the

@@ -373,7 +373,7 @@ Partial Public Class frmMain
         End Try
     End Sub
 
-    Public Sub AddServerPluginIcon(pluginName As String, plugin As ServerPluginDetails) Implements IPluginHost.AddServerPluginIcon
+    Public Sub AddServerPluginIcon(pluginName As String, plugin As Object) Implements IPluginHost.AddServerPluginIcon
         ' SuspendLayout sits outside the Try so the Finally always pairs it with ResumeLayout,
         ' including on the early Exit Sub paths.
         pnlTools.SuspendLayout()
@@ -430,7 +430,7 @@ Partial Public Class frmMain
                         ServerPluginServices.EnablePlugin(_plugins, pluginName, "", "")
                     End If
                 Case "Obo"
-                    pi = _plugins.Where(Function(p) p.ListingClassName = "OM.Obo.TempList").FirstOrDefault
+                    pi = _plugins.Where(Function(p) p.ListingClassName = "BELREDOR.Obo.TempList").FirstOrDefault
                     If pi IsNot Nothing Then
                         ' For Obo, MoreDetails fills the URL slot. The icon is added even when not
                         ' visible, but in a hidden state, and the plugin is enabled only when
@@ -508,7 +508,7 @@ Partial Public Class frmMain
     ''' The icon is removed first, so re-adding never leaves a duplicate. Obo is re-added even when
     ''' not visible because AddServerPluginIcon hides it itself.
     ''' </summary>
-    Public Sub ToggleServerPluginIcon(pluginName As String, serverPlugin As ServerPluginDetails) Implements IPluginHost.ToggleServerPluginIcon
+    Public Sub ToggleServerPluginIcon(pluginName As String, serverPlugin As Object) Implements IPluginHost.ToggleServerPluginIcon
         Try
             ' Remove this control
             RemoveServerPluginControls(pluginName)

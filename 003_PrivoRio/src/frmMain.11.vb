@@ -204,14 +204,14 @@ Partial Public Class frmMain
         End Try
     End Sub
 
-    Public Function GetAddChatroomScreen() As CustomGroupMaster Implements OM.Plugin.IPluginHost.GetAddChatroomScreen
+    Public Function GetAddChatroomScreen() As Form Implements OM.Plugin.IPluginHost.GetAddChatroomScreen
         Return frmUsers.FrmCusgroup
     End Function
 
     ''' <summary>
     ''' This returns Nothing unless the settings dialog is currently open.
     ''' </summary>
-    Public Function GetSettingsScreen() As frmSettings Implements OM.Plugin.IPluginHost.GetSettingsScreen
+    Public Function GetSettingsScreen() As Form Implements OM.Plugin.IPluginHost.GetSettingsScreen
         Return _settingsFrm
     End Function
 

@@ -172,7 +172,7 @@ Partial Public Class frmMain
 #End Region
 
 #Region "Text Box Cursor Move"
-    Public Sub MoveCursorToEnd()
+    Public Sub MoveCursorToEnd() Implements OM.Plugin.IPluginHost.MoveCursorToEnd
         Try
             ' Length 0 leaves only the caret at the end and no selected text.
             txtSearch.SelectionStart = txtSearch.Text.Length
@@ -278,7 +278,7 @@ Partial Public Class frmMain
     End Sub
 
 #End Region
-    Public Function IsValidAtCommand() As Boolean
+    Public Function IsValidAtCommand() As Boolean Implements OM.Plugin.IPluginHost.IsValidAtCommand
         Dim currentString As String
         ' Blank or whitespace-only text never counts as a command.
         If String.IsNullOrEmpty(txtSearch.Text.Trim()) Then
@@ -291,7 +291,7 @@ Partial Public Class frmMain
         Return StringHelper.IsValidEndWithAtCommand(currentString) OrElse StringHelper.IsValidAtCommand(currentString)
     End Function
 #Region "Plugin Assign And Perform Search"
-    Public Function AssignAndDoSearch(searchText As String) As Object
+    Public Function AssignAndDoSearch(searchText As String) As Object Implements OM.Plugin.IPluginHost.AssignAndDoSearch
         Try
             ' The main view is shown first so the search box the results go to is visible.
             If DEFAULTVIEW = False Then

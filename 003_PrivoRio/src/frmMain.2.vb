@@ -38,7 +38,6 @@ Partial Public Class frmMain
 #End Region
 
 #Region "Form Events"
-    Public Property _activePluginName As String
 
     ''' <summary>
     ''' Exposes the publicly settable backing property to plugins as read-only.

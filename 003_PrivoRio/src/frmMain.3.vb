@@ -48,7 +48,7 @@ Partial Public Class frmMain
         End Try
     End Sub
 
-    Public Sub DisableActiveTabBrowserControls(isEnable As Boolean)
+    Public Sub DisableActiveTabBrowserControls(isEnable As Boolean) Implements IPluginHost.DisableActiveTabBrowserControls
         Try
             ICHAT_TABS.DisableActiveTabBrowserControls(isEnable)
         Catch ex As Exception
@@ -312,14 +312,14 @@ Partial Public Class frmMain
                     Case "OM.Desk.Main",
                          "OM.Task.TaskList",
                          "OM.Drive.DriveFilesList",
-                         "OM.Obo.TempList"
+                         "BELREDOR.Obo.TempList"
                         Continue For
                     Case "OM.Mail.frmMail"
                         AddPluginToLeftPanel(pInfo, noDisplay:=True)
                         Continue For
                 End Select
                 Select Case pInfo.IModuleClassName
-                    Case "OM.Workflow.WorkflowModule"
+                    Case "BELREDOR.Workflow.WorkflowModule"
                         Continue For
                 End Select
                 AddPluginToLeftPanel(pInfo)
@@ -360,7 +360,7 @@ Partial Public Class frmMain
     ''' </summary>
     Public Sub ToggleLocalPlugins()
         Try
-            Dim plugin = GetPluginInfoByModuleName("OM.Workflow.WorkflowModule")
+            Dim plugin = GetPluginInfoByModuleName("BELREDOR.Workflow.WorkflowModule")
             If plugin Is Nothing Then
                 Return
             End If
@@ -387,7 +387,7 @@ Partial Public Class frmMain
     Private Sub AddPluginToLeftPanel(pInfo As PluginInfo, Optional ByVal pluginLocalName As String = "", Optional arg1 As String = "", Optional arg2 As String = "", Optional ByVal noDisplay As Boolean = False)
         Try
 #Region "Add Plugin Image"
-            If Not String.IsNullOrEmpty(pInfo.ListingClassName) AndAlso Not noDisplay AndAlso pInfo.ListingClassName <> "OM.Obo.TempList" Then
+            If Not String.IsNullOrEmpty(pInfo.ListingClassName) AndAlso Not noDisplay AndAlso pInfo.ListingClassName <> "BELREDOR.Obo.TempList" Then
                 ' This listing instance is created only to read its icons, name and tooltip. It is
                 ' closed and disposed before the method moves on.
                 Dim plugin As List = TryCast(PluginServices.CreateInstance(pInfo.AssemblyPath, pInfo.ListingClassName), List)
@@ -523,7 +523,7 @@ Partial Public Class frmMain
                             If ServerPluginServices.GetServerPlugin("Output Desk") Is Nothing Then
                                 Continue For
                             End If
-                        Case "OM.Workflow.WorkflowModule"
+                        Case "BELREDOR.Workflow.WorkflowModule"
                             If IS_WORKFLOW_ENABLED = False Then
                                 Continue For
                             End If

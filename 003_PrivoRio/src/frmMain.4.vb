@@ -82,7 +82,7 @@ Partial Public Class frmMain
                 For Each modItem In PLUGIN_MODULES
                     Try
                         ' Workflow is skipped while disabled and is matched by type name string.
-                        If modItem.[GetType]().ToString() = "OM.Workflow.WorkflowModule" AndAlso Not IS_WORKFLOW_ENABLED Then
+                        If modItem.[GetType]().ToString() = "BELREDOR.Workflow.WorkflowModule" AndAlso Not IS_WORKFLOW_ENABLED Then
                             Continue For
                         End If
                         modItem.MoreDelayExecute()
@@ -211,12 +211,29 @@ Partial Public Class frmMain
                 Return CStrToBoolean(OMDB.GetSettingsValue("SeparateWindowCalendar", CStr(True), False))
             Case "OM.Task.TaskList"
                 Return CStrToBoolean(OMDB.GetSettingsValue("SeparateWindowTaskBoard", CStr(False), False))
-            Case "OM.Report.TempList", "OM.Obo.TempList"
+            Case "BELREDOR.Report.TempList", "BELREDOR.Obo.TempList"
                 Return True
             Case Else
                 Return False
         End Select
     End Function
+
+    ''' <summary>
+    ''' A separate-window plug-in opens its own window: its module gets an openseparatewindow
+    ''' message (the Report module opens or brings up its report window).
+    ''' </summary>
+    Private Sub LoadPluginAsSeparateWindow(listingClassName As String)
+        Try
+            Dim msg As New OM.Packet.protocol.client.Message()
+            msg.SetAttribute("openseparatewindow", 1)
+            Select Case listingClassName
+                Case "BELREDOR.Report.TempList" : PluginServices.SendMessageToPlugin("Report", msg)
+                Case "BELREDOR.Obo.TempList" : PluginServices.SendMessageToPlugin("Obo", msg)
+            End Select
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
 
     Public Sub ShowFirstRightSidePlugin()
         Try

@@ -422,7 +422,7 @@ Partial Public Class frmMain
                     ' classes silently stops the match.
                     Case frm.GetType.ToString.Equals("OM.Desk.TicketDetail")
                         oldform = Util.DeskForms(frm.Key)
-                    Case frm.GetType.ToString.Equals("OM.Obo.OboChat")
+                    Case frm.GetType.ToString.Equals("BELREDOR.Obo.OboChat")
                         oldform = Util.AiChatForms(frm.Key)
                 End Select
             End If
@@ -676,7 +676,7 @@ Partial Public Class frmMain
             _isShortcutReport = True
             ' List forms are named by full type name text, which the compiler does not check
             ' against the real classes.
-            OpenListForm("OM.Report.TempList")
+            OpenListForm("BELREDOR.Report.TempList")
         Catch ex As Exception
             LogData(ex)
         End Try

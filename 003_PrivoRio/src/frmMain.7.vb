@@ -486,7 +486,7 @@ Partial Public Class frmMain
     ''' </summary>
     ''' <param name="listformFullClassName"></param>
 
-    Public Function GetListForm(listformFullClassName As String) As PluginInfo Implements IPluginHost.GetListForm
+    Public Function GetListForm(listformFullClassName As String) As Object Implements IPluginHost.GetListForm
         ' Matches ListingClassName exactly with case-sensitive String.Equals. Exceptions are
         ' swallowed, and no match returns Nothing.
         Try
@@ -520,7 +520,7 @@ Partial Public Class frmMain
     Public Sub OpenListForm(listformFullClassName As String, focusList As Boolean) Implements IPluginHost.OpenListForm
         ' Shows the main window first if it is not active, then acts on the first tool whose
         ' PluginInfo has this ListingClassName. When the centre's right panel is collapsed, the
-        ' list opens in the centre; OM.Report.TempList opens in its own window instead. When the
+        ' list opens in the centre; BELREDOR.Report.TempList opens in its own window instead. When the
         ' panel is open, the list opens on the right side. Exceptions are swallowed.
         Dim p As PluginInfo
         Try
@@ -541,7 +541,7 @@ Partial Public Class frmMain
                             _isShortcutReport = False
                         End If
                         If stcCenter.Panel2Collapsed Then
-                            If p.ListingClassName = "OM.Report.TempList" Then
+                            If p.ListingClassName = "BELREDOR.Report.TempList" Then
                                 LoadPluginAsSeparateWindow(p.ListingClassName)
                             Else
                                 ShowListScreen(p, focusList)

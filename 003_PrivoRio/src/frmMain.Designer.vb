@@ -38,7 +38,7 @@ Partial Class frmMain
     Friend WithEvents picSearchR As PictureBox
     Friend WithEvents picSearchC As PictureBox
     Friend WithEvents lblCloseSearch As Label
-    Friend WithEvents lblCmpname As DragLabel
+    Friend WithEvents lblCmpname As OM.Common.DragLabel
     Public WithEvents pnltxtPersonalMsg As System.Windows.Forms.Panel
 
     Friend WithEvents mnuReceivedFiles As System.Windows.Forms.ToolStripMenuItem

@@ -17,7 +17,7 @@ Partial Class frmSettings
     Private WithEvents lblTextVoiceChatStatus As Label
     Friend WithEvents PanelEx1 As PanelEx
     Friend WithEvents picvideo As OM.Common.PictureBoxEx
-    Friend WithEvents pnlVideoDevCard As RoundedBorderPanel
+    Friend WithEvents pnlVideoDevCard As OM.Common.RoundedPanel
     Friend WithEvents lblVideoDevSection As Label
     Friend WithEvents lblLivePreviewSection As Label
     Friend WithEvents DataGridViewTextBoxColumn4 As DataGridViewTextBoxColumn
@@ -39,8 +39,8 @@ Partial Class frmSettings
     Friend WithEvents lblEmoji As Label
     Friend WithEvents webEditEmoji As WebBrowser
     Friend WithEvents lnkResetEmoji As LinkLabel
-    Friend WithEvents pnlEmojiCard As RoundedBorderPanel
-    Friend WithEvents pnlStorageCard As RoundedBorderPanel
+    Friend WithEvents pnlEmojiCard As OM.Common.RoundedPanel
+    Friend WithEvents pnlStorageCard As OM.Common.RoundedPanel
     Friend WithEvents lblStorageIcon As Label
     Friend WithEvents txtHideUser As SearchRoundedTextBox
     Friend WithEvents PnlHideUsers As OM.Common.RoundedPanel

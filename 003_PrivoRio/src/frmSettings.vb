@@ -32,9 +32,9 @@ Partial Public Class frmSettings
     Friend WithEvents flpPreset As OM.Common.RoundedFlowLayoutPanel
     Friend WithEvents PnlBorderPreset As OM.Common.RoundedPanel
     Friend WithEvents lblActivePresets As System.Windows.Forms.Label
-    Friend WithEvents pnlIdleCard As RoundedBorderPanel
+    Friend WithEvents pnlIdleCard As OM.Common.RoundedPanel
     Friend WithEvents pnlIdleSep As System.Windows.Forms.Panel
-    Friend WithEvents pnlSoundCard As RoundedBorderPanel
+    Friend WithEvents pnlSoundCard As OM.Common.RoundedPanel
     Friend WithEvents togIdle As ToggleSwitch
     Friend WithEvents lblIdleTxt As System.Windows.Forms.Label
     Friend WithEvents cbochatclose As OM.Common.Roundedcombobox

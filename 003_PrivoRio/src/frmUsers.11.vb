@@ -221,7 +221,7 @@ Partial Public Class frmUsers
             Dim message As String = String.Empty
 
             If cuser Is Nothing Then Return String.Empty
-            availability = cuser.Name + Constants.vbCrLf + cuser.Groupname
+            availability = cuser.Name + Microsoft.VisualBasic.Constants.vbCrLf + cuser.Groupname
             Dim arr() As String
 
             If cuser.PersonalMessage IsNot Nothing AndAlso cuser.PersonalMessage.Equals("") = False Then
@@ -230,13 +230,13 @@ Partial Public Class frmUsers
                 If cuser.PersonalMessage.Contains("|") Then
                     arr = cuser.PersonalMessage.Split("|"c)
                     message = arr(1)
-                    availability += Constants.vbCrLf + StringHelper.ReplaceAmpSymbol(arr(0))
+                    availability += Microsoft.VisualBasic.Constants.vbCrLf + StringHelper.ReplaceAmpSymbol(arr(0))
                 Else
-                    availability += Constants.vbCrLf + StringHelper.ReplaceAmpSymbol(cuser.PersonalMessage)
+                    availability += Microsoft.VisualBasic.Constants.vbCrLf + StringHelper.ReplaceAmpSymbol(cuser.PersonalMessage)
                 End If
             End If
             If Not String.IsNullOrEmpty(cuser.Phone) Then
-                availability += Constants.vbCrLf + cuser.Phone
+                availability += Microsoft.VisualBasic.Constants.vbCrLf + cuser.Phone
             End If
             Dim lastStatusTime As String = String.Empty
             Dim stat As UserStatus = cuser.UserStatus
@@ -262,7 +262,7 @@ Partial Public Class frmUsers
                 AddHandler cuser.OnLastStatus, AddressOf UpdateUserStatusTime
                 Actions.RequestLastStatus(ExClient.Client, cuser, cuser.JKey)
             End If
-            availability += Constants.vbCrLf + ChangeLanguageForText(ToFullString(stat)) + lastStatusTime
+            availability += Microsoft.VisualBasic.Constants.vbCrLf + ChangeLanguageForText(ToFullString(stat)) + lastStatusTime
             Return availability
         Catch ex As Exception
             LogData(ex)

@@ -17,7 +17,6 @@ Imports System.IO.Directory
 Imports System.Security.Permissions
 Imports OM.Packet
 Imports InputMessenger
-Imports PrivoRio.Modcommon
 
 #End Region
 

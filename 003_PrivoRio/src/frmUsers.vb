@@ -115,7 +115,7 @@ Partial Public Class frmUsers
     ''' <summary>
     ''' The event is Private, so only code inside this class can raise it or attach handlers to it.
     ''' </summary>
-    Private Event TabChanged As TabChangedEventHandler
+    Public Event TabChanged As TabChangedEventHandler
 
     Private _recentRefreshTimer As Timer
     Private _scrollbarTimer As Timer

@@ -9,7 +9,7 @@ Public NotInheritable Class RdProLog
 
     Public Shared Sub Write(message As String)
         Try
-            BELREDOR.Common.Func.LogData("RDPro: " & message)
+            OM.Common.Func.LogData("RDPro: " & message)
         Catch ex As Exception
         End Try
     End Sub
@@ -19,7 +19,7 @@ Public NotInheritable Class RdProLog
     ''' </summary>
     Public Shared Sub Write(message As String, ex As Exception)
         Try
-            BELREDOR.Common.Func.LogData("RDPro: " & message, ex)
+            OM.Common.Func.LogData("RDPro: " & message, ex)
         Catch inner As Exception
         End Try
     End Sub

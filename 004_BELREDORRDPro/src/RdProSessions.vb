@@ -29,6 +29,8 @@ Public NotInheritable Class RdProSessions
         ''' counts once.
         ''' </summary>
         Public ReadOnly Sessions As New HashSet(Of Long)()
+        ''' <summary>Set once the direct connection of the session is up; a new start clears it.</summary>
+        Public P2PConnected As Boolean
 
         ''' <summary>
         ''' Host wins when both flags are set, so a chat that hosts and views at once reports Host.
@@ -50,6 +52,7 @@ Public NotInheritable Class RdProSessions
     ''' </summary>
     Private Shared _lastHostKey As String = String.Empty
     Private Shared _lastViewerKey As String = String.Empty
+    Private Shared _deviceConsentKey As String = String.Empty
     Private Shared _diagLocal As String = String.Empty
     Private Shared _diagPeer As String = String.Empty
     Private Shared _diagState As String = String.Empty
@@ -131,6 +134,8 @@ Public NotInheritable Class RdProSessions
                         ' helper omits them.
                         detail = $"{TokenText(params("peer"))} sameLan={TokenText(params("sameLan"))} {TokenText(params("elapsedMs"))}ms"
                         If state.Equals("connected") Then
+                            Dim connectedState = StateFor(key, create:=False)
+                            If connectedState IsNot Nothing Then connectedState.P2PConnected = True
                             RdProLog.Write("DIRECT P2P SUCCESS (" & roleValue.ToString() & "): " & detail)
                             ' Only a connected pair is remembered. The peer text is filtered
                             ' through PublicV4, so a private or IPv6 peer stores nothing.
@@ -193,6 +198,11 @@ Public NotInheritable Class RdProSessions
                     Dim key As String = hostKey
                     If String.IsNullOrEmpty(key) Then Return
                     Dim phase As String = TokenText(params("phase")).ToLowerInvariant()
+                    RdProSession.AddDevConsentPhase(phase)
+                    SyncLock _lock
+                        ' The consent prompt is up on this host until the install is done.
+                        _deviceConsentKey = If(phase.Equals("prompting"), key, String.Empty)
+                    End SyncLock
                     If phase.Equals("prompting") Then
                         RaiseEvent HostInputNotice(key, "install-prompting", TokenText(params("window")))
                     ElseIf phase.Equals("installed") Then
@@ -337,6 +347,87 @@ Public NotInheritable Class RdProSessions
             s.ViewRequestPending = False
             Return pending
         End SyncLock
+    End Function
+
+    ''' <summary>
+    ''' Like TakeViewRequestPending, but the request stays pending.
+    ''' </summary>
+    Public Shared Function IsViewRequestPending(key As String) As Boolean
+        Dim s = StateFor(key, create:=False)
+        Return s IsNot Nothing AndAlso s.ViewRequestPending
+    End Function
+
+    ''' <summary>A session of this chat is running but its direct connection is not up yet.</summary>
+    Public Shared Function IsPending(key As String) As Boolean
+        Dim s = StateFor(key, create:=False)
+        Return s IsNot Nothing AndAlso s.Role <> RdProRole.None AndAlso Not s.P2PConnected
+    End Function
+
+    ''' <summary>
+    ''' Whether an offer on this chat can be taken: RDPro is on, the agent is there and the chat
+    ''' is not already viewing.
+    ''' </summary>
+    Public Shared Function IsReadyForDirectConnection(key As String) As Boolean
+        Return RdProSettings.Enabled AndAlso RdAgentLocator.FindAgent() IsNot Nothing AndAlso Not IsViewing(key)
+    End Function
+
+    ''' <summary>IsReadyForDirectConnection, logging why an offer cannot be taken.</summary>
+    Public Shared Function ReadyForDirectConnection(key As String) As Boolean
+        If IsReadyForDirectConnection(key) Then Return True
+        RdProLog.Write("not ready for a direct connection on " & key & ": enabled=" & RdProSettings.Enabled &
+                       " agent=" & (RdAgentLocator.FindAgent() IsNot Nothing) & " viewing=" & IsViewing(key))
+        Return False
+    End Function
+
+    ''' <summary>The agent's consent prompt for installing the input helper is up for this host chat.</summary>
+    Public Shared Function IsConnectionDeviceActive(key As String) As Boolean
+        SyncLock _lock
+            Return Not String.IsNullOrEmpty(key) AndAlso _deviceConsentKey = key
+        End SyncLock
+    End Function
+
+    Private Shared ReadOnly _hosts As New Dictionary(Of String, RdProHost)()
+
+    ''' <summary>The host side of a chat, made on first use.</summary>
+    Public Shared Function Host(key As String) As RdProHost
+        SyncLock _lock
+            Dim h As RdProHost = Nothing
+            If Not _hosts.TryGetValue(key, h) Then
+                h = New RdProHost()
+                _hosts(key) = h
+            End If
+            Return h
+        End SyncLock
+    End Function
+
+    ''' <summary>
+    ''' A bare capability ack (RK with no step attribute) only tells the peer is capable: it is
+    ''' taken here and goes no further.
+    ''' </summary>
+    Public Shared Function ConsumePingIfAny(msg As OM.Packet.protocol.client.Message, key As String) As Boolean
+        If msg Is Nothing OrElse Not msg.HasAttribute("RK") Then Return False
+        For Each stepAttr In {"P", "R", "A", "C", "N"}
+            If msg.HasAttribute(stepAttr) Then Return False
+        Next
+        RdProLog.Write("capability ack (RK) for " & key)
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' Signals the sessions handle themselves: the viewer's answer (A=1) carries its candidates,
+    ''' and the host punches toward them on a worker thread.
+    ''' </summary>
+    Public Shared Function DispatchSignal(msg As OM.Packet.protocol.client.Message, key As String) As Boolean
+        If msg Is Nothing OrElse Not msg.HasAttribute("A") OrElse Not msg.GetAttribute("A").Equals("1") Then Return False
+        Dim candidates As String = If(msg.HasAttribute("cand"), msg.GetAttribute("cand"), String.Empty)
+        Threading.ThreadPool.QueueUserWorkItem(Sub()
+                                                   Try
+                                                       AddPeerCandidates(key, candidates)
+                                                   Catch ex As Exception
+                                                       RdProLog.Write("DispatchSignal punch", ex)
+                                                   End Try
+                                               End Sub)
+        Return True
     End Function
 
     ''' <summary>
@@ -485,6 +576,7 @@ Public NotInheritable Class RdProSessions
         Dim state = StateFor(key, create:=True)
         SyncLock _lock
             state.HostActive = True
+            state.P2PConnected = False
             state.IsGroup = isGroup
             ' Cleared on every start so a count from an earlier group share does not carry over.
             state.Sessions.Clear()
@@ -564,6 +656,7 @@ Public NotInheritable Class RdProSessions
         Dim state = StateFor(key, create:=True)
         SyncLock _lock
             state.ViewerActive = True
+            state.P2PConnected = False
             If isGroup Then state.IsGroup = True
         End SyncLock
         RdProLog.Write($"viewer.connect ok {host}:{port} viewOnly={viewOnly} group={isGroup}")

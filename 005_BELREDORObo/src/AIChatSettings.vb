@@ -7,7 +7,7 @@ Imports OM.Common
 ''' through the page DOM and its script functions, and the page calls back through window.external.
 ''' </summary>
 Public Class AIChatSettings
-    Inherits Plugin.frmBorder
+    Inherits OM.Plugin.frmBorder
 
     ''' <summary>
     ''' Client heights used when the Advanced Settings section is hidden (460) or shown (760). Only

@@ -106,7 +106,7 @@ Public Class Actions
     ''' other than EmailImprove maps to improvereply.
     ''' </summary>
     Private Shared Function GetDeskReplyAttr(typeValue As String) As String
-        If typeValue = CInt(OboRequestType.EmailImprove).ToString() Then
+        If typeValue = CInt(OboCAD.EMAILIMPROVE).ToString() Then
             Return "emailimprove"
         End If
         Return "improvereply"
@@ -238,7 +238,7 @@ Public Class Actions
         Try
             ' Unlike alternate replies and email improvement, this sends on the existing client
             ' without queuing or connecting first.
-            OBO_CLIENT.SendMessage(CInt(OboRequestType.SuggestReply), message, chatKey, pluginid, "", "", "")
+            OBO_CLIENT.SendMessage(CInt(OboCAD.SUGGESTREPLY), message, chatKey, pluginid, "", "", "")
         Catch ex As Exception
             LogData(ex)
         End Try
@@ -278,7 +278,7 @@ Public Class Actions
     End Sub
     Public Shared Sub RequestAlternateReply(chatKey As String, message As String, pluginid As String)
         Try
-            ConnectAndSendMessage(CInt(OboRequestType.AlternateReply), message, chatKey, pluginid)
+            ConnectAndSendMessage(CInt(OboCAD.ALTERNATEREPLY), message, chatKey, pluginid)
         Catch ex As Exception
             LogData(ex)
         End Try
@@ -320,7 +320,7 @@ Public Class Actions
 
     Public Shared Sub RequestEmailImprove(chatKey As String, message As String, pluginid As String)
         Try
-            ConnectAndSendMessage(CInt(OboRequestType.EmailImprove), message, chatKey, pluginid)
+            ConnectAndSendMessage(CInt(OboCAD.EMAILIMPROVE), message, chatKey, pluginid)
         Catch ex As Exception
             LogData(ex)
         End Try
@@ -328,9 +328,9 @@ Public Class Actions
     Public Shared Sub RequestStopOboStream(chatKey As String, pluginid As String)
         Try
             ' A stop is dropped when the client is not authenticated; it never queues or connects.
-            ' Both emailimprovestop and oboreplystop arrive here and go out as EmailImproveStop.
+            ' Both emailimprovestop and oboreplystop arrive here and go out as STOP_SEARCH.
             If OBO_CLIENT Is Nothing OrElse OBO_CLIENT.Authenticated = False Then Return
-            OBO_CLIENT.SendMessage(CInt(OboRequestType.EmailImproveStop), "", chatKey, pluginid, "", "", "")
+            OBO_CLIENT.SendMessage(CInt(OboCAD.STOP_SEARCH), "", chatKey, pluginid, "", "", "")
         Catch ex As Exception
             LogData(ex)
         End Try

@@ -1,5 +1,5 @@
-Imports BELREDOR.Common.Func
-Imports BELREDOR.OMDB
+Imports OM.Common.Func
+Imports OM.OMDB
 
 ''' <summary>
 ''' Chat provider that talks to any OpenAI-compatible LLM API directly,

@@ -1,7 +1,7 @@
 Imports System.Text
-Imports BELREDOR.Common.Modcommon
-Imports BELREDOR.OMDB
-Imports BELREDOR.Plugin
+Imports OM.Common.Modcommon
+Imports OM.OMDB
+Imports OM.Plugin
 
 Public Class BubbleChatView
     Implements IChatView
@@ -51,14 +51,14 @@ Public Class BubbleChatView
             Next
             If sl.Length > 0 Then sl.Remove(sl.Length - 2, 2) : txtMsg = sl.ToString()
         Catch ex As Exception
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
         If Not txtMsg Is Nothing Then txtMsg = txtMsg.Trim
         Return txtMsg
     End Function
 
     Public Function GetMessageCSS(ByVal displayName As String) As String Implements IChatView.GetMessageCSS
-        If displayName = BELREDOR.User.UserServices.GetCurrentUserDisplayName Then
+        If displayName = OM.User.UserServices.GetCurrentUserDisplayName Then
             GetMessageCSS = "message my-message"
         Else
             GetMessageCSS = "message other-message"
@@ -73,8 +73,8 @@ Public Class BubbleChatView
             Dim itmStr As New StringBuilder
             Dim isMore, isError As Boolean
             If Not dataMsg Is Nothing Then
-                isMore = Common.Func.CStrToBoolean(dataMsg.m)
-                isError = Common.Func.CStrToBoolean(dataMsg.e)
+                isMore = OM.Common.Func.CStrToBoolean(dataMsg.m)
+                isError = OM.Common.Func.CStrToBoolean(dataMsg.e)
             End If
             If messageDate.Year = 1900 Then messageDate = Now()
             With itmStr
@@ -99,13 +99,13 @@ Public Class BubbleChatView
             End With
             GetMessageHTML = itmStr.ToString
         Catch ex As Exception
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Function
 
     Private Function GetNameHtml(ByVal isMyChat As Boolean, ByVal chatName As String, ByVal dt As Date) As String
         If isMyChat Then
-            GetNameHtml = "<div class='message-data align-right'> &nbsp; <span class='message-data-time'>" & ToFullDateTimeFormat(dt) & "</span> &nbsp; <span class='message-data-name'>" & System.Net.WebUtility.HtmlEncode(BELREDOR.User.UserServices.GetCurrentUserDisplayName()) & "</span> </div>"
+            GetNameHtml = "<div class='message-data align-right'> &nbsp; <span class='message-data-time'>" & ToFullDateTimeFormat(dt) & "</span> &nbsp; <span class='message-data-name'>" & System.Net.WebUtility.HtmlEncode(OM.User.UserServices.GetCurrentUserDisplayName()) & "</span> </div>"
         Else
             If String.IsNullOrEmpty(chatName) Then chatName = "Obo"
             GetNameHtml = "<div class='message-data'><span class='message-data-name'>" & System.Net.WebUtility.HtmlEncode(chatName) & "</span> &nbsp; <span class='message-data-time'>" & ToFullDateTimeFormat(dt) & "</span></div>"
@@ -119,8 +119,8 @@ Public Class BubbleChatView
             Dim itmStr As New StringBuilder
             Dim isMore, isError As Boolean
             If Not matchLogs Is Nothing Then
-                isMore = Common.Func.CStrToBoolean(matchLogs.m)
-                isError = Common.Func.CStrToBoolean(matchLogs.error)
+                isMore = OM.Common.Func.CStrToBoolean(matchLogs.m)
+                isError = OM.Common.Func.CStrToBoolean(matchLogs.error)
             End If
             If messageDate.Year = 1900 Then messageDate = Now()
             With itmStr
@@ -145,7 +145,7 @@ Public Class BubbleChatView
             End With
             GetMatchLogHTML = itmStr.ToString
         Catch ex As Exception
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Function
 End Class

@@ -1,4 +1,4 @@
-Imports BELREDOR.Common
+Imports OM.Common
 
 Public Class BubbleChatViewCSS
     Public Shared Function GetMainCSS() As String

@@ -1,4 +1,4 @@
-Imports BELREDOR.OMDB
+Imports OM.OMDB
 
 ''' <summary>
 ''' Factory for creating chat providers based on the configured type.

@@ -1,8 +1,8 @@
-Imports BELREDOR.Client
-Imports BELREDOR.Common
+Imports OM.Client
+Imports OM.Common
 Imports System.Timers
-Imports BELREDOR.OMDB
-Imports BELREDOR.Packet
+Imports OM.OMDB
+Imports OM.Packet
 
 
 ''' <summary>
@@ -182,7 +182,7 @@ Public Class OboClient
             ' Remembers the address that worked so later reconnects try it first. Sign-in is sent
             ' right after the socket connects.
             _successIPIndex = _currentIPIndex
-            SendMessage(MsgType.AUTH, PLUGIN_HOST.GetCustomAuthMessage, "", "", "", PLUGIN_HOST.GetSessionID, "")
+            SendMessage(OboCAD.AUTHENTICATE, PLUGIN_HOST.GetCustomAuthMessage, "", "", "", PLUGIN_HOST.GetSessionID, "")
         Catch ex As Exception
             LogData(ex)
         End Try
@@ -254,7 +254,7 @@ Public Class OboClient
             ' but still reach MessageReceived.
             If Not Authenticated Then
                 Select Case response.type
-                    Case MsgType.AUTH
+                    Case OboCAD.AUTHENTICATE
                         Authenticated = True
                         IsAuthenticationFailed = False
                         _socket.Authenticated = True
@@ -264,7 +264,7 @@ Public Class OboClient
 
                         ' Queued work runs only once the server has accepted sign-in.
                         ToDoQueueTask.DoAllTask()
-                    Case MsgType.NOT_AUTH
+                    Case OboCAD.AUTH_FAILED
                         Authenticated = False
                         _socket.Authenticated = False
                         ' Set before the socket closes, so the disconnect path finds the flag and
@@ -275,15 +275,15 @@ Public Class OboClient
                 End Select
             Else
                 Select Case response.type
-                    Case MsgType.SUGGEST_REPLY
+                    Case OboCAD.SUGGESTREPLY
                         'SUGGEST_REPLY
                         Actions.ResponseSuggestReply(response.message, response.s, response.d)
 
-                    Case MsgType.ALTER_REPLY
+                    Case OboCAD.ALTERNATEREPLY
                         'ALTER_REPLY
                         Actions.ResponseAlternateReply(response.message, response.s, response.d)
 
-                    Case MsgType.IMPROV_EMAIL
+                    Case OboCAD.EMAILIMPROVE
                         'IMPROV_EMAIL
                         Actions.ResponseEmailImprove(response.message, response.s, response.d, response.key)
 
@@ -308,7 +308,7 @@ Public Class OboClient
             If _socket Is Nothing Then
                 Return
             End If
-            Console.WriteLine(String.Format("Obo-Send >> {0}", BELREDOR.Client.Func.BytesToString(b)))
+            Console.WriteLine(String.Format("Obo-Send >> {0}", OM.Common.Func.BytesToString(b)))
             _socket.Send(b)
         Catch ex As Exception
             LogData(ex)
@@ -330,7 +330,7 @@ Public Class OboClient
             If Not Authenticated Then
                 Return
             End If
-            SendMessage(MsgType.OBO_PING, "", "", "", "", "", "")
+            SendMessage(OboCAD.PING, "", "", "", "", "", "")
         Catch ex As Exception
             AppendFile(ex)
         End Try

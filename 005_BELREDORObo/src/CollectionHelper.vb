@@ -1,4 +1,4 @@
-Imports BELREDOR.Common
+Imports OM.Common
 
 Public Class CollectionHelper
     Public Shared Function CheckAiChatExists(ByVal key As String) As Boolean

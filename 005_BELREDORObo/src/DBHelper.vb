@@ -1,14 +1,14 @@
 Imports System.Windows.Forms
 
-Imports BELREDOR.OMDB
-Imports BELREDOR.OMDB.DTO
-Imports BELREDOR.Common.Func
-Imports BELREDOR.User.UserServices
+Imports OM.OMDB
+Imports OM.OMDB.DTO
+Imports OM.Common.Func
+Imports OM.User.UserServices
 
 Public Class DBHelper
 
-	Public Shared OMDB As BELREDOR.OMDB.OMRepository
-	Public Shared OMLOGDB As BELREDOR.OMDB.OMLogRepository
+	Public Shared OMDB As OM.OMDB.OMRepository
+	Public Shared OMLOGDB As OM.OMDB.OMLogRepository
 
 	''' <summary>
 	''' If either repository fails to open, the error is only logged, and later calls fail inside
@@ -17,8 +17,8 @@ Public Class DBHelper
 	Public Shared Sub Init()
 		Try
 
-			OMDB = New BELREDOR.OMDB.OMRepository(OM_DB_PATH)
-			OMLOGDB = New BELREDOR.OMDB.OMLogRepository(OM_LOG_DB_PATH)
+			OMDB = New OM.OMDB.OMRepository(OM_DB_PATH)
+			OMLOGDB = New OM.OMDB.OMLogRepository(OM_LOG_DB_PATH)
 
 		Catch ex As Exception
 			LogData(ex)

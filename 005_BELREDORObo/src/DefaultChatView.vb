@@ -1,11 +1,11 @@
 Imports System.Text
 Imports System.Text.RegularExpressions
 
-Imports BELREDOR.Common
-Imports BELREDOR.OMDB
-Imports BELREDOR.Packet
-Imports BELREDOR.Plugin
-Imports BELREDOR.Plugin.PluginCallbackHost
+Imports OM.Common
+Imports OM.OMDB
+Imports OM.Packet
+Imports OM.Plugin
+Imports OM.Plugin.PluginCallbackHost
 Imports System.IO
 Imports System.Net
 

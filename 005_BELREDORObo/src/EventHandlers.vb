@@ -1,4 +1,4 @@
-Imports BELREDOR.Common.Func
+Imports OM.Common.Func
 
 Public Class EventHandlers
 	Public Shared Event LoadDriveFiles(ByVal key As String)

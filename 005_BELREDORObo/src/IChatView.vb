@@ -1,4 +1,4 @@
-Imports BELREDOR.Plugin
+Imports OM.Plugin
 Imports System.Runtime.InteropServices.Marshal
 Imports System.Runtime.InteropServices
 Imports mshtml

@@ -451,7 +451,7 @@ Partial Public Class OboChat
             ' styleSheets.length, so theme rules come later and win over base rules of equal
             ' specificity.
             Dim style = CType(dom.createStyleSheet("", 0), mshtml.IHTMLStyleSheet)
-            style.cssText = GetStyles()
+            style.cssText = ICHAT_DESIGN.GetStyles()
             Dim head = Me.webChat.Document.GetElementsByTagName("head")(0)
             Dim scriptEl = Me.webChat.Document.CreateElement("script")
             Dim el = DirectCast(scriptEl.DomElement, mshtml.IHTMLScriptElement)
@@ -475,6 +475,80 @@ Partial Public Class OboChat
             Func.LogData(ex)
         End Try
     End Sub
+
+    ''' <summary>Theme colours laid over the view's base styles; re-applied on a theme change.</summary>
+    Private Function GetThemeCSS() As String
+        Try
+            Dim bg = ColorTranslator.ToHtml(Template.BACKGROUND_COLOR)
+            Dim fg = ColorTranslator.ToHtml(Template.FORE_COLOR)
+            Dim sep = ColorTranslator.ToHtml(Template.PANEL_SPLIT_COLOR)
+            Return $"body, .chat-pane, .panel-body {{ background-color: {bg}; color: {fg}; }} .name-panel {{ border-bottom: 1px solid {sep}; }} .agent-dropdown {{ background-color: {bg}; color: {fg}; border: 1px solid {sep}; }}"
+        Catch ex As Exception
+            Func.LogData(ex)
+        End Try
+        Return String.Empty
+    End Function
+
+    ''' <summary>
+    ''' The page script: every function the form calls through InvokeScript, and the onclick
+    ''' handlers of the message markup, which call back through window.external.
+    ''' </summary>
+    Private Function GetJS() As String
+        Return "
+var scrollDisabled = false;
+function $id(id) { return document.getElementById(id); }
+function chatList() { return $id('obo-chat'); }
+function bodyOf(key) { return $id('cb_' + key); }
+function hasClass(e, cls) { return (' ' + e.className + ' ').indexOf(' ' + cls + ' ') >= 0; }
+function divs() { return document.getElementsByTagName('div'); }
+function toBottom(key) { var b = bodyOf(key); if (b) b.scrollTop = b.scrollHeight; }
+function preOf(id) { var c = $id('c_' + id); if (!c) return null; var p = c.getElementsByTagName('pre'); return p.length ? p[0] : c; }
+function appendhtml(key, html, scroll) { var l = chatList(); if (!l) return; var d = document.createElement('div'); d.innerHTML = html; while (d.firstChild) l.appendChild(d.firstChild); if (scroll == '1') toBottom(key); }
+function inserthtml(html) { var l = chatList(); if (!l) return; var d = document.createElement('div'); d.innerHTML = html; while (d.lastChild) l.insertBefore(d.lastChild, l.firstChild); }
+function appendstreammsg(key, id, text, scroll) { var p = preOf(id); if (!p) return '0'; p.appendChild(document.createTextNode(text)); if (scroll == '1') toBottom(key); return '1'; }
+function appendhtmlbyid(key, id, html, scroll) { var p = preOf(id); if (!p) return; p.innerHTML += html; if (scroll == '1') toBottom(key); }
+function finalizestreammsg(key, id, html, md) { var c = $id('c_' + id); if (!c) return; preOf(id).innerHTML = html; if (md == '1' && !hasClass(c, 'md-formatted')) c.className += ' md-formatted'; }
+function clearbody(key) { var l = chatList(); if (l) l.innerHTML = ''; }
+function hideloading() { var e = divs(); for (var i = e.length - 1; i >= 0; i--) { if (hasClass(e[i], 'loading')) e[i].parentNode.removeChild(e[i]); } }
+function hideallmorelink() { var e = divs(); for (var i = 0; i < e.length; i++) { if (hasClass(e[i], 'link') && hasClass(e[i], 'more')) e[i].style.display = 'none'; } }
+function loaderHtml(key) { return '<div class=""prev-loader"" id=""prevloader_' + key + '"">...</div>'; }
+function showloadimage(key) { hideprevmsgloader(key, ''); inserthtml(loaderHtml(key)); }
+function showprevmsgloaderonly(key, id) { hideprevmsgloader(key, id); var t = $id(id) || $id('c_' + id); var d = document.createElement('div'); d.innerHTML = loaderHtml(key); if (t && t.parentNode) t.parentNode.insertBefore(d.firstChild, t); else inserthtml(loaderHtml(key)); }
+function hideprevmsgloader(key, id) { var l = $id('prevloader_' + key); if (l) l.parentNode.removeChild(l); }
+function showprevmsg(key, id) { hideprevmsgloader(key, id); var t = $id('c_' + id) || $id(id); if (t) t.scrollIntoView(true); }
+function addloadimageinwebtab(img) { var l = chatList(); if (l) l.insertAdjacentHTML('beforeend', img); }
+function disablechatscroll(key) { scrollDisabled = true; }
+function resetscroll(key) { scrollDisabled = false; }
+function setscrolltop(key, top) { var b = bodyOf(key); if (b) b.scrollTop = parseInt(top, 10); }
+function scrolltobottombody(id) { var b = $id(id); if (b) b.scrollTop = b.scrollHeight; }
+function scrolltotop(id) { var b = $id(id); if (b) b.scrollTop = 0; }
+function smoothscrolltoelement(id, key) { var e = $id(id); if (e) e.scrollIntoView(false); }
+function setScrollListener() { var e = divs(); for (var i = 0; i < e.length; i++) { if (e[i].id.indexOf('cb_') == 0) { e[i].onscroll = function () { if (!scrollDisabled && this.scrollTop == 0) window.external.OnWebTabScroll(this.id.substring(3)); }; } } }
+function adjustChatBody(key) { var b = bodyOf(key); if (!b) return; var h = document.documentElement.clientHeight - b.offsetTop; if (h > 0) b.style.height = h + 'px'; }
+function showjustnotify(msg) { var n = $id('just-notify'); if (!n) return; n.innerHTML = msg; n.style.display = 'block'; setTimeout(function () { n.style.display = 'none'; }, 3000); }
+function getclassnamedivcount(cls) { var n = 0, e = divs(); for (var i = 0; i < e.length; i++) { if (hasClass(e[i], cls)) n++; } return '' + n; }
+function getclassnamediv(cls, index) { var n = 0, e = divs(); for (var i = 0; i < e.length; i++) { if (hasClass(e[i], cls)) { if (n == parseInt(index, 10)) return e[i].id; n++; } } return null; }
+function haselementbyquery(id) { return ($id(id) || (document.querySelector && document.querySelector(id))) ? '1' : '0'; }
+function havecontent() { var l = chatList(); return (l && l.getElementsByTagName('div').length > 0) ? '1' : '0'; }
+function setbodyclassname(cls) { document.body.className = cls; }
+function setmovetabclassname(cls, count) { var e = divs(); for (var i = 0; i < e.length; i++) { if (e[i].className.indexOf('move-tab') == 0) { e[i].className = 'move-tab ' + cls; e[i].setAttribute('data-count', count); } } }
+function populateAgentDropdown(json) { var s = $id('cboagent'); if (!s) return; var list = JSON.parse(json || '[]'); while (s.options.length > 1) s.remove(1); for (var i = 0; i < list.length; i++) { var n = typeof list[i] == 'string' ? list[i] : (list[i].name || list[i].n); var o = document.createElement('option'); o.value = n; o.text = n; s.add(o); } s.style.display = list.length ? '' : 'none'; }
+function selectagent(name) { var s = $id('cboagent'); if (s) s.value = name || ''; }
+function updatemodeldetails(json) { var m = {}; try { m = JSON.parse(json); } catch (e) { } showApiStatus(m.name || ''); }
+function showApiStatus(model) { var m = $id('modelname'), s = $id('modelsep'); if (m) m.innerHTML = model; if (s) s.style.display = model ? '' : 'none'; }
+function updateonlinestatus(bit) { var i = $id('status-icon'); if (i) i.className = 'pull-left status-icon ' + (bit == '1' ? 'online-icon' : 'offline-icon'); }
+function updateStatus(connected, text) { updateonlinestatus(connected == 'true' ? '1' : '0'); var t = $id('status-text'); if (t) t.innerHTML = text; }
+function updatestatusmessage(msg) { var t = $id('status-text'); if (t) t.innerHTML = msg; }
+function updateHeaderName(name) { var h = $id('header-name'); if (h) h.innerHTML = name; }
+function setSuggestionCallbackFunc() { var i = $id('suggest-input'); if (i) i.onkeyup = function () { window.external.SuggestionSearch(this.value); }; }
+function addSuggestionList(json) { var r = JSON.parse(json), box = $id('suggest-list'); if (!box) { box = document.createElement('div'); box.id = 'suggest-list'; box.className = 'suggest-list'; document.body.appendChild(box); } var h = '', files = r.DriveFiles || []; for (var i = 0; i < files.length; i++) h += '<div class=""suggest-item"" data-key=""' + files[i].Key + '"">' + files[i].IconHtml + files[i].Name + '</div>'; box.innerHTML = h; box.style.display = files.length ? 'block' : 'none'; }
+function focusSuggestionInput() { var i = $id('suggest-input'); if (i) i.focus(); }
+function usesample(el) { window.external.UseSample(el.innerText || el.textContent); }
+function moresearch(el) { el.style.display = 'none'; window.external.MoreSearch(); }
+function viewmessage(el, id, date) { window.external.ViewMessage(id, date); }
+function pmouseoveroutimage(el, src) { var img = el.getElementsByTagName('img'); if (img.length) img[0].src = src; }
+"
+    End Function
 
     Public Overrides ReadOnly Property DraftText() As String
         Get

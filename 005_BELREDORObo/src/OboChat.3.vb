@@ -7,7 +7,7 @@ Imports OM.Client
 Imports OM.OMDB.ClientDataBase.Obo
 
 Partial Public Class OboChat
-    Inherits Plugin.Details
+    Inherits OM.Plugin.Details
 
 #Region "Controls"
 
@@ -264,6 +264,57 @@ Partial Public Class OboChat
         Catch ex As Exception
             LogData(ex)
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' Wires the chat provider, the settings and drive-file notices, theme changes and the
+    ''' page's DOM events to this form; an assistant's API provider is connected here.
+    ''' </summary>
+    Private Sub AddHandlers()
+        Try
+            If _chatProvider IsNot Nothing Then
+                AddHandler _chatProvider.ClientSignIn, AddressOf OnThreadClientSigin
+                AddHandler _chatProvider.MessageReceived, AddressOf OnThreadMessageReceived
+                AddHandler _chatProvider.ClientDisconnect, AddressOf OnThreadClientDisconnect
+                ' The bot's socket is opened by its provider; an assistant connects now.
+                If Not _chatProvider.IsObo Then
+                    _chatProvider.Connect()
+                ElseIf _chatProvider.IsConnected Then
+                    OnClientSigin()
+                End If
+            End If
+            AddHandler EventHandlers.SettingsSaved, AddressOf OnSettingsSaved
+            AddHandler EventHandlers.LoadDriveFiles, AddressOf OnThreadLoadDriveFiles
+            AddHandler Template.OnThemeChange, AddressOf OnThemeChange
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+        Try
+            Dim doc = DirectCast(Me.webChat.Document.DomDocument, mshtml.HTMLDocumentEvents2_Event)
+            AddHandler doc.onmousedown, AddressOf WebChat_mousedown
+            AddHandler doc.onclick, AddressOf WebChat_mouseclick
+            AddHandler doc.ondblclick, AddressOf WebChat_mousedoubleclick
+            AddHandler doc.onselectionchange, AddressOf WebChat_onselectionchange
+            AddHandler doc.onkeypress, AddressOf WebBrowser_keypress
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+    Private Sub RemoveHandlers()
+        Try
+            If _chatProvider IsNot Nothing Then
+                RemoveHandler _chatProvider.ClientSignIn, AddressOf OnThreadClientSigin
+                RemoveHandler _chatProvider.MessageReceived, AddressOf OnThreadMessageReceived
+                RemoveHandler _chatProvider.ClientDisconnect, AddressOf OnThreadClientDisconnect
+            End If
+            RemoveHandler EventHandlers.SettingsSaved, AddressOf OnSettingsSaved
+            RemoveHandler EventHandlers.LoadDriveFiles, AddressOf OnThreadLoadDriveFiles
+            RemoveHandler Template.OnThemeChange, AddressOf OnThemeChange
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+        ' The page's DOM handlers go with the page.
     End Sub
 
     Private Sub OnSettingsSaved(sender As Object, e As SettingsSavedEventArgs)

@@ -3,14 +3,14 @@ Imports System.Drawing.Drawing2D
 Imports System.Reflection
 Imports System.Runtime.InteropServices
 Imports mshtml
-Imports BELREDOR.Common
-Imports BELREDOR.Client
-Imports BELREDOR.User
+Imports OM.Common
+Imports OM.Client
+Imports OM.User
 Imports System.Text.RegularExpressions
-Imports BELREDOR.Packet
+Imports OM.Packet
 
 Partial Public Class OboChat
-    Inherits Plugin.Details
+    Inherits OM.Plugin.Details
 
 #Region "Private Variables"
 
@@ -269,7 +269,7 @@ Partial Public Class OboChat
 #End Region
     Private Function EditLastMessage() As Boolean
         Try
-            Dim sender As String = BELREDOR.User.UserServices.GetCurrentUserDisplayName
+            Dim sender As String = OM.User.UserServices.GetCurrentUserDisplayName
             ' The generic "message " class is stripped, leaving the sender-specific class used
             ' to find the user's own messages.
             Dim messageClass As String = ICHAT_DESIGN.GetMessageCSS(sender).Replace("message ", "").Trim

@@ -1,12 +1,12 @@
-Imports BELREDOR.Client
-Imports BELREDOR.Common
+Imports OM.Client
+Imports OM.Common
 
 Public Class SocketChatProvider
     Implements IChatProvider
 
     Public Event ClientSignIn() Implements IChatProvider.ClientSignIn
     Public Event ClientDisconnect() Implements IChatProvider.ClientDisconnect
-    Public Event MessageReceived(ByVal response As Packet.OboDataDetails) Implements IChatProvider.MessageReceived
+    Public Event MessageReceived(ByVal response As OboDataDetails) Implements IChatProvider.MessageReceived
 
     ''' <summary>
     ''' OBO_CLIENT is read after the connect call, so the handlers attach to whichever client exists
@@ -129,7 +129,7 @@ Public Class SocketChatProvider
         RaiseEvent ClientDisconnect()
     End Sub
 
-    Private Sub OnMessageReceived(ByVal response As Packet.OboDataDetails)
+    Private Sub OnMessageReceived(ByVal response As OboDataDetails)
         RaiseEvent MessageReceived(response)
     End Sub
 

@@ -1,4 +1,4 @@
-Imports BELREDOR.Common
+Imports OM.Common
 Public Class TempList
     Public Sub New()
         InitializeComponent()

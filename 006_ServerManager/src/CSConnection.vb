@@ -298,3 +298,33 @@ Public Class CSClient
     End Sub
 
 End Class
+
+''' <summary>
+''' Keeps the admin channel to the contact server: one CSClient, reconnected every 30 seconds
+''' after a failure or disconnect (attempts alternate between ContactServer and ContactServer2).
+''' </summary>
+Public Module CSConnection
+
+    Public Client As CSClient
+    Private _retryTimer As System.Threading.Timer
+
+    Public Sub ConnectToContactServer()
+        Try
+            If Client Is Nothing Then
+                Client = New CSClient()
+                AddHandler Client.ContactServer_StatusChange, AddressOf Client_StatusChange
+            End If
+            Client.Connect()
+        Catch ex As Exception
+            Func.AppendFile("ConnectToContactServer", ex)
+        End Try
+    End Sub
+
+    Private Sub Client_StatusChange(s As ConnectionStatus, details As String)
+        Console.WriteLine("Contact Server: {0} {1}", s, details)
+        If s = ConnectionStatus.CONNECTION_FAILED OrElse s = ConnectionStatus.DISCONNECTED Then
+            _retryTimer = New System.Threading.Timer(Sub(state) ConnectToContactServer(), Nothing, 30000, System.Threading.Timeout.Infinite)
+        End If
+    End Sub
+
+End Module

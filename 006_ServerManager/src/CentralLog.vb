@@ -46,6 +46,23 @@ Public Class CentralLog
 
 #Region "Load Data"
 
+    ''' <summary>
+    ''' Writes the blank page and attaches the style sheet and script ShowLog needs, then fills the
+    ''' user list (with a blank "all users" entry for rooms) and, for rooms, the room list.
+    ''' </summary>
+    Private Sub CentralLog_Load(sender As Object, e As EventArgs)
+        Try
+            If webLog.Document Is Nothing Then
+                webLog.DocumentText = "<html><head></head><body></body></html>"
+            End If
+            If webLog.Document IsNot Nothing Then LoadStyleSheet(CType(webLog.Document.DomDocument, IHTMLDocument2))
+            LoadUsers(_isChatRoom)
+            If _isChatRoom Then LoadChatRoom()
+        Catch ex As Exception
+            AppendFile("CentralLog_Load", ex)
+        End Try
+    End Sub
+
     Private Sub LoadChatRoom()
         Try
             Dim myList = gLS.GetChatRoomList(COMPANY_ID)

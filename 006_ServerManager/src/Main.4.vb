@@ -2,7 +2,6 @@ Option Strict Off
 Option Explicit On
 
 Imports System.IO
-Imports System.Data.SqlClient
 Imports System.Text
 Imports System.ServiceProcess
 Imports System.Security.AccessControl

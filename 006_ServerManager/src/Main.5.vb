@@ -2,7 +2,6 @@ Imports OM
 Imports OM.OMLS
 Imports OM.OMLSDB
 Imports OM.OMLSDB.DTO
-Imports System.Data.SqlClient
 Imports System.Text
 Imports System.Linq
 

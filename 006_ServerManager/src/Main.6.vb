@@ -47,12 +47,12 @@ Partial Public Class Main
 
                     Dim sb As New System.Text.StringBuilder()
                     Dim userKey As String
-                    For Each dto In dtos
-                        userKey = dto.UserKey
+                    For Each userDto In dtos
+                        userKey = userDto.UserKey
                         ' A user without a key is sent as its ID followed by "@ ", so ID 42
                         ' becomes "42@ ".
                         If String.IsNullOrEmpty(userKey) Then
-                            userKey = String.Format("{0}@ ", dto.UserID)
+                            userKey = String.Format("{0}@ ", userDto.UserID)
                         End If
 
                         sb.Append(userKey).Append("^")

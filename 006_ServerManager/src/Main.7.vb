@@ -1,4 +1,3 @@
-Imports System.Data.SqlClient
 Imports System.IO
 Imports System.Net.Sockets
 Imports System.ServiceProcess
@@ -138,7 +137,7 @@ Partial Public Class Main
                 If Not CertificateHelper.CheckCertificate(txtCustomCertificate.Tag, _customCertificatePassword) Then GetCustomCertificatePassword()
             End If
         Catch ex As Exception
-            AppendFile("GetCustomCertificatePassword", ex)
+            Func.AppendFile("GetCustomCertificatePassword", ex)
         End Try
     End Sub
     Private Sub rdoCustomCertificate_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles rdoCustomCertificate.CheckedChanged
@@ -363,7 +362,7 @@ Partial Public Class Main
             End If
             Return AccessStart
         Catch ex As Exception
-            AppendFile("CheckVersionLicense", ex)
+            Func.AppendFile("CheckVersionLicense", ex)
         End Try
     End Function
     ''' <summary>

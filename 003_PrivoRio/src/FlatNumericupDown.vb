@@ -1,0 +1,24 @@
+''' <summary>A flat frame around a borderless NumericUpDown (Nbox), as the settings page draws its inputs.</summary>
+Public Class FlatNumericupDown
+    Inherits UserControl
+
+    Public ReadOnly Property Nbox As NumericUpDown
+
+    Public Sub New()
+        Nbox = New NumericUpDown With {.BorderStyle = BorderStyle.None, .Dock = DockStyle.Fill}
+        Padding = New Padding(4, 3, 2, 3)
+        Controls.Add(Nbox)
+        Size = New Size(60, 26)
+    End Sub
+
+    Protected Overrides Sub OnBackColorChanged(e As EventArgs)
+        MyBase.OnBackColorChanged(e)
+        Nbox.BackColor = BackColor
+    End Sub
+
+    Protected Overrides Sub OnPaint(e As PaintEventArgs)
+        MyBase.OnPaint(e)
+        ControlPaint.DrawBorder(e.Graphics, ClientRectangle, Color.Silver, ButtonBorderStyle.Solid)
+    End Sub
+
+End Class

@@ -1,0 +1,21 @@
+Namespace Common.Commands
+
+    ''' <summary>
+    ''' The command codes a message carries in its "cmd" (or "cmd2") attribute for the requests the client,
+    ''' the plug-ins and the server exchange. None (0) is "no command".
+    ''' </summary>
+    Public Enum CAD
+        None = 0
+        REPORT = 144
+        SearchUserChatRoom = 171
+        SetMessageIsReadMulti = 172
+        Acknowledgement = 173
+        RemoveChatRoomUsers = 174
+        Attention = 175
+        ListSharedFile = 176
+        GetDriveFiles = 177
+        RB_VIDEO_CALL = 178
+        RB_DESKTOP_SHARE_SUBSCRIPTION = 179
+    End Enum
+
+End Namespace

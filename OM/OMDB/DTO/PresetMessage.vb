@@ -1,0 +1,11 @@
+Namespace OMDB.DTO
+
+    ''' <summary>A canned message with its shortcut.</summary>
+    Public Class PresetMessage
+        Public Property PresetMessageID As Long
+        Public Property PresetMsg As String
+        Public Property ShortcutKey As String
+        Public Property InstantSend As Boolean?
+    End Class
+
+End Namespace

@@ -1,0 +1,11 @@
+Namespace Packet.protocol.iq
+
+    Public Enum RoomAffiliation
+        none
+        outcast
+        member
+        admin
+        owner
+    End Enum
+
+End Namespace

@@ -1,0 +1,10 @@
+Namespace Packet.protocol.iq
+
+    Public Enum RoomRole
+        none
+        visitor
+        participant
+        moderator
+    End Enum
+
+End Namespace

@@ -1,0 +1,46 @@
+Namespace User
+    ''' <summary>
+    ''' A contact's presence as the user list shows it. None (-1) stands for "no status given".
+    ''' </summary>
+    Public Enum UserStatus
+        None = -1
+        Online = 0
+        Offline
+        Mobile
+        Mobile2
+        Available
+        Away
+        Busy
+        DoNotDisturb
+        Idle
+        Invisible
+        Hidden
+        OnThePhone
+        OnPhone
+        InMeeting
+        InAnotherLocation
+        OnDuty
+        AwayFromMobile
+        Online_Mobile
+        MobileOnline
+        OnlineFromMobile
+        OMMobile
+        OnMobile
+        MobileDevice
+        MobileOffline
+        OfflineMobile
+        Online_Mobile_Offline
+        OFFLINE_MODE
+        GoneOffline
+        Chatroom
+        Deleted
+        DENY
+        UnKnown
+        Logoff
+        Inactive
+        Unavailable
+        M
+        ActiveOnClientBrowser
+        ActiveOnMobileBrowser
+    End Enum
+End Namespace

@@ -1,0 +1,463 @@
+' Stands in for the chat server's handling of one connected client (sign-in, roster, presence, messages, iq).
+Imports System.IO
+Imports System.Net.Sockets
+Imports System.Text
+Imports System.Threading
+Imports OM.Client
+Imports OM.OMLSDB.DTO
+Imports OM.Packet.protocol.iq
+
+''' <summary>One client connection: reads its XML stream and answers or routes each packet.</summary>
+Public Class ClientSession
+
+    Public Const SASL_NS As String = "urn:ietf:params:xml:ns:xmpp-sasl"
+    Public Const INVALID_LOGIN As String = "Invalid User Name or Password!"
+    Public Const CODE_MISMATCH As String = "Authentication Code Mismatched!"
+
+    Private ReadOnly _server As ChatServer
+    Private ReadOnly _tcp As TcpClient
+    Private ReadOnly _stream As NetworkStream
+    Private ReadOnly _sendLock As New Object
+    Private _pendingUser As User
+    Private _pendingCode As String
+    Private _deviceID As String = ""
+
+    Public Property User As User
+    Public Property Resource As String = ""
+    Public Property SessionID As String = Guid.NewGuid().ToString("N")
+    Public Property LastPresence As Presence
+
+    Public Sub New(server As ChatServer, tcp As TcpClient)
+        _server = server
+        _tcp = tcp
+        _stream = tcp.GetStream()
+    End Sub
+
+    Public ReadOnly Property FullJid As String
+        Get
+            Return _server.KeyOf(User) & If(Resource = "", "", "/" & Resource)
+        End Get
+    End Property
+
+    Public Sub Start()
+        Dim t As New Thread(AddressOf Run) With {.IsBackground = True, .Name = "ClientSession"}
+        t.Start()
+    End Sub
+
+    Private Sub Run()
+        Try
+            Dim parser As New StreamParser()
+            AddHandler parser.OnStreamStart, Sub(s, e) OnStart(DirectCast(e, Element))
+            AddHandler parser.OnStreamElement, Sub(s, e) OnElement(DirectCast(e, Element))
+            parser.Parse(_stream)
+        Catch ex As Exception
+            ' the client went away
+        End Try
+        Close()
+        If User IsNot Nothing Then _server.RemoveSession(Me)
+    End Sub
+
+    Public Sub Send(el As Element)
+        Send(el.ToString())
+    End Sub
+
+    Public Sub Send(xml As String)
+        Try
+            Dim b = Encoding.UTF8.GetBytes(xml)
+            SyncLock _sendLock
+                _stream.Write(b, 0, b.Length)
+            End SyncLock
+        Catch
+        End Try
+    End Sub
+
+    Public Sub Close()
+        Try
+            _tcp.Close()
+        Catch
+        End Try
+    End Sub
+
+    Private Sub OnStart(header As Element)
+        Dim sb As New StringBuilder("<stream:stream xmlns=""jabber:client"" xmlns:stream=""http://etherx.jabber.org/streams""")
+        sb.AppendFormat(" from=""{0}"" id=""{1}"" version=""1.0"">", Element.Escape(_server.Domain, True), SessionID)
+        Send(sb.ToString())
+        Dim features As New OM.Packet.protocol.stream.Features()
+        If header.HasAttribute("tempmsg") Then
+            features.SetAttribute("tempmsg", TempMessage(header.GetAttribute("tempmsg")))
+        Else
+            Dim mechs As New Element("mechanisms", SASL_NS)
+            mechs.AddChild(New Element("mechanism") With {.Value = "OM"})
+            features.AddChild(mechs)
+        End If
+        Send(features)
+    End Sub
+
+    Private Sub OnElement(el As Element)
+        Try
+            If User Is Nothing Then
+                Select Case el.TagName
+                    Case "auth" : Authenticate(el)
+                    Case "response" : CheckCode(el.Value)
+                End Select
+                Return
+            End If
+            If TypeOf el Is Message Then
+                OnMessage(DirectCast(el, Message))
+            ElseIf TypeOf el Is Presence Then
+                OnPresence(DirectCast(el, Presence))
+            ElseIf TypeOf el Is IQ Then
+                OnIq(DirectCast(el, IQ))
+            End If
+        Catch ex As Exception
+            _server.Log("Session " & SessionID & ": " & ex.ToString())
+        End Try
+    End Sub
+
+#Region "Sign-in"
+    Private Sub Authenticate(auth As Element)
+        Dim f As String()
+        Try
+            f = SaslHandler.ReadAuthMessage(auth.Value)
+        Catch
+            Refuse(INVALID_LOGIN)
+            Return
+        End Try
+        Dim loginName = Field(f, 0), password = Field(f, 1), accessKey = Field(f, 2)
+        _deviceID = Field(f, 4)
+        If auth.GetAttribute("mechanism") = "WINAUTH" Then
+            Refuse("Windows authentication is not available on this server.")
+            Return
+        End If
+        Dim u = _server.Db(Function(r) r.GetUserByLoginName(loginName))
+        Dim ok As Boolean = False
+        If u IsNot Nothing AndAlso u.Active Then
+            If password <> "" Then
+                ok = (u.Password = _server.Db(Function(r) r.SaltMd5AddSecret(password)))
+            ElseIf accessKey <> "" Then
+                ok = (accessKey = MakeAccessKey(u))
+            End If
+        End If
+        If Not ok Then
+            _server.Log("Sign-in refused for " & loginName)
+            Refuse(INVALID_LOGIN)
+            Return
+        End If
+        If auth.GetAttribute("twoway") = "1" Then
+            _pendingUser = u
+            _pendingCode = New Random().Next(100000, 999999).ToString()
+            SendCode(u)
+            Send(New Element("challenge", SASL_NS) With {.Value = If(u.Email, "")})
+            Return
+        End If
+        Accept(u)
+    End Sub
+
+    ''' <summary>Stands in for the mail with the authentication code: the code is written to AuthCodes.log in the data folder.</summary>
+    Private Sub SendCode(u As User)
+        Try
+            File.AppendAllText(Path.Combine(_server.DataDir, "AuthCodes.log"), String.Format("{0:s} {1} {2} {3}{4}", Now, u.LoginName, u.Email, _pendingCode, Environment.NewLine))
+        Catch ex As Exception
+            _server.Log("SendCode: " & ex.Message)
+        End Try
+    End Sub
+
+    Private Sub CheckCode(code As String)
+        If _pendingUser Is Nothing Then Return
+        If code IsNot Nothing AndAlso code.Trim() = _pendingCode Then
+            Dim u = _pendingUser
+            _pendingUser = Nothing
+            Accept(u)
+        Else
+            Dim fail As New Element("failure", SASL_NS)
+            fail.SetAttribute("retry", "1")
+            fail.SetTag("text", CODE_MISMATCH)
+            Send(fail)
+        End If
+    End Sub
+
+    Private Sub Refuse(reason As String)
+        Dim fail As New Element("failure", SASL_NS)
+        fail.AddChild(New Element("not-authorized"))
+        fail.SetTag("text", reason)
+        Send(fail)
+    End Sub
+
+    ''' <summary>The key that lets "keep me signed in" sign in without the password; it stops working when the password changes.</summary>
+    Private Function MakeAccessKey(u As User) As String
+        Return _server.Db(Function(r) r.SaltMd5AddSecret(u.LoginName & ":" & u.Password & ":" & _deviceID))
+    End Function
+
+    Private Sub Accept(u As User)
+        Resource = If(String.IsNullOrEmpty(_deviceID), SessionID.Substring(0, 8), _deviceID)
+        If String.IsNullOrEmpty(u.UserKey) OrElse u.UserKey.EndsWith("@ ") Then u.UserKey = u.UserID & "@" & _server.Domain
+        u.Resource = Resource
+        u.LastLoggedIN = Now
+        _server.Db(Function(r)
+                       r.UpdateUser(u, True)
+                       Return True
+                   End Function)
+        User = _server.Db(Function(r) r.GetUser(u.UserID))
+        _server.AddSession(Me)
+        Send(New Element("success", SASL_NS) With {.Value = String.Join(ControlChars.NullChar, SignInDetails())})
+        _server.Log("Signed in: " & User.LoginName & " (" & FullJid & ")")
+    End Sub
+
+    ''' <summary>The sign-in reply, in the order of the client's frmMain.SuccessMessageDetail.</summary>
+    Private Function SignInDetails() As String()
+        Dim u = User
+        Dim companyID = u.CompanyID
+        Dim company = _server.Db(Function(r) r.GetDefaultCompany(companyID))
+        Dim cs = _server.Db(Function(r) r.GetClientSettings(u.CompanyID))
+        Dim g = If(u.GroupId > 0, _server.Db(Function(r) r.GetGroup(u.GroupId)), Nothing)
+        Dim b = Function(v As Boolean?, dflt As Boolean) If(v.GetValueOrDefault(dflt), "1", "0")
+        Dim d As New List(Of String) From {
+            u.CompanyID.ToString(), u.UserID.ToString(), u.UserKey, u.LoginName, u.DisplayName, If(u.GroupName, ""),
+            If(u.Gender, ""), If(u.Email, ""), If(u.MobilePhone, ""), "", "", If(company Is Nothing, "", company.CompanyName), If(u.Role, "U"),
+            b(If(g Is Nothing, Nothing, g.BlockFile), False), "127.0.0.1",
+            If(cs IsNot Nothing AndAlso cs.Idle, cs.IdleMinutes.ToString(), "0"),
+            b(If(cs Is Nothing, Nothing, CType(cs.ChangePassword, Boolean?)), True), b(If(cs Is Nothing, Nothing, CType(cs.ChangePhone, Boolean?)), True),
+            b(cs?.RemoteDesktop, True), b(cs?.VoiceChat, True), b(cs?.VideoChat, True), b(cs?.ConfidenticalMessage, True),
+            b(cs?.DisplayMobileStatusOnline, True), b(cs?.ChangeProfilePicture, True), b(cs?.DisableSignout, False),
+            Now.ToString("yyyy-MM-dd HH:mm:ss"), GetType(ClientSession).Assembly.GetName().Version.ToString(),
+            "1", b(cs?.BuzzMessage, True), b(cs?.PreviousGroupChatMessage, True), b(cs?.ServerLessCommunication, False),
+            "1", b(cs?.AcknowledgementMessage, True), "1", "1", "1", "", "0", "0", "1", "1", "0", "1", "0", "0", "0", "0", "1",
+            _deviceID, MakeAccessKey(u), "", "0", "0", "0", "", "1", TimeZoneInfo.Local.Id, "1", "0"}
+        Return d.ToArray()
+    End Function
+
+    Private Shared Function Field(f As String(), i As Integer) As String
+        Return If(i < f.Length, f(i), "")
+    End Function
+
+    ''' <summary>Answers a connection that only carries a request (the forgot-password steps): NUL-separated tag, step, success flag, text.</summary>
+    Private Function TempMessage(request As String) As String
+        Dim p = request.Split(ControlChars.NullChar)
+        Dim nul = ControlChars.NullChar
+        If p(0) <> "FORGOTPASSW" OrElse p.Length < 3 Then Return ""
+        Dim email = p(2)
+        Dim u = _server.Db(Function(r) AllUsers(r).FirstOrDefault(Function(x) String.Equals(x.Email, email, StringComparison.OrdinalIgnoreCase)))
+        If u Is Nothing Then Return String.Join(nul, {"FORGOTPASSW", p(1), "0", "No user has this email address."})
+        Dim codeFile = Path.Combine(_server.DataDir, "ResetCodes", u.UserID & ".txt")
+        Select Case p(1)
+            Case "1"
+                Dim code = New Random().Next(100000, 999999).ToString()
+                Directory.CreateDirectory(Path.GetDirectoryName(codeFile))
+                File.WriteAllText(codeFile, code)
+                File.AppendAllText(Path.Combine(_server.DataDir, "AuthCodes.log"), String.Format("{0:s} {1} {2} {3}{4}", Now, u.LoginName, u.Email, code, Environment.NewLine))
+                Return String.Join(nul, {"FORGOTPASSW", "1", "1", "The code was sent to your email."})
+            Case "2", "3"
+                If Not File.Exists(codeFile) OrElse File.ReadAllText(codeFile) <> Field(p, 3) Then Return String.Join(nul, {"FORGOTPASSW", p(1), "0", CODE_MISMATCH})
+                If p(1) = "2" Then Return String.Join(nul, {"FORGOTPASSW", "2", "1", ""})
+                u.Password = _server.Db(Function(r) r.SaltMd5AddSecret(Field(p, 4)))
+                _server.Db(Function(r)
+                               r.UpdateUser(u, False)
+                               Return True
+                           End Function)
+                File.Delete(codeFile)
+                Return String.Join(nul, {"FORGOTPASSW", "3", "1", "The password was changed."})
+        End Select
+        Return ""
+    End Function
+
+    Private Shared Function AllUsers(r As LSRepository) As IEnumerable(Of User)
+        Dim id As Long = 0
+        Dim c = r.GetDefaultCompany(id)
+        If c Is Nothing Then Return New List(Of User)
+        Return r.GetUserList(c.CompanyID)
+    End Function
+#End Region
+
+#Region "Presence and messages"
+    Private Sub OnPresence(pres As Presence)
+        pres.From = New Jid(FullJid)
+        If pres.To IsNot Nothing AndAlso ChatServer.IsRoom(pres.To) Then
+            ' joining or leaving a group chat
+            Dim room = pres.To.BareJid
+            If pres.Type = PresenceType.unavailable Then _server.LeaveAdhocRoom(room.Bare, User.UserID) Else _server.JoinAdhocRoom(room.Bare, User.UserID)
+            pres.From = New Jid(room.Bare & "/" & _server.KeyOf(User))
+            For Each id In _server.RoomMembers(room)
+                If id <> User.UserID Then
+                    Dim copy = StreamParser.ParseElement(pres.ToString())
+                    copy.SetAttribute("to", _server.Db(Function(r) _server.KeyOf(r.GetUser(id))))
+                    For Each s In _server.SessionsOf(id)
+                        s.Send(copy)
+                    Next
+                End If
+            Next
+            Return
+        End If
+        If pres.To IsNot Nothing Then
+            ' directed presence to one user
+            _server.Deliver(ChatServer.UserIdOf(pres.To), pres)
+            Return
+        End If
+        If pres.Type = PresenceType.unavailable Then
+            LastPresence = Nothing
+            ' The sign-out time, for the work time report.
+            _server.Db(Function(r)
+                           r.AddUserStatusHistory(User.UserID, "Offline")
+                           Return True
+                       End Function)
+        Else
+            Dim first = LastPresence Is Nothing
+            LastPresence = pres
+            If pres.Status IsNot Nothing Then _server.SetPersonalMessage(User.UserID, pres.Status)
+            _server.Db(Function(r)
+                           r.AddUserStatusHistory(User.UserID, If(pres.Show = ShowType.NONE, "Online", pres.Show.ToString()))
+                           Return True
+                       End Function)
+            If first Then _server.FlushOffline(Me)
+        End If
+        _server.BroadcastPresence(Me, pres)
+    End Sub
+
+    Private Sub OnMessage(msg As Message)
+        msg.From = New Jid(FullJid)
+        If PluginRequests.Handle(_server, Me, msg) Then Return
+        If msg.To Is Nothing Then Return
+        Dim ev = msg.XEvent
+        If ChatServer.IsRoom(msg.To) Then
+            Dim room = msg.To.BareJid
+            Dim members = _server.RoomMembers(room)
+            If Not members.Contains(User.UserID) Then
+                Dim err = StreamParser.ParseElement(msg.ToString())
+                err.SetAttribute("type", "error")
+                err.SetAttribute("to", FullJid)
+                err.SetAttribute("from", room.Bare)
+                err.AddChild(New [Error](403, "You are not a member of this room."))
+                Send(err)
+                Return
+            End If
+            msg.From = New Jid(room.Bare & "/" & _server.KeyOf(User))
+            For Each id In members
+                If id <> User.UserID Then _server.Deliver(id, StreamParser.ParseElement(msg.ToString()))
+            Next
+            PluginRequests.LogChat(_server, User, msg)
+            Return
+        End If
+        Dim target = ChatServer.UserIdOf(msg.To)
+        Dim targetUser = _server.Db(Function(r) r.GetUser(target))
+        If targetUser Is Nothing Then
+            Dim err As New Message With {.Type = MessageType.error, .To = New Jid(FullJid), .From = msg.To, .Id = msg.Id}
+            err.AddChild(New [Error](404, "No such user."))
+            Send(err)
+            Return
+        End If
+        Dim delivered = _server.Deliver(target, msg)
+        PluginRequests.LogChat(_server, User, msg)
+        ' a requested server receipt: delivered now, or kept for later
+        If ev IsNot Nothing AndAlso msg.Id IsNot Nothing AndAlso (ev.ServerDelivered OrElse ev.Offline) Then
+            Dim receipt As New Message With {.To = New Jid(FullJid), .From = msg.To}
+            receipt.XEvent = New x.Event With {.Id = msg.Id, .ServerDelivered = delivered OrElse ev.ServerDelivered, .Offline = Not delivered AndAlso ev.Offline}
+            Send(receipt)
+        End If
+    End Sub
+#End Region
+
+#Region "iq"
+    Private Sub OnIq(iq As IQ)
+        iq.From = New Jid(FullJid)
+        Dim q = iq.Query
+        If TypeOf q Is Roster AndAlso iq.Type = IqType.get Then
+            SendRoster(iq)
+        ElseIf q IsNot Nothing AndAlso q.Namespace = "jabber:iq:register" AndAlso iq.Type = IqType.set Then
+            ChangePassword(iq)
+        ElseIf iq.SelectSingleElement(Of Vcard)() IsNot Nothing AndAlso (iq.To Is Nothing OrElse iq.To.Bare = _server.Domain OrElse iq.GetAttribute("dest") <> "") Then
+            OnVcard(iq)
+        ElseIf iq.SelectSingleElement(Of Vcard)() IsNot Nothing AndAlso iq.Type = IqType.get Then
+            OnVcard(iq)
+        ElseIf iq.To IsNot Nothing AndAlso ChatServer.UserIdOf(iq.To) > 0 Then
+            ' between two clients (file transfer, remote desktop...)
+            If _server.SessionsOf(ChatServer.UserIdOf(iq.To)).Count = 0 Then
+                ReplyError(iq, 503, "The user is not signed in.")
+            Else
+                _server.Deliver(ChatServer.UserIdOf(iq.To), iq)
+            End If
+        ElseIf iq.Type = IqType.get OrElse iq.Type = IqType.set Then
+            ReplyError(iq, 501, "Not served by this server.")
+        End If
+    End Sub
+
+    Private Sub SendRoster(request As IQ)
+        Dim riq As New RosterIq(IqType.result) With {.Id = request.Id, .To = New Jid(FullJid)}
+        For Each u In _server.VisibleUsers(User)
+            riq.Roster.AddRosterItem(_server.RosterItemOf(u))
+        Next
+        If request.HasAttribute("skippresence") Then riq.SetAttribute("skippresence", "1")
+        Send(riq)
+        If Not request.HasAttribute("skippresence") Then
+            For Each p In _server.OnlinePresences(Me)
+                Send(p)
+            Next
+        End If
+    End Sub
+
+    Private Sub ChangePassword(iq As IQ)
+        Dim q = iq.Query
+        Dim oldPass = q.GetTag("oldpassword"), newPass = q.GetTag("password")
+        If User.Password <> _server.Db(Function(r) r.SaltMd5AddSecret(If(oldPass, ""))) OrElse String.IsNullOrEmpty(newPass) Then
+            Dim err As New IQ(IqType.error) With {.Id = iq.Id, .To = New Jid(FullJid)}
+            err.Query = New Element("query", "jabber:iq:register")
+            err.AddChild(New [Error](406, "Invalid Old Password!"))
+            Send(err)
+            Return
+        End If
+        User.Password = _server.Db(Function(r) r.SaltMd5AddSecret(newPass))
+        _server.Db(Function(r)
+                       r.UpdateUser(User, False)
+                       Return True
+                   End Function)
+        Send(New IQ(IqType.result) With {.Id = iq.Id, .To = New Jid(FullJid)})
+    End Sub
+
+    Private Sub OnVcard(iq As IQ)
+        Dim viq As New VcardIq(iq)
+        If iq.Type = IqType.get Then
+            Dim id = If(iq.To Is Nothing, User.UserID, ChatServer.UserIdOf(iq.To))
+            Dim u = _server.Db(Function(r) r.GetUser(id))
+            If u Is Nothing Then
+                ReplyError(iq, 404, "No such user.")
+                Return
+            End If
+            Dim reply As New VcardIq(IqType.result) With {.Id = iq.Id, .To = New Jid(FullJid), .From = New Jid(_server.KeyOf(u))}
+            If iq.HasAttribute("dest") Then reply.SetAttribute("dest", iq.GetAttribute("dest"))
+            Dim filter = viq.Vcard.SelectSingleElement("filter")
+            Dim fields As New Dictionary(Of String, String) From {
+                {"NICKNAME", u.DisplayName}, {"GENDER", u.Gender}, {"GROUPNAME", u.GroupName}, {"MOBILE_PHONE", u.MobilePhone},
+                {"EMAIL", u.Email}, {"USERNAME", u.LoginName}, {"ROLE", u.Role}, {"PHOTOKEY", If(u.UserPhoto Is Nothing, "", u.UserPhoto.PhotoKey)}}
+            For Each kv In fields
+                If filter Is Nothing OrElse filter.ChildNodes.Count = 0 OrElse filter.HasTag(kv.Key) Then reply.Vcard.SetTag(kv.Key, If(kv.Value, ""))
+            Next
+            Send(reply)
+            Return
+        End If
+        ' a set: the user's own profile, and the machine details ServerManager shows
+        Dim v = viq.Vcard
+        Dim u2 = User
+        If v.HasTag("EMAIL") Then u2.Email = v.GetTag("EMAIL")
+        If v.HasTag("MOBILE_PHONE") Then u2.MobilePhone = v.GetTag("MOBILE_PHONE")
+        _server.Db(Function(r)
+                       r.UpdateUser(u2, False)
+                       Dim photo = v.Photo
+                       If photo IsNot Nothing AndAlso Not photo.HasTag("BINVAL") Then r.DeletePhoto(u2.UserID)
+                       Return True
+                   End Function)
+        If v.HasTag("HOSTNAME") OrElse v.HasTag("OS") Then
+            Dim info As New VcardIq(iq)
+            info.SetAttribute("from", FullJid)
+            If Not info.Vcard.HasTag("ROLE") Then info.Vcard.SetTag("ROLE", If(User.Role, "U"))
+            _server.RaiseVcard(info)
+        End If
+        Send(New IQ(IqType.result) With {.Id = iq.Id, .To = New Jid(FullJid)})
+    End Sub
+
+    Private Sub ReplyError(iq As IQ, code As Integer, text As String)
+        Dim err As New IQ(IqType.error) With {.Id = iq.Id, .To = New Jid(FullJid)}
+        If iq.To IsNot Nothing Then err.From = iq.To
+        err.AddChild(New [Error](code, text))
+        Send(err)
+    End Sub
+#End Region
+
+End Class

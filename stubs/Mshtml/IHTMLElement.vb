@@ -1,0 +1,15 @@
+' Stands in for mshtml.IHTMLElement (Windows' HTML element interface); members the parts call.
+Namespace mshtml
+    Public Interface IHTMLElement
+        Property id As String
+        Property className As String
+        ReadOnly Property tagName As String
+        ReadOnly Property parentElement As IHTMLElement
+        Property innerText As String
+        Property innerHTML As String
+        Property outerHTML As String
+        ReadOnly Property all As Object
+        Function getAttribute(strAttributeName As String, Optional lFlags As Integer = 0) As Object
+        Sub setAttribute(strAttributeName As String, AttributeValue As Object, Optional lFlags As Integer = 1)
+    End Interface
+End Namespace
