@@ -300,7 +300,7 @@ Public Class ViewLog
 
     Private Sub DisplayShowPreviousMessageLink()
         Try
-            Dim load20 = EmbedImageToSourcePath(My.Resources.load_20, "load_20.gif")
+            Dim load20 = HtmlHelper.EmbedImageToSourcePath(My.Resources.load_20, "load_20.gif")
             Dim onclick As String = "window.external.ShowMorelog()"
             Dim previousMessageID As String = GetPreviousMessageID(_lastMessageID)
             Dim tooltip As String = "Load More Messages"

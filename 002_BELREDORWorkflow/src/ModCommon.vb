@@ -11,6 +11,7 @@ Module ModCommon
     Public OTDB As OTDatabase
     Public APP_TEMP_PATH As String
     Public IS_PERSIAN_CALENDAR As Boolean
+    Public WORKFLOW_MAIN_FORM As WorkflowMain
 
     Public Function ChangeLanguageForText(msg As String) As String
         Try

@@ -184,6 +184,11 @@ Public Class WorkflowActions
     ''' </summary>
     Public Shared Sub ProcessMessage(msg As Message)
         Try
+            ' The client's left-rail icon asks for the workflow window.
+            If msg.HasAttribute("openseparatewindow") Then
+                OpenWorkflowForm()
+                Return
+            End If
             Dim command As Integer = Convert.ToInt32(msg.GetAttribute("cmd"))
 
             Select Case command
@@ -194,6 +199,20 @@ Public Class WorkflowActions
                     ProcessSyncWorkflow(msg)
 
             End Select
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+    ''' <summary>Opens the workflow window, or brings up the one already open.</summary>
+    Public Shared Sub OpenWorkflowForm()
+        Try
+            If ModCommon.WORKFLOW_MAIN_FORM Is Nothing OrElse ModCommon.WORKFLOW_MAIN_FORM.IsDisposed Then
+                ModCommon.WORKFLOW_MAIN_FORM = New WorkflowMain()
+                ModCommon.WORKFLOW_MAIN_FORM.Show()
+            Else
+                ModCommon.WORKFLOW_MAIN_FORM.SetMeActive()
+            End If
         Catch ex As Exception
             LogData(ex)
         End Try

@@ -280,7 +280,7 @@ Partial Friend NotInheritable Class Actions
 
     Public Shared Sub UpdatePhotoToDB(ByVal userID As Long, ByVal newPhotoKey As String)
         Try
-            Dim u As User = OMDB.GetUser(userID)
+            Dim u As OM.OMDB.DTO.User = OMDB.GetUser(userID)
             If u IsNot Nothing Then
                 ' The DB user is preferred. The in-memory user is used only for its key when the
                 ' DB has no record.
@@ -295,12 +295,12 @@ Partial Friend NotInheritable Class Actions
         End Try
     End Sub
 
-    Public Shared Function UpdatePhotoToDB(ByVal u As User, ByVal newPhotoKey As String, Optional ByVal saveToDb As Boolean = True) As Boolean
+    Public Shared Function UpdatePhotoToDB(ByVal u As OM.OMDB.DTO.User, ByVal newPhotoKey As String, Optional ByVal saveToDb As Boolean = True) As Boolean
         ' This overload requests photos at the Five interval, while the user-ID overload uses One.
         Return UpdatePhotoToDB(u, newPhotoKey, EnumToDoIntervalTaskSeconds.Five, , saveToDb)
     End Function
 
-    Public Shared Function UpdatePhotoToDB(ByVal u As User, ByVal newPhotoKey As String, ByVal interval As EnumToDoIntervalTaskSeconds,
+    Public Shared Function UpdatePhotoToDB(ByVal u As OM.OMDB.DTO.User, ByVal newPhotoKey As String, ByVal interval As EnumToDoIntervalTaskSeconds,
                                            Optional ByVal userKey As String = "", Optional saveToDb As Boolean = True) As Boolean
         Dim isPhotoChange As Boolean = False
         Try

@@ -384,14 +384,14 @@ Partial Friend NotInheritable Class Actions
 
     Public Shared Sub RosterFromDB(Optional skipCurrentUser As Boolean = False, Optional skipPresence As Boolean = False)
         Try
-            Dim ulst() As User = OMDB.GetActiveUserList()
+            Dim ulst() As OM.OMDB.DTO.User = OMDB.GetActiveUserList()
             Dim rosterIq As New OM.Packet.protocol.iq.RosterIq()
             rosterIq.Type = OM.Packet.protocol.client.IqType.set
 
             rosterIq.Query = New OM.Packet.protocol.iq.Roster()
 
             Dim isNewUser As Boolean
-            For Each u As User In ulst
+            For Each u As OM.OMDB.DTO.User In ulst
                 isNewUser = False
                 ' The group falls back from NewGroupName to GroupName, then to "Others". Users
                 ' with no group or no display name get a vCard request.

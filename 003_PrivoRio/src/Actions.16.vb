@@ -62,10 +62,10 @@ Partial Friend NotInheritable Class Actions
             Dim xArg As ExtendsChatArgs
             ' Keys are copied to an array first, so the loop walks a fixed snapshot even if the
             ' dictionary changes while tabs close.
-            Dim keys(Util.AnnouncementForms.Keys.Count - 1) As String
-            Util.AnnouncementForms.Keys.CopyTo(keys, 0)
+            Dim keys(OM.File.Util.AnnouncementForms.Keys.Count - 1) As String
+            OM.File.Util.AnnouncementForms.Keys.CopyTo(keys, 0)
             For Each kvp As String In keys
-                plgDetail = Util.AnnouncementForms(kvp)
+                plgDetail = OM.File.Util.AnnouncementForms(kvp)
                 ' New announcements stay open. Only existing ones that have a chat tab are closed.
                 If Modcommon.IsNewAnnouncement(plgDetail) Then Continue For
 
@@ -469,7 +469,7 @@ Partial Friend NotInheritable Class Actions
 
             End If
         Catch ex As Exception
-            OM.Client.Func.AppendFile(ex)
+            OM.Common.Func.AppendFile(ex)
         End Try
         Return valid
     End Function

@@ -78,7 +78,7 @@ Partial Friend NotInheritable Class Actions
                     formatMessage = RemoveHTMLTag(chatLog.Message.Trim, True)
                 End If
                 ' This is an exact, case-sensitive match on display name.
-                isMyMessage = chatLog.FromName.Equals(Client.Displayname)
+                isMyMessage = chatLog.FromName.Equals(ExClient.Client.Displayname)
                 formatMessage = FormatReactMessage(name, content, formatMessage)
             Else
                 formatMessage = FormatReactMessage(name, content)
@@ -92,7 +92,7 @@ Partial Friend NotInheritable Class Actions
         Try
             ' Our own name is shown as "Me", e.g. "Me reacted :) to: hello", or "Me reacted :)"
             ' when there is no target text.
-            name = IIf(name = Client.Displayname, "Me", name)
+            name = IIf(name = ExClient.Client.Displayname, "Me", name)
             If Not String.IsNullOrEmpty(formatMessage) Then
                 message = $"{name} reacted {message} to: {formatMessage}"
             Else
@@ -157,21 +157,21 @@ Partial Friend NotInheritable Class Actions
                 ' current time.
                 If Not CHATLOG_SAVE Then
                     Dim oldReactMessage As String = chatMaster.GetReactedUsersFromHtml(messageID)
-                    reactMessage = chatMaster.BuildReactedUsersInMemory(oldReactMessage, Client.Displayname, msg, Now)
+                    reactMessage = chatMaster.BuildReactedUsersInMemory(oldReactMessage, ExClient.Client.Displayname, msg, Now)
                 End If
                 chatMaster.UpdateReactMessage(extendArg, messageID, reactMessage)
             End If
             ' Add/Change contact in recent list
-            SetReactMessageInRecentTab(monthTable, key, messageID, Client.Displayname, msg, True)
+            SetReactMessageInRecentTab(monthTable, key, messageID, ExClient.Client.Displayname, msg, True)
             'Check user is online
             If extendArg IsNot Nothing AndAlso Not IsValidConnection(extendArg) Then
                 ' One-to-one chats queue to the recipient's user ID and name. Groups and rooms use
                 ' ID 0 and the chat key. The trailing arguments flag this as a reaction, unlike
                 ' the "VOTED" queue entries.
                 If Not extendArg.IsGroupChat AndAlso Not extendArg.IsChatRoom Then
-                    SaveOfflineMessage(Now, Client.UserId, extendArg.ToUser.UserId, extendArg.ToUser.Name.ToString, Client.Displayname, messageID, msg, "", monthTable, "", "", False, False, False, False, "", "", "", "", "", 0, "", True, "", "", "", False, "", False, False, "", False, False, True, "")
+                    SaveOfflineMessage(Now, ExClient.Client.UserId, extendArg.ToUser.UserId, extendArg.ToUser.Name.ToString, ExClient.Client.Displayname, messageID, msg, "", monthTable, "", "", False, False, False, False, "", "", "", "", "", 0, "", True, "", "", "", False, "", False, False, "", False, False, True, "")
                 Else
-                    SaveOfflineMessage(Now, Client.UserId, 0, extendArg.Key, Client.Displayname, messageID, msg, "", monthTable, "", "", False, False, False, False, "", "", "", "", "", 0, "", True, "", "", "", extendArg.IsChatRoom, "", False, False, "", False, False, True, "")
+                    SaveOfflineMessage(Now, ExClient.Client.UserId, 0, extendArg.Key, ExClient.Client.Displayname, messageID, msg, "", monthTable, "", "", False, False, False, False, "", "", "", "", "", 0, "", True, "", "", "", extendArg.IsChatRoom, "", False, False, "", False, False, True, "")
                 End If
             End If
         Catch ex As Exception
@@ -187,7 +187,7 @@ Partial Friend NotInheritable Class Actions
             OMDB.SaveSettingstoDB("EmojiList", reactEmojis)
             EventHandlers.RaiseCustomizeReactEmojisChanged()
         Catch ex As Exception
-            OM.Client.Func.AppendFile(ex)
+            OM.Common.Func.AppendFile(ex)
         End Try
     End Sub
 #End Region
@@ -199,7 +199,7 @@ Partial Friend NotInheritable Class Actions
     Public Shared Function SendVoteMessage([to] As Jid, mid As String, voteMessage As String, Optional tableName As String = "", Optional isChatRoom As Boolean = False, Optional remoteServerID As Long = 0, Optional createdTime As Date = #1/1/1900#, Optional isServerOffline As Boolean = False) As String
         Try
             'Update vote message after save to db
-            Dim reactMessage As String = UpdateVoteMessageUsers(mid, voteMessage, Client.Displayname, 0, tableName, createdTime)
+            Dim reactMessage As String = UpdateVoteMessageUsers(mid, voteMessage, ExClient.Client.Displayname, 0, tableName, createdTime)
             Dim m As New Message
             ' Addresses on a conference server are group chats. They are sent to the room's bare
             ' address with our display name as resource. The chatroom attribute is set only for
@@ -209,7 +209,7 @@ Partial Friend NotInheritable Class Actions
                 If isChatRoom Then
                     m.SetAttribute("chatroom", "1")
                 End If
-                [to] = New Jid(String.Format("{0}/{1}", [to].Bare, Client.Displayname))
+                [to] = New Jid(String.Format("{0}/{1}", [to].Bare, ExClient.Client.Displayname))
             Else
                 m.Type = MessageType.Message
             End If
@@ -297,13 +297,13 @@ Partial Friend NotInheritable Class Actions
                 chatMaster.UpdateVoteMessage(extendArg, messageID, reactMessage)
             End If
             ' Add/Change contact in recent list
-            SetVoteMessageInRecentTab(monthTable, key, messageID, Client.Displayname, msg, True)
+            SetVoteMessageInRecentTab(monthTable, key, messageID, ExClient.Client.Displayname, msg, True)
             'Check user is online
             If extendArg IsNot Nothing AndAlso Not IsValidConnection(extendArg) Then
                 If Not extendArg.IsGroupChat AndAlso Not extendArg.IsChatRoom Then
-                    SaveOfflineMessage(Now, Client.UserId, extendArg.ToUser.UserId, extendArg.ToUser.Name.ToString, Client.Displayname, messageID, msg, "", monthTable, "", "", False, False, False, False, "", "", "", "", "", 0, "", True, "", "", "", False, "", False, False, "", False, False, False, "VOTED")
+                    SaveOfflineMessage(Now, ExClient.Client.UserId, extendArg.ToUser.UserId, extendArg.ToUser.Name.ToString, ExClient.Client.Displayname, messageID, msg, "", monthTable, "", "", False, False, False, False, "", "", "", "", "", 0, "", True, "", "", "", False, "", False, False, "", False, False, False, "VOTED")
                 Else
-                    SaveOfflineMessage(Now, Client.UserId, 0, extendArg.Key, Client.Displayname, messageID, msg, "", monthTable, "", "", False, False, False, False, "", "", "", "", "", 0, "", True, "", "", "", extendArg.IsChatRoom, "", False, False, "", False, False, False, "VOTED")
+                    SaveOfflineMessage(Now, ExClient.Client.UserId, 0, extendArg.Key, ExClient.Client.Displayname, messageID, msg, "", monthTable, "", "", False, False, False, False, "", "", "", "", "", 0, "", True, "", "", "", extendArg.IsChatRoom, "", False, False, "", False, False, False, "VOTED")
                 End If
             End If
         Catch ex As Exception
@@ -316,7 +316,7 @@ Partial Friend NotInheritable Class Actions
             Dim contentM As String = FormatVoteMessage(monthTable, messageID, name, content, isMyMessage)
             ' Our own votes always mark the entry active. Our own reactions do not: with isActive
             ' False, a reaction on our own message stays inactive.
-            If (Not isActive AndAlso Not isMyMessage) OrElse name = Client.Displayname Then
+            If (Not isActive AndAlso Not isMyMessage) OrElse name = ExClient.Client.Displayname Then
                 isActive = True
             End If
             ' Votes are passed to the recent grid flagged as react-style updates.
@@ -337,7 +337,7 @@ Partial Friend NotInheritable Class Actions
             If chatLog IsNot Nothing Then
                 dt = ConvertDateString(chatLog.CreatedTime)
                 formatMessage = GetChildReplyMessage(chatLog.Message, chatLog.ReplyMessageID, False, False, True)
-                isMyMessage = chatLog.FromName.Equals(Client.Displayname)
+                isMyMessage = chatLog.FromName.Equals(ExClient.Client.Displayname)
                 formatMessage = FormatVoteMessage(name, formatMessage)
             Else
                 formatMessage = FormatVoteMessage(name, "")
@@ -349,7 +349,7 @@ Partial Friend NotInheritable Class Actions
     End Function
     Public Shared Function FormatVoteMessage(name As String, message As String) As String
         Try
-            name = IIf(name = Client.Displayname, "Me", name)
+            name = IIf(name = ExClient.Client.Displayname, "Me", name)
             If Not String.IsNullOrEmpty(message) Then
                 ' E.g. "Me voted ➔ <poll text>".
                 message = $"{name} voted ➔ {message}"

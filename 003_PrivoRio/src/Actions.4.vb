@@ -182,7 +182,7 @@ Partial Friend NotInheritable Class Actions
                                             chatForm = ICHAT_TABS.GetGroupChatForm(chatKey)
                                             xa = ICHAT_TABS.GetExtendsArg(chatKey)
                                         Else
-                                            OM.Common.ToDoTask.DoTask(chatKey)
+                                            ToDoTask.DoTask(chatKey)
                                             chatForm = ICHAT_TABS.GetGroupChatForm(chatKey)
                                             xa = ICHAT_TABS.GetExtendsArg(chatKey)
                                         End If

@@ -8,7 +8,7 @@ Imports OM.OMDB.DTO
 Imports OM.Packet.protocol
 Imports OM.Packet.protocol.client
 Partial Friend NotInheritable Class Actions
-    Private Shared Sub SaveLogFirst(xClient As OM.Client.XMPPClient, fChat As ChatMaster, fKey As String, msg As OM.Packet.protocol.client.Message)
+    Friend Shared Sub SaveLogFirst(xClient As OM.Client.XMPPClient, fChat As ChatMaster, fKey As String, msg As OM.Packet.protocol.client.Message)
         Try
             If msg.From Is Nothing OrElse Modcommon.CHATLOG_SAVE = False Then Exit Sub
             Dim createdDate As Date = Now

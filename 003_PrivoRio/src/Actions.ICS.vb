@@ -69,8 +69,8 @@ Partial Friend NotInheritable Class Actions
     Public Shared Sub RequestUserPhotosAndUpdateToDB()
         Try
             Dim ids() As Long = GetOfflineUsers.Select(Function(ou) ou.UserId).ToArray()
-            Dim lusers() As User = OMDB.GetUserList(ids)
-            Dim dbUser As User, user As LUser, userList As New List(Of Photo)
+            Dim lusers() As OM.OMDB.DTO.User = OMDB.GetUserList(ids)
+            Dim dbUser As OM.OMDB.DTO.User, user As LUser, userList As New List(Of OM.OMDB.DTO.Photo)
             If Not lusers Is Nothing Then
                 For i As Short = 0 To lusers.Length - 1
                     dbUser = lusers(i)

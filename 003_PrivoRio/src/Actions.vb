@@ -153,7 +153,7 @@ Partial Friend NotInheritable Class Actions
             If item.Jid Is Nothing Then Return
 
             Dim uid As Integer = Modcommon.UserID(item.Jid)
-            Dim isCurrentUser As Boolean = uid = Client.UserId
+            Dim isCurrentUser As Boolean = uid = ExClient.Client.UserId
             Dim userTitle As String = String.Empty
             Dim user = UserCollection.GetUser(uid)
             Dim isNew As Boolean

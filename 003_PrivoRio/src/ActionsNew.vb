@@ -661,7 +661,7 @@ continueProcess:
                         ' registered under.
                         Dim filekey As String = iq.GetAttribute("filekey")
                         If String.IsNullOrEmpty(filekey) Then
-                            filekey = OM.Client.Func.BuildHash(iq.Id, iq.From, iq.To)
+                            filekey = OM.Common.Func.BuildHash(iq.Id, iq.From, iq.To)
                         End If
 
                         Dim ft As FileTransfer = OM.File.Util.FileForms(filekey)

@@ -507,7 +507,7 @@ Partial Public Class BrowserChatTabs
         End Try
     End Function
 
-    Public Sub AddChatTabButton(ByVal cMaster As ChatMaster, ByVal toU As User, ByVal msg As OM.Packet.protocol.client.Message, Optional ByVal autoSend As Boolean = False, Optional ByVal Open As Boolean = False, Optional ByVal Notes As Boolean = False, Optional ByVal AlertOnStatus As Boolean = False, Optional ByVal isBlink As Boolean = False) Implements IChatTabs.AddChatTabButton
+    Public Sub AddChatTabButton(ByVal cMaster As ChatMaster, ByVal toU As LUser, ByVal msg As OM.Packet.protocol.client.Message, Optional ByVal autoSend As Boolean = False, Optional ByVal Open As Boolean = False, Optional ByVal Notes As Boolean = False, Optional ByVal AlertOnStatus As Boolean = False, Optional ByVal isBlink As Boolean = False) Implements IChatTabs.AddChatTabButton
 
     End Sub
 

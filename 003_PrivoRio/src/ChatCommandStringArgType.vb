@@ -1,6 +1,6 @@
 Imports System.Text.RegularExpressions
 Imports OM
-Imports Helper = OM.Common.ChatCommandStringHelper
+Imports Helper = PrivoRio.ChatCommandStringHelper
 
 ''' <summary>
 ''' Key handler for a command's text argument. Space or Tab may append a pair of quotes with the

@@ -328,6 +328,329 @@ Partial Public Class ChatMaster
 
 #End Region
 
+#Region "Incoming Message"
+
+    ''' <summary>
+    ''' Shows a received message in its chat: the text gets the same emoji, PRE, link and sign
+    ''' replacements as an outgoing one; edits and deletions (a replace element) change the shown
+    ''' bubble. A new message (isNewMessage) that the user can't see yet is kept as unread for the
+    ''' displayed report. The log row is written before, by ReceiveMessage.
+    ''' </summary>
+    Private Sub IncomingMessage(xArg As ExtendsChatArgs, msg As Message, isNewMessage As Boolean, isOtherDevice As Boolean)
+        Try
+            If msg Is Nothing OrElse msg.Body Is Nothing Then Exit Sub
+            Dim isGroup As Boolean = xArg.IsGroupChat OrElse xArg.IsChatRoom OrElse xArg.MessageType = MessageType.groupchat
+            Dim displayName As String
+            If isGroup Then
+                displayName = If(msg.From IsNot Nothing, msg.From.Resource, String.Empty)
+            Else
+                displayName = If(xArg.ToUser IsNot Nothing, xArg.ToUser.Name, String.Empty)
+            End If
+
+            Dim messageDate As Date = Now
+            If msg.HasAttribute("dt") Then
+                messageDate = UTCFormatDate(msg.GetAttribute("dt")).ToLocalTime
+                If messageDate > Now Then messageDate = Now
+            End If
+            xArg.ChatTime = messageDate
+            Dim displayTm As String = messageDate.ToString("hh:mm tt", System.Globalization.CultureInfo.InvariantCulture)
+
+            Dim chatMessage As String = msg.Body
+            Dim replyMessage As String = String.Empty
+            Dim replyMessageHdn As String = String.Empty
+            Dim rid As String = String.Empty
+            Dim isForwarded As Boolean
+            Dim files As String = String.Empty
+            Dim fdescription As String = String.Empty
+            Dim ack As Boolean = msg.HasAttribute("ack") AndAlso msg.GetAttribute("ack").Equals("1")
+            Dim ackBulletImage As String = String.Empty
+            If msg.HasAttribute("files") Then files = msg.GetAttribute("files")
+            If msg.HasAttribute("fdescription") Then fdescription = msg.GetAttribute("fdescription")
+            If ack Then ackBulletImage = ICHAT_DESIGN.GetAcknowledgementBulletImage("s-inactive")
+
+            If msg.HasAttribute("rid") Then
+                rid = msg.GetAttribute("rid")
+                Dim jm As JsonMessage = Nothing
+                replyMessage = HtmlHelper.GetReplyMessage(xArg, jm, msg.Body, UserID(msg.From), xArg.Key, rid, xArg.Gcolor, "",
+                                                          Me, Nothing, "R", files, msg.Id, False, False, 0L, "", "", "", False)
+                Select Case rid
+                    Case "1"
+                        replyMessageHdn = replyMessage
+                        replyMessage = String.Empty
+                    Case "4"
+                        isForwarded = True
+                End Select
+                If jm IsNot Nothing Then chatMessage = jm.Message
+            End If
+
+            Dim isBuzz As Boolean = msg.HasAttribute("buzz")
+            If isBuzz AndAlso isNewMessage Then
+                PlayBuzzSound()
+                StartBuzzTimer(True)
+            End If
+
+            Dim textFontFamily As String = String.Empty
+            chatMessage = ReplaceEmojiSymbolToImage(chatMessage)
+            chatMessage = StringHelper.ReplaceToPRE(chatMessage, textFontFamily, False)
+            chatMessage = ConvertUrlsToLinks(chatMessage)
+            If Not isForwarded Then chatMessage = ConvertLocalPath(chatMessage)
+            chatMessage = PluginReplaceMessage.ReplaceMessage(chatMessage)
+            chatMessage = ReplaceAMP(chatMessage)
+            chatMessage = ReplaceCurrencySign(chatMessage)
+            chatMessage = ReplaceRegisteredSign(chatMessage)
+
+            xArg.LastMessage = msg.Body.Replace("&amp;", "&").Replace("&nbsp;", " ")
+            Dim fontSize As String = "height:12pt"
+
+            ' An empty body with a replace element deletes the shown message; otherwise it is an
+            ' edit, appended as new only when the original is not shown.
+            If msg.SelectSingleElement("replace") IsNot Nothing Then
+                If String.IsNullOrEmpty(msg.Body) Then
+                    DeleteMessage(xArg, msg, True)
+                    Exit Sub
+                End If
+                If EditMessage(xArg, msg, chatMessage, displayTm, fontSize, textFontFamily, False, replyMessage, replyMessageHdn, isOtherDevice, ack, messageDate) Then
+                    Exit Sub
+                End If
+            End If
+
+            Dim islast As Boolean = IsLastUser(xArg, displayName, messageDate)
+            Dim readBullet As String = HtmlHelper.GetBulletImage("", "read")
+            DisplayDateHeader(xArg.Key, messageDate, False, False)
+            Dim attachment As String
+            If isGroup Then
+                attachment = ICHAT_DESIGN.GetGroupchatIncomingMessage(Me, xArg, msg.Id, islast, displayName, messageDate, fontSize, readBullet,
+                                                                      textFontFamily, chatMessage, replyMessage, "", ackBulletImage, False, fdescription, "shown animated zoomIn fadeInUp", rid)
+            Else
+                attachment = ICHAT_DESIGN.GetIncomingMessage(xArg, msg.Id, islast, displayName, messageDate, IIf(xArg.IsSeal, "bullet lock_bullet", "bullet"), fontSize, readBullet,
+                                                             textFontFamily, chatMessage, replyMessage, replyMessageHdn, "", ackBulletImage, False, fdescription, "shown animated zoomIn fadeInUp", rid)
+            End If
+            AppendHtml(xArg.Key, attachment, msg.Id)
+
+            xArg.PrevName = displayName
+            xArg.PrevDate = messageDate
+            xArg.SetHistoryLatestMessageIDs(msg.Id, messageDate)
+
+            If isNewMessage Then
+                ' Not seen yet: kept for the displayed report that CheckNewMessageExists sends.
+                If Not IsActiveChatTab(xArg.Key) OrElse Not IsActiveWindow(Handle) Then
+                    xArg.NewMessageExists = True
+                    UnreadMessageCollection.Add(xArg.Key, msg.Id, messageDate, msg.HasAttribute("otr"))
+                    SetTabColor(xArg)
+                Else
+                    MessageAcknowledgement.SendDisplayedReport(msg.From, msg.Id, OMLOGDB.CTableName(messageDate), False, xArg.IsChatRoom)
+                End If
+                If SHOW_RECENT_USERS Then
+                    Dim rMessage As String = RegexHelper.RemoveHTMLTag(chatMessage, True)
+                    If rMessage = String.Empty Then rMessage = xArg.LastMessage.Trim
+                    frmUsers.ChangeRecentTabUserGrid(xArg.Key, Not xArg.NewMessageExists, rMessage, xArg.IsGroupChat,
+                                                     xArg.IsChatRoom, True, False, displayName, False,
+                                                     rid, False, "", ack, False, Nothing, "", False, True, False, False, False, False, False)
+                End If
+            End If
+            ScrollToBottom(xArg, False, False)
+        Catch ex As Exception
+            LogData("IncomingMessage", ex)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Chat traffic handed over by frmMain.OnMessage: the log row is written first, then the
+    ''' message goes to its chat's queue; a message for a one-to-one chat with no window opens it
+    ''' (blinking), the message becoming the window's first one.
+    ''' </summary>
+    Public Shared Sub ReceiveMessage(msg As Message)
+        Try
+            ' Plug-in traffic is MessageGrabber's.
+            If msg Is Nothing OrElse msg.From Is Nothing OrElse msg.HasAttribute("pluginid") Then Exit Sub
+            Select Case msg.Type
+                Case MessageType.chat, MessageType.groupchat
+                Case Else
+                    Exit Sub
+            End Select
+            Dim details = Actions.GetMessageTypeDetails(msg)
+            If String.IsNullOrEmpty(details.Key) Then Exit Sub
+            Dim cForm As ChatMaster = If(ICHAT_TABS.IsChatFormExsits(details.Key), ICHAT_TABS.GetChatForm(details.Key), Nothing)
+            Actions.SaveLogFirst(ExClient.Client(), cForm, details.Key, msg)
+            If cForm Is Nothing Then
+                If msg.Body Is Nothing OrElse details.IsGroupChat OrElse details.IsChatRoom Then Exit Sub
+                Dim u As LUser = UserCollection.GetUser(CInt(details.UserId))
+                If u IsNot Nothing Then ICHAT_TABS.OpenChatWindow(u, msg)
+                Exit Sub
+            End If
+            Dim xArg As ExtendsChatArgs = ICHAT_TABS.GetExtendsArg(cForm, details.Key)
+            If xArg Is Nothing Then Exit Sub
+            cForm.AddAndProcessMessage(xArg, msg)
+        Catch ex As Exception
+            LogData("ReceiveMessage", ex)
+        End Try
+    End Sub
+
+#End Region
+
+#Region "Unread messages"
+
+    ''' <summary>
+    ''' Runs when the user looks at the chat (sends, activates its tab): the received messages
+    ''' still unread get their displayed report and the chat loses its new-message mark.
+    ''' </summary>
+    Public Sub CheckNewMessageExists()
+        Try
+            Dim xArg As ExtendsChatArgs = GetExtendsArg()
+            If xArg Is Nothing Then Exit Sub
+            xArg.NewMessageExists = False
+            If UnreadMessageCollection.CheckUserExists(xArg.Key) Then
+                MessageAcknowledgement.SendDisplayedReport(xArg.Key, xArg.IsChatRoom)
+                frmUsers.ClearRecentTabOrangecolor(xArg.Key, xArg.IsGroupChat, xArg.IsChatRoom)
+                If DEFAULTVIEW AndAlso TitlebarChatCount.CheckUserExists(xArg.Key) Then
+                    TitlebarChatCount.ReplaceUser(xArg.Key)
+                    frmMain.ChangeTitleInTaskBar(False)
+                End If
+            End If
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Keeps sent message ids (comma-joined when several) that the other side has not seen yet;
+    ''' their bullets turn to "read" when it has.
+    ''' </summary>
+    Public Sub AddUnReadMessageID(xArg As ExtendsChatArgs, messageIDs As String, Optional isFile As Boolean = False)
+        Try
+            If String.IsNullOrEmpty(messageIDs) Then Exit Sub
+            For Each id As String In messageIDs.Split(","c)
+                If id <> String.Empty AndAlso Not xArg.UnreadMessages.Exists(Function(u) u.MessageID = id) Then
+                    xArg.UnreadMessages.Add(New UnreadMessageArg With {.MessageID = id, .IsFile = isFile})
+                End If
+            Next
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+    ''' <summary>Ids of older sent messages, moved to UnreadMessages once a reply is possible.</summary>
+    Public Sub AddAllUnReadMessageID(xArg As ExtendsChatArgs, messageIDs As String)
+        Try
+            If String.IsNullOrEmpty(messageIDs) Then Exit Sub
+            For Each id As String In messageIDs.Split(","c)
+                If id <> String.Empty AndAlso Not xArg.AllUnreadMessages.Contains(id) Then xArg.AllUnreadMessages.Add(id)
+            Next
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+    Public Sub MoveAllUnReadMessageID(xArg As ExtendsChatArgs)
+        Try
+            AddUnReadMessageID(xArg, String.Join(",", xArg.AllUnreadMessages))
+            xArg.AllUnreadMessages.Clear()
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+    Public Sub RemoveUnReadMessageID(xArg As ExtendsChatArgs, messageID As String)
+        Try
+            xArg.UnreadMessages.RemoveAll(Function(u) u.MessageID = messageID)
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The other side has seen the chat: the sent messages kept as unread are marked read, in
+    ''' the log (when isUpdateToLocaldb) and on their bullets.
+    ''' </summary>
+    Public Sub UpdateUnreadMessage(xArg As ExtendsChatArgs, tableName As String, isUpdateToLocaldb As Boolean)
+        Try
+            If xArg Is Nothing OrElse xArg.UnreadMessages.Count = 0 Then Exit Sub
+            Dim ids As String() = xArg.UnreadMessages.Select(Function(u) u.MessageID).ToArray()
+            xArg.UnreadMessages.Clear()
+            If isUpdateToLocaldb AndAlso xArg.ToUser IsNot Nothing Then Actions.UpdateUnreadMessage(xArg.ToUser.UserId, ids, tableName)
+            For Each id As String In ids
+                SetSeenMessage(xArg, id)
+            Next
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+    ''' <summary>The other side typing means it has the chat in view: its unread marks go.</summary>
+    Public Sub BeginInvokeUpdateUnreadMessage()
+        Try
+            If IsDisposed Then Exit Sub
+            BeginInvoke(New MethodInvoker(Sub() UpdateUnreadMessage(GetExtendsArg(), String.Empty, True)))
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A message for a tab the user is not looking at: the tab shows its new-message alert, with
+    ''' the text (emoji images back to codes) as the chat's last message.
+    ''' </summary>
+    Public Sub ChangeEmojiMsgToCodeIntab(xArg As ExtendsChatArgs, msg As Message, isFile As Boolean)
+        Try
+            If xArg Is Nothing OrElse msg Is Nothing OrElse msg.Body Is Nothing Then Exit Sub
+            xArg.LastMessage = ReplaceEmojiToCode(msg.Body)
+            If IsActiveChatTab(xArg.Key) AndAlso IsActiveWindow(Handle) Then Exit Sub
+            Dim isMine As Boolean = msg.From IsNot Nothing AndAlso UserID(msg.From) = ExClient.Client().UserId
+            xArg.NewMessageExists = Not isMine
+            If IsWebBrowserDisposed(False) OrElse webChat.Document Is Nothing Then Exit Sub
+            webChat.Document.InvokeScript("shownewmsgalert", New Object() {xArg.Key, 1, CBit(isMine)})
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+#End Region
+
+#Region "Html append"
+
+    Public Sub AppendHtml(key As String, html As String, Optional messageID As String = "")
+        ICHAT_TABS.AppendHtml(Me, key, html)
+    End Sub
+
+    Public Sub InsertHtml(key As String, html As String)
+        ICHAT_TABS.InsertHtml(Me, key, html)
+    End Sub
+
+    ''' <summary>Earlier messages go into the chat's next-message container.</summary>
+    Public Sub AppendNextHtml(key As String, html As String)
+        Try
+            If IsWebBrowserDisposed(True) Then Exit Sub
+            webChat.Document.InvokeScript("appendnexthtml", {key, html})
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+    Public Sub InsertGalleryHtml(key As String, html As String)
+        ICHAT_TABS.InsertGalleryHtml(Me, key, html)
+    End Sub
+
+    Public Sub AppendGalleryHtml(key As String, html As String, Optional messageID As String = "")
+        ICHAT_TABS.AppendGalleryHtml(Me, key, html)
+    End Sub
+
+    Public Sub AppendGalleryHtmlEnd(key As String, html As String, Optional messageID As String = "")
+        ICHAT_TABS.AppendGalleryHtmlEnd(Me, key, html)
+    End Sub
+
+    ''' <summary>Log rows fetched later (downloaded history) appended to the chat.</summary>
+    Public Sub AppendLogsToHtml(xArg As ExtendsChatArgs, logs As List(Of OM.OMDB.DTO.UserLog))
+        Try
+            If logs Is Nothing OrElse logs.Count = 0 Then Exit Sub
+            AppendHtml(xArg.Key, AppendChatLogs(xArg, logs, False, False), "")
+            ScrollToBottom(xArg, False, False)
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+#End Region
+
 #Region "Tmr Arrow Blink"
 
 

@@ -9,11 +9,11 @@ Partial Public Class ChatMaster
         picScreenClipper.Image = My.Resources.Snip
     End Sub
 
-    Private Sub picPoll_MouseHover(sender As Object, e As EventArgs)
+    Private Sub picPoll_MouseHover(sender As Object, e As EventArgs) Handles picPoll.MouseHover
         picPoll.Image = My.Resources.poll_blue
     End Sub
 
-    Private Sub picPoll_MouseLeave(sender As Object, e As EventArgs)
+    Private Sub picPoll_MouseLeave(sender As Object, e As EventArgs) Handles picPoll.MouseLeave
         picPoll.Image = My.Resources.poll
     End Sub
 

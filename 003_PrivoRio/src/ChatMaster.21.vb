@@ -257,6 +257,32 @@ Partial Public Class ChatMaster
 
 #End Region
 
+    ''' <summary>
+    ''' Starts sharing this screen for the peer's view request and sends the peer the offer:
+    ''' 0 when started, 1 when the host could not start.
+    ''' </summary>
+    Private Function StartRDProHost(xArg As ExtendsChatArgs, allowControl As Boolean, peerLoginName As String) As Integer
+        Try
+            Dim info As RdHostInfo = RdProSessions.StartHost(xArg.Key, allowControl)
+            LogData("RDPro: host started for " & peerLoginName & " on " & xArg.Key)
+            SendRDProOffer(xArg, info, allowControl)
+            Return 0
+        Catch ex As Exception
+            LogData("StartRDProHost", ex)
+            Return 1
+        End Try
+    End Function
+
+    ''' <summary>Hands the viewer's candidates to the running host; a failed punch is a failed direct connection.</summary>
+    Private Sub PunchWithHostCandidates(chatKey As String, viewerCandidates As String)
+        Try
+            RdProSessions.AddPeerCandidates(chatKey, viewerCandidates)
+        Catch ex As Exception
+            LogData("PunchWithHostCandidates", ex)
+            RunRDProOnUi(New MethodInvoker(Sub() OnRDProP2PFailed(chatKey, ex.Message)))
+        End Try
+    End Sub
+
 #Region "Input notices - remote-desktop feedback"
 
     ' The last input-notice kind shown per chat key. Used to show the

@@ -55,7 +55,7 @@ Partial Public Class ChatMaster
                 pnlChatToolContainer.Controls.Add(picSeal)
             End If
 
-            If ENABLE_REMOTE_DESKTOP AndAlso Not RDPro.RdProSettings.Enabled Then
+            If ENABLE_REMOTE_DESKTOP AndAlso Not RdProSettings.Enabled Then
                 If xArg.remotedesktopTag.Equals("R") OrElse xArg.remotedesktopTag.Equals("RE") OrElse xArg.remotedesktopTag.Equals("G") Then
                     pnlChatToolContainer.Controls.Add(picViewDesktop)
                 End If
@@ -98,7 +98,7 @@ Partial Public Class ChatMaster
             pnlChatToolContainer.ResumeLayout()
 
         Catch ex As Exception
-            Common.Func.LogData("DisplayChatToolIcons", ex)
+            OM.Common.Func.LogData("DisplayChatToolIcons", ex)
         End Try
     End Sub
 
@@ -139,7 +139,7 @@ Partial Public Class ChatMaster
 
             ' The classic RD icon goes here only while idle (empty tag) and RD Pro is off. Active
             ' tags place it in the main toolbar.
-            If ENABLE_REMOTE_DESKTOP AndAlso String.IsNullOrEmpty(xArg.remotedesktopTag) AndAlso Not RDPro.RdProSettings.Enabled Then
+            If ENABLE_REMOTE_DESKTOP AndAlso String.IsNullOrEmpty(xArg.remotedesktopTag) AndAlso Not RdProSettings.Enabled Then
                 pnlMoreIcons.Controls.Add(picViewDesktop)
             End If
 
@@ -168,7 +168,7 @@ Partial Public Class ChatMaster
             ' panel.
             AdjustMorePanelWidth()
         Catch ex As Exception
-            Common.Func.LogData("DisplayChatToolMoreIcons", ex)
+            OM.Common.Func.LogData("DisplayChatToolMoreIcons", ex)
         End Try
     End Sub
 
@@ -318,7 +318,7 @@ Partial Public Class ChatMaster
                 Return My.Resources.video_stop
             End If
         Catch ex As Exception
-            Common.Func.LogData("GetVideoIcon", ex)
+            OM.Common.Func.LogData("GetVideoIcon", ex)
         End Try
     End Function
 
@@ -338,7 +338,7 @@ Partial Public Class ChatMaster
             End If
 
         Catch ex As Exception
-            Common.Func.LogData("GetAudioIcon", ex)
+            OM.Common.Func.LogData("GetAudioIcon", ex)
         End Try
     End Function
 
@@ -361,7 +361,7 @@ Partial Public Class ChatMaster
                 Return My.Resources.remote_desktop_grey
             End If
         Catch ex As Exception
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
 
         End Try
     End Function
@@ -385,7 +385,7 @@ Partial Public Class ChatMaster
             End If
 
         Catch ex As Exception
-            Common.Func.LogData("GetVoiceIcon", ex)
+            OM.Common.Func.LogData("GetVoiceIcon", ex)
         End Try
     End Function
 
@@ -408,7 +408,7 @@ Partial Public Class ChatMaster
             picSeal.Refresh()
 
         Catch ex As Exception
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 
@@ -427,7 +427,7 @@ Partial Public Class ChatMaster
                 ToggleSeal(xArg, UserID(fJid).Equals(ExClient.Client.UserId))
             End If
         Catch ex As Exception
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 
@@ -435,7 +435,7 @@ Partial Public Class ChatMaster
         Try
             SetSeal(xArg, Not xArg.IsSeal, otrStarter)
         Catch ex As Exception
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 
@@ -471,7 +471,7 @@ Partial Public Class ChatMaster
         Try
             picAcknowledgment.Image = GetAcknowledgementOpacityImage(xArg)
         Catch ex As Exception
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
     Public Sub SetAcknowledgementMessage(val As Boolean)
@@ -485,7 +485,7 @@ Partial Public Class ChatMaster
             DisplayChatToolMoreIcons(xArg)
             picSeal.Refresh()
         Catch ex As Exception
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
     Public Sub ToggleAcknowledgementMessage(Optional xArg As ExtendsChatArgs = Nothing)
@@ -498,7 +498,7 @@ Partial Public Class ChatMaster
 
             SetAcknowledgementMessage(Not xArg.IsActiveAcknowledgement)
         Catch ex As Exception
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 #End Region
@@ -715,7 +715,7 @@ Partial Public Class ChatMaster
             ' The first tick ends the timer, so it acts as a one-second one-shot.
             EndScrollTimer()
         Catch ex As Exception
-            Common.Func.LogData(ex)
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 

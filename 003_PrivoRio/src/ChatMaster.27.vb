@@ -670,4 +670,121 @@ END_PROCESS:
             Func.LogData(ex)
         End Try
     End Sub
+#Region "Message menu and reply"
+
+    ''' <summary>
+    ''' Sets the items of the message menu for the right-clicked message: edit and delete for
+    ''' the own messages, private reply and open chat for others' group messages, file items for
+    ''' files, pin or unpin. False (no menu) for an element without a message id.
+    ''' </summary>
+    Public Function ShowEditMessageMenu(messageID As String, messageTime As String, displayName As String, readClassName As String,
+                                        isFile As Boolean, isLock As Boolean, isMeeting As Boolean, isNotification As Boolean,
+                                        msgDetail As MessageDetails) As Boolean
+        Try
+            If String.IsNullOrEmpty(messageID) Then Return False
+            Dim xArg As ExtendsChatArgs = GetExtendsArg()
+            If xArg Is Nothing Then Return False
+            Dim isMine As Boolean = StringHelper.DecodeEscapeSingleQuotes(If(displayName, String.Empty)) = ExClient.Client().Displayname
+            Dim isGroup As Boolean = xArg.IsGroupChat OrElse xArg.IsChatRoom
+            Dim isPin As Boolean = msgDetail IsNot Nothing AndAlso msgDetail.IsPinMessage
+            Dim isPoll As Boolean = msgDetail IsNot Nothing AndAlso msgDetail.IsPollMessage
+
+            mnuEditMessage.Visible = isMine AndAlso Not isLock AndAlso Not isMeeting AndAlso Not isNotification AndAlso Not isPoll
+            mnuDeleteMessage.Visible = (isMine OrElse HaveManagerRightsForAll(xArg)) AndAlso Not isNotification
+            tsSepDeleteMessage.Visible = mnuDeleteMessage.Visible
+            mnuReplyMessage.Visible = Not isLock
+            mnuQuoteSelection.Visible = Not isLock AndAlso Not isFile
+            mnuReplyPrivately.Visible = isGroup AndAlso Not isMine
+            mnuOpenChat.Visible = isGroup AndAlso Not isMine
+            mnuForwardMessage.Visible = Not isLock
+            mnuOpenFileFolder.Visible = isFile
+            mnuMoveFile.Visible = isFile
+            mnuReactMessage.Visible = Not isLock AndAlso Not isNotification
+            mnuPinMessage.Visible = Not isPin AndAlso Not isLock
+            mnuUnpinMessage.Visible = isPin
+            mnuGoToMessage.Visible = isPin
+            Return True
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' Shows the message being answered above the send box (for a file, the file); the chat's
+    ''' arguments keep it so it comes back when the tab is shown again.
+    ''' </summary>
+    Public Sub ShowReplyMessage(replyMessageID As String, displayName As String, content As String, messageDate As String, isFile As Boolean,
+                                Optional isDriveFile As Boolean = False, Optional fileHash As String = "", Optional childMessage As String = "",
+                                Optional isForwardMessage As Boolean = False, Optional isLeave As Boolean = False,
+                                Optional isQuoteSelection As Boolean = False, Optional createdName As String = "")
+        Try
+            Dim xArg As ExtendsChatArgs = GetExtendsArg()
+            If xArg Is Nothing Then Exit Sub
+            If _replyControl Is Nothing Then
+                _replyControl = New ReplyMessage With {.Dock = DockStyle.Top, .ShowCancelButton = True}
+                AddHandler _replyControl.CloseReply, Sub() HideReplyMessage(True)
+                pnlSendContainer.Controls.Add(_replyControl)
+            End If
+            _replyControl.Tag = replyMessageID
+            _replyControl.MessageDate = messageDate
+            _replyControl.IsLeave = isLeave
+            _replyControl.IsQuoteSelection = isQuoteSelection
+            _replyControl.IsForwardMessage = isForwardMessage
+            _replyControl.lblName.Text = displayName
+            If isFile Then
+                _replyControl.AssignFile(content, displayName, isDriveFile, createdName)
+            Else
+                _replyControl.HideFile()
+                _replyControl.lblMessage.Text = RegexHelper.RemoveHTMLTag(content, True)
+            End If
+            _replyControl.SetChildMessage(childMessage)
+            _replyControl.Init()
+            _replyControl.SetColor(IIf(isForwardMessage, ICHAT_DESIGN.GetForwardMessageColor(True), ICHAT_DESIGN.GetReplyMessageColor(True)))
+            _replyControl.AdjustHeight()
+            _replyControl.SetMessageTooltip()
+            _replyControl.Visible = True
+
+            xArg.isreply = True
+            xArg.replymessageID = replyMessageID
+            xArg.replydisplayName = displayName
+            xArg.replycontent = content
+            xArg.replymessageDate = messageDate
+            xArg.replyisFile = isFile
+            xArg.IsReplyLeave = isLeave
+            xArg.IsQuoteSelection = isQuoteSelection
+            SetSendFocus(True)
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+    ''' <summary>Takes the reply away; clearReply also forgets it for the chat.</summary>
+    Public Sub HideReplyMessage(clearReply As Boolean)
+        Try
+            If _replyControl IsNot Nothing Then
+                pnlSendContainer.Controls.Remove(_replyControl)
+                _replyControl.Dispose()
+                _replyControl = Nothing
+            End If
+            If Not clearReply Then Exit Sub
+            Dim xArg As ExtendsChatArgs = GetExtendsArg()
+            If xArg Is Nothing Then Exit Sub
+            xArg.isreply = False
+            xArg.replymessageID = String.Empty
+            xArg.replydisplayName = String.Empty
+            xArg.replycontent = String.Empty
+            xArg.replymessageDate = String.Empty
+            xArg.replyisFile = False
+            xArg.IsReplyLeave = False
+            xArg.IsQuoteSelection = False
+            xArg.isFiledrop = False
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+#End Region
+
+
 End Class

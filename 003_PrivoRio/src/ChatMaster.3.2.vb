@@ -38,6 +38,13 @@ Partial Public Class ChatMaster
     Private Promptreply As String = "Suggest a clear, concise, and professional reply to the following content. The response should be short, direct, and affirmative when applicable. Do not add unnecessary details, explanations, or questions. Ensure the response is minimal while still addressing the request appropriately. If the input is a request that can be fulfilled, respond affirmatively. If the input lacks sufficient clarity, respond only with "". If line numbers are present in the input, include them in the output, matching the input."
 
     ''' <summary>
+    ''' The controls only; the derived form's constructor sets the chat (chat room, plug-in tab).
+    ''' </summary>
+    Sub New()
+        InitializeComponent()
+    End Sub
+
+    ''' <summary>
     ''' Group-chat constructor. The send key is the room's bare JID plus "/" plus the own display
     ''' name. Any exception here is swallowed without logging.
     ''' </summary>
@@ -67,7 +74,7 @@ Partial Public Class ChatMaster
     ''' <summary>
     ''' One-to-one constructor. A preset message's body also becomes LastMessage.
     ''' </summary>
-    Sub New(toU As User, msg As OM.Packet.protocol.client.Message, Optional autoSend As Boolean = False, Optional Open As Boolean = False, Optional Notes As Boolean = False, Optional AlertOnStatus As Boolean = False)
+    Sub New(toU As LUser, msg As OM.Packet.protocol.client.Message, Optional autoSend As Boolean = False, Optional Open As Boolean = False, Optional Notes As Boolean = False, Optional AlertOnStatus As Boolean = False)
         Try
 
             InitializeComponent()

@@ -18,7 +18,7 @@ Partial Class ChatMaster
         lblSearchDown.Image = My.Resources.downarrow2_blue
     End Sub
 
-    Private Sub lblStarredMsg_MouseHover(sender As System.Object, e As System.EventArgs) Handles lblStarredMsg.MouseHover
+    Private Sub lblStarredMsg_MouseHover(sender As System.Object, e As System.EventArgs) Handles lblStarredMsg.MouseHover, lblStarredMsg.MouseEnter
         lblStarredMsg.Image = My.Resources.star1_blue
     End Sub
 
@@ -50,7 +50,7 @@ Partial Class ChatMaster
         lblViewLog.Image = My.Resources.searcharrow3
     End Sub
 
-    Private Sub lblViewLog_MouseHover(sender As System.Object, e As System.EventArgs) Handles lblViewLog.MouseHover
+    Private Sub lblViewLog_MouseHover(sender As System.Object, e As System.EventArgs) Handles lblViewLog.MouseHover, lblViewLog.MouseEnter
         lblViewLog.Image = My.Resources.viewlog_blue
     End Sub
 

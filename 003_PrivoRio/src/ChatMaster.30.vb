@@ -89,7 +89,7 @@ Partial Public Class ChatMaster
             ' With group announcements, an Announcement plugin may not be stored under the given
             ' key, so the first announcement key is used instead.
             If xArg Is Nothing AndAlso pluginName = "Announcement" AndAlso IS_GROUP_ANNOUNCEMENTS Then
-                cKey = Util.GetFirstAnnouncementKey()
+                cKey = OM.File.Util.GetFirstAnnouncementKey()
                 If Not String.IsNullOrEmpty(cKey) Then xArg = BrowserChatCollection.GetExtendsChatArg(cKey) 'Recheck the chat extends arg
             End If
 
@@ -115,7 +115,7 @@ Partial Public Class ChatMaster
             If a_IsCloseMeOnly = True Then
                 ' Close-me-only becomes a full close when no announcements other than new ones
                 ' remain, so the header and the group announcements are closed too.
-                If Util.GetAnnouncementCountExceptNew() = 0 Then a_IsCloseMeOnly = False
+                If OM.File.Util.GetAnnouncementCountExceptNew() = 0 Then a_IsCloseMeOnly = False
             End If
 
             If a_IsCloseMeOnly = False Then

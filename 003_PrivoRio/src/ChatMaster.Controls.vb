@@ -707,4 +707,379 @@ Partial Public Class ChatMaster
     End Sub
 #End Region
 
+#Region "Control handlers"
+
+    ''' <summary>
+    ''' Called by the tab host once the form shows the chat: the page's mouse events and the
+    ''' theme change are hooked (removed first, so a form hosting several tabs hooks them once).
+    ''' </summary>
+    Public Sub AddControlsHandler(xArg As ExtendsChatArgs)
+        Try
+            RemoveControlsHandler(xArg)
+            AddHandler OM.Common.Template.OnThemeChange, AddressOf OnThemeChange
+            If webChat.Document Is Nothing OrElse webChat.Document.DomDocument Is Nothing Then Exit Sub
+            _htmlDocument = TryCast(webChat.Document.DomDocument, IHTMLDocument2)
+            Dim doc = TryCast(webChat.Document.DomDocument, mshtml.HTMLDocumentEvents2_Event)
+            If doc Is Nothing Then Exit Sub
+            AddHandler doc.onmousedown, AddressOf WebChat_mousedown
+            AddHandler doc.onclick, AddressOf WebChat_mouseclick
+            AddHandler doc.ondblclick, AddressOf WebChat_mousedoubleclick
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+    Public Sub RemoveControlsHandler(xArg As ExtendsChatArgs)
+        Try
+            RemoveHandler OM.Common.Template.OnThemeChange, AddressOf OnThemeChange
+            RemoveWebbrowserControlHandler()
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+    ''' <summary>The page's event hooks go before the document is written again.</summary>
+    Private Sub RemoveWebbrowserControlHandler()
+        Try
+            Dim doc = TryCast(_htmlDocument, mshtml.HTMLDocumentEvents2_Event)
+            If doc Is Nothing Then Exit Sub
+            RemoveHandler doc.onmousedown, AddressOf WebChat_mousedown
+            RemoveHandler doc.onclick, AddressOf WebChat_mouseclick
+            RemoveHandler doc.ondblclick, AddressOf WebChat_mousedoubleclick
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A right click on a message keeps its element for the menu items and lets the view decide
+    ''' which items the message gets (ShowCURDMenu, ShowEditMessageMenu).
+    ''' </summary>
+    Private Function WebChat_mousedown(pEvtObj As mshtml.IHTMLEventObj) As Boolean
+        Try
+            If pEvtObj.button <> 2 Then Return True
+            _activeElement = webChat.Document.GetElementFromPoint(New Point(pEvtObj.clientX, pEvtObj.clientY))
+            Dim messageID As String = String.Empty
+            Dim isPinMessage As Boolean
+            If ICHAT_DESIGN.ShowCURDMenu(Me, pEvtObj, messageID, isPinMessage) Then
+                mnuChatReceive.Show(webChat, New Point(pEvtObj.clientX, pEvtObj.clientY))
+            End If
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+        Return False
+    End Function
+
+    ''' <summary>The derived form runs the master's load work when the host places it.</summary>
+    Protected Sub MasterInitiate()
+        ChatMaster_Load(Me, EventArgs.Empty)
+    End Sub
+
+    Private Sub CancelEdit_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs) Handles CancelEdit.LinkClicked
+        CancelEditMessage()
+    End Sub
+
+    Private Sub ChatMaster_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
+        Try
+            Dim xArg As ExtendsChatArgs = GetExtendsArg()
+            RemoveControlsHandler(xArg)
+            If xArg Is Nothing Then Exit Sub
+            DisconnectCallsForChat(xArg.Key)
+            ICHAT_TABS.RemoveFormFromCollection(Me, xArg)
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+    ''' <summary>A right-to-left input language turns the send box to the right.</summary>
+    Private Sub ChatMaster_InputLanguageChanged(sender As Object, e As InputLanguageChangedEventArgs) Handles Me.InputLanguageChanged
+        Try
+            txtSend.RightToLeft = If(e.Culture.TextInfo.IsRightToLeft, RightToLeft.Yes, RightToLeft.No)
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+    Private Sub lblCloseSearch_Click(sender As Object, e As EventArgs) Handles lblCloseSearch.Click
+        CloseSearchPanel()
+    End Sub
+
+    Private Sub lblViewLog_Click(sender As Object, e As EventArgs) Handles lblViewLog.Click
+        ShowHistoryMenu(GetExtendsArg())
+    End Sub
+
+    Public Sub EditLastMessage(element As HtmlElement)
+        Try
+            If element Is Nothing Then Exit Sub
+            ICHAT_DESIGN.EditLastMessage(GetExtendsArg(), Me, element)
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+    Private Sub mnuEditMessage_Click(sender As Object, e As EventArgs) Handles mnuEditMessage.Click
+        EditLastMessage(_activeElement)
+    End Sub
+
+    ''' <summary>
+    ''' The view asks and marks the bubble; the deletion (an edit with an empty body) goes to the
+    ''' other side, and the log row goes when the view says the server keeps no log.
+    ''' </summary>
+    Private Sub mnuDeleteMessage_Click(sender As Object, e As EventArgs) Handles mnuDeleteMessage.Click
+        Try
+            Dim xArg As ExtendsChatArgs = GetExtendsArg()
+            If xArg Is Nothing OrElse _activeElement Is Nothing Then Exit Sub
+            Dim messageID As String = String.Empty
+            Dim deleteID As String = String.Empty
+            Dim deleteInDb As Boolean
+            Dim tableName As String = String.Empty
+            If Not ICHAT_DESIGN.DeleteMessage(xArg, Me, _activeElement, messageID, deleteID, deleteInDb, tableName) Then Exit Sub
+            SendEditMessage(String.Empty, deleteID, False, Nothing, tableName)
+            If deleteInDb Then
+                If xArg.IsGroupChat OrElse xArg.IsChatRoom Then
+                    Actions.DeleteGroupChatLog(xArg.Key, messageID, False, tableName)
+                Else
+                    Actions.DeleteLog(xArg.ToUser.UserId, messageID, False, tableName)
+                End If
+            End If
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+    Private Sub ReplyToSelectedMessage(isQuoteSelection As Boolean)
+        Try
+            Dim selectDt As SelectMessageArg = GetSelectMessageDetails(False)
+            If selectDt Is Nothing OrElse Not selectDt.IsValid Then Exit Sub
+            Dim content As String = selectDt.Content
+            If isQuoteSelection Then
+                Dim range As mshtml.IHTMLTxtRange = DirectCast(DirectCast(webChat.Document.DomDocument, mshtml.IHTMLDocument2).selection.createRange(), mshtml.IHTMLTxtRange)
+                If range.text IsNot Nothing Then content = ICHAT_DESIGN.FormatCopyMessage(range.htmlText, range.text.Trim())
+            End If
+            ShowReplyMessage(selectDt.OrgMessageID, selectDt.DisplayName, StringHelper.ReplaceMessageForSave(content), selectDt.MessageDate, selectDt.IsFile, False, "", "", False, False, isQuoteSelection, "")
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+    Private Sub mnuReplyMessage_Click(sender As Object, e As EventArgs) Handles mnuReplyMessage.Click
+        ReplyToSelectedMessage(False)
+    End Sub
+
+    Private Sub mnuQuoteSelection_Click(sender As Object, e As EventArgs) Handles mnuQuoteSelection.Click
+        ReplyToSelectedMessage(True)
+    End Sub
+
+    ''' <summary>A group message answered in the one-to-one chat with its sender.</summary>
+    Private Sub mnuReplyPrivately_Click(sender As Object, e As EventArgs) Handles mnuReplyPrivately.Click
+        Try
+            Dim selectDt As SelectMessageArg = GetSelectMessageDetails(False)
+            If selectDt Is Nothing OrElse Not selectDt.IsValid Then Exit Sub
+            Dim u As LUser = UserCollection.GetUserByName(StringHelper.DecodeEscapeSingleQuotes(selectDt.DisplayName))
+            If u Is Nothing Then Exit Sub
+            Dim cForm As ChatMaster = ICHAT_TABS.OpenChatWindow(u)
+            If cForm Is Nothing Then Exit Sub
+            cForm.ShowReplyMessage(selectDt.OrgMessageID, selectDt.DisplayName, StringHelper.ReplaceMessageForSave(selectDt.Content), selectDt.MessageDate, selectDt.IsFile, False, "", "", False, False, False, "")
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+    Private Sub mnuOpenChat_Click(sender As Object, e As EventArgs) Handles mnuOpenChat.Click
+        Try
+            Dim selectDt As SelectMessageArg = GetSelectMessageDetails(False)
+            If selectDt Is Nothing OrElse Not selectDt.IsValid Then Exit Sub
+            Dim u As LUser = UserCollection.GetUserByName(StringHelper.DecodeEscapeSingleQuotes(selectDt.DisplayName))
+            If u IsNot Nothing Then Actions.OpenChatWindow(u)
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+    Private Sub mnuReactMessage_Click(sender As Object, e As EventArgs) Handles mnuReactMessage.Click
+        Try
+            Dim selectDt As SelectMessageArg = GetSelectMessageDetails(False)
+            If selectDt Is Nothing OrElse Not selectDt.IsValid Then Exit Sub
+            webChat.Document.InvokeScript("autoshowreactemoji", New String() {GetExtendsArg().Key, selectDt.OrgMessageID})
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+    Private Sub mnuPinMessage_Click(sender As Object, e As EventArgs) Handles mnuPinMessage.Click, mnuUnpinMessage.Click
+        Try
+            Dim selectDt As SelectMessageArg = GetSelectMessageDetails(False)
+            If selectDt Is Nothing OrElse Not selectDt.IsValid Then Exit Sub
+            Actions.SendPinMessage(Me, GetExtendsArg(), selectDt.OrgMessageID, selectDt.MessageDate, sender Is mnuUnpinMessage)
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+    Private Sub mnuGoToMessage_Click(sender As Object, e As EventArgs) Handles mnuGoToMessage.Click
+        Try
+            Dim xArg As ExtendsChatArgs = GetExtendsArg()
+            Dim pinID As String = GetPinMessage(xArg)
+            If Not String.IsNullOrEmpty(pinID) Then FocusToMessage(pinID, xArg.Key, 6)
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+    ''' <summary>Files picked on this computer take the same way as files dropped on the chat.</summary>
+    Private Sub mnuMyComputerFiles_Click(sender As Object, e As EventArgs) Handles mnuMyComputerFiles.Click
+        Try
+            Using dlg As New OpenFileDialog With {.Multiselect = True}
+                If dlg.ShowDialog(Me) <> DialogResult.OK Then Exit Sub
+                Dim data As New DataObject(DataFormats.FileDrop, dlg.FileNames)
+                webChat_FileDrop(data)
+            End Using
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+    Private Sub mnuShowToolbar_Click(sender As Object, e As EventArgs) Handles mnuShowToolbar.Click
+        Try
+            SHOW_TOOLBAR = Not SHOW_TOOLBAR
+            mnuShowToolbar.Checked = SHOW_TOOLBAR
+            DisplayChatToolIcons(GetExtendsArg())
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+    Private Sub picBuzz_MouseHover(sender As Object, e As EventArgs) Handles picBuzz.MouseHover
+        picBuzz.Image = My.Resources.buzz_sel
+    End Sub
+
+    Private Sub picBuzz_MouseLeave(sender As Object, e As EventArgs) Handles picBuzz.MouseLeave
+        picBuzz.Image = My.Resources.buzz
+    End Sub
+
+    Private Sub picFileSend_MouseHover(sender As Object, e As EventArgs) Handles picFileSend.MouseHover
+        picFileSend.Image = My.Resources.file_send_blue
+    End Sub
+
+    Private Sub picFileSend_MouseLeave(sender As Object, e As EventArgs) Handles picFileSend.MouseLeave
+        picFileSend.Image = My.Resources.file_send_s
+    End Sub
+
+    Private Sub picSmiley_MouseHover(sender As Object, e As EventArgs) Handles picSmiley.MouseHover
+        picSmiley.Image = My.Resources.emoji_sel
+    End Sub
+
+    Private Sub picSmiley_MouseLeave(sender As Object, e As EventArgs) Handles picSmiley.MouseLeave
+        picSmiley.Image = My.Resources.emoji
+    End Sub
+
+    Private Sub picVideoconference_MouseHover(sender As Object, e As EventArgs) Handles picVideoconference.MouseHover
+        picVideoconference.Image = My.Resources.video_con_blue_n
+    End Sub
+
+    Private Sub picVideoconference_MouseLeave(sender As Object, e As EventArgs) Handles picVideoconference.MouseLeave
+        picVideoconference.Image = My.Resources.video_con_n
+    End Sub
+
+    Private Sub picScreenClipper_MouseHover(sender As Object, e As EventArgs) Handles picScreenClipper.MouseHover
+        picScreenClipper.Image = My.Resources.Snip_sel
+    End Sub
+
+    Private Sub picMicMute_Click(sender As Object, e As EventArgs) Handles picMicMute.Click
+        Try
+            Dim xArg As ExtendsChatArgs = GetExtendsArg()
+            If xArg IsNot Nothing AndAlso xArg.RDVC IsNot Nothing Then xArg.RDVC.MuteMicVoice()
+            picMicMute.Image = GetmuteImage(True)
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+    Private Sub picMicMute_MouseHover(sender As Object, e As EventArgs) Handles picMicMute.MouseHover
+        picMicMute.Image = GetmuteImage(True)
+    End Sub
+
+    Private Sub picMicMute_MouseLeave(sender As Object, e As EventArgs) Handles picMicMute.MouseLeave
+        picMicMute.Image = GetmuteImage(False)
+    End Sub
+
+    Private Sub picMore_MouseMove(sender As Object, e As MouseEventArgs) Handles picMore.MouseMove
+        If Not pnlMoreIcons.Visible Then DisplayChatToolMoreIcons(GetExtendsArg())
+    End Sub
+
+    Private Sub picText_Click(sender As Object, e As EventArgs) Handles picText.Click
+        Try
+            Dim f As New frmFont(Me)
+            f.ShowDialog(Me)
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+    Private Sub picViewDesktopTest_MouseDown(sender As Object, e As MouseEventArgs) Handles picViewDesktopTest.MouseDown
+        RemoteDesktopTestGroup_click(GetExtendsArg())
+    End Sub
+
+    Private Sub picViewDesktopTest_MouseHover(sender As Object, e As EventArgs) Handles picViewDesktopTest.MouseHover, picViewDesktopTest.MouseEnter
+        picViewDesktopTest.Image = GetRDProIcon(True)
+    End Sub
+
+    Private Sub picViewDesktopTest_MouseLeave(sender As Object, e As EventArgs) Handles picViewDesktopTest.MouseLeave
+        picViewDesktopTest.Image = GetRDProIcon(False)
+    End Sub
+
+    Private Sub picVoiceChat_MouseEnter(sender As Object, e As EventArgs) Handles picVoiceChat.MouseEnter
+        Dim xArg As ExtendsChatArgs = GetExtendsArg()
+        If xArg IsNot Nothing Then RefreshVoiceTooltipFor(xArg.Key)
+    End Sub
+
+    Private Sub pnlChatTool_Click(sender As Object, e As EventArgs) Handles pnlChatTool.Click, pnlChatToolContainer.MouseClick
+        SetSendFocus(True)
+    End Sub
+
+    Private Sub txtSend_GotFocus(sender As Object, e As EventArgs) Handles txtSend.GotFocus
+        _sendLostfocus = False
+        If txtSend.Tag = "W" Then txtSend.Select(0, 0)
+    End Sub
+
+    Private Sub txtSend_LostFocus(sender As Object, e As EventArgs) Handles txtSend.LostFocus
+        _sendLostfocus = True
+    End Sub
+
+    Private Sub txtSend_MouseDown(sender As Object, e As MouseEventArgs) Handles txtSend.MouseDown, txtSend.MouseClick
+        sendmousedown = True
+    End Sub
+
+    ''' <summary>Tab and the arrows pick from an open command argument list.</summary>
+    Private Sub txtSend_PreviewKeyDown(sender As Object, e As PreviewKeyDownEventArgs) Handles txtSend.PreviewKeyDown
+        Select Case e.KeyCode
+            Case Keys.Tab, Keys.Up, Keys.Down
+                If lstUserArg.Visible OrElse lstBooleanArg.Visible Then e.IsInputKey = True
+        End Select
+    End Sub
+
+    Private Sub txtSend_Resize(sender As Object, e As EventArgs) Handles txtSend.Resize
+        InitSendBoxSlimScrollBar()
+    End Sub
+
+    ''' <summary>
+    ''' Typing: the watermark goes, the other side is told (composing), and a typed command is
+    ''' checked for its argument list.
+    ''' </summary>
+    Private Sub txtSend_TextChanged(sender As Object, e As EventArgs) Handles txtSend.TextChanged
+        Try
+            ClearWaterMarkText()
+            If txtSend.Tag = "W" Then Exit Sub
+            Dim xArg As ExtendsChatArgs = GetExtendsArg()
+            If xArg Is Nothing Then Exit Sub
+            If txtSend.TextLength > 0 Then StartChatStateTimer()
+            ShowHideMenu()
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+#End Region
+
+
 End Class

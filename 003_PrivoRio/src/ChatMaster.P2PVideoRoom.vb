@@ -496,7 +496,7 @@ Partial Public Class ChatMaster
 
                     roomCall.Peers.Remove(peerName)
 
-                    ThreadPool.QueueUserWorkItem(Sub(state) CloseDialerPeer(If(roomCall.Room Is Nothing, Nothing, roomCall.Room.GetPeer(peerName))))
+                    If roomCall.Room IsNot Nothing Then ThreadPool.QueueUserWorkItem(Sub(state) roomCall.Room.HangUpPeer(peerName))
 
                     If wasConnected Then
                         RemoveP2PVideoRoomMemberIcon(roomCall.Key, peerName)

@@ -20,7 +20,7 @@ Public Class CustomGroupHelper
             m.Id = messageID
             m.Type = protocol.client.MessageType.headline
             m.From = ExClient.Client.MyJid
-            m.SetAttribute("mt", MessageType.ManageData)
+            m.SetAttribute("mt", MessageModeType.ManageData)
             m.SetAttribute("cmd", ManageDataCommand.GetCustomGroups)
             m.SetAttribute("updateddate", updatedDates.UpdatedDate)
             m.SetAttribute("refreshdate", updatedDates.RefreshDate)
@@ -180,7 +180,7 @@ Public Class CustomGroupHelper
             m.Id = messageID
             m.Type = protocol.client.MessageType.headline
             m.From = ExClient.Client.MyJid
-            m.SetAttribute("mt", MessageType.ManageData)
+            m.SetAttribute("mt", MessageModeType.ManageData)
             m.SetAttribute("cmd", ManageDataCommand.AddCustomGroup)
             Dim b As String
             ' The third field must read "1" for ProcessCustomGroups to treat the group as the
@@ -203,7 +203,7 @@ Public Class CustomGroupHelper
             m.Id = messageID
             m.Type = protocol.client.MessageType.headline
             m.From = ExClient.Client.MyJid
-            m.SetAttribute("mt", MessageType.ManageData)
+            m.SetAttribute("mt", MessageModeType.ManageData)
             m.SetAttribute("cmd", ManageDataCommand.AddCustomGroupUsers)
             Dim b As String
             b = String.Format("{0}||{1}||{2}||{3}||{4}", serverCustomGroupID, CBit(isAdd), users, groups, chatrooms)

@@ -9,7 +9,7 @@ Imports System.Xml.Linq
 ''' for IE8 and earlier. Declarations prefixed with * are read only by IE7 and below, which instead
 ''' gets absolute positioning with a scripted top.
 ''' </summary>
-Public Class DefaultChatDesignCSS
+Public Class DefaultChatViewCSS
     Public Shared Function GetMainCSS() As String
         ' The empty XML literal serves as a text buffer. Add with a String appends text content,
         ' and Value returns all of that text joined in order. The #greybk.n_* and #whitebk.n_*

@@ -93,7 +93,7 @@ Partial Public Class DefaultChatView
         ' group chats it is attached only when the chat is a chat room.
         If isChatRoom OrElse Not isGroupChat Then
             If displayName = ExClient.Client().Displayname Then
-                strOnclick = $" onclick='getlastseenusers(""{chatKey}"",""{messageID}"",""{Common.Func.ToStandardDateString(msgDt)}"")'"
+                strOnclick = $" onclick='getlastseenusers(""{chatKey}"",""{messageID}"",""{OM.Common.Modcommon.ToStandardDateString(msgDt)}"")'"
                 bulletStyle = bulletStyle & " ;cursor:pointer;"
                 style = " bubble-seen-users"
             End If

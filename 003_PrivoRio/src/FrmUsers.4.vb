@@ -35,7 +35,7 @@ Partial Public Class frmUsers
 
                 Dim favGroups As FavouriteGroups = UserSettings.GetFavouriteGroups()
                 If favGroups IsNot Nothing Then
-                    FavouriteHelper.SetFavouriteGroups(favGroups.ddu)
+                    FavouriteHelper.SetFavouriteGroups(favGroups.FavouriteGroups)
                 End If
 
                 Dim sortOpts As SortOptions = UserSettings.GetSortOptions()
@@ -541,7 +541,7 @@ Partial Public Class frmUsers
             tagno.User = False
             tagno.GroupName = groupname
 
-            For Each usr As User In u
+            For Each usr As LUser In u
                 ' Hidden users get no row of their own.
                 If CheckHideUser(usr.UserId, usr.Groupname) = False Then
                     AddFilterGroupUsersToGrid(usr)

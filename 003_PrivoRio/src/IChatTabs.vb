@@ -13,7 +13,7 @@ Public Interface IChatTabs
     ''' All optional flags default to False. Default values are compiled into each call site, so a
     ''' changed default reaches callers only after they are rebuilt.
     ''' </summary>
-    Sub AddChatTabButton(ByVal cMaster As ChatMaster, ByVal toU As User,
+    Sub AddChatTabButton(ByVal cMaster As ChatMaster, ByVal toU As LUser,
                           ByVal msg As OM.Packet.protocol.client.Message, Optional ByVal autoSend As Boolean = False, Optional ByVal Open As Boolean = False, Optional ByVal Notes As Boolean = False, Optional ByVal AlertOnStatus As Boolean = False, Optional ByVal isBlink As Boolean = False)
 
     Sub AddWebChatTab(ByVal cMaster As ChatMaster,

@@ -1,9 +1,18 @@
 ''' <summary>
-''' Base form of the server's web plug-ins (the office wall): shown either inside the main window,
-''' without its own title bar and task-bar button, or as a window of its own.
+''' Base form of the server's web plug-ins (the office wall): a page (webOutputPlugin) shown
+''' either inside the main window, without its own title bar and task-bar button, or as a window
+''' of its own.
 ''' </summary>
 Public MustInherit Class OutputPlugin
     Inherits OM.Plugin.frmBorder
+
+    Protected webOutputPlugin As OM.Common.WebBrowserEx
+
+    Public Sub New()
+        webOutputPlugin = New OM.Common.WebBrowserEx With {.Dock = DockStyle.Fill, .Name = "webOutputPlugin"}
+        Controls.Add(webOutputPlugin)
+        webOutputPlugin.BringToFront()
+    End Sub
 
     ''' <summary>Loads the plug-in's page again.</summary>
     Public MustOverride Sub RefreshUrl()
@@ -26,6 +35,10 @@ Public MustInherit Class OutputPlugin
         Catch ex As Exception
             LogData("OutputPlugin-OpenPlugin", ex)
         End Try
+    End Sub
+
+    Public Sub ShowOutputWindow()
+        OpenPlugin()
     End Sub
 
 End Class

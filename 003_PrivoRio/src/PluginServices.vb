@@ -28,6 +28,8 @@ NotInheritable Class PluginServices
                                                             "Microsoft.mshtml.dll"}
 
     Private Shared _standAlonePlugins As New List(Of String)
+    ''' <summary>The server web plug-ins (OutputPlugin) that are open, by name.</summary>
+    Private Shared PluginForms As New Hashtable
 
     Public Shared Function GetPluginID(ByVal pluginName As String) As String
         Return OM.Common.Func.Encrypt(pluginName, "PLUGIN_ID_KEY_PLACEHOLDER")
@@ -302,6 +304,8 @@ NotInheritable Class PluginServices
                             pID = GetPluginID("OM.Report")
                         Case "Obo"
                             pID = GetPluginID("OM.Obo")
+                        Case "Workflow"
+                            pID = GetPluginID("OM.Workflow")
                         Case "OutputDesk"
                             pID = GetPluginID("OM.Desk")
                         ' Any other name is tagged as a task message, but only when the server

@@ -463,7 +463,7 @@ Public Class SearchUsers
                 For Each info In users
                     ' Skips the signed-in user, entries without a name or key, and users hidden by
                     ' CheckHideUser.
-                    If info Is Nothing = False AndAlso Not String.IsNullOrEmpty(info.Name) AndAlso Not String.IsNullOrEmpty(info.Key) AndAlso Client().UserId <> info.UserId Then
+                    If info Is Nothing = False AndAlso Not String.IsNullOrEmpty(info.Name) AndAlso Not String.IsNullOrEmpty(info.Key) AndAlso ExClient.Client().UserId <> info.UserId Then
                         If Not Actions.CheckHideUser(info.UserId, info.Groupname) = True Then
 
 
@@ -503,16 +503,16 @@ Public Class SearchUsers
                     Dim usercout As Person
                     Dim gusercout As Integer = 0
                     For Each gru In users
-                        If gru Is Nothing = False AndAlso Not String.IsNullOrEmpty(gru.Groupname) AndAlso Not String.IsNullOrEmpty(gru.Key) AndAlso Client().UserId <> gru.UserId Then
+                        If gru Is Nothing = False AndAlso Not String.IsNullOrEmpty(gru.Groupname) AndAlso Not String.IsNullOrEmpty(gru.Key) AndAlso ExClient.Client().UserId <> gru.UserId Then
 
                             If Actions.CheckHideUser(-1, gru.Groupname) = False Then
                                 ' The shown count comes from UsersCount or UsersListCount
                                 ' depending on ADD_OFFLINEUSER_GROUP_CHAT; a count of zero omits
                                 ' the "(n)" suffix.
                                 If ADD_OFFLINEUSER_GROUP_CHAT Then
-                                    gusercout = GroupCollection.GetGroup(gru.Groupname).UsersCount
+                                    gusercout = OM.User.GroupCollection.GetGroup(gru.Groupname).UsersCount
                                 Else
-                                    gusercout = GroupCollection.GetGroup(gru.Groupname).UsersListCount
+                                    gusercout = OM.User.GroupCollection.GetGroup(gru.Groupname).UsersListCount
 
                                 End If
                                 If gusercout = 0 Then

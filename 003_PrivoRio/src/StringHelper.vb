@@ -1400,4 +1400,9 @@ Public Class StringHelper
         End Try
         Return content
     End Function
+    ''' <summary>Text cut to maxLength characters, the cut marked with "...".</summary>
+    Public Shared Function ThreeDots(content As String, maxLength As Integer) As String
+        If String.IsNullOrEmpty(content) OrElse content.Length <= maxLength Then Return content
+        Return content.Substring(0, maxLength) & "..."
+    End Function
 End Class

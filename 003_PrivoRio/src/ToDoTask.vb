@@ -31,7 +31,7 @@ Friend NotInheritable Class ToDoTask
 
             InitTaskList()
         Catch ex As Exception
-            OM.Client.Func.AppendFile(ex)
+            OM.Common.Func.AppendFile(ex)
         End Try
     End Sub
 
@@ -39,7 +39,7 @@ Friend NotInheritable Class ToDoTask
         Try
             _taskList = New SafeDictionary(Of String, TaskInfo)
         Catch ex As Exception
-            OM.Client.Func.AppendFile(ex)
+            OM.Common.Func.AppendFile(ex)
         End Try
     End Sub
 

@@ -588,7 +588,7 @@ Friend NotInheritable Class ViewLogFileWorker
 	End Function
 
 	Private Function GetTmArg(dt As DateTime) As String
-		Return String.Format(" tm=""{0}"" ", Func.ToStandardDateString(dt))
+		Return String.Format(" tm=""{0}"" ", Modcommon.ToStandardDateString(dt))
 	End Function
 
 	Private Function GetUnArg(name As String) As String

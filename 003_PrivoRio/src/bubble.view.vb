@@ -77,7 +77,7 @@ Partial Public Class BubbleChatView
     End Function
 
 
-    Function GetBubbleBulletMessage(Optional messageID As String = "", Optional bulletClass As String = "", Optional bulletStyle As String = "", Optional readImg As String = "", Optional bubbleParentClass As String = "", Optional isChatRoom As Boolean = False, Optional msgDt As DateTime = Nothing, Optional chatKey As String = "", Optional displayName As String = "", Optional isGroupChat As Boolean = False) As Object Implements IChatView.GetBubbleBulletMessage
+    Function GetBubbleBulletMessage(Optional messageID As String = "", Optional bulletClass As String = "", Optional bulletStyle As String = "", Optional readImg As String = "", Optional bubbleParentClass As String = "", Optional isChatRoom As Boolean = False, Optional msgDt As DateTime = #1/1/1900#, Optional chatKey As String = "", Optional displayName As String = "", Optional isGroupChat As Boolean = False) As Object Implements IChatView.GetBubbleBulletMessage
         Dim extraAttr As String = String.Empty
         ' The bullet opens the seen-by list only for the current user's own messages, and only in
         ' chat rooms or one-to-one chats.
@@ -95,7 +95,7 @@ Partial Public Class BubbleChatView
         Return $"<div id='be_{messageID}' class='bubble-emotion {bubbleParentClass}' {extraAttr}><span id='b_{messageID}'  class='bullet {bulletClass}' style='{bulletStyle}'>{readImg}</span></div>"
     End Function
 
-    Function GetAckBubbleBulletMessage(xArg As ExtendsChatArgs, Optional messageID As String = "", Optional ackImg As String = "", Optional dt As DateTime = Nothing, Optional className As String = "", Optional isGroupChat As Boolean = False, Optional displayName As String = "", Optional ackUsers As String = "") As Object Implements IChatView.GetAckBubbleBulletMessage
+    Function GetAckBubbleBulletMessage(xArg As ExtendsChatArgs, Optional messageID As String = "", Optional ackImg As String = "", Optional dt As DateTime = Nothing, Optional className As String = "", Optional isGroupChat As Boolean = False, Optional displayName As String = "", Optional ackUsers As String = "") As Object
         ' Converts the message date to its log table name and calls the overload that takes
         ' tableName.
         Return GetAckBubbleBulletMessage(xArg, messageID, ackImg, OMLOGDB.CTableName(dt), className, isGroupChat, displayName, ackUsers)
@@ -150,7 +150,7 @@ Partial Public Class BubbleChatView
     End Function
 
     Function GetAckBubbleBulletMessage(xArg As ExtendsChatArgs, messageID As String, ackImg As String, tableName As String, Optional className As String = "", Optional isGroupChat As Boolean = False, Optional displayName As String = "",
-                                   Optional ackUsers As String = "") As Object
+                                   Optional ackUsers As String = "") As Object Implements IChatView.GetAckBubbleBulletMessage
         Dim cName As String = StringHelper.GetClassnameFromHTML(ackImg)
         Dim ackHtml As String = String.Empty
         ' r-inactive starts hidden. Below, it becomes visible when a group or request state has

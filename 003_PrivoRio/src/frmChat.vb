@@ -17,7 +17,7 @@ Partial Public Class frmChat
 
         End Try
     End Sub
-    Public Sub New(ByVal toU As User, ByVal msg As protocol.client.Message, Optional autoSend As Boolean = False, Optional Open As Boolean = False, Optional Notes As Boolean = False, Optional AlertOnStatus As Boolean = False, Optional isBlink As Boolean = False)
+    Public Sub New(ByVal toU As LUser, ByVal msg As protocol.client.Message, Optional autoSend As Boolean = False, Optional Open As Boolean = False, Optional Notes As Boolean = False, Optional AlertOnStatus As Boolean = False, Optional isBlink As Boolean = False)
         MyBase.New(toU, msg, autoSend, Open, Notes, AlertOnStatus)
         Try
             InitializeComponent()

@@ -663,7 +663,7 @@ Public Class frmCustomGroupsNew
     End Sub
 
     Public Sub EditCusGroup()
-        Dim settingsScreen = frmMain.GetSettingsScreen()
+        Dim settingsScreen As frmSettings = frmMain.GetSettingsScreen()
         Try
 
             If settingsScreen IsNot Nothing Then
@@ -684,7 +684,7 @@ Public Class frmCustomGroupsNew
     ''' exact group.
     ''' </summary>
     Public Sub EditCusGroup(customGroupId As Long)
-        Dim settingsScreen = frmMain.GetSettingsScreen()
+        Dim settingsScreen As frmSettings = frmMain.GetSettingsScreen()
         Try
             Dim cGroup = Modcommon.OMDB.GetCustomGroup(customGroupId)
             If cGroup Is Nothing Then Exit Sub
@@ -956,7 +956,7 @@ Public Class frmCustomGroupsNew
                 Exit Sub
             End If
 
-            Dim settingsScreen = frmMain.GetSettingsScreen()
+            Dim settingsScreen As frmSettings = frmMain.GetSettingsScreen()
 
             Dim f As OM.OMDB.DTO.ChatRoom
             HideLoadPic()

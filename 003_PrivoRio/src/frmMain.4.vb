@@ -211,7 +211,7 @@ Partial Public Class frmMain
                 Return CStrToBoolean(OMDB.GetSettingsValue("SeparateWindowCalendar", CStr(True), False))
             Case "OM.Task.TaskList"
                 Return CStrToBoolean(OMDB.GetSettingsValue("SeparateWindowTaskBoard", CStr(False), False))
-            Case "BELREDOR.Report.TempList", "BELREDOR.Obo.TempList"
+            Case "BELREDOR.Report.TempList", "BELREDOR.Obo.TempList", "BELREDOR.Workflow.TempList"
                 Return True
             Case Else
                 Return False
@@ -229,6 +229,7 @@ Partial Public Class frmMain
             Select Case listingClassName
                 Case "BELREDOR.Report.TempList" : PluginServices.SendMessageToPlugin("Report", msg)
                 Case "BELREDOR.Obo.TempList" : PluginServices.SendMessageToPlugin("Obo", msg)
+                Case "BELREDOR.Workflow.TempList" : PluginServices.SendMessageToPlugin("Workflow", msg)
             End Select
         Catch ex As Exception
             LogData(ex)

@@ -103,7 +103,7 @@ Partial Public Class frmMain
   End Sub
 
   Public Function GetLanguageList() As Hashtable Implements IPluginHost.GetLanguageList
-    GetLanguageList = Util.LanguageText
+    GetLanguageList = OM.File.Util.LanguageText
   End Function
 
   Public Function IsHideCalendarMonthViewDisplay() As Boolean Implements IPluginHost.IsHideCalendarMonthViewDisplay
@@ -331,7 +331,7 @@ Partial Public Class frmMain
   End Function
 
   Public Function LanguageCount() As Integer Implements IPluginHost.LanguageCount
-    Return Util.LanguageText.Count
+    Return OM.File.Util.LanguageText.Count
   End Function
 
   Public Function IsRightSidePluginEnabled() As Boolean Implements IPluginHost.IsRightSidePluginEnabled
@@ -547,7 +547,7 @@ Partial Public Class frmMain
       ' The first announcement form's chat window hosts the plugin container and tab headers. This
       ' needs AnnouncementForms to have an entry. If it does not, the exception is logged after
       ' the setting was already saved and applied.
-      Dim form As ChatMaster = ModCommon.GetChatForm(Util.AnnouncementForms.Keys(0))
+      Dim form As ChatMaster = ModCommon.GetChatForm(OM.File.Util.AnnouncementForms.Keys(0))
 
       If form.pnlPluginContainer IsNot Nothing Then
         form.pnlPluginContainer.Controls.Clear()
@@ -555,8 +555,8 @@ Partial Public Class frmMain
 
       ' Closing every tab before reopening any keeps the two passes apart. The single-window flag
       ' is passed as a bit to the script.
-      For Each key In Util.AnnouncementForms.Keys
-        Dim frm = Util.AnnouncementForms(key)
+      For Each key In OM.File.Util.AnnouncementForms.Keys
+        Dim frm = OM.File.Util.AnnouncementForms(key)
 
         If Not IsNewAnnouncement(frm) Then
           ICHAT_TABS.RemoveBrowserChatCollection(frm.Key)
@@ -566,8 +566,8 @@ Partial Public Class frmMain
       Next
 
       ' Same filter as the closing loop, so exactly the closed announcements are reopened.
-      For Each key In Util.AnnouncementForms.Keys
-        Dim frm = Util.AnnouncementForms(key)
+      For Each key In OM.File.Util.AnnouncementForms.Keys
+        Dim frm = OM.File.Util.AnnouncementForms(key)
 
         If Not IsNewAnnouncement(frm) Then
           ShowDetailScreen(frm, String.Empty, frm.Key, False, False)

@@ -87,9 +87,13 @@ Partial Public Class frmMain
     Private Sub OnRosterItem()
     End Sub
 
+    ''' <summary>The roster is in: the list is sorted and the own presence goes out.</summary>
     Private Sub OnRosterEnd()
         Try
-            BeginInvoke(New MethodInvoker(Sub() frmUsers.SortGrid()))
+            BeginInvoke(New MethodInvoker(Sub()
+                                              frmUsers.SortGrid()
+                                              Actions.SendPresence()
+                                          End Sub))
         Catch ex As Exception
             LogData("OnRosterEnd", ex)
         End Try
@@ -105,7 +109,7 @@ Partial Public Class frmMain
 
     Private Sub OnIq(sender As Object, iq As IQ)
         Try
-            BeginInvoke(New MethodInvoker(Sub() ActionsNew.ProcessIQ(_xClient, iq)))
+            BeginInvoke(New MethodInvoker(Sub() Actions.ProcessIQ(_xClient, iq)))
         Catch ex As Exception
             LogData("OnIq", ex)
         End Try
@@ -125,19 +129,26 @@ Partial Public Class frmMain
     Private Sub ProcessMessage(msg As Message)
         Try
             MessageGrabber.OnElement(msg)
+            ChatMaster.ReceiveMessage(msg)
         Catch ex As Exception
             LogData("ProcessMessage", ex)
         End Try
     End Sub
 
-    ''' <summary>The server refused the sign-in: the reason goes to the login screen.</summary>
+    ''' <summary>
+    ''' The server refused the sign-in ("failure": its text goes to the login screen) or asks for the
+    ''' code it sent by email ("challenge": the code step of the login screen opens).
+    ''' </summary>
     Private Sub OnAuthError(sender As Object, e As Element)
         Try
-            Dim reason As String = If(e Is Nothing, String.Empty, e.Value)
-            If String.IsNullOrEmpty(reason) Then reason = "Invalid User Name or Password!"
             BeginInvoke(New MethodInvoker(Sub()
                                               If Not IsLoginForm() Then LoadForms(FrmType.Login, True, False)
-                                              _frmlogin.EnableControls(True, ChangeLanguageForText(reason), True)
+                                              If e IsNot Nothing AndAlso e.TagName = "challenge" Then
+                                                  _frmlogin.EnableAuthenticateCode(e.Value, _xClient.Username)
+                                              Else
+                                                  Dim reason As String = If(e Is Nothing, String.Empty, e.GetTag("text"))
+                                                  _frmlogin.EnableControls(True, ChangeLanguageForText(reason), True)
+                                              End If
                                           End Sub))
         Catch ex As Exception
             LogData("OnAuthError", ex)
@@ -178,7 +189,6 @@ Partial Public Class frmMain
             ChangeStatus(_xClient.UserStatus)
             lblPersonalmsg.Text = If(String.IsNullOrEmpty(_xClient.PersonalMessage), ChangeLanguageForText("Enter Personal Message"), _xClient.PersonalMessage)
             _xClient.RequestRoster(False)
-            Actions.SendPresence()
             PluginServices.OpenStandAlonePlugins()
             StatusNotificationHelper.Init()
         Catch ex As Exception

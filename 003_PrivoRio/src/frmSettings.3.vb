@@ -498,7 +498,7 @@ Partial Public Class frmSettings
                                         Exit For
                                     End If
                                 Next
-                                ClientDB.RemoveHideUserGroup(0, tb.Text)
+                                OMDB.RemoveHideUserGroup(0, tb.Text)
                                 FLPhidegroup.Controls.Remove(container)
                                 Me.txthidegroup.AddSuggestions()
                                 FLPhidegroup.Controls.Cast(Of System.Windows.Forms.Control).ToList.ForEach(Sub(c) DirectCast(c, CurveUser).UserNameWidth = Me.GetusercontrolWidth)
@@ -524,7 +524,7 @@ Partial Public Class frmSettings
                                         Exit For
                                     End If
                                 Next
-                                ClientDB.RemoveHideUserGroup(UserCollection.GetUser(tb.Text).UserId)
+                                OMDB.RemoveHideUserGroup(UserCollection.GetUser(tb.Text).UserId)
                                 FLPHideUser.Controls.Remove(container)
                                 Me.txtHideUser.AddSuggestions()
                                 FLPHideUser.Controls.Cast(Of System.Windows.Forms.Control).ToList.ForEach(Sub(c) DirectCast(c, CurveUser).UserNameWidth = Me.GetusercontrolWidth)

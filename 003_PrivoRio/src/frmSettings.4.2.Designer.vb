@@ -49,5 +49,8 @@ Partial Class frmSettings
     Friend WithEvents chkChatclose As System.Windows.Forms.CheckBox
     Friend WithEvents lblchatclosemin As System.Windows.Forms.Label
     Friend WithEvents lnkDownloadLogs As OM.Common.RoundedLabel
+    Friend WithEvents grbVoiceProcessing As System.Windows.Forms.GroupBox
+    Friend WithEvents lblNoiseSuppression As System.Windows.Forms.Label
+    Friend WithEvents cboNoiseSuppression As OM.Common.Roundedcombobox
 
 End Class

@@ -159,7 +159,7 @@ Partial Public Class frmSettings
             ' Exiting here still runs the Finally, so layout is always resumed.
             If data Is Nothing Then Exit Sub
             For Each obj In data
-                lstcustomgrpuser = (From usr In lstcgusr Where usr.GroupID = obj.ID).ToList
+                lstcustomgrpuser = (From usr In lstcgusr Where usr.CustomGroupID = obj.CustomGroupID).ToList
                 Dim groupItem As New GroupItem(obj, lstcustomgrpuser.Count)
                 groupItem.Width = GetGroupItemWidth()
                 AddHandler groupItem.picDragHandle.MouseDown, AddressOf GroupItem_DragHandle_MouseDown

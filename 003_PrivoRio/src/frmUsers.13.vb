@@ -92,12 +92,12 @@ Partial Public Class frmUsers
 
                 drawRing = tac.Tag.Equals("OU")
 
-                If tac.status = User.UserStatus.OFFLINE_MODE Then
+                If tac.status = OM.User.UserStatus.OFFLINE_MODE Then
                     drawRing = True
                 End If
 
                 If tac.Tag = "OU" OrElse tac.Tag = "U" Then
-                    Dim u As User.LUser = User.UserCollection.GetUser(tac.UserId)
+                    Dim u As LUser = UserCollection.GetUser(tac.UserId)
 
                     userLeaveExists = UserLeavesHelper.CheckUserInTodayLeave(tac.UserId)
                     compareColor1 = UserLeavesHelper.CheckUserInTomorrowLeave(tac.UserId)
@@ -443,7 +443,7 @@ draw:
                                                     End If
 
                                                     If isTerminalClient AndAlso tac.status <> OM.User.UserStatus.OFFLINE_MODE Then
-                                                        If tac.status <> User.UserStatus.MOBILE OrElse DISPLAY_MOBILE_STATUS_ONLINE Then
+                                                        If tac.status <> OM.User.UserStatus.MOBILE OrElse DISPLAY_MOBILE_STATUS_ONLINE Then
                                                             tmpRect = New Rectangle(tmpRect.X + 10, loc.Y, dgv.Width - 70, 28)
 
                                                             Dim deviceImage = tac.DeviceImage
@@ -469,7 +469,7 @@ draw:
                                             End If
 
                                             If isTerminalClient AndAlso HIDE_PHOTO AndAlso tac.status <> OM.User.UserStatus.OFFLINE_MODE Then
-                                                If tac.status <> User.UserStatus.MOBILE OrElse DISPLAY_MOBILE_STATUS_ONLINE Then
+                                                If tac.status <> OM.User.UserStatus.MOBILE OrElse DISPLAY_MOBILE_STATUS_ONLINE Then
                                                     If Not search Then
                                                         tmpRect = New Rectangle(tmpRect.X + 14, loc.Y, dgv.Width - 70, 28)
 
@@ -521,8 +521,8 @@ drawPersonalAndChatroomMessages:
                        Not str.ToLower.Contains(ChangeLanguageForText("offline  |")) AndAlso Not str.Equals(ChangeLanguageForText("Offline")) AndAlso
                        Not tac.Tag.Equals("CU") AndAlso Not tac.Tag.Equals("AIU") AndAlso Not tac.Tag.Equals("GC") AndAlso Not tac.Tag.Equals("A") Then
 
-                        If isTerminalClient AndAlso tac.status <> User.UserStatus.OFFLINE_MODE Then
-                            If tac.status <> User.UserStatus.MOBILE OrElse DISPLAY_MOBILE_STATUS_ONLINE Then
+                        If isTerminalClient AndAlso tac.status <> OM.User.UserStatus.OFFLINE_MODE Then
+                            If tac.status <> OM.User.UserStatus.MOBILE OrElse DISPLAY_MOBILE_STATUS_ONLINE Then
                                 loc2 = New Point(loc2.X + 20, loc2.Y)
 
                                 If tac.DeviceImage Is Nothing Then
@@ -631,8 +631,8 @@ drawPersonalAndChatroomMessages:
                                         End If
 drawImage:
 
-                                        If isTerminalClient AndAlso tac.status <> User.UserStatus.OFFLINE_MODE Then
-                                            If tac.status <> User.UserStatus.MOBILE OrElse DISPLAY_MOBILE_STATUS_ONLINE Then
+                                        If isTerminalClient AndAlso tac.status <> OM.User.UserStatus.OFFLINE_MODE Then
+                                            If tac.status <> OM.User.UserStatus.MOBILE OrElse DISPLAY_MOBILE_STATUS_ONLINE Then
                                                 widh = widh + 12
                                             End If
                                         End If
@@ -666,7 +666,7 @@ drawImage:
                                 ChangePersonalMessageColorInRecentTab(tac.IsTyping, tac.IsDraft, e.Graphics, " " & str2, fontSubTitle, smallRect, selectionTextColor, flags, isTerminalClient, tac, bubbleImage, isLeaves)
                             End If
                         Else
-                            If tac.status <> User.UserStatus.MOBILE AndAlso Not str.Equals(ChangeLanguageForText("Online")) Then
+                            If tac.status <> OM.User.UserStatus.MOBILE AndAlso Not str.Equals(ChangeLanguageForText("Online")) Then
                                 If tac.DeviceImage IsNot Nothing AndAlso bubbleImage IsNot Nothing Then
                                     loc2 = New Point(loc2.X + 6, loc2.Y)
                                     If isLeaves Then
@@ -740,7 +740,7 @@ drawImage:
                                     End If
 
                                     If isTerminalClient AndAlso tac.status <> OM.User.UserStatus.OFFLINE_MODE Then
-                                        If tac.status <> User.UserStatus.MOBILE OrElse DISPLAY_MOBILE_STATUS_ONLINE Then
+                                        If tac.status <> OM.User.UserStatus.MOBILE OrElse DISPLAY_MOBILE_STATUS_ONLINE Then
                                             tmpRect.X = tmpRect.X + 13
                                         End If
                                     End If
@@ -833,7 +833,7 @@ drawImage:
                                                     End If
 
                                                     If isTerminalClient AndAlso tac.status <> OM.User.UserStatus.OFFLINE_MODE Then
-                                                        If tac.status <> User.UserStatus.MOBILE OrElse DISPLAY_MOBILE_STATUS_ONLINE Then
+                                                        If tac.status <> OM.User.UserStatus.MOBILE OrElse DISPLAY_MOBILE_STATUS_ONLINE Then
                                                             widh = widh + 11
 
                                                             If tac.DeviceImage Is Nothing Then
@@ -935,7 +935,7 @@ drawImage:
 
                                         userStatus = tac.status.ToString
 
-                                        If tac.status = User.UserStatus.DENY AndAlso search Then
+                                        If tac.status = OM.User.UserStatus.DENY AndAlso search Then
                                             tmpRect = New Rectangle(loc.X + 30, loc.Y + 22, dgv.Width - 70, 28)
 
                                             If tac.DeviceImage Is Nothing AndAlso Not RECENT_TAB_SELECTED Then
@@ -985,8 +985,8 @@ drawImage:
                                             tmpRect.Width -= draw_background
                                         End If
 
-                                        If isTerminalClient AndAlso tac.status <> User.UserStatus.OFFLINE_MODE Then
-                                            If tac.status <> User.UserStatus.MOBILE OrElse DISPLAY_MOBILE_STATUS_ONLINE Then
+                                        If isTerminalClient AndAlso tac.status <> OM.User.UserStatus.OFFLINE_MODE Then
+                                            If tac.status <> OM.User.UserStatus.MOBILE OrElse DISPLAY_MOBILE_STATUS_ONLINE Then
                                                 tmpRect.X = tmpRect.X + 13
                                             End If
                                         End If
@@ -1018,8 +1018,8 @@ drawImage:
                                     End If
                                 End If
 
-                                If isTerminalClient AndAlso tac.status <> User.UserStatus.OFFLINE_MODE Then
-                                    If tac.status <> User.UserStatus.MOBILE OrElse DISPLAY_MOBILE_STATUS_ONLINE Then
+                                If isTerminalClient AndAlso tac.status <> OM.User.UserStatus.OFFLINE_MODE Then
+                                    If tac.status <> OM.User.UserStatus.MOBILE OrElse DISPLAY_MOBILE_STATUS_ONLINE Then
                                         loc2 = New Point(loc2.X + 14, loc2.Y)
                                     End If
                                 End If
@@ -1157,7 +1157,7 @@ drawImage:
                                     End If
                                 End If
                             Else
-                                If tac.status <> User.UserStatus.MOBILE Then
+                                If tac.status <> OM.User.UserStatus.MOBILE Then
                                     Dim rect2 As String = ""
 
                                     str = String.Format("{0} ", str)
@@ -1189,17 +1189,17 @@ drawImage:
                                                 loc2 = New Point(loc2.X + 12, loc2.Y)
                                             End If
 
-                                            If tac.status <> User.UserStatus.OFFLINE_MODE AndAlso tac.DeviceImage IsNot Nothing AndAlso RECENT_TAB_SELECTED AndAlso search Then
+                                            If tac.status <> OM.User.UserStatus.OFFLINE_MODE AndAlso tac.DeviceImage IsNot Nothing AndAlso RECENT_TAB_SELECTED AndAlso search Then
                                                 loc2 = New Point(loc2.X - 18, loc2.Y)
                                             End If
 
-                                            If isTerminalClient AndAlso tac.status <> User.UserStatus.OFFLINE_MODE Then
-                                                If tac.status <> User.UserStatus.MOBILE OrElse DISPLAY_MOBILE_STATUS_ONLINE Then
+                                            If isTerminalClient AndAlso tac.status <> OM.User.UserStatus.OFFLINE_MODE Then
+                                                If tac.status <> OM.User.UserStatus.MOBILE OrElse DISPLAY_MOBILE_STATUS_ONLINE Then
                                                     loc2 = New Point(loc2.X + 16, loc2.Y)
                                                 End If
                                             End If
 
-                                            If tac.status <> User.UserStatus.OFFLINE_MODE AndAlso tac.DeviceImage Is Nothing AndAlso Not RECENT_TAB_SELECTED Then
+                                            If tac.status <> OM.User.UserStatus.OFFLINE_MODE AndAlso tac.DeviceImage Is Nothing AndAlso Not RECENT_TAB_SELECTED Then
                                                 loc2 = New Point(loc2.X + 22, loc2.Y)
                                             End If
 
@@ -1282,8 +1282,8 @@ drawImage:
                                                                 End If
                                                             End If
 
-                                                            If isTerminalClient AndAlso tac.status <> User.UserStatus.OFFLINE_MODE Then
-                                                                If tac.status <> User.UserStatus.MOBILE OrElse DISPLAY_MOBILE_STATUS_ONLINE Then
+                                                            If isTerminalClient AndAlso tac.status <> OM.User.UserStatus.OFFLINE_MODE Then
+                                                                If tac.status <> OM.User.UserStatus.MOBILE OrElse DISPLAY_MOBILE_STATUS_ONLINE Then
                                                                     widh = widh + 16
                                                                 End If
                                                             End If
@@ -1349,12 +1349,12 @@ drawImage:
                                                 tmpRect = New Rectangle(tmpRect.X + 18, tmpRect.Y, tmpRect.Width, tmpRect.Height)
                                             End If
 
-                                            If tac.status <> User.UserStatus.OFFLINE_MODE AndAlso tac.DeviceImage IsNot Nothing AndAlso RECENT_TAB_SELECTED Then
+                                            If tac.status <> OM.User.UserStatus.OFFLINE_MODE AndAlso tac.DeviceImage IsNot Nothing AndAlso RECENT_TAB_SELECTED Then
                                                 If search Then
                                                     tmpRect = New Rectangle(tmpRect.X - 16, tmpRect.Y, tmpRect.Width, tmpRect.Height)
                                                 End If
                                             End If
-                                            If tac.status <> User.UserStatus.OFFLINE_MODE AndAlso tac.DeviceImage Is Nothing AndAlso Not RECENT_TAB_SELECTED Then
+                                            If tac.status <> OM.User.UserStatus.OFFLINE_MODE AndAlso tac.DeviceImage Is Nothing AndAlso Not RECENT_TAB_SELECTED Then
                                                 tmpRect = New Rectangle(tmpRect.X + 26, tmpRect.Y, tmpRect.Width, tmpRect.Height)
                                             End If
 

@@ -52,7 +52,7 @@ Partial Public Class frmUsers
                         Else
                             Dim ru As LUser = UserCollection.GetUser(CType(sender.Item(0, rowindex), TextAndImageCell).UserId)
                             ' Dropping on one's own row sends nothing.
-                            If ru Is Nothing OrElse ru.UserId = Client().UserId Then Return
+                            If ru Is Nothing OrElse ru.UserId = ExClient.Client().UserId Then Return
                             DragFiletoUserlist(ru, ComingFilePath)
                         End If
                     End If
@@ -91,18 +91,18 @@ Partial Public Class frmUsers
                         Dim fileTransferObj As New OM.File.FileTransfer
                         fileTransferObj.Init(ru.JKey, filename, "", False, "", False, "", "", 1, "", False, "", False, "", "", "", "", False, False, False, False, False, False, False, False, #1/1/1900#, "", "", "", False, "", False, False, False, False, False, "", "", False, 0L)
                         ' The FileWorker instance is not kept; constructing it is the only call.
-                        Call New FileWorker(derObjChatWindow, extArg, fileTransferObj, "", False, #1/1/1900#)
+                        Dim fileWorkerObj As New FileWorker(derObjChatWindow, extArg, fileTransferObj, "", False, #1/1/1900#)
                     Else
                         derObjChatWindow = ICHAT_TABS.GetChatForm(ru.Key)
                         extArg = ICHAT_TABS.GetExtendsArg(derObjChatWindow, ru.Key)
                         Dim fileTransferObj As New OM.File.FileTransfer
                         fileTransferObj.Init(ru.JKey, filename, "", False, "", False, "", "", 1, "", False, "", False, "", "", "", "", False, derObjChatWindow.IsSecureChat(extArg), False, False, False, False, False, False, #1/1/1900#, "", "", "", False, "", False, False, False, False, False, "", "", False, 0L)
-                        Call New FileWorker(derObjChatWindow, extArg, fileTransferObj, "", False, #1/1/1900#)
+                        Dim fileWorkerObj As New FileWorker(derObjChatWindow, extArg, fileTransferObj, "", False, #1/1/1900#)
                         ' Only a window that was already open is made active here.
                         SetActiveChatWindow(ru.Key, False)
                     End If
                     ' The recent list is updated once per file, with that file's name.
-                    Call ChangeRecentTabUserGrid(ru.Key, True, Path.GetFileName(filename), False, False, True, False, Client().Displayname, False, "", False, "", False, False, Nothing, "", False, True, False, False, False, False, False)
+                    Call ChangeRecentTabUserGrid(ru.Key, True, Path.GetFileName(filename), False, False, True, False, ExClient.Client().Displayname, False, "", False, "", False, False, Nothing, "", False, True, False, False, False, False, False)
                 Next
             End If
         Catch ex As Exception

@@ -12,7 +12,7 @@ Partial Public Class frmUsers
     Private Function FormatSearchDate(dt As DateTime) As String
         Try
 
-            Const DAY_INTERAL As Integer = 4
+            Const DAY_INTERAL As DateInterval = DateInterval.Day
             Dim ItemDate = dt.Date
             Dim sText As String
             ' DAY_INTERAL is DateInterval.Day, so this counts calendar-day boundaries between

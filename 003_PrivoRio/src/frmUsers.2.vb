@@ -36,7 +36,7 @@ Partial Public Class frmUsers
 
 #Region "Variables"
     ReadOnly Hideuserstable As New DataTable
-    Private ReadOnly userstable As New DataTable
+    Friend userstable As New DataTable
     Private userInitiatedSelection As Boolean = False
     ''' <summary>
     ''' -1 means no row index is held.
@@ -53,7 +53,7 @@ Partial Public Class frmUsers
     Private SearchLastMessageId As String = ""
     Private monthCnt As Integer = 0
 
-    ReadOnly prevuserLogLst As New List(Of UserViewLog)
+    Private prevuserLogLst As New List(Of UserViewLog)
     Private _selrow As Boolean = False
     Private _Tabclickcount As Integer = 0
     Private _cmove As Integer = -1
@@ -63,7 +63,7 @@ Partial Public Class frmUsers
     Private _recenttopkey As String = ""
     Private _hideofflineusers As Boolean = False
     Private _ctrlSelectedUsers As New Hashtable
-    Private changegrid As Boolean = True
+    Friend changegrid As Boolean = True
     ReadOnly tip As New ToolTip
     Private _cellFontSizeKey As Integer = -1
     Private _scrollbarToggleValue As Integer = -1

@@ -20,7 +20,7 @@ Partial Public Class frmUsers
             If RECENT_TAB_SELECTED AndAlso SHOW_RECENT_USERS = True Then Exit Sub
             If dgvUsers.ColumnCount = 0 Then InitializeUserGrid(True)
 
-            Dim photolocation As String = modcommon.GetUserPhoto(guser.UserId, guser.UserStatus, True, False, True, True, 5, False, "", "")
+            Dim photolocation As Image = modcommon.GetUserPhoto(guser.UserId, guser.UserStatus, True, False, True, True, 5, False, "", "")
             Dim personalmessage As String = String.Empty
             If String.IsNullOrEmpty(guser.PersonalMessage) Then
                 personalmessage = String.Empty
@@ -29,7 +29,7 @@ Partial Public Class frmUsers
             End If
             ' Mobile users count as offline unless DISPLAY_MOBILE_STATUS_ONLINE is set. Offline
             ' ones are filed under "Offline Users" rather than their own group.
-            If guser.UserStatus <> User.UserStatus.Offline AndAlso (guser.UserStatus <> User.UserStatus.Mobile OrElse DISPLAY_MOBILE_STATUS_ONLINE) Then
+            If guser.UserStatus <> OM.User.UserStatus.Offline AndAlso (guser.UserStatus <> OM.User.UserStatus.Mobile OrElse DISPLAY_MOBILE_STATUS_ONLINE) Then
                 AddUserToDataTable(guser.Name, "U", guser.UserStatus, guser.Key, guser.Groupname, customgroupid, customgroupname, True)
             Else
                 AddUserToDataTable(guser.Name, "OU", guser.UserStatus, guser.Key, "Offline Users", customgroupid, customgroupname, True)
@@ -52,7 +52,7 @@ Partial Public Class frmUsers
             If CheckHideUser(guser.UserId, guser.Groupname) AndAlso guser.UserId <> ExClient.Client.UserId Then Exit Sub
             If RECENT_TAB_SELECTED AndAlso SHOW_RECENT_USERS = True Then Exit Sub
 
-            Dim photolocation As String = modcommon.GetUserPhoto(guser.UserId, guser.UserStatus, True, False, True, True, 5, False, "", "")
+            Dim photolocation As Image = modcommon.GetUserPhoto(guser.UserId, guser.UserStatus, True, False, True, True, 5, False, "", "")
             Dim personalmessage As String = String.Empty
             If String.IsNullOrEmpty(guser.PersonalMessage) Then
                 personalmessage = String.Empty
@@ -61,7 +61,7 @@ Partial Public Class frmUsers
             End If
             ' Unlike the favourite grid, offline members stay under their own group name here and
             ' are only marked "OU".
-            If guser.UserStatus <> User.UserStatus.Offline AndAlso (guser.UserStatus <> User.UserStatus.Mobile OrElse DISPLAY_MOBILE_STATUS_ONLINE) Then
+            If guser.UserStatus <> OM.User.UserStatus.Offline AndAlso (guser.UserStatus <> OM.User.UserStatus.Mobile OrElse DISPLAY_MOBILE_STATUS_ONLINE) Then
                 AddUserToDataTable(guser.Name, "U", guser.UserStatus, guser.Key, guser.Groupname, customgroupid, customgroupname, False, False, False, sortorder)
             Else
                 AddUserToDataTable(guser.Name, "OU", guser.UserStatus, guser.Key, guser.Groupname, customgroupid, customgroupname, False, False, False, sortorder)

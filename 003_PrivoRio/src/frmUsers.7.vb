@@ -54,7 +54,7 @@ Partial Public Class frmUsers
             RemoveUserFromDataTable(ruser.Key, "U")
             ' In group view the "Online Users" count only drops for users it counted, using the
             ' same rule as GetOnlineUsersCount.
-            If SORT_VIEW = SortView.Group Then
+            If SORT_VIEW = SortType.Groups Then
                 If ruser.UserStatus <> UserStatus.InAnotherLocation OrElse DISPLAY_MOBILE_STATUS_ONLINE Then
                     Dim group = GroupCollection.GetGroup("Online Users")
                     group.UsersListCount = group.UsersListCount - 1
@@ -103,7 +103,7 @@ Partial Public Class frmUsers
             LogData(ex)
         End Try
     End Sub
-    Private Sub ChangeAllUsersCount(ByVal Increase As Boolean, ruser As User)
+    Private Sub ChangeAllUsersCount(ByVal Increase As Boolean, ruser As LUser)
         Try
             ' The count is only kept while favourites or recent users are shown.
             If SHOW_FAVOURITE_USERS OrElse SHOW_RECENT_USERS Then

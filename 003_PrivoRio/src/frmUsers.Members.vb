@@ -181,6 +181,15 @@ Partial Public Class frmUsers
         End Try
     End Sub
 
+    ''' <summary>The server confirmed a change of a custom group (ToDoDelegateArgTask): the favourites are shown again.</summary>
+    Private Sub ShowFavouriteUsers(m As OM.Packet.protocol.client.Message)
+        Try
+            BeginInvoke(New MethodInvoker(Sub() ShowFavouriteUsers(True)))
+        Catch ex As Exception
+            LogData("ShowFavouriteUsers", ex)
+        End Try
+    End Sub
+
     Public Sub ShowRecentUsers(Optional key As String = "")
         Try
             ALL_USERS_TAB_SELECTED = False
@@ -335,6 +344,477 @@ Partial Public Class frmUsers
 
     Private Sub mnuShowProfilePicture_Click(sender As Object, e As EventArgs) Handles mnuShowProfilePicture.Click
         ShowProfilePicture()
+    End Sub
+
+#End Region
+
+#Region "Chat rooms and AI chats"
+
+    ''' <summary>The "Chat Rooms" header row.</summary>
+    Public Sub AddChatRoomGroup()
+        Try
+            AddUserGroup("Chat Rooms")
+            AddUserToDataTable("Chat Rooms", "C")
+        Catch ex As Exception
+            LogData("AddChatRoomGroup", ex)
+        End Try
+    End Sub
+
+    ''' <summary>The chat rooms the user is in (local database), under the "Chat Rooms" header.</summary>
+    Public Sub AddChatRooms()
+        Try
+            Dim rooms As List(Of OM.OMDB.DTO.ChatRoom) = OMDB.GetChatRooms()
+            If rooms Is Nothing OrElse rooms.Count = 0 Then Exit Sub
+            AddChatRoomGroup()
+            For Each r In rooms
+                If r.LeaveRoom.GetValueOrDefault() Then Continue For
+                AddChatRoomsToGrid(r.ChatRoomKey, r.ChatRoomName, r.ChatRoomID, "", CStr(r.UserCount), r.ChatRoomNotification.GetValueOrDefault(True), False,
+                                   r.LeaveRoom.GetValueOrDefault(), r.AdminOnlyChat.GetValueOrDefault(), r.PhotoKey)
+            Next
+            SortGrid()
+            dgvUsers.RowCount = userstable.Rows.Count
+        Catch ex As Exception
+            LogData("AddChatRooms", ex)
+        End Try
+    End Sub
+
+    Public Sub InvodeDeleteChatRoomInGrid(roomName As String, roomKey As String)
+        Try
+            BeginInvoke(New MethodInvoker(Sub() DeleteChatRoomInGrid(roomKey)))
+        Catch ex As Exception
+            LogData("InvodeDeleteChatRoomInGrid", ex)
+        End Try
+    End Sub
+
+    ''' <summary>The AI assistants set up by the user, under the "AI Assistants" header (key "aichat_" + id).</summary>
+    Public Sub AddAIChats()
+        Try
+            If Not ALLOW_AI_ASSISTANTS Then Exit Sub
+            Dim chats As List(Of OM.OMDB.DTO.AIChat) = OMDB.GetActiveAIChats()
+            If chats Is Nothing OrElse chats.Count = 0 Then Exit Sub
+            AddUserGroup("AI Assistants")
+            AddUserToDataTable("AI Assistants", "AI")
+            For Each c In chats
+                AddUserToDataTable(c.AIChatName, "AIU", UserStatus.Offline, "aichat_" & c.AIChatID, "AI Assistants")
+            Next
+            SortGrid()
+            dgvUsers.RowCount = userstable.Rows.Count
+        Catch ex As Exception
+            LogData("AddAIChats", ex)
+        End Try
+    End Sub
+
+    ''' <summary>Reloads the AI assistants' rows after one was added, changed or removed.</summary>
+    Public Sub RefreshAIChats()
+        Try
+            For i As Integer = userstable.Rows.Count - 1 To 0 Step -1
+                Dim parts = Split(CStr(userstable.Rows(i)(0)), TXTSEPARATOR)
+                If parts.Length > 1 AndAlso (parts(1) = "AIU" OrElse parts(1) = "AI") Then userstable.Rows.RemoveAt(i)
+            Next
+            AddAIChats()
+            dgvUsers.RowCount = userstable.Rows.Count
+            dgvUsers.Invalidate()
+        Catch ex As Exception
+            LogData("RefreshAIChats", ex)
+        End Try
+    End Sub
+
+    Public Sub UpdateAiChatInGrid(key As String, name As String, serverUrl As String, providerName As String, modelName As String)
+        Try
+            ChangeUserTable(key, JoinValuesOfDataTable(name, "AIU", UserStatus.Offline.ToString, key, "AI Assistants", "", "", "False", "False", 0), "AIU")
+        Catch ex As Exception
+            LogData("UpdateAiChatInGrid", ex)
+        End Try
+    End Sub
+
+    Public Sub DeleteAIChatInGrid(key As String)
+        Try
+            Dim index = GetRowIndex(key)
+            If index < 0 Then Exit Sub
+            userstable.Rows.RemoveAt(index)
+            dgvUsers.RowCount = userstable.Rows.Count
+            dgvUsers.Invalidate()
+        Catch ex As Exception
+            LogData("DeleteAIChatInGrid", ex)
+        End Try
+    End Sub
+
+#End Region
+
+#Region "Recent tab"
+
+    Public Function IsExistsInRecent(key As String) As Boolean
+        Return RecentCollection.CheckRecentExists(key) OrElse NewRecentUsersHelper.CheckRecentUserExists(key)
+    End Function
+
+    ''' <summary>
+    ''' A chat had activity (message, file, call...): it goes to the top of the recent list; an
+    ''' incoming message in a chat that is not active marks it unread (orange).
+    ''' </summary>
+    Public Sub ChangeRecentTabUserGrid(key As String, Optional isActive As Boolean = False, Optional lastMessage As String = "",
+                                       Optional isGroupChat As Boolean = False, Optional isChatRoom As Boolean = False,
+                                       Optional isOutgoing As Boolean = False, Optional isVoiceCall As Boolean = False,
+                                       Optional displayName As String = "", Optional isAnnouncement As Boolean = False,
+                                       Optional arg10 As String = "", Optional arg11 As Boolean = False, Optional arg12 As String = "",
+                                       Optional arg13 As Boolean = False, Optional arg14 As Boolean = False, Optional arg15 As Object = Nothing,
+                                       Optional arg16 As String = "", Optional arg17 As Boolean = False, Optional isFile As Boolean = False,
+                                       Optional arg19 As Boolean = False, Optional arg20 As Boolean = False, Optional arg21 As Boolean = False,
+                                       Optional arg22 As Boolean = False, Optional isReactMessage As Boolean = False)
+        Try
+            If String.IsNullOrEmpty(key) Then Exit Sub
+            NewRecentUsersHelper.AddRecentUser(key, False, isGroupChat OrElse isChatRoom)
+            If Not isActive AndAlso Not isOutgoing Then SetRecentTabToOrangecolor(key)
+            If RECENT_TAB_SELECTED Then
+                If isGroupChat OrElse isChatRoom Then
+                    AddGroupchatToRecentGrid(key, isActive, lastMessage, isGroupChat, isChatRoom, isOutgoing, isVoiceCall)
+                Else
+                    SortRecentGrid()
+                End If
+                UpdateCellValue(key)
+            End If
+            SetRecentTabCount()
+        Catch ex As Exception
+            LogData("ChangeRecentTabUserGrid", ex)
+        End Try
+    End Sub
+
+    Public Sub AddOpenChatwindowToRecentGrid(key As String, isGroupChat As Boolean, isChatRoom As Boolean, isOutgoing As Boolean, isActive As Boolean)
+        ChangeRecentTabUserGrid(key, isActive, String.Empty, isGroupChat, isChatRoom, isOutgoing)
+    End Sub
+
+    Public Sub AddAnnoucementToRecentGrid(msgid As String, isUnread As Boolean, recent As Object)
+        ChangeRecentTabUserGrid(msgid, Not isUnread, String.Empty, False, False, False, False, String.Empty, True)
+    End Sub
+
+    ''' <summary>An unread chat is drawn orange in the recent list until it is opened.</summary>
+    Public Sub SetRecentTabToOrangecolor(key As String)
+        OrangeChatHelper.AddChat(key)
+        SetMessageCountforRecentTab()
+        UpdateCellValue(key)
+    End Sub
+
+    Public Sub ClearRecentTabOrangecolor(key As String, isGroupChat As Boolean, isChatRoom As Boolean)
+        OrangeChatHelper.RemoveChat(key)
+        SetMessageCountforRecentTab()
+        UpdateCellValue(key)
+    End Sub
+
+    ''' <summary>The recent tab shows the number of unread chats (painted from its Tag).</summary>
+    Public Sub SetMessageCountforRecentTab()
+        Try
+            lblRecent.Tag = OrangeChatHelper.ChatCount()
+            lblRecent.Invalidate()
+        Catch ex As Exception
+            LogData("SetMessageCountforRecentTab", ex)
+        End Try
+    End Sub
+
+    Public Sub SetRecentTabCount()
+        SetMessageCountforRecentTab()
+    End Sub
+
+    Public Sub ShowRecentLabel()
+        lblRecent.Visible = True
+    End Sub
+
+    Public Sub HideRecentLabel()
+        lblRecent.Visible = False
+    End Sub
+
+    Public Sub ShowFavoriteLabel()
+        lblFavouriteUser.Visible = True
+    End Sub
+
+    Public Sub HideFavoriteLabel()
+        lblFavouriteUser.Visible = False
+    End Sub
+
+    ''' <summary>A group chat's title in the recent list (the name kept for it), else its key.</summary>
+    Public Function CreateGroupChatTitleforRecentTab(key As String) As String
+        Try
+            Dim recent = RecentCollection.GetRecent(key)
+            If recent IsNot Nothing AndAlso Not String.IsNullOrEmpty(recent.ChatRoomName) Then Return recent.ChatRoomName
+        Catch ex As Exception
+            LogData("CreateGroupChatTitleforRecentTab", ex)
+        End Try
+        Return key
+    End Function
+
+    Public Sub ChangeGroupChatTitleinRecentList(title As String, key As String)
+        Try
+            Dim recent = RecentCollection.GetRecent(key)
+            If recent IsNot Nothing Then recent.ChatRoomName = title
+            UpdateCellValue(key)
+        Catch ex As Exception
+            LogData("ChangeGroupChatTitleinRecentList", ex)
+        End Try
+    End Sub
+
+    Public Sub ChangeImageInRecentTab(key As String, image As Image)
+        Try
+            Dim recent = RecentCollection.GetRecent(key)
+            If recent IsNot Nothing Then recent.cellImg = image
+            UpdateCellValue(key)
+        Catch ex As Exception
+            LogData("ChangeImageInRecentTab", ex)
+        End Try
+    End Sub
+
+    Public Sub ChangePhotoInRecentGrid(u As LUser)
+        UpdateCellValue(u.Key)
+    End Sub
+
+    ''' <summary>A contact signed in from another resource: its recent entry moves to the new key.</summary>
+    Public Sub ChangeUserKey(u As LUser, newKey As String)
+        Try
+            If u.Key = newKey Then Exit Sub
+            RecentCollection.ChangeKey(u.Key, newKey)
+            UpdateCellValue(u.Key)
+        Catch ex As Exception
+            LogData("ChangeUserKey", ex)
+        End Try
+    End Sub
+
+#End Region
+
+#Region "Selection and view"
+
+    Public Sub ClearSelectedUser()
+        dgvUsers.ClearSelection()
+    End Sub
+
+    Public Sub ClearSelectedUsers()
+        dgvUsers.ClearSelection()
+        dgvFilterUsers.ClearSelection()
+    End Sub
+
+    Public Sub ClearSelectedUserPopupview()
+        If Not DEFAULTVIEW Then ClearSelectedUsers()
+    End Sub
+
+    ''' <summary>Ticks the View menu item of the window view in use.</summary>
+    Public Sub CheckedWindowview(view As String)
+        mnuTabbed.Checked = view = WindowViewType.Tabbed.ToString()
+        mnuPopup.Checked = view = WindowViewType.Popup.ToString()
+        mnuSingle.Checked = view = WindowViewType.Single.ToString()
+    End Sub
+
+    ''' <summary>Stores the window view (Tabbed, Popup...) and the sort chosen for the list; empty values are kept.</summary>
+    Public Sub SaveDisplayOptions(view As String, sortType As String)
+        Try
+            If Not String.IsNullOrEmpty(view) Then
+                Dim opts = UserSettings.GetDisplayOptions()
+                opts.WindowView = view
+                UserSettings.SetDisplayOptions(opts)
+                CheckedWindowview(view)
+            End If
+            If Not String.IsNullOrEmpty(sortType) Then
+                Dim sortOpts = UserSettings.GetSortOptions()
+                sortOpts.sorttype = sortType
+                UserSettings.SetSortOptions(sortOpts)
+            End If
+        Catch ex As Exception
+            LogData("SaveDisplayOptions", ex)
+        End Try
+    End Sub
+
+#End Region
+
+#Region "Keys, menus and groups"
+
+    ''' <summary>Shows "press Enter to search the messages" under the results ("S" search, "B" more below).</summary>
+    Private Sub PressEnterLabelSearchLog(kind As String)
+        lblSearchBottom.Text = If(kind = "B", ChangeLanguageForText("Press Enter for more messages"), ChangeLanguageForText("Press Enter to search messages"))
+        lblSearchBottom.Visible = True
+    End Sub
+
+    Private Sub HidePressEnterLabelSearchLog(scroll As Boolean)
+        lblSearchBottom.Visible = False
+    End Sub
+
+    ''' <summary>Typing in the list starts a search with the typed character.</summary>
+    Private Sub StartToSearchUser(dgv As DataGridView, ch As String)
+        frmMain.ShowSearch(ch)
+    End Sub
+
+    ''' <summary>The key of the contact or chat in a row (-1: the current row).</summary>
+    Private Function GetRowKey(dgv As DataGridView, rowIndex As Integer) As String
+        If rowIndex < 0 AndAlso dgv.CurrentRow IsNot Nothing Then rowIndex = dgv.CurrentRow.Index
+        If rowIndex < 0 OrElse rowIndex >= dgv.RowCount Then Return String.Empty
+        Dim cell = TryCast(dgv.Item(0, rowIndex), TextAndImageCell)
+        Return If(cell Is Nothing, String.Empty, cell.ckey)
+    End Function
+
+    ''' <summary>Opens the chat with the contact of the row (-1: the current row).</summary>
+    Private Sub ShowChat(dgv As DataGridView, rowIndex As Integer)
+        Try
+            Dim key = GetRowKey(dgv, rowIndex)
+            If String.IsNullOrEmpty(key) Then Exit Sub
+            Dim u = UserCollection.GetUser(UserID(key))
+            If u IsNot Nothing Then Actions.OpenChatWindow(CType(u, LUser))
+        Catch ex As Exception
+            LogData("ShowChat", ex)
+        End Try
+    End Sub
+
+    Private Sub ShowChat(dgv As DataGridView, cell As DataGridViewCell)
+        ShowChat(dgv, cell.RowIndex)
+    End Sub
+
+    ''' <summary>A group chat's last message as the recent list shows it: plain text, an incoming one after its sender's name.</summary>
+    Private Function FormatLastMessage(log As OM.OMDB.DTO.RecentLog, msg As String) As String
+        Dim text = RegexHelper.RemoveHTMLTag(msg, True)
+        If log IsNot Nothing AndAlso "R".Equals(log.Type) AndAlso Not String.IsNullOrEmpty(log.FromName) Then text = log.FromName & ": " & text
+        Return text
+    End Function
+
+    ''' <summary>Opens the chat with the selected contact and sends the picture on the clipboard there.</summary>
+    Private Sub SendClipBoardImage(dgv As DataGridView)
+        Try
+            If Not Clipboard.ContainsImage() Then Exit Sub
+            ShowChat(dgv, -1)
+            Dim chat = GetChatForm(GetRowKey(dgv, -1))
+            If chat IsNot Nothing Then chat.mnuSendClipboardImage.PerformClick()
+        Catch ex As Exception
+            LogData("SendClipBoardImage", ex)
+        End Try
+    End Sub
+
+    ''' <summary>A file dropped on a chat room's row goes to that room (its chat opens): path, else the dropped files.</summary>
+    Private Sub DropFileInChatRoom(chatRoomID As Long, e As DragEventArgs, path As String)
+        Try
+            Dim chat As ChatMaster = ChatRoom.CreateChatRoomForm(ExClient.Client(), chatRoomID)
+            If chat Is Nothing Then Exit Sub
+            If Not String.IsNullOrEmpty(path) Then
+                chat.SendDropFile(path)
+            ElseIf e.Data.GetDataPresent(DataFormats.FileDrop) Then
+                For Each f As String In CType(e.Data.GetData(DataFormats.FileDrop), String())
+                    If IO.File.Exists(f) Then chat.SendDropFile(f)
+                Next
+            End If
+        Catch ex As Exception
+            LogData("DropFileInChatRoom", ex)
+        End Try
+    End Sub
+
+    ''' <summary>A file dropped on a contact's row is sent in the chat with them (opened if needed).</summary>
+    Private Sub DragFiletoUserlist(u As LUser, path As String)
+        Try
+            Dim chat As ChatMaster
+            If ICHAT_TABS.IsChatFormExsits(u.Key) Then
+                chat = ICHAT_TABS.GetChatForm(u.Key)
+            Else
+                chat = ICHAT_TABS.OpenChatWindow(u, Nothing, True, False, False, True, False, False, False)
+            End If
+            If chat IsNot Nothing Then chat.SendDropFile(path)
+        Catch ex As Exception
+            LogData("DragFiletoUserlist", ex)
+        End Try
+    End Sub
+
+    ''' <summary>Opens or closes every group of the list.</summary>
+    Private Sub ExpandHideGroupsAll(dgv As DataGridView, expand As Boolean)
+        Try
+            If expand Then ExpandAllUserInDataTable() Else CollapseAllUserInDataTable()
+            dgv.RowCount = userstable.Rows.Count
+            dgv.Invalidate()
+        Catch ex As Exception
+            LogData("ExpandHideGroupsAll", ex)
+        End Try
+    End Sub
+
+    ''' <summary>Opens or closes the group of a header row; closed groups are remembered (HideGroupHelper).</summary>
+    Private Sub ExpandHideGroups(dgv As DataGridView, rowIndex As Integer, groupName As String, tag As Object)
+        Try
+            If HideGroupHelper.CheckGroupExists(groupName) Then
+                HideGroupHelper.RemoveGroup(groupName)
+                ExpandUserInDataTable(groupName)
+            Else
+                HideGroupHelper.AddGroup(groupName)
+                HideUserInDataTable(groupName)
+            End If
+            dgv.RowCount = userstable.Rows.Count
+            dgv.Invalidate()
+        Catch ex As Exception
+            LogData("ExpandHideGroups", ex)
+        End Try
+    End Sub
+
+    ''' <summary>The context menu of a row, at the row (menu key) or at x, y.</summary>
+    Private Sub ShowMenuInUserlist(dgv As DataGridView, rowIndex As Integer, x As Integer, y As Integer)
+        Try
+            If rowIndex < 0 OrElse rowIndex >= dgv.RowCount Then Exit Sub
+            Dim r = dgv.GetRowDisplayRectangle(rowIndex, False)
+            mnuUser.Show(dgv, If(x = 0 AndAlso y = 0, New Point(r.Left + 20, r.Bottom), New Point(x, y)))
+        Catch ex As Exception
+            LogData("ShowMenuInUserlist", ex)
+        End Try
+    End Sub
+
+    ''' <summary>The header counts of the search results are painted from the groups: repaint.</summary>
+    Private Sub ChangeFilterCustomGroupsCount(count As Integer)
+        dgvFilterUsers.Invalidate()
+    End Sub
+
+    Private Sub ChangeFilterChatRoomsCount(count As Integer)
+        dgvFilterUsers.Invalidate()
+    End Sub
+
+    Private Sub ChangeFilterAIChatsCount(count As Integer)
+        dgvFilterUsers.Invalidate()
+    End Sub
+
+    Private Sub ChangeChatRoomsCount(dgv As DataGridView, delta As Integer)
+        UpdateCellValue("Chat Rooms")
+    End Sub
+
+    ''' <summary>A custom group in the favourites tab, with its member count.</summary>
+    Private Sub AddCustomChatGrouptoFavorites(customGroupID As String, customGroupName As String, count As Integer, expand As Boolean, sortOrder As Integer)
+        Try
+            Dim group As New UserGroup With {.Groupname = customGroupName, .UsersListCount = count}
+            AddGroupToFavoriteGrid(group, customGroupID, customGroupName, expand, sortOrder)
+        Catch ex As Exception
+            LogData("AddCustomChatGrouptoFavorites", ex)
+        End Try
+    End Sub
+
+    ''' <summary>The recent list is rebuilt while it is shown.</summary>
+    Private Sub AutoRefreshRecentTab()
+        If RECENT_TAB_SELECTED Then ShowRecentUsers()
+    End Sub
+
+    Private Sub ThreadShowRecentUsersCount()
+        Try
+            BeginInvoke(New MethodInvoker(AddressOf SetRecentTabCount))
+        Catch ex As Exception
+            LogData("ThreadShowRecentUsersCount", ex)
+        End Try
+    End Sub
+
+    ''' <summary>A contact's new photo also goes to the tab of the chat with them.</summary>
+    Private Sub ChangePhotoInChatTab(u As LUser)
+        Try
+            If ICHAT_TABS Is Nothing Then Exit Sub
+            ICHAT_TABS.ChangeTabTitleAndImage(u.Key, u.Name, UserServices.GetUserPhotoPath(u, u.Name))
+        Catch ex As Exception
+            LogData("ChangePhotoInChatTab", ex)
+        End Try
+    End Sub
+
+    ''' <summary>Who is on leave changed (EventHandlers.SetUserLeaves / SetUserLeave): their rows are repainted.</summary>
+    Private Sub OnSetUserLeaves(userIDs As List(Of Long))
+        For Each id In userIDs
+            OnSetUserLeave(id)
+        Next
+    End Sub
+
+    Private Sub OnSetUserLeave(userID As Long)
+        Try
+            Dim u = UserCollection.GetUser(userID)
+            If u IsNot Nothing Then BeginInvoke(New MethodInvoker(Sub() UpdateCellValue(u.Key)))
+        Catch ex As Exception
+            LogData("OnSetUserLeave", ex)
+        End Try
     End Sub
 
 #End Region

@@ -73,7 +73,7 @@ Partial Public Class frmViewLog
     ''' type or flags) and the default search reruns. Otherwise the text becomes the keyword and
     ''' focus returns to the box.
     ''' </summary>
-    Private Sub SearchFilter()
+    Friend Sub SearchFilter()
         Try
             If Not IsSearchTextAvailable() Then
 

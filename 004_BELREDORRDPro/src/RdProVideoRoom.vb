@@ -240,7 +240,24 @@ Public NotInheritable Class RdProVideoRoom
         End If
     End Sub
 
+    ''' <summary>Peers whose video leg is connected, from the agent's connected/ended events.</summary>
+    Private ReadOnly _connectedPeers As New HashSet(Of String)()
+
+    ''' <summary>Whether any member's leg of the room is connected.</summary>
+    Public Function HasPeer() As Boolean
+        SyncLock _lock
+            Return _connectedPeers.Count > 0
+        End SyncLock
+    End Function
+
     Private Sub OnCallEvent(name As String, params As JObject)
+        Dim peer As String = RdProVoice.Text(params("peer"))
+        SyncLock _lock
+            If name = "vcallroom.connected" AndAlso peer.Length > 0 Then _connectedPeers.Add(peer)
+            If name = "vcallroom.ended" Then
+                If peer.Length > 0 Then _connectedPeers.Remove(peer) Else _connectedPeers.Clear()
+            End If
+        End SyncLock
         Try
             ' A throwing subscriber is logged, not propagated to the agent.
             RaiseEvent RoomEvent(Me, name, RdProVoice.Text(params("peer")), params)

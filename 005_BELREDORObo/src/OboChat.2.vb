@@ -422,7 +422,7 @@ Partial Public Class OboChat
 
     Private Function GetPanePhoto() As String
         Try
-            Dim s = Func.EmbedImageToHtmlImage(APP_TEMP_PATH,
+            Dim s = HtmlHelper.EmbedImageToHtmlImage(APP_TEMP_PATH,
                                                My.Resources.obo_36,
                                                Me.TabImageName,
                                                "", "", "",

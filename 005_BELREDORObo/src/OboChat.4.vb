@@ -211,7 +211,7 @@ Partial Public Class OboChat
 
     Private Function GetOboAboutHtml() As String
         Try
-            Dim imgHtml = Common.Func.EmbedImageToHtmlImage(APP_TEMP_PATH, My.Resources.obo_36, "obo_36.png", "Obo", "about-icon", "style='max-width:48px; max-height:48px;'", True)
+            Dim imgHtml = Common.HtmlHelper.EmbedImageToHtmlImage(APP_TEMP_PATH, My.Resources.obo_36, "obo_36.png", "Obo", "about-icon", "style='max-width:48px; max-height:48px;'", True)
             Dim title As String = "Obo"
             Dim desc As String = ChangeLanguageForText("I'm the PrivoRio bot. Ask me in plain language and I'll help you get things done across your workspace.")
 
@@ -234,7 +234,7 @@ Partial Public Class OboChat
         Try
             Dim imgHtml As String = String.Empty
             If TabImage IsNot Nothing Then
-                imgHtml = Common.Func.EmbedImageToHtmlImage(APP_TEMP_PATH, MyBase.TabImage, MyBase.TabImageName, _chatName, "about-icon", "style='max-width:48px; max-height:48px;'", True)
+                imgHtml = Common.HtmlHelper.EmbedImageToHtmlImage(APP_TEMP_PATH, MyBase.TabImage, MyBase.TabImageName, _chatName, "about-icon", "style='max-width:48px; max-height:48px;'", True)
             End If
             ' Without a chat name the title falls back to "Assistant". Without a tab image no icon
             ' is shown.
@@ -449,7 +449,7 @@ Partial Public Class OboChat
 
     Public Sub AppendLoadHtml()
         Try
-            Dim imgPath As String = HtmlHelper.EmbedImageToSourcePath(HtmlHelper.GetResourceImage("ripple_load_32", "ripple_load_d_32"), HtmlHelper.GetTemplateValue("ripple_load_32.gif", "ripple_load_d_32.gif"))
+            Dim imgPath As String = HtmlHelper.EmbedImageToSourcePath(OM.Common.Modcommon.GetResourceImage("ripple_load_32", "ripple_load_d_32"), OM.Common.Modcommon.GetTemplateValue("ripple_load_32.gif", "ripple_load_d_32.gif"))
             Dim html As String = String.Format("<img src='{0}' /><span class='status'></span>", imgPath)
             ' isMyHtml False with isTemp True skips Markdown and sample linking for the loader
             ' markup. The leading space in " loading" keeps it a separate CSS class.

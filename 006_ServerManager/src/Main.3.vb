@@ -33,7 +33,8 @@ Partial Public Class Main
 
             Dim dir As String = My.Application.Info.DirectoryPath
 
-            PHOTO_PATH = IO.Path.Combine(dir, String.Format("Client\Profile\Photos\{0}", COMPANY_ID))
+            ' Joined part by part: photos are saved by GDI+, which gets no backslash mapping under Mono.
+            PHOTO_PATH = IO.Path.Combine(dir, "Client", "Profile", "Photos", CStr(COMPANY_ID))
             PHOTO_SMALL_PATH = IO.Path.Combine(PHOTO_PATH, "Small")
             OFFLINE_PATH = IO.Path.Combine(dir, "OfflineMessages")
             PLUGIN_PATH = IO.Path.Combine(dir, "Plugins")

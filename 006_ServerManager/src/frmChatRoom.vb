@@ -289,8 +289,9 @@ Public Class frmChatRoom
             For Each itm As DataGridViewRow In Me.dgvGUsers.SelectedRows
                 ' A DataGridViewRow can belong to only one grid, so it leaves the source grid
                 ' before being added to the target.
-                dgvGUsers.Rows.Remove(itm)
+                ' Deselected while still in its grid: Mono refuses Selected on a detached row.
                 itm.Selected = False
+                dgvGUsers.Rows.Remove(itm)
                 dgvGroupusers.Rows.Add(itm)
                 ' Every row added to the member list starts with role "M"; the new index is used
                 ' because the row has moved.

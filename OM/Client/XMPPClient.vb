@@ -202,6 +202,25 @@ Namespace Client
             Return ""
         End Function
 
+        ''' <summary>
+        ''' Raises the roster events for a user list the server sent as a file (items with Jid, Name, Group, PhotoKey,
+        ''' PersonalMessage, Hidden), as if the roster had come as an iq.
+        ''' </summary>
+        Public Sub sendRoster(users As IEnumerable, onServerAt As Object)
+            Dim riq As New RosterIq(IqType.result)
+            riq.SetAttribute("usersasfile", "1")
+            If onServerAt IsNot Nothing Then riq.SetAttribute("dt", onServerAt.ToString())
+            For Each u As Object In users
+                Dim item As New RosterItem With {.Jid = New Jid(CStr(u.Jid)), .Name = CStr(u.Name), .Subscription = SubscriptionType.both}
+                If Not String.IsNullOrEmpty(CStr(u.Group)) Then item.AddGroup(CStr(u.Group))
+                If Not String.IsNullOrEmpty(CStr(u.PhotoKey)) Then item.SetAttribute("pk", CStr(u.PhotoKey))
+                If Not String.IsNullOrEmpty(CStr(u.PersonalMessage)) Then item.SetAttribute("pmsg", CStr(u.PersonalMessage))
+                If CBool(u.Hidden) Then item.SetAttribute("hd", "1")
+                riq.Roster.AddRosterItem(item)
+            Next
+            HandleIq(riq)
+        End Sub
+
         Private Sub HandleIq(iq As IQ)
             Dim roster = TryCast(iq.Query, Roster)
             If roster IsNot Nothing AndAlso (iq.Type = IqType.result OrElse iq.Type = IqType.set) Then

@@ -71,7 +71,13 @@ Namespace Client
                 _closing = False
                 Dim gen As Integer = Interlocked.Increment(_generation)
                 SetState(ConnectionState.Connecting, ServerIP)
-                Dim t As New Thread(Sub() Run(gen)) With {.IsBackground = True, .Name = "XMPPConnection"}
+                Dim t As New Thread(Sub()
+                                        Try
+                                            Run(gen)
+                                        Catch ex As Exception
+                                            Common.Func.LogData(ex)
+                                        End Try
+                                    End Sub) With {.IsBackground = True, .Name = "XMPPConnection"}
                 t.Start()
             Catch ex As Exception
                 Common.Func.LogData(ex)

@@ -28,6 +28,15 @@ Namespace Common
             AddHandler _tbox.TextChanged, AddressOf TBox_TextChanged
             AddHandler _tbox.KeyPress, Sub(s, e) OnKeyPress(e)
             AddHandler _lblWaterMark.Click, Sub() _tbox.Focus()
+            ' The watermark steps aside while the box has the focus, so the caret shows.
+            AddHandler _tbox.GotFocus, Sub()
+                                           _lblWaterMark.Visible = False
+                                           Invalidate()
+                                       End Sub
+            AddHandler _tbox.LostFocus, Sub()
+                                            _lblWaterMark.Visible = _tbox.TextLength = 0
+                                            Invalidate()
+                                        End Sub
             AddHandler _lblClose.Click, AddressOf LblClose_Click
             AddHandler _lblSearch.Paint, AddressOf LblSearch_Paint
         End Sub
@@ -119,7 +128,7 @@ Namespace Common
         End Property
 
         Private Sub TBox_TextChanged(sender As Object, e As EventArgs)
-            _lblWaterMark.Visible = _tbox.TextLength = 0
+            _lblWaterMark.Visible = _tbox.TextLength = 0 AndAlso Not _tbox.Focused
             _lblClose.Visible = _showCloseIcon AndAlso _tbox.TextLength > 0
             OnTextChanged(e)
         End Sub

@@ -163,6 +163,34 @@ Namespace Common
 
 #End Region
 
+#Region "Chat page pieces"
+
+        ''' <summary>
+        ''' An AI reply made ready for the send box: surrounding quotes and code fences taken off, the bold and heading
+        ''' marks of markdown removed, blank ends trimmed.
+        ''' </summary>
+        Public Function GetAIResponseReplace(text As String) As String
+            If String.IsNullOrEmpty(text) Then Return String.Empty
+            Dim s As String = text.Trim()
+            s = Regex.Replace(s, "^```[a-zA-Z0-9]*\s*|\s*```$", "")
+            If s.Length >= 2 AndAlso s.StartsWith("""") AndAlso s.EndsWith("""") Then s = s.Substring(1, s.Length - 2)
+            s = Regex.Replace(s, "\*\*(.+?)\*\*", "$1")
+            s = Regex.Replace(s, "^#{1,6}\s+", "", RegexOptions.Multiline)
+            Return s.Trim()
+        End Function
+
+        ''' <summary>The style of the "switch tab" button (GetMoveTabHtml).</summary>
+        Public Function GetMoveTabCSS() As String
+            Return ".move-tab{display:inline-block;width:22px;height:22px;cursor:pointer;border-radius:3px;vertical-align:middle;background-repeat:no-repeat;background-position:center;}.move-tab:hover{background-color:rgba(128,128,128,0.2);}"
+        End Function
+
+        ''' <summary>The mark between the two dates of a "days:(from-to)" search: "-", or " ~ " where dates are written with "-".</summary>
+        Public Function GetDateSeparator() As String
+            Return If(Globalization.CultureInfo.CurrentCulture.DateTimeFormat.DateSeparator = "-", " ~ ", "-")
+        End Function
+
+#End Region
+
 #Region "Conversions"
 
         Public Function CStrToBoolean(value As Object) As Boolean
@@ -200,15 +228,6 @@ Namespace Common
                 i += 1
             End While
             Return String.Format("{0} {1}", Math.Round(size, 2), units(i))
-        End Function
-
-        ''' <summary>The date as the protocol and the log tables store it: yyyy-MM-dd HH:mm:ss.fff, invariant.</summary>
-        Public Function ToStandardDateString(dt As Date) As String
-            Return dt.ToString("yyyy-MM-dd HH:mm:ss.fff", Globalization.CultureInfo.InvariantCulture)
-        End Function
-
-        Public Function ToShortDateTimeFormat(dt As Date) As String
-            Return dt.ToString("dd-MMM-yyyy hh:mm tt", Globalization.CultureInfo.InvariantCulture)
         End Function
 
         ''' <summary>The local offset from UTC in minutes, sent in the "tz" attribute.</summary>
@@ -286,21 +305,10 @@ Namespace Common
             End Try
         End Function
 
-        ''' <summary>Writes the image into folder under fileName (once) and returns an img tag pointing at it.</summary>
-        Public Function EmbedImageToHtmlImage(folder As String, img As Image, fileName As String, title As String,
-                                              cssClass As String, attributes As String, overwrite As Boolean) As String
-            Try
-                Dim filePath As String = Path.Combine(folder, fileName)
-                If img IsNot Nothing AndAlso (overwrite OrElse Not IO.File.Exists(filePath)) Then
-                    Directory.CreateDirectory(folder)
-                    img.Save(filePath, Imaging.ImageFormat.Png)
-                End If
-                Return String.Format("<img src='{0}' title='{1}' alt='{1}' class='{2}' {3}/>",
-                                     New Uri(filePath).AbsoluteUri, HttpHtmlEncode(title), cssClass, attributes)
-            Catch ex As Exception
-                LogData(ex)
-                Return String.Empty
-            End Try
+        ''' <summary>The "switch tab" button of a chat page; the page's window.external.MoveToNextTab handles the click.</summary>
+        Public Function GetMoveTabHtml(bgImage As String, title As String) As String
+            Return String.Format("<div class='move-tab' title='{0}' style=""background-image:url('{1}');"" onclick='window.external.MoveToNextTab();'></div>",
+                                 HttpHtmlEncode(title), bgImage)
         End Function
 
 #End Region
@@ -377,12 +385,6 @@ Namespace Common
             Return key.Equals(GetPluginGroupChatKey("Obo"), StringComparison.OrdinalIgnoreCase)
         End Function
 
-        Public Function CreateJID(key As String, resource As String) As Packet.Jid
-            Dim jid As New Packet.Jid(key)
-            jid.Resource = resource
-            Return jid
-        End Function
-
         Public Sub FlushMemory()
             Try
                 GC.Collect()
@@ -435,6 +437,12 @@ Namespace Common
         End Function
 
 #End Region
+
+        ''' <summary>True when the text (with firstLetterOnly: its first letter) is Arabic or Hebrew.</summary>
+        Public Function IsRTL(content As String, Optional firstLetterOnly As Boolean = False) As Boolean
+            If String.IsNullOrEmpty(content) Then Return False
+            Return OMCommon.Func.IsRTL(If(firstLetterOnly, content.Substring(0, 1), content))
+        End Function
 
     End Module
 

@@ -9,15 +9,15 @@ Namespace Common
     ''' The HTML, CSS and JavaScript pieces the chat, view-log and plug-in pages are built from. Images are
     ''' written once into TEMP_PATH and referenced by their file URI.
     ''' </summary>
-    Public NotInheritable Class HtmlHelper
+    Public Module HtmlHelper
 
-        Private Shared ReadOnly _imageExtensions As String() = {".jpg", ".jpeg", ".png", ".gif", ".bmp"}
-        Private Shared ReadOnly _audioExtensions As String() = {".mp3", ".wav", ".ogg", ".m4a", ".wma"}
+        Private ReadOnly _imageExtensions As String() = {".jpg", ".jpeg", ".png", ".gif", ".bmp"}
+        Private ReadOnly _audioExtensions As String() = {".mp3", ".wav", ".ogg", ".m4a", ".wma"}
 
 #Region "Images"
 
         ''' <summary>Saves the image as TEMP_PATH\fileName (once) and returns its file URI; "" when it cannot.</summary>
-        Public Shared Function EmbedImageToSourcePath(img As Image, fileName As String) As String
+        Public Function EmbedImageToSourcePath(img As Image, fileName As String) As String
             Try
                 If img Is Nothing OrElse String.IsNullOrEmpty(fileName) Then Return String.Empty
                 Dim folder As String = If(String.IsNullOrEmpty(TEMP_PATH), Path.GetTempPath(), TEMP_PATH)
@@ -35,8 +35,40 @@ Namespace Common
             End Try
         End Function
 
+        ''' <summary>Saves the image as folder\fileName (once) and returns its file URI; "" when it cannot.</summary>
+        Public Function EmbedImageToSourcePath(folder As String, img As Image, fileName As String) As String
+            Try
+                Dim filePath As String = Path.Combine(folder, fileName)
+                If img IsNot Nothing AndAlso Not IO.File.Exists(filePath) Then
+                    Directory.CreateDirectory(folder)
+                    img.Save(filePath, Imaging.ImageFormat.Png)
+                End If
+                Return New Uri(filePath).AbsoluteUri
+            Catch ex As Exception
+                LogData(ex)
+                Return String.Empty
+            End Try
+        End Function
+
+        ''' <summary>Writes the image into folder under fileName (once, or again when overwrite) and returns an img tag pointing at it.</summary>
+        Public Function EmbedImageToHtmlImage(folder As String, img As Image, fileName As String, title As String,
+                                              cssClass As String, attributes As String, overwrite As Boolean) As String
+            Try
+                Dim filePath As String = Path.Combine(folder, fileName)
+                If img IsNot Nothing AndAlso (overwrite OrElse Not IO.File.Exists(filePath)) Then
+                    Directory.CreateDirectory(folder)
+                    img.Save(filePath, Imaging.ImageFormat.Png)
+                End If
+                Return String.Format("<img src='{0}' title='{1}' alt='{1}' class='{2}' {3}/>",
+                                     New Uri(filePath).AbsoluteUri, HttpHtmlEncode(title), cssClass, attributes)
+            Catch ex As Exception
+                LogData(ex)
+                Return String.Empty
+            End Try
+        End Function
+
         ''' <summary>An img tag of a resource image saved into TEMP_PATH.</summary>
-        Public Shared Function EmbedImageToHtmlImage(img As Image, fileName As String, Optional title As String = "", Optional cssClass As String = "",
+        Public Function EmbedImageToHtmlImage(img As Image, fileName As String, Optional title As String = "", Optional cssClass As String = "",
                                                      Optional attributes As String = "", Optional isDraggable As Boolean = False) As String
             Dim src As String = EmbedImageToSourcePath(img, fileName)
             Return String.Format("<img src='{0}' class='{1}' title='{2}' {3}{4}/>", src, cssClass, HttpHtmlEncode(title), attributes,
@@ -44,7 +76,7 @@ Namespace Common
         End Function
 
         ''' <summary>An img tag of a picture file (width and height when above 0).</summary>
-        Public Shared Function EmbedImageToHtmlImage(fileFullPath As String, Optional title As String = "", Optional cssClass As String = "",
+        Public Function EmbedImageToHtmlImage(fileFullPath As String, Optional title As String = "", Optional cssClass As String = "",
                                                      Optional attributes As String = "", Optional width As Integer = 0, Optional height As Integer = 0) As String
             Dim src As String = fileFullPath
             Try
@@ -57,36 +89,28 @@ Namespace Common
         End Function
 
         ''' <summary>The small bullet before a chat line; cssClass gives its delivery state.</summary>
-        Public Shared Function GetBulletImage(Optional title As String = "", Optional cssClass As String = "") As String
+        Public Function GetBulletImage(Optional title As String = "", Optional cssClass As String = "") As String
             Return String.Format("<img src='{0}' class='bullet {1}' title='{2}' draggable='false' />",
                                  EmbedImageToSourcePath(Modcommon.GetResourceImage("bullets"), "bullets.png"), cssClass, HttpHtmlEncode(title))
         End Function
 
-        Public Shared Function GetStarredImage(Optional cssClass As String = "") As String
+        Public Function GetStarredImage(Optional cssClass As String = "") As String
             Return EmbedImageToSourcePath(Modcommon.GetResourceImage("starred", "starred_d"), Modcommon.GetTemplateValue("starred.png", "starred_d.png"))
         End Function
 
-        Public Shared Function GetSealImage() As String
+        Public Function GetSealImage() As String
             Return EmbedImageToSourcePath(Modcommon.GetResourceImage("seal"), "seal.png")
         End Function
 
         ''' <summary>The call icon of a call notice: the missed-call icon when the text tells of a missed call.</summary>
-        Public Shared Function GetCallImage(content As String) As String
+        Public Function GetCallImage(content As String) As String
             Dim missed As Boolean = Not String.IsNullOrEmpty(content) AndAlso content.IndexOf("miss", StringComparison.OrdinalIgnoreCase) >= 0
             Dim name As String = If(missed, "miss_call", "voice_call")
             Return String.Format("<img src='{0}' class='middle' draggable='false' />", EmbedImageToSourcePath(Modcommon.GetResourceImage(name), name & ".png"))
         End Function
 
-        Public Shared Function GetResourceImage(imgName As String, darkImgName As String) As Image
-            Return Modcommon.GetResourceImage(imgName, darkImgName)
-        End Function
-
-        Public Shared Function GetTemplateValue(val1 As String, val2 As String) As String
-            Return Modcommon.GetTemplateValue(val1, val2)
-        End Function
-
         ''' <summary>The icon URI of a file by its extension (a picture shows itself).</summary>
-        Public Shared Function GetExtensionImgString(fileName As String) As String
+        Public Function GetExtensionImgString(fileName As String) As String
             Dim ext As String = Path.GetExtension(If(fileName, "")).TrimStart("."c).ToLower()
             Dim icon As String
             Select Case ext
@@ -108,7 +132,7 @@ Namespace Common
 #Region "Users and rooms"
 
         ''' <summary>The file URI of the user's photo: the profile photo when it exists, else the letter or default photo.</summary>
-        Public Shared Function GetUserImagePathOnly(user As User.UserInfo, Optional displayName As String = "", Optional isBig As Boolean = False, Optional isRound As Boolean = False) As String
+        Public Function GetUserImagePathOnly(user As User.UserInfo, Optional displayName As String = "", Optional isBig As Boolean = False, Optional isRound As Boolean = False) As String
             Try
                 Dim photoKey As String = Nothing
                 Dim lu As User.LUser = TryCast(user, User.LUser)
@@ -126,12 +150,12 @@ Namespace Common
         End Function
 
         ''' <summary>An img tag of the user's photo (see GetUserImagePathOnly).</summary>
-        Public Shared Function GetUserImage(user As User.UserInfo, Optional cssClass As String = "", Optional attributes As String = "", Optional displayName As String = "", Optional isRound As Boolean = True) As String
+        Public Function GetUserImage(user As User.UserInfo, Optional cssClass As String = "", Optional attributes As String = "", Optional displayName As String = "", Optional isRound As Boolean = True) As String
             Return String.Format("<img src='{0}' class='{1}{2}' {3}/>", GetUserImagePathOnly(user, displayName, False, isRound), cssClass, If(isRound, " round", ""), attributes)
         End Function
 
         ''' <summary>A round picture of the initials of a name, for users and groups without a photo.</summary>
-        Private Shared Function GetLetterImage(name As String) As Image
+        Friend Function GetLetterImage(name As String) As Image
             Dim size As Integer = Math.Max(PROFILE_SIZE, 16)
             Dim bmp As New Bitmap(size, size)
             Using g As Graphics = Graphics.FromImage(bmp)
@@ -148,14 +172,14 @@ Namespace Common
             Return bmp
         End Function
 
-        Private Shared Function GetLetters(name As String) As String
+        Private Function GetLetters(name As String) As String
             Dim words As String() = If(name, "").Split({" "c}, StringSplitOptions.RemoveEmptyEntries)
             Dim letters As String = String.Concat(words.Take(2).Select(Function(w) Char.ToUpper(w(0))))
             letters = Regex.Replace(letters, "[^\p{L}\p{N}]", "")
             Return If(letters.Length = 0, "U", letters)
         End Function
 
-        Public Shared Function GetChatRoomImagePath(photoKey As String) As String
+        Public Function GetChatRoomImagePath(photoKey As String) As String
             If Not String.IsNullOrEmpty(photoKey) Then
                 Dim photoPath As String = Path.Combine(CHATROOM_PHOTO_SMALL_PATH, photoKey)
                 If IO.File.Exists(photoPath) Then Return New Uri(photoPath).AbsoluteUri
@@ -163,12 +187,12 @@ Namespace Common
             Return EmbedImageToSourcePath(Modcommon.GetResourceImage("c_hash"), "c_hash.png")
         End Function
 
-        Public Shared Function GetChatRoomImage(photoPath As String, Optional cssClass As String = "", Optional attributes As String = "", Optional title As String = "") As String
+        Public Function GetChatRoomImage(photoPath As String, Optional cssClass As String = "", Optional attributes As String = "", Optional title As String = "") As String
             Return EmbedImageToHtmlImage(photoPath, title, cssClass, attributes, 20, 20)
         End Function
 
         ''' <summary>True when the source is a photo the viewer can open (a picture file on this machine).</summary>
-        Public Shared Function IsValidProfilePhoto(photo As String) As Boolean
+        Public Function IsValidProfilePhoto(photo As String) As Boolean
             Try
                 If String.IsNullOrEmpty(photo) Then Return False
                 Dim localPath As String = ConvertFileUriToLocalPath(photo)
@@ -180,7 +204,7 @@ Namespace Common
         End Function
 
         ''' <summary>Opens a profile photo with the program the system uses for pictures.</summary>
-        Public Shared Sub OpenUserProfile(profilePath As String)
+        Public Sub OpenUserProfile(profilePath As String)
             OpenFile(profilePath)
         End Sub
 
@@ -189,7 +213,7 @@ Namespace Common
 #Region "Files"
 
         ''' <summary>Opens a file (or its folder, with the file selected, when openFolder) in the system's program.</summary>
-        Public Shared Sub OpenFile(Optional filePath As String = "", Optional openFolder As Boolean = False)
+        Public Sub OpenFile(Optional filePath As String = "", Optional openFolder As Boolean = False)
             Try
                 Dim localPath As String = ConvertFileUriToLocalPath(filePath)
                 If String.IsNullOrEmpty(localPath) OrElse Not IO.File.Exists(localPath) Then
@@ -207,7 +231,7 @@ Namespace Common
         End Sub
 
         ''' <summary>Lets the user save a copy of a received file elsewhere (Save As).</summary>
-        Public Shared Sub MoveFile(filePath As String)
+        Public Sub MoveFile(filePath As String)
             Try
                 Dim localPath As String = ConvertFileUriToLocalPath(filePath)
                 If Not IO.File.Exists(localPath) Then
@@ -223,7 +247,7 @@ Namespace Common
         End Sub
 
         ''' <summary>True when the element's HTML is a file line (a file block or an open-file link).</summary>
-        Public Shared Function IsSentFile(outerHtml As String) As Boolean
+        Public Function IsSentFile(outerHtml As String) As Boolean
             If String.IsNullOrEmpty(outerHtml) Then Return False
             Return outerHtml.IndexOf("s_file_block", StringComparison.OrdinalIgnoreCase) >= 0 OrElse
                    outerHtml.IndexOf("openreceivedfile", StringComparison.OrdinalIgnoreCase) >= 0 OrElse
@@ -231,7 +255,7 @@ Namespace Common
         End Function
 
         ''' <summary>An audio player for a received sound file.</summary>
-        Public Shared Function GetAudioHTML(filePath As String) As String
+        Public Function GetAudioHTML(filePath As String) As String
             Dim src As String = filePath
             Try
                 If Path.IsPathRooted(filePath) Then src = New Uri(filePath).AbsoluteUri
@@ -242,7 +266,7 @@ Namespace Common
         End Function
 
         ''' <summary>The line of a file a plug-in posted (a URL whose name is Base64 "id-name"): the picture, or its icon and name.</summary>
-        Public Shared Function GetPluginFileHTML(url As String, Optional isLink As Boolean = True) As String
+        Public Function GetPluginFileHTML(url As String, Optional isLink As Boolean = True) As String
             Try
                 If String.IsNullOrEmpty(url) Then Return String.Empty
                 Dim parts As String() = url.Split("/"c)
@@ -262,7 +286,7 @@ Namespace Common
         End Function
 
         ''' <summary>The quick actions under a received file: forward, star (unless starred) and open.</summary>
-        Public Shared Function GetQuickForwardHtml(fileHash As String, isStarred As Boolean, showOpenFile As Boolean, messageID As String) As String
+        Public Function GetQuickForwardHtml(fileHash As String, isStarred As Boolean, showOpenFile As Boolean, messageID As String) As String
             Dim sb As New StringBuilder()
             sb.AppendFormat("<div class='quick_forward' id='qf_{0}'>", fileHash)
             sb.AppendFormat("<span class='qf_item' title='{1}' onclick=""window.external.QuickForward('{0}')"">{1}</span>", messageID, ChangeLanguageForText("Forward"))
@@ -277,7 +301,7 @@ Namespace Common
         End Function
 
         ''' <summary>The name a drive file link shows: its file name without the drive folders.</summary>
-        Public Shared Function ConvertDriveFilePathToName(filePath As String, isLink As Boolean, isFolder As Boolean, versionKey As String, createdBy As String,
+        Public Function ConvertDriveFilePathToName(filePath As String, isLink As Boolean, isFolder As Boolean, versionKey As String, createdBy As String,
                                                          fileSize As Long, isShared As Boolean, role As String, fileID As String, createdName As String) As String
             If Not String.IsNullOrEmpty(createdName) Then Return createdName
             If String.IsNullOrEmpty(filePath) Then Return String.Empty
@@ -288,7 +312,7 @@ Namespace Common
         End Function
 
         ''' <summary>The text of a drive-file line as a plain link (its href), for copying.</summary>
-        Public Shared Function GetAndConvertDriveFileToLink(innerHtml As String) As String
+        Public Function GetAndConvertDriveFileToLink(innerHtml As String) As String
             If String.IsNullOrEmpty(innerHtml) Then Return String.Empty
             Dim m As Match = Regex.Match(innerHtml, "(?:href|data-src)\s*=\s*[""']([^""']+)[""']", RegexOptions.IgnoreCase)
             If m.Success Then Return HttpHtmlDecode(m.Groups(1).Value)
@@ -300,18 +324,18 @@ Namespace Common
 #Region "Replies"
 
         ''' <summary>The class an important message (reply code "6") gets.</summary>
-        Public Shared Function GetImportantCss(replyMessageID As String) As String
+        Public Function GetImportantCss(replyMessageID As String) As String
             Return If(replyMessageID = "6", " important-message", "")
         End Function
 
         ''' <summary>Puts the important-message mark in front of an important message's text (reply code "6").</summary>
-        Public Shared Function InjectImportantIcon(content As String, Optional replyMessageID As String = "6") As String
+        Public Function InjectImportantIcon(content As String, Optional replyMessageID As String = "6") As String
             If replyMessageID <> "6" Then Return content
             Return String.Format("<span class='important-icon' title='{0}'>!</span>{1}", ChangeLanguageForText("Important"), content)
         End Function
 
         ''' <summary>The first quoted message of a reply's JSON body; Nothing when the body is not such JSON.</summary>
-        Public Shared Function GetJsonReplyMessageDetails(message As String) As JsonMessageDetails
+        Public Function GetJsonReplyMessageDetails(message As String) As JsonMessageDetails
             Try
                 Dim jm As JsonMessage = Newtonsoft.Json.JsonConvert.DeserializeObject(Of JsonMessage)(message)
                 If jm Is Nothing OrElse jm.UsersMessages Is Nothing OrElse jm.UsersMessages.Count = 0 Then Return Nothing
@@ -325,7 +349,7 @@ Namespace Common
         ''' The text of a message that is a reply: the new text of its JSON body (with the quoted text after it when
         ''' withQuoted), or the body itself when it is not JSON.
         ''' </summary>
-        Public Shared Function GetChildReplyMessage(message As String, replyMessageID As String, Optional isHtml As Boolean = False,
+        Public Function GetChildReplyMessage(message As String, replyMessageID As String, Optional isHtml As Boolean = False,
                                                     Optional withQuoted As Boolean = False, Optional plainText As Boolean = False) As String
             Try
                 If String.IsNullOrEmpty(replyMessageID) Then Return message
@@ -346,7 +370,7 @@ Namespace Common
         ''' The quoted block(s) shown above a reply, from the message's JSON body (jMessage receives the parsed body).
         ''' Group chats colour each name from hashColor; clicking a quote scrolls to the quoted message.
         ''' </summary>
-        Public Shared Function GetReplyMessage(xArg As Object, ByRef jMessage As JsonMessage, msg As String, userId As Long, groupChatKey As String, replyId As String,
+        Public Function GetReplyMessage(xArg As Object, ByRef jMessage As JsonMessage, msg As String, userId As Long, groupChatKey As String, replyId As String,
                                                Optional hashColor As Hashtable = Nothing, Optional bgColor As String = "", Optional chatForm As Object = Nothing,
                                                Optional viewLogForm As Object = Nothing, Optional type As String = "", Optional fileAttachedPath As String = "",
                                                Optional messageID As String = "", Optional isForward As Boolean = False, Optional isEdit As Boolean = False,
@@ -382,27 +406,27 @@ Namespace Common
 
 #Region "Page pieces"
 
-        Public Shared Function GetLoadMoreHtml(id As String, title As String, text As String) As String
+        Public Function GetLoadMoreHtml(id As String, title As String, text As String) As String
             Return String.Format("<div id='{0}' class='load-more' title='{1}' onclick='javascript:loadpreviousmessages(""{0}"")'><span>{2}</span></div>",
                                  id, HttpHtmlEncode(title), HttpHtmlEncode(text))
         End Function
 
-        Public Shared Function GetEmptyStateHtml(title As String, detail As String, Optional narrow As Boolean = False) As String
+        Public Function GetEmptyStateHtml(title As String, detail As String, Optional narrow As Boolean = False) As String
             Return String.Format("<div class='empty-state{0}'><div class='empty-state-title'>{1}</div><div class='empty-state-detail'>{2}</div></div>",
                                  If(narrow, " narrow", ""), HttpHtmlEncode(title), detail)
         End Function
 
-        Public Shared Function GetApiMessageIconHtml(title As String) As String
+        Public Function GetApiMessageIconHtml(title As String) As String
             Return String.Format("<span class='api-icon' title='{0}'>&#9881;</span>", HttpHtmlEncode(title))
         End Function
 
         ''' <summary>The pinned-message strip at the top of a chat (filled by the page's script).</summary>
-        Public Shared Function GetPinMessageHtml(chatKey As String) As String
+        Public Function GetPinMessageHtml(chatKey As String) As String
             Return String.Format("<div id='pin_{0}' class='pin-message' style='display:none'><span class='pin-icon'>&#128204;</span><span class='pin-text'></span></div>", chatKey)
         End Function
 
         ''' <summary>The first pre element inside the element (the text of a chat line).</summary>
-        Public Shared Function GetFirstPreTag(element As HtmlElement) As HtmlElement
+        Public Function GetFirstPreTag(element As HtmlElement) As HtmlElement
             If element Is Nothing Then Return Nothing
             If String.Equals(element.TagName, "PRE", StringComparison.OrdinalIgnoreCase) Then Return element
             Dim pres As HtmlElementCollection = element.GetElementsByTagName("pre")
@@ -414,16 +438,16 @@ Namespace Common
 
 #Region "Styles and scripts"
 
-        Private Shared Function Css(light As String, dark As String) As String
+        Private Function Css(light As String, dark As String) As String
             Return If(Template.IS_DARK_THEME, dark, light)
         End Function
 
-        Private Shared Function Hex(c As Color) As String
+        Private Function Hex(c As Color) As String
             Return FromColor(c)
         End Function
 
         ''' <summary>The body, link and text styles of a log page in the current theme.</summary>
-        Public Shared Function GetStyles() As String
+        Public Function GetStyles() As String
             Return String.Format("body{{margin:0;padding:6px;font-family:'Segoe UI',Arial,sans-serif;font-size:13px;color:{0};background:{1};}}" &
                                  "a{{color:{2};}}pre{{white-space:pre-wrap;word-wrap:break-word;margin:0;font-family:inherit;}}.sep{{clear:both;}}" &
                                  ".middle{{vertical-align:middle;}}.bullet{{vertical-align:middle;margin-right:4px;}}",
@@ -431,33 +455,33 @@ Namespace Common
                    GetReplyCSS()
         End Function
 
-        Private Shared Function GetReplyCSS() As String
+        Private Function GetReplyCSS() As String
             Return String.Format(".reply{{border-left:3px solid {0};background:{1};padding:4px 8px;margin:2px 0;cursor:pointer;border-radius:3px;}}" &
                                  ".reply_name{{font-weight:bold;margin-right:6px;}}.msg_time{{color:{2};font-size:11px;}}.reply_message{{white-space:pre-wrap;}}" &
                                  ".important-message{{border-left:3px solid {3};}}.important-icon{{color:{3};font-weight:bold;margin-right:4px;}}",
                                  Hex(Template.REPLY_LEFT_COLOR), Hex(Template.REPLY_BG_COLOR), Hex(Template.DATE_HEADER_COLOR), Hex(Template.ALERT_COLOR))
         End Function
 
-        Public Shared Function GetJavascript() As String
+        Public Function GetJavascript() As String
             Return GetCommonJs() &
                    "function scrolltoelement(id){var e=document.getElementById(id);if(e){e.scrollIntoView();}}" &
                    "function openinnewtab(url){window.open(url);}" &
                    "function scrollbottom(){window.scrollTo(0,document.body.scrollHeight);}"
         End Function
 
-        Public Shared Function GetCommonJs() As String
+        Public Function GetCommonJs() As String
             Return "function $id(id){return document.getElementById(id);}" &
                    "function hasClass(e,c){return (' '+e.className+' ').indexOf(' '+c+' ')>-1;}" &
                    "function addClass(e,c){if(!hasClass(e,c)){e.className=(e.className+' '+c).replace(/^\s+/,'');}}" &
                    "function removeClass(e,c){e.className=(' '+e.className+' ').replace(' '+c+' ',' ').replace(/^\s+|\s+$/g,'');}"
         End Function
 
-        Public Shared Function GetChatLogDarkCSS() As String
+        Public Function GetChatLogDarkCSS() As String
             Return "body{color:#E4E6EB;background:#1E1F22;}a{color:#8AB4F8;}.reply{background:#2B2D31;}.msg_time,.logdate{color:#949BA4;}" &
                    ".greybk{background:#2B2D31;}.whitebk{background:#1E1F22;}"
         End Function
 
-        Public Shared Function GetCustomCheckboxCSS() As String
+        Public Function GetCustomCheckboxCSS() As String
             Return String.Format(".custom-checkbox{{position:relative;display:inline-block;padding-left:22px;cursor:pointer;user-select:none;}}" &
                                  ".custom-checkbox input{{position:absolute;opacity:0;cursor:pointer;}}" &
                                  ".custom-checkbox .checkmark{{position:absolute;left:0;top:1px;width:14px;height:14px;border:1px solid {0};border-radius:3px;background:{1};}}" &
@@ -466,155 +490,155 @@ Namespace Common
                                  Hex(Template.CONTROL_SEP_COLOR), Hex(Template.EDIT_BG_COLOR), Hex(Template.SELECT_BLUE_COLOR))
         End Function
 
-        Public Shared Function GetFontCSS() As String
+        Public Function GetFontCSS() As String
             Dim family As String = If(String.IsNullOrEmpty(CHAT_FONT_NAME), "'Segoe UI',Arial,sans-serif", "'" & CHAT_FONT_NAME & "'")
             Dim size As String = If(String.IsNullOrEmpty(CHAT_FONT_SIZE), "13px", CHAT_FONT_SIZE & "pt")
             Return String.Format("body,pre,.msg_body{{font-family:{0};font-size:{1};}}", family, size)
         End Function
 
-        Public Shared Function GetFontCSSCompactView() As String
+        Public Function GetFontCSSCompactView() As String
             Return GetFontCSS() & ".msg_body{line-height:1.35;margin:1px 0;}.nickname{font-weight:bold;}"
         End Function
 
-        Public Shared Function GetFontCSSCompactViewforViewlog() As String
+        Public Function GetFontCSSCompactViewforViewlog() As String
             Return GetFontCSSCompactView() & ".logfromname{font-weight:bold;margin-top:6px;}"
         End Function
 
-        Public Shared Function GetAnimationCSS() As String
+        Public Function GetAnimationCSS() As String
             Return "@keyframes blink{0%{opacity:1;}50%{opacity:.3;}100%{opacity:1;}}.blink{animation:blink 1s linear 3;}" &
                    "@keyframes fadein{from{opacity:0;}to{opacity:1;}}.fadein{animation:fadein .3s ease-in;}"
         End Function
 
-        Public Shared Function GetCustomMinBackgroundMessageCSS(hasBackground As Boolean) As String
+        Public Function GetCustomMinBackgroundMessageCSS(hasBackground As Boolean) As String
             If Not hasBackground Then Return String.Empty
             Return String.Format(".msg_body,.nickname,.msg_alertstatus{{background:{0};border-radius:6px;padding:2px 6px;display:inline-block;}}",
                                  Css("rgba(255,255,255,0.85)", "rgba(30,31,34,0.85)"))
         End Function
 
-        Public Shared Function GetCustomBackgroundDarkThemeMessageCSS() As String
+        Public Function GetCustomBackgroundDarkThemeMessageCSS() As String
             Return ".msg_body,.nickname{color:#E4E6EB;}.msg_body{background:rgba(30,31,34,0.85);}"
         End Function
 
-        Public Shared Function GetCustomBackgroundCSS() As String
+        Public Function GetCustomBackgroundCSS() As String
             Return String.Format(".bg-item{{display:inline-block;width:96px;height:64px;margin:6px;border:2px solid transparent;border-radius:6px;background-size:cover;cursor:pointer;}}" &
                                  ".bg-item.selected{{border-color:{0};}}", Hex(Template.SELECT_BLUE_COLOR))
         End Function
 
-        Public Shared Function GetCustomBackgroundDarkThemeCSS() As String
+        Public Function GetCustomBackgroundDarkThemeCSS() As String
             Return "body{background:#1E1F22;color:#E4E6EB;}.bg-item{border-color:#3F4147;}"
         End Function
 
-        Public Shared Function GetChatBackgroundJS() As String
+        Public Function GetChatBackgroundJS() As String
             Return GetCommonJs() &
                    "function selectbackground(e,file){var l=document.getElementsByClassName('bg-item');for(var i=0;i<l.length;i++){removeClass(l[i],'selected');}addClass(e,'selected');window.external.SelectBackground(file);}"
         End Function
 
-        Public Shared Function GetFileAlreadyExistsCSS() As String
+        Public Function GetFileAlreadyExistsCSS() As String
             Return String.Format(".file_exists{{color:{0};font-size:11px;margin-left:6px;}}", Hex(Template.ALERT_COLOR))
         End Function
 
-        Public Shared Function GetPinMessageCSS() As String
+        Public Function GetPinMessageCSS() As String
             Return String.Format(".pin-message{{position:sticky;top:0;z-index:5;background:{0};border-bottom:1px solid {1};padding:4px 8px;cursor:pointer;white-space:nowrap;overflow:hidden;text-overflow:ellipsis;}}" &
                                  ".pin-icon{{margin-right:6px;}}", Hex(Template.REPLY_BG_COLOR), Hex(Template.LINE_SEP_COLOR))
         End Function
 
-        Public Shared Function GetButtonCSS() As String
+        Public Function GetButtonCSS() As String
             Return String.Format(".btn{{display:inline-block;padding:5px 14px;border-radius:4px;border:1px solid {0};background:{0};color:#fff;cursor:pointer;font-size:12px;}}" &
                                  ".btn.secondary{{background:transparent;color:{0};}}.btn:disabled{{opacity:.5;cursor:default;}}", Hex(Template.SELECT_BLUE_COLOR))
         End Function
 
-        Public Shared Function GetButtonStyles() As String
+        Public Function GetButtonStyles() As String
             Return GetButtonCSS()
         End Function
 
-        Public Shared Function GetLightDocumentSlimScrollBarCSS(Optional isDark As Boolean = False) As String
+        Public Function GetLightDocumentSlimScrollBarCSS(Optional isDark As Boolean = False) As String
             Dim thumb As String = If(isDark OrElse Template.IS_DARK_THEME, "#4E5058", "#C1C7CD")
             Return String.Format("::-webkit-scrollbar{{width:6px;height:6px;}}::-webkit-scrollbar-thumb{{background:{0};border-radius:3px;}}" &
                                  "html{{scrollbar-width:thin;scrollbar-color:{0} transparent;scrollbar-face-color:{0};scrollbar-track-color:transparent;}}", thumb)
         End Function
 
-        Public Shared Function GetLightDocumentSlimScrollBarJS() As String
+        Public Function GetLightDocumentSlimScrollBarJS() As String
             Return "function scrolltotop(){window.scrollTo(0,0);}function isatbottom(){return (window.innerHeight+window.pageYOffset)>=document.body.scrollHeight-2;}"
         End Function
 
-        Public Shared Function GetDeviceHistoryCSS() As String
+        Public Function GetDeviceHistoryCSS() As String
             Return GetStyles() & String.Format("table.device{{width:100%;border-collapse:collapse;}}table.device th,table.device td{{text-align:left;padding:4px 6px;border-bottom:1px solid {0};}}" &
                                                "table.device th{{color:{1};font-weight:600;}}", Hex(Template.LINE_SEP_COLOR), Hex(Template.HEADER_FORE_COLOR2))
         End Function
 
-        Public Shared Function GetDeviceHistoryJS() As String
+        Public Function GetDeviceHistoryJS() As String
             Return GetCommonJs() & "function cleartoken(id){window.external.ClearDeviceToken(id);}"
         End Function
 
-        Public Shared Function GetViewlogStyles() As String
+        Public Function GetViewlogStyles() As String
             Return GetStyles() & String.Format(".logdate{{color:{0};font-size:11px;margin:8px 0 2px;}}.logfromname{{font-weight:bold;}}" &
                                                ".greybk{{background:{1};}}.whitebk{{background:{2};}}", Hex(Template.DATE_HEADER_COLOR), Hex(Template.LEFT_BG_COLOR), Hex(Template.BACKGROUND_COLOR))
         End Function
 
-        Public Shared Function GetViewlogJavascript() As String
+        Public Function GetViewlogJavascript() As String
             Return GetJavascript() & "function highlight(t){if(window.find){window.find(t);}}"
         End Function
 
-        Public Shared Function GetViewLogUserListCSS() As String
+        Public Function GetViewLogUserListCSS() As String
             Return String.Format(".user-item{{padding:6px 8px;cursor:pointer;border-bottom:1px solid {0};}}.user-item:hover{{background:{1};}}.user-item.selected{{background:{2};}}" &
                                  ".user-item img{{width:24px;height:24px;border-radius:50%;vertical-align:middle;margin-right:6px;}}",
                                  Hex(Template.LINE_SEP_COLOR), Hex(Template.ACTIVE_BG_COLOR), Hex(Template.ROW_SEL_BG_COLOR))
         End Function
 
-        Public Shared Function GetViewLogUserListDarkCSS() As String
+        Public Function GetViewLogUserListDarkCSS() As String
             Return ".user-item{border-bottom-color:#3F4147;color:#E4E6EB;}.user-item:hover{background:#35373C;}.user-item.selected{background:#404249;}"
         End Function
 
-        Public Shared Function GetViewLogUserListjs() As String
+        Public Function GetViewLogUserListjs() As String
             Return GetCommonJs() &
                    "function selectuser(e,key){var l=document.getElementsByClassName('user-item');for(var i=0;i<l.length;i++){removeClass(l[i],'selected');}addClass(e,'selected');window.external.SelectUser(key);}"
         End Function
 
-        Public Shared Function GetEmptyStateCSS() As String
+        Public Function GetEmptyStateCSS() As String
             Return String.Format(".empty-state{{text-align:center;margin-top:60px;color:{0};}}.empty-state.narrow{{margin-top:20px;}}.empty-state-title{{font-size:15px;font-weight:600;}}" &
                                  ".empty-state-detail{{font-size:12px;margin-top:6px;}}", Hex(Template.HEADER_FORE_COLOR3))
         End Function
 
-        Public Shared Function GetLoadMoreCSS() As String
+        Public Function GetLoadMoreCSS() As String
             Return String.Format(".load-more{{text-align:center;margin:6px 0;}}.load-more span{{color:{0};cursor:pointer;font-size:12px;}}.load-more span:hover{{text-decoration:underline;}}",
                                  Hex(Template.LINK_FORE_COLOR))
         End Function
 
-        Public Shared Function GetThemeCSS() As String
+        Public Function GetThemeCSS() As String
             Return String.Format(".theme-item{{display:inline-block;width:32px;height:32px;margin:5px;border-radius:50%;cursor:pointer;border:3px solid transparent;}}" &
                                  ".theme-item.selected{{border-color:{0};}}", Hex(Template.FORE_COLOR))
         End Function
 
-        Public Shared Function GetThemeJS() As String
+        Public Function GetThemeJS() As String
             Return GetCommonJs() &
                    "function selecttheme(e,i){var l=document.getElementsByClassName('theme-item');for(var j=0;j<l.length;j++){removeClass(l[j],'selected');}addClass(e,'selected');window.external.SelectTheme(i);}"
         End Function
 
-        Public Shared Function GetSharedFilesCSS() As String
+        Public Function GetSharedFilesCSS() As String
             Return String.Format(".shared-file{{padding:6px 8px;border-bottom:1px solid {0};cursor:pointer;}}.shared-file:hover{{background:{1};}}.shared-file.selected{{background:{2};}}" &
                                  ".shared-file img{{vertical-align:middle;margin-right:6px;}}", Hex(Template.LINE_SEP_COLOR), Hex(Template.ACTIVE_BG_COLOR), Hex(Template.ROW_SEL_BG_COLOR))
         End Function
 
-        Public Shared Function GetSharedFilesThemeCss() As String
+        Public Function GetSharedFilesThemeCss() As String
             Return String.Format("body{{background:{0};color:{1};}}", Hex(Template.BACKGROUND_COLOR), Hex(Template.FORE_COLOR))
         End Function
 
-        Public Shared Function GetSharedFilesJS() As String
+        Public Function GetSharedFilesJS() As String
             Return GetCommonJs() &
                    "function selectfile(e,key){if(hasClass(e,'selected')){removeClass(e,'selected');}else{addClass(e,'selected');}window.external.SelectFile(key,hasClass(e,'selected'));}"
         End Function
 
-        Public Shared Function GetVoipNotificationCSS() As String
+        Public Function GetVoipNotificationCSS() As String
             Return GetStyles() & GetButtonCSS() & ".voip{display:flex;align-items:center;padding:8px;}.voip img{width:40px;height:40px;border-radius:50%;margin-right:10px;}" &
                    ".voip .name{font-weight:bold;}.voip .actions{margin-left:auto;}"
         End Function
 
-        Public Shared Function GetVoipNotificationJS() As String
+        Public Function GetVoipNotificationJS() As String
             Return GetCommonJs() & "function accept(){window.external.Accept();}function decline(){window.external.Decline();}"
         End Function
 
 #End Region
 
-    End Class
+    End Module
 
 End Namespace

@@ -6,6 +6,10 @@ Public Class LabelEx
     Private _isSelected As Boolean
     Public Property NormalImg As Image
     Public Property SelectedImg As Image
+    ''' <summary>When set, hovering shows OpacityColor and leaving restores OrgBackColor.</summary>
+    Public Property NeedOpacity As Boolean
+    Public Property OpacityColor As Color = Color.Transparent
+    Public Property OrgBackColor As Color = Color.Transparent
 
     ''' <summary>
     ''' Setting true shows SelectedImg even when it is Nothing, which clears Image. Setting false
@@ -34,13 +38,17 @@ Public Class LabelEx
     Private Sub LabelEx_MouseHover(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.MouseHover
         ' The hover tint applies only while unselected, so it never overwrites the selected
         ' highlight.
-        If Not Me._isSelected Then
+        If Me.NeedOpacity Then
+            Me.BackColor = Me.OpacityColor
+        ElseIf Not Me._isSelected Then
             Me.BackColor = CommonCardStyle.ChipBackColor
         End If
     End Sub
     Private Sub LabelEx_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.MouseLeave
         ' Transparent matches the unselected back colour that IsSelected sets.
-        If Not Me._isSelected Then
+        If Me.NeedOpacity Then
+            Me.BackColor = Me.OrgBackColor
+        ElseIf Not Me._isSelected Then
             Me.BackColor = Color.Transparent
         End If
     End Sub

@@ -160,6 +160,7 @@ Namespace Common
         Public CURRENT_DPI As DPIType = DPIType.DPI_96
         Public CUSTOM_DEPARTMENTS As String = ""
         Public DEFAULTVIEW As Boolean = True
+        Public DEFAULT_VIEW_WIDTH As String = "750"
         Public DISABLE_SIGNOUT As Boolean
         Public DISALLOW_PASTE As Boolean
         Public DISPLAY_ALL_USERS_TAB As Boolean = True
@@ -237,8 +238,12 @@ Namespace Common
         Public LOGOUT_SOUND As String = ""
         Public LOG_PATH As String = ""
         Public MAIN_CLOSE As Boolean
+        Public MAIN_HEIGHT As String = ""
+        Public MAIN_LOCATIONX As String = ""
+        Public MAIN_LOCATIONY As String = ""
         Public MainView As Object
         Public MAIN_RIGHT_WIDTH As String = ""
+        Public MAIN_WIDTH As String = ""
         Public MESSAGE_SOUND As String = ""
         Public MESSAGE_SOUND_DEVICE As String = ""
         Public MINTABWIDTH As Integer = 150
@@ -311,7 +316,7 @@ Namespace Common
 
 #Region "Start-up"
 
-        ''' <summary>Sets the paths and values the client needs before any form loads: temp, theme, emoji and profile folders.</summary>
+        ''' <summary>Sets the paths the client needs before any form loads: the data, log, photo, temp, theme, emoji and plug-in folders.</summary>
         Public Sub SetDefaultValues()
             Try
                 Dim exeDir As String = Path.GetDirectoryName(Application.ExecutablePath)
@@ -326,7 +331,17 @@ Namespace Common
                 THEME_PATH = Path.Combine(exeDir, "Themes")
                 EMOJIIMGPATH = Path.Combine(exeDir, "Emoji")
                 RECENTEMOJIPATH = Path.Combine(appData, "RecentEmoji.txt")
-                For Each dir As String In {appData, TEMP_APPDATA_PATH, TEMP_PATH, TEMP_DRIVE_PATH, TEMP_AI_CHAT_PATH, TEMP_LETTER_PROFILE_PATH}
+                ' The user's data (databases, logs, photos, received files) lives under the program's folder in AppData.
+                FILE_PATH = appData
+                LOG_PATH = Path.Combine(appData, "Logs")
+                PROFILE_PATH = Path.Combine(appData, "Profile")
+                PROFILE_SMALL_PATH = Path.Combine(PROFILE_PATH, "Small")
+                PROFILE_BIG_PATH = Path.Combine(PROFILE_PATH, "Big")
+                CHATROOM_PHOTO_PATH = Path.Combine(appData, "ChatRoom")
+                CHATROOM_PHOTO_SMALL_PATH = Path.Combine(CHATROOM_PHOTO_PATH, "Small")
+                CHATROOM_PHOTO_BIG_PATH = Path.Combine(CHATROOM_PHOTO_PATH, "Big")
+                For Each dir As String In {appData, TEMP_APPDATA_PATH, TEMP_PATH, TEMP_DRIVE_PATH, TEMP_AI_CHAT_PATH, TEMP_LETTER_PROFILE_PATH, LOG_PATH,
+                                           PROFILE_PATH, PROFILE_SMALL_PATH, PROFILE_BIG_PATH, CHATROOM_PHOTO_PATH, CHATROOM_PHOTO_SMALL_PATH, CHATROOM_PHOTO_BIG_PATH}
                     CreateDir(dir)
                 Next
                 IS_WINDOWS_10 = Environment.OSVersion.Platform = PlatformID.Win32NT AndAlso Environment.OSVersion.Version.Major >= 10
@@ -334,21 +349,6 @@ Namespace Common
             Catch ex As Exception
                 LogData(ex)
             End Try
-        End Sub
-
-        ''' <summary>Sets the folders under the signed-in user's data folder: logs, profile and chat-room photos.</summary>
-        Public Sub SetUserPaths(userFolder As String)
-            FILE_PATH = userFolder
-            LOG_PATH = Path.Combine(userFolder, "Logs")
-            PROFILE_PATH = Path.Combine(userFolder, "Profile")
-            PROFILE_SMALL_PATH = Path.Combine(PROFILE_PATH, "Small")
-            PROFILE_BIG_PATH = Path.Combine(PROFILE_PATH, "Big")
-            CHATROOM_PHOTO_PATH = Path.Combine(userFolder, "ChatRoom")
-            CHATROOM_PHOTO_SMALL_PATH = Path.Combine(CHATROOM_PHOTO_PATH, "Small")
-            CHATROOM_PHOTO_BIG_PATH = Path.Combine(CHATROOM_PHOTO_PATH, "Big")
-            For Each dir As String In {FILE_PATH, LOG_PATH, PROFILE_PATH, PROFILE_SMALL_PATH, PROFILE_BIG_PATH, CHATROOM_PHOTO_PATH, CHATROOM_PHOTO_SMALL_PATH, CHATROOM_PHOTO_BIG_PATH}
-                CreateDir(dir)
-            Next
         End Sub
 
         Public Sub SetSecurityProtocol()
@@ -581,12 +581,39 @@ Namespace Common
 
         <Extension()>
         Public Function ToShortDateTimeFormat(dt As Date) As String
-            Return Func.ToShortDateTimeFormat(dt)
+            Return dt.ToString("dd-MMM-yyyy hh:mm tt", CultureInfo.InvariantCulture)
         End Function
 
+        ''' <summary>The full date and time as a chat's search date keeps it (read back with CDate).</summary>
+        Public Function ToFullDate(dt As Date) As String
+            Return dt.ToString("yyyy-MM-dd HH:mm:ss.fff", CultureInfo.InvariantCulture)
+        End Function
+
+        ''' <summary>The date as the protocol and the log tables store it: yyyy-MM-dd HH:mm:ss.fff, invariant.</summary>
         <Extension()>
         Public Function ToStandardDateString(dt As Date) As String
-            Return Func.ToStandardDateString(dt)
+            Return dt.ToString("yyyy-MM-dd HH:mm:ss.fff", CultureInfo.InvariantCulture)
+        End Function
+
+        ''' <summary>A version as the client shows it: major.minor.build.</summary>
+        <Extension()>
+        Public Function ToVersionString(v As Version) As String
+            If v Is Nothing Then Return String.Empty
+            Return String.Format("{0}.{1}.{2}", v.Major, v.Minor, Math.Max(0, v.Build))
+        End Function
+
+        ''' <summary>Date and time in the user's short form (drive file lists).</summary>
+        Public Function ToShortDateTimeFormat2(dt As Date) As String
+            Return dt.ToString("g", CultureInfo.CurrentCulture)
+        End Function
+
+        ''' <summary>Time for today, "Yesterday time", else the full date with the time (poll answers).</summary>
+        Public Function ToFullDateTimeFormat2(dt As Date) As String
+            Select Case DateDiff(DateInterval.Day, dt.Date, Now.Date)
+                Case 0 : Return dt.ToShortTimeString
+                Case 1 : Return String.Format("{0} {1}", ChangeLanguageForText("Yesterday"), dt.ToShortTimeString)
+                Case Else : Return String.Format("{0} {1}", dt.ToString("MMM dd, yyyy"), dt.ToShortTimeString)
+            End Select
         End Function
 
         ''' <summary>The month shown under the day in a chat's date header ("Mar" this year, "Mar 2023" before).</summary>
@@ -798,28 +825,9 @@ Namespace Common
             End Try
         End Sub
 
-        <Runtime.InteropServices.StructLayout(Runtime.InteropServices.LayoutKind.Sequential)>
-        Private Structure FLASHWINFO
-            Public cbSize As UInteger
-            Public hwnd As IntPtr
-            Public dwFlags As UInteger
-            Public uCount As UInteger
-            Public dwTimeout As UInteger
-        End Structure
-
-        <Runtime.InteropServices.DllImport("user32.dll")>
-        Private Function FlashWindowEx(ByRef pwfi As FLASHWINFO) As Boolean
-        End Function
-
         ''' <summary>Flashes the window's task-bar button until the window comes to the front.</summary>
         Public Sub FlashBeginChatAlways(handle As IntPtr)
-            Try
-                Dim fi As New FLASHWINFO With {.hwnd = handle, .dwFlags = 3UI Or 12UI, .uCount = UInteger.MaxValue}
-                fi.cbSize = CUInt(Runtime.InteropServices.Marshal.SizeOf(fi))
-                FlashWindowEx(fi)
-            Catch ex As Exception
-                ' No task bar to flash (not Windows).
-            End Try
+            FlashWin.FlashWindowEx(handle)
         End Sub
 
         ''' <summary>True when the announcement form is one being written (its key is not yet a sent announcement's).</summary>
@@ -861,9 +869,18 @@ Namespace Common
             Return Not String.IsNullOrEmpty(CUSTOM_DEPARTMENTS)
         End Function
 
-        ''' <summary>The status text a user list shows for the user's (or the given) status.</summary>
-        Public Function GetUserListStatus(u As User.UserInfo, status As User.UserStatus) As String
-            If u IsNot Nothing Then status = u.UserStatus
+        ''' <summary>
+        ''' The second line a user list shows: the status text of the given status (a UserStatus), or of the user's own
+        ''' status (True/False), where True shows the user's personal message instead when there is one.
+        ''' </summary>
+        Public Function GetUserListStatus(u As User.UserInfo, statusOrDetail As Object) As String
+            Dim status As User.UserStatus = User.UserStatus.Offline
+            If TypeOf statusOrDetail Is User.UserStatus Then
+                status = CType(statusOrDetail, User.UserStatus)
+            ElseIf u IsNot Nothing Then
+                status = u.UserStatus
+                If CBoolean(statusOrDetail) AndAlso Not String.IsNullOrEmpty(u.PersonalMessage) Then Return u.PersonalMessage
+            End If
             Select Case status
                 Case User.UserStatus.Offline : Return ChangeLanguageForText("Offline")
                 Case User.UserStatus.Online, User.UserStatus.Available : Return ChangeLanguageForText("Online")
@@ -882,6 +899,32 @@ Namespace Common
             Return Regex.IsMatch(html, "<img\s[^>]*src\s*=", RegexOptions.IgnoreCase)
         End Function
 
+        ''' <summary>
+        ''' The file of the first image in a dropped HTML fragment: a local src as it is, a web one
+        ''' downloaded to TEMP_PATH; "" when there is none.
+        ''' </summary>
+        Public Function DD_GetHtmlImages(html As String) As String
+            Try
+                Dim m = Regex.Match(html, "<img\s[^>]*src\s*=\s*[""']([^""']+)[""']", RegexOptions.IgnoreCase)
+                If Not m.Success Then Return ""
+                Dim src As String = Net.WebUtility.HtmlDecode(m.Groups(1).Value)
+                Dim uri As Uri = Nothing
+                If Not Uri.TryCreate(src, UriKind.Absolute, uri) Then Return ""
+                If uri.IsFile Then Return If(IO.File.Exists(uri.LocalPath), uri.LocalPath, "")
+                If uri.Scheme <> Uri.UriSchemeHttp AndAlso uri.Scheme <> Uri.UriSchemeHttps Then Return ""
+                Dim fileName As String = Path.GetFileName(uri.LocalPath)
+                If String.IsNullOrEmpty(fileName) Then fileName = "image.png"
+                Dim target As String = Path.Combine(TEMP_PATH, fileName)
+                Using wc As New Net.WebClient()
+                    wc.DownloadFile(uri, target)
+                End Using
+                Return target
+            Catch ex As Exception
+                LogData("DD_GetHtmlImages", ex)
+            End Try
+            Return ""
+        End Function
+
         ''' <summary>Keeps a profile photo within PROFILE_BIG_SIZE: a larger one is scaled down in place.</summary>
         Public Sub CheckProfileImageAndResize(filePath As String)
             Try
@@ -894,6 +937,182 @@ Namespace Common
                 If w > PROFILE_BIG_SIZE OrElse h > PROFILE_BIG_SIZE Then ImageHelper.Resize(filePath, PROFILE_BIG_SIZE, PROFILE_BIG_SIZE, filePath, False)
             Catch ex As Exception
                 LogData(filePath, ex)
+            End Try
+        End Sub
+
+#End Region
+
+#Region "Notifications"
+
+        ' The pop-ups are kept in File.Util.ChatBottomForms under their key, a newer one for a key replacing the older.
+
+        ''' <summary>Shows the pop-up of a new message (or call request); not while notifications are paused or pop-ups are off (call requests always show).</summary>
+        Public Sub ShowMessageNotification(message As String, chatKey As String, chatForm As Object, msg As Packet.protocol.client.Message,
+                                           Optional isCallRequest As Boolean = False, Optional callerName As String = "", Optional channel As String = "",
+                                           Optional isVideo As Boolean = False, Optional orgMessage As String = "", Optional isRemoteDesktop As Boolean = False)
+            If Not isCallRequest AndAlso (IS_PAUSE_NOTIFY OrElse Not SHOW_POPUP_MESSAGE) Then Exit Sub
+            ShowNotification(isCallRequest, message, chatKey, chatForm, msg, isCallRequest, False, False, False, callerName, channel, isVideo, orgMessage, "", isRemoteDesktop, False)
+        End Sub
+
+        ''' <summary>The mail pop-up: the unread count when unread mail is waiting (isUnread), else the title and the mail's date.</summary>
+        Public Sub ShowUnreadMailnotify(title As String, mailDate As String, isUnread As Boolean)
+            Dim text As String = If(String.IsNullOrEmpty(mailDate), title, String.Format("{0}  {1}", title, mailDate))
+            ShowNotification(False, text, "mail", Nothing, Nothing, False, True, False, isUnread, "", "", False, "", "Mail", False, False)
+        End Sub
+
+        ''' <summary>A pop-up about a chat room (e.g. "You are removed from ...").</summary>
+        Public Sub ShowChatRoomNotification(message As String)
+            ShowNotification(False, message, GetUniqueAlphaNumericID(), Nothing, Nothing, False, False, False, False, "", "", False, "", "", False, False)
+        End Sub
+
+        Private Sub ShowNotification(keepOpen As Boolean, text As String, key As String, chatForm As Object, msg As Packet.protocol.client.Message,
+                                     isCallRequest As Boolean, isMail As Boolean, isNotes As Boolean, isUnread As Boolean, callerName As String,
+                                     channel As String, isVideo As Boolean, orgMessage As String, pluginName As String, isRemoteDesktop As Boolean, isSilent As Boolean)
+            Try
+                Dim forms As Dictionary(Of String, Object) = Global.OM.File.Util.ChatBottomForms
+                If forms.ContainsKey(key) Then
+                    Dim old As Form = TryCast(forms(key), Form)
+                    forms.Remove(key)
+                    If old IsNot Nothing AndAlso Not old.IsDisposed Then old.Close()
+                End If
+                Dim n As New MessageNotification(text, key, forms.Count, chatForm, msg, isCallRequest, isMail, isNotes, isUnread,
+                                                 callerName, channel, isVideo, orgMessage, pluginName, isRemoteDesktop, isSilent)
+                forms(n.Key) = n
+                n.Notify(keepOpen)
+            Catch ex As Exception
+                LogData(ex)
+            End Try
+        End Sub
+
+        ''' <summary>The pop-up video window of a one-to-one video call; onMute hears the popup's mute button.</summary>
+        Public Function ShellVideoChat(chatKey As String, target As Object, peerName As String, frozen As Image, onMute As Action(Of String, Boolean)) As RD.RemoteDesktop
+            Dim shell As New RD.RemoteDesktop With {.Videochat = True, .Jchannel = chatKey}
+            If onMute IsNot Nothing Then AddHandler shell.OnMuteMic, Sub(isMute As Boolean) onMute(chatKey, isMute)
+            shell.ActivatePopup("", True, False, False, peerName)
+            Return shell
+        End Function
+
+#End Region
+
+#Region "Users and idle"
+
+        ''' <summary>
+        ''' The user's photo: the saved profile photo (big or small), the photo at photoUrlPath, else a picture of the
+        ''' name's initials; greyed when isGray and the user is offline, corners rounded by radius when isRound.
+        ''' </summary>
+        Public Function GetUserPhoto(userID As Integer, status As User.UserStatus, Optional loadPhoto As Boolean = True, Optional isBigPhoto As Boolean = False,
+                                     Optional withStatus As Boolean = True, Optional isRound As Boolean = True, Optional radius As Integer = 5,
+                                     Optional isGray As Boolean = False, Optional displayName As String = "", Optional photoUrlPath As String = "") As Image
+            Try
+                Dim u As User.UserInfo = User.UserCollection.GetUser(userID)
+                If u IsNot Nothing AndAlso String.IsNullOrEmpty(displayName) Then displayName = u.Name
+                Dim img As Image = Nothing
+                If loadPhoto Then
+                    If Not String.IsNullOrEmpty(photoUrlPath) Then img = ImageFromFile(ConvertFileUriToLocalPath(photoUrlPath))
+                    Dim lu As User.LUser = TryCast(u, User.LUser)
+                    If img Is Nothing AndAlso lu IsNot Nothing AndAlso Not String.IsNullOrEmpty(lu.PhotoKey) Then
+                        img = ImageFromFile(Path.Combine(If(isBigPhoto, PROFILE_BIG_PATH, PROFILE_PATH), lu.PhotoKey))
+                    End If
+                End If
+                If img Is Nothing Then img = HtmlHelper.GetLetterImage(displayName)
+                If isGray AndAlso status = User.UserStatus.Offline Then img = ToGray(img)
+                If isRound AndAlso radius > 0 Then img = RoundCorners(img, radius)
+                Return img
+            Catch ex As Exception
+                LogData(ex)
+                Return Nothing
+            End Try
+        End Function
+
+        ''' <summary>The photo saved under the key (PROFILE_PATH), else the initials of the user.</summary>
+        Public Function GetUserPhotofromkey(photoKey As String, userID As Long) As Image
+            Dim img As Image = Nothing
+            If Not String.IsNullOrEmpty(photoKey) Then img = ImageFromFile(Path.Combine(PROFILE_PATH, photoKey))
+            If img Is Nothing Then
+                Dim u As User.UserInfo = User.UserCollection.GetUser(userID)
+                img = HtmlHelper.GetLetterImage(If(u Is Nothing, "", u.Name))
+            End If
+            Return img
+        End Function
+
+        Private Function ToGray(img As Image) As Image
+            Dim bmp As New Bitmap(img.Width, img.Height)
+            Using g As Graphics = Graphics.FromImage(bmp), ia As New ImageAttributes()
+                ia.SetColorMatrix(New ColorMatrix(New Single()() {
+                    New Single() {0.3F, 0.3F, 0.3F, 0, 0}, New Single() {0.59F, 0.59F, 0.59F, 0, 0}, New Single() {0.11F, 0.11F, 0.11F, 0, 0},
+                    New Single() {0, 0, 0, 1, 0}, New Single() {0, 0, 0, 0, 1}}))
+                g.DrawImage(img, New Rectangle(0, 0, img.Width, img.Height), 0, 0, img.Width, img.Height, GraphicsUnit.Pixel, ia)
+            End Using
+            Return bmp
+        End Function
+
+        Private Function RoundCorners(img As Image, radius As Integer) As Image
+            Dim bmp As New Bitmap(img.Width, img.Height)
+            Using g As Graphics = Graphics.FromImage(bmp), gp As New GraphicsPath()
+                Dim d As Integer = Math.Min(radius * 2, Math.Min(img.Width, img.Height))
+                gp.AddArc(0, 0, d, d, 180, 90)
+                gp.AddArc(img.Width - d - 1, 0, d, d, 270, 90)
+                gp.AddArc(img.Width - d - 1, img.Height - d - 1, d, d, 0, 90)
+                gp.AddArc(0, img.Height - d - 1, d, d, 90, 90)
+                gp.CloseFigure()
+                g.SmoothingMode = SmoothingMode.AntiAlias
+                g.SetClip(gp)
+                g.DrawImage(img, 0, 0, img.Width, img.Height)
+            End Using
+            Return bmp
+        End Function
+
+        ''' <summary>True when the user has been idle (IDLECOUNT, in seconds) for the idle time set (IDLE_MIN minutes).</summary>
+        Public Function IsUserIdle() As Boolean
+            Dim minutes As Integer
+            Return Integer.TryParse(IDLE_MIN, minutes) AndAlso minutes > 0 AndAlso IDLECOUNT >= minutes * 60
+        End Function
+
+        ''' <summary>The show value of a presence from its text ("away", "dnd", ...); an unknown text throws.</summary>
+        Public Function ToShowType(value As String) As Packet.protocol.client.ShowType
+            Return CType([Enum].Parse(GetType(Packet.protocol.client.ShowType), value.Trim(), True), Packet.protocol.client.ShowType)
+        End Function
+
+        Public Function Is_Above_1_8_1_Server() As Boolean
+            Return IsLatestServer(New Version(1, 8, 1))
+        End Function
+
+        Public Function Is_Above_2_0_17_Server() As Boolean
+            Return IsLatestServer(New Version(2, 0, 17))
+        End Function
+
+        Public Function Is_Above_3_0_2_Server() As Boolean
+            Return IsLatestServer(New Version(3, 0, 2))
+        End Function
+
+#End Region
+
+#Region "Screen and system"
+
+        Public Function SystemVirtualScreenWidth() As Integer
+            Return SystemInformation.VirtualScreen.Width
+        End Function
+
+        Public Function SystemVirtualScreenHeight() As Integer
+            Return SystemInformation.VirtualScreen.Height
+        End Function
+
+        ''' <summary>Opens the address in the system's browser.</summary>
+        Public Sub OpenURL(url As String)
+            Try
+                If String.IsNullOrEmpty(url) Then Exit Sub
+                Process.Start(New ProcessStartInfo(url) With {.UseShellExecute = True})
+            Catch ex As Exception
+                LogData(url, ex)
+            End Try
+        End Sub
+
+        ''' <summary>Zip entry names in the system's code page, so received archives keep their non-English file names.</summary>
+        Public Sub SetICSharpCodeDefaultCodePage()
+            Try
+                ICSharpCode.SharpZipLib.Zip.ZipStrings.CodePage = Text.Encoding.Default.CodePage
+            Catch ex As Exception
+                LogData(ex)
             End Try
         End Sub
 
@@ -922,15 +1141,42 @@ Namespace Common
 
 #Region "Text"
 
+        ''' <summary>
+        ''' The emoji characters of a message as emoji pictures (EMOJIIMGPATH\(code points in hex, "-" joined).png, the
+        ''' emojione naming); text and tags are left as they are.
+        ''' </summary>
+        Public Function ReplaceEmojiSymbolToImage(text As String) As String
+            If String.IsNullOrEmpty(text) Then Return text
+            Dim folder As String = String.Empty
+            Try
+                If Not String.IsNullOrEmpty(EMOJIIMGPATH) Then folder = New Uri(EMOJIIMGPATH).AbsoluteUri.TrimEnd("/"c)
+            Catch ex As Exception
+                LogData(ex)
+            End Try
+            Return _emoji.Replace(text,
+                Function(m)
+                    Dim codes As New List(Of String)
+                    Dim i As Integer = 0
+                    While i < m.Value.Length
+                        Dim cp As Integer = Char.ConvertToUtf32(m.Value, i)
+                        If cp <> &HFE0F Then codes.Add(cp.ToString("x"))
+                        i += If(Char.IsSurrogatePair(m.Value, i), 2, 1)
+                    End While
+                    Return String.Format("<img class=""emojione"" alt=""{0}"" src=""{1}/{2}.png"" />", m.Value, folder, String.Join("-", codes))
+                End Function)
+        End Function
+
+        Private ReadOnly _emoji As New Regex("(?:[\uD83C-\uD83E][\uDC00-\uDFFF]|[\u2600-\u27BF])(?:\uFE0F)?(?:\u200D(?:[\uD83C-\uD83E][\uDC00-\uDFFF]|[\u2600-\u27BF])(?:\uFE0F)?)*")
+
         ''' <summary>True when the text is a task message (it starts with the task mark the task plug-in sends).</summary>
         Public Function IsTaskMsg(msg As String) As Boolean
             Return Not String.IsNullOrEmpty(msg) AndAlso msg.TrimStart().StartsWith("#task", StringComparison.OrdinalIgnoreCase)
         End Function
 
-        ''' <summary>True when text holds word as a whole word (case as given by ignoreCase).</summary>
-        Public Function Contains(text As String, word As String, Optional ignoreCase As Boolean = True) As Boolean
-            If String.IsNullOrEmpty(text) OrElse String.IsNullOrEmpty(word) Then Return False
-            Return Regex.IsMatch(text, "(?<!\w)" & Regex.Escape(word) & "(?!\w)", If(ignoreCase, RegexOptions.IgnoreCase, RegexOptions.None))
+        ''' <summary>True when text holds value (compared as comparison says), e.g. a message naming the user.</summary>
+        Public Function Contains(text As String, value As String, comparison As StringComparison) As Boolean
+            If String.IsNullOrEmpty(text) OrElse String.IsNullOrEmpty(value) Then Return False
+            Return text.IndexOf(value, comparison) >= 0
         End Function
 
         ''' <summary>Collapses runs of spaces and tabs into one space and trims each line.</summary>
@@ -940,20 +1186,26 @@ Namespace Common
             Return String.Join(vbCrLf, lines.Select(Function(l) Regex.Replace(l, "[ \t]+", " ").Trim()))
         End Function
 
-        ''' <summary>"rtl" when the text is right-to-left (all of it when isFullRTL, else its first letter), otherwise "ltr".</summary>
-        Public Function CheckRTL(text As String, isFullRTL As Boolean) As String
-            If String.IsNullOrEmpty(text) Then Return "ltr"
+        ''' <summary>The direction a text box takes for its text: right-to-left when the text is (all of it when isFullRTL, else its first letter).</summary>
+        Public Function CheckRTL(text As String, isFullRTL As Boolean) As RightToLeft
+            If String.IsNullOrEmpty(text) Then Return RightToLeft.No
             Dim letters As String = Regex.Replace(text, "[\W\d_]", "")
-            If letters.Length = 0 Then Return "ltr"
-            If isFullRTL Then Return If(Regex.IsMatch(letters, "^[\u0590-\u08FF\uFB1D-\uFDFF\uFE70-\uFEFF]+$"), "rtl", "ltr")
-            Return If(OMCommon.Func.IsRTL(letters.Substring(0, 1)), "rtl", "ltr")
+            If letters.Length = 0 Then Return RightToLeft.No
+            If isFullRTL Then Return If(Regex.IsMatch(letters, "^[\u0590-\u08FF\uFB1D-\uFDFF\uFE70-\uFEFF]+$"), RightToLeft.Yes, RightToLeft.No)
+            Return If(OMCommon.Func.IsRTL(letters.Substring(0, 1)), RightToLeft.Yes, RightToLeft.No)
         End Function
 
-        ''' <summary>True when a message's font style is the default one (normal weight, style and decoration).</summary>
+        ''' <summary>
+        ''' True when a message's text format ("family|size|colour|flags", flags B, I, U, R) is the default one: Segoe UI,
+        ''' size 10, the theme's text colour (empty) and no flags. Such a format is not sent.
+        ''' </summary>
         Public Function IsDefaultFontStyle(style As String) As Boolean
             If String.IsNullOrEmpty(style) Then Return True
-            Dim s As String = style.ToLower().Replace(" ", "")
-            Return Not (s.Contains("bold") OrElse s.Contains("italic") OrElse s.Contains("underline") OrElse s.Contains("color:") OrElse s.Contains("font-family") OrElse s.Contains("font-size"))
+            Dim parts As String() = style.Split("|"c)
+            Dim part As Func(Of Integer, String) = Function(i) If(i < parts.Length, parts(i).Trim(), "")
+            Return (part(0) = "" OrElse part(0).Equals("Segoe UI", StringComparison.OrdinalIgnoreCase)) AndAlso
+                   (part(1) = "" OrElse part(1) = "10") AndAlso
+                   Template.ConvertTemplateForeColor(part(2)) = "" AndAlso part(3) = ""
         End Function
 
         ''' <summary>The filter_type a gallery history request carries.</summary>

@@ -34,7 +34,7 @@ Namespace Common
             ShowInTaskbar = False
         End Sub
 
-        ''' <summary>Fills the list, checking the names chosen before.</summary>
+        ''' <summary>Fills the list, checking the names chosen so far.</summary>
         Protected Sub LoadUsers(users As IEnumerable(Of UserInfo))
             lstUsers.BeginUpdate()
             lstUsers.Items.Clear()
@@ -44,9 +44,19 @@ Namespace Common
             lstUsers.EndUpdate()
         End Sub
 
+        ''' <summary>Keeps the choice while the list is narrowed and refilled.</summary>
+        Private Sub lstUsers_ItemCheck(sender As Object, e As ItemCheckEventArgs) Handles lstUsers.ItemCheck
+            Dim name As String = DirectCast(lstUsers.Items(e.Index), UserInfo).Name
+            If e.NewValue = CheckState.Checked Then
+                If Not _selectedNames.Contains(name) Then _selectedNames.Add(name)
+            Else
+                _selectedNames.Remove(name)
+            End If
+        End Sub
+
         Private Sub btnOK_Click(sender As Object, e As EventArgs) Handles btnOK.Click
             Try
-                Dim chosen As List(Of UserInfo) = lstUsers.CheckedItems.Cast(Of UserInfo)().ToList()
+                Dim chosen As List(Of UserInfo) = UserServices.GetUserList().Where(Function(u) _selectedNames.Contains(u.Name)).ToList()
                 _accepted = True
                 RaiseEvent OnSelectedUsers(Me, String.Join(";", chosen.Select(Function(u) u.Name)), String.Join(";", chosen.Select(Function(u) u.Key)))
             Catch ex As Exception

@@ -18,12 +18,19 @@ Namespace Common
             Controls.Add(_tbox)
             _lblWaterMark.BringToFront()
             AddHandler _tbox.TextChanged, Sub(s, e)
-                                              _lblWaterMark.Visible = _tbox.TextLength = 0
+                                              _lblWaterMark.Visible = _tbox.TextLength = 0 AndAlso Not _tbox.Focused
                                               OnTextChanged(e)
                                           End Sub
             AddHandler _lblWaterMark.Click, Sub() _tbox.Focus()
-            AddHandler _tbox.GotFocus, Sub() Invalidate()
-            AddHandler _tbox.LostFocus, Sub() Invalidate()
+            ' The watermark steps aside while the box has the focus, so the caret shows.
+            AddHandler _tbox.GotFocus, Sub()
+                                           _lblWaterMark.Visible = False
+                                           Invalidate()
+                                       End Sub
+            AddHandler _tbox.LostFocus, Sub()
+                                            _lblWaterMark.Visible = _tbox.TextLength = 0
+                                            Invalidate()
+                                        End Sub
         End Sub
 
         Public ReadOnly Property TBox As TextBox

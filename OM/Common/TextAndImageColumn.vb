@@ -23,7 +23,7 @@ Namespace Common
             End If
         End Sub
 
-        Public ReadOnly Property CellType As TextAndImageType
+        Friend ReadOnly Property CellType As TextAndImageType
             Get
                 Return _cellType
             End Get

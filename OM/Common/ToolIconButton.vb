@@ -146,6 +146,11 @@ Public Class ToolIconButton
 
 #End Region
 
+    ''' <summary>Redraws in the theme's current colours (they are read while painting).</summary>
+    Public Sub ApplyTheme()
+        Invalidate()
+    End Sub
+
     Public Sub New()
         Me.Size = New System.Drawing.Size([BUTTON_SIZE], [BUTTON_SIZE])
         Me.Cursor = System.Windows.Forms.Cursors.Hand

@@ -119,8 +119,8 @@ Namespace OMDB
             End SyncLock
         End Sub
 
-        Public Sub SetServerVersion(version As String)
-            SaveSettingstoDB("ServerVersion", version)
+        Public Sub SetServerVersion(version As Version)
+            SaveSettingstoDB("ServerVersion", If(version Is Nothing, "", version.ToString()))
         End Sub
 
         Public Sub ClearSyncMessageIDs()
@@ -594,6 +594,15 @@ Namespace OMDB
 
         Public Sub DeleteHideUserGroup()
             _db.Execute("DELETE FROM HideUserGroup")
+        End Sub
+
+        ''' <summary>Removes one hidden user (userId), or with userId 0 the hidden group groupName.</summary>
+        Public Sub RemoveHideUserGroup(userId As Long, Optional groupName As String = "")
+            If userId = 0 Then
+                _db.Execute("DELETE FROM HideUserGroup WHERE UserID=0 AND GroupName=@p0", groupName)
+            Else
+                _db.Execute("DELETE FROM HideUserGroup WHERE UserID=@p0", userId)
+            End If
         End Sub
 
 #End Region

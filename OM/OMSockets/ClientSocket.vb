@@ -17,7 +17,7 @@ Namespace OMSockets
         Public Event ErrorConnection(s As Object, e As EventArgs)
         Public Event Disconnected(s As Object, e As EventArgs)
 
-        Public Property Authenticated As Boolean
+
 
         Private _client As TcpClient
         Private _stream As Stream

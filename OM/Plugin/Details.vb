@@ -19,11 +19,8 @@ Namespace Plugin
         Public Event EnablePanelForDragDrop(enable As Boolean)
         Public Event SetMoveTabNotification(className As String, newTabCount As Integer, containsMoreTab As Boolean, containsNewTab As Boolean)
 
-        Protected _pluginHost As IPluginHost
-        Protected _pluginList As List
+        Private _pluginHost As IPluginHost
         Protected _defaultView As Boolean
-        Protected _filePath As String
-        Protected _userKey As String
         Private _lastState As FormWindowState = FormWindowState.Normal
 
         Public Property Key As String
@@ -31,6 +28,8 @@ Namespace Plugin
         Public Property IsPopupView As Boolean
         Public Property TabImage As Image
         Public Property TabImageName As String
+        ''' <summary>Kind of screen ("Chat", "GChat", "ChatRoom") the host picks the tab's icon by.</summary>
+        Public Property ImageKey As String
         Public Property TaskbarNotification As Boolean
         Public Property CreatedDate As Date = Now
         Public Property BodyHeight As Integer
@@ -48,30 +47,14 @@ Namespace Plugin
         End Sub
 
         ''' <summary>
-        ''' Called by the host each time it places the form, before it is shown.
+        ''' Called by the host each time it places the form, before it is shown; raises Initiate.
+        ''' The list, file path and user key are the host's context for forms that need them.
         ''' </summary>
         Public Sub Init(pluginHost As IPluginHost, pluginList As List, defaultView As Boolean, filePath As String, userKey As String)
             Try
                 _pluginHost = pluginHost
-                _pluginList = pluginList
                 _defaultView = defaultView
-                _filePath = filePath
-                _userKey = userKey
                 RaiseEvent Initiate()
-            Catch ex As Exception
-                LogData(ex)
-            End Try
-        End Sub
-
-        ''' <summary>
-        ''' A tab shows no title bar; a popup shows it with the given title.
-        ''' </summary>
-        Public Sub ShowBorder(isDefaultView As Boolean, title As String)
-            Try
-                pnlTitlebar.Visible = Not isDefaultView
-                Padding = If(isDefaultView, New Padding(0), New Padding(1))
-                lblTitle.Text = title
-                Text = title
             Catch ex As Exception
                 LogData(ex)
             End Try

@@ -13,7 +13,6 @@ Namespace Plugin
 
         Protected _pluginHost As IPluginHost
         Protected _defaultView As Boolean
-        Protected _filePath As String
 
         Public Property PluginName As String
         Public Shadows Property Icon As Image
@@ -31,7 +30,6 @@ Namespace Plugin
         Public Sub Init(pluginHost As IPluginHost, defaultView As Boolean, filePath As String)
             _pluginHost = pluginHost
             _defaultView = defaultView
-            _filePath = filePath
         End Sub
 
         Public Sub RaiseEvent_FocusList()

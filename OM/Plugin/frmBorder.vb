@@ -102,6 +102,21 @@ Namespace Plugin
             End Try
         End Sub
 
+        ''' <summary>
+        ''' In the default (tabbed) view the form sits in the host without title bar or frame; as a
+        ''' window of its own it shows both, with the given title.
+        ''' </summary>
+        Public Sub ShowBorder(defaultView As Boolean, title As String)
+            Try
+                pnlTitlebar.Visible = Not defaultView
+                Padding = If(defaultView, New Padding(0), New Padding(1))
+                lblTitle.Text = title
+                Text = title
+            Catch ex As Exception
+                LogData(ex)
+            End Try
+        End Sub
+
         Public Sub HideMinMaxButton()
             lblMin.Visible = False
             lblMax.Visible = False

@@ -1,10 +1,9 @@
 Namespace User
     ''' <summary>
-    ''' One member of a chat room.
+    ''' One member of a chat room: the member's server user id and display name.
     ''' </summary>
     Public Class ChatRoomUserInfo
-        Public Property ChatRoomID As Long
-        Public Property UserID As Long
+        Public Property ServerUserID As Long
         Public Property UserDisplayName As String
     End Class
 End Namespace

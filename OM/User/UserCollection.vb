@@ -1,6 +1,6 @@
 Namespace User
     ''' <summary>
-    ''' The client's user list, keyed by user id. Hidden users are kept but left out of GetUsers.
+    ''' The client's live user list, keyed by user id. Hidden users are kept but left out of GetUsers.
     ''' </summary>
     Public NotInheritable Class UserCollection
 

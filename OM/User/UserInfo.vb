@@ -16,5 +16,26 @@ Namespace User
         Public Property IsTerminalClient As Boolean
         Public Property IsHidden As Boolean
         Public Property IsFilterUser As Boolean
+        Public Property PersonalMessage As String
+        Public Property PinMessage As String
+        Public Property PhotoKey As String
+        Public Property PhotoLetterKey As String
+        Public Property Phone As String
+        Public Property Email As String
+        ''' <summary>The device the user is active on.</summary>
+        Public Property ActiveDevice As String
+        ''' <summary>The last status line the server sent (time^text).</summary>
+        Public Overridable Property Status As String
+
+        ''' <summary>The bare address (id@server) of JKey, as lists of users in messages carry it.</summary>
+        Public ReadOnly Property JID As String
+            Get
+                Return If(JKey Is Nothing, String.Empty, JKey.Bare)
+            End Get
+        End Property
+
+        Public Function GetName() As String
+            Return Name
+        End Function
     End Class
 End Namespace

@@ -37,6 +37,11 @@ Namespace User
         DENY
         UnKnown
         Logoff
+        DisConnected
+        NotActivate
+        Block
+        ND
+        [Set]
         Inactive
         Unavailable
         M

@@ -238,9 +238,36 @@ Public Class ChatServer
         Return New List(Of Long)
     End Function
 
+    ''' <summary>The rooms of the database the user belongs to.</summary>
+    Public Function RoomsOf(u As User) As List(Of ChatRoom)
+        Return Db(Function(r) r.GetChatRoomList(u.CompanyID).Select(Function(c) r.GetChatRoomByRoomID(c.ChatRoomID)).
+                      Where(Function(c) c.ChatRoomUserList IsNot Nothing AndAlso c.ChatRoomUserList.Any(Function(m) m.UserID = u.UserID)).ToList())
+    End Function
+
+    ''' <summary>A room's name and members by role (O owners, A admins, M members) as the muc#owner form the client reads.</summary>
+    Public Function RoomConfigIq(room As ChatRoom, toJid As String) As IQ
+        Dim iq As New IQ(IqType.set) With {.From = New Jid(room.RoomKey), .To = New Jid(toJid)}
+        If room.UpdatedDate.HasValue Then iq.SetAttribute("dt", OM.Packet.util.Time.ISO_8601Date(room.UpdatedDate.Value))
+        Dim form As New x.Data With {.Type = x.XDataFormType.submit}
+        Dim name As New x.Field With {.Var = "muc#roomconfig_roomname"}
+        name.AddValue(room.RoomName)
+        form.AddField(name)
+        For Each kv In {New KeyValuePair(Of String, String)("O", "muc#roomconfig_roomowners"), New KeyValuePair(Of String, String)("A", "muc#roomconfig_roomadmins"), New KeyValuePair(Of String, String)("M", "muc#roomconfig_roommembers")}
+            Dim f As New x.Field With {.Var = kv.Value}
+            For Each m In room.ChatRoomUserList.Where(Function(cu) cu.Role = kv.Key AndAlso cu.UserID.HasValue)
+                f.AddValue(If(String.IsNullOrEmpty(m.UserKey) OrElse m.UserKey.EndsWith("@ "), m.UserID & "@" & Domain, m.UserKey))
+            Next
+            form.AddField(f)
+        Next
+        Dim q As New Element("query", "http://jabber.org/protocol/muc#owner")
+        q.AddChild(form)
+        iq.Query = q
+        Return iq
+    End Function
+
     ''' <summary>Delivers to every session of the user, or stores it for the next sign-in; True when delivered now.</summary>
-    Public Function Deliver(userID As Long, el As Element) As Boolean
-        Dim targets = SessionsOf(userID)
+    Public Function Deliver(userID As Long, el As Element, Optional except As ClientSession = Nothing) As Boolean
+        Dim targets = SessionsOf(userID).Where(Function(s) s IsNot except).ToList()
         For Each s In targets
             s.Send(el)
         Next

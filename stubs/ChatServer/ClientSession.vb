@@ -54,7 +54,11 @@ Public Class ClientSession
             ' the client went away
         End Try
         Close()
-        If User IsNot Nothing Then _server.RemoveSession(Me)
+        Try
+            If User IsNot Nothing Then _server.RemoveSession(Me)
+        Catch ex As Exception
+            _server.Log("Session end: " & ex.Message)
+        End Try
     End Sub
 
     Public Sub Send(el As Element)
@@ -319,6 +323,23 @@ Public Class ClientSession
         Dim ev = msg.XEvent
         If ChatServer.IsRoom(msg.To) Then
             Dim room = msg.To.BareJid
+            Dim invites = msg.SelectElements("x").SelectMany(Function(xx) xx.SelectElements(Of Invite)()).ToList()
+            If invites.Count > 0 Then
+                ' a mediated invitation: the invitee joins the group chat and gets the invitation from the room
+                _server.JoinAdhocRoom(room.Bare, User.UserID)
+                For Each inv In invites
+                    Dim invitee = ChatServer.UserIdOf(inv.To)
+                    _server.JoinAdhocRoom(room.Bare, invitee)
+                    Dim fwd = DirectCast(StreamParser.ParseElement(msg.ToString()), Message)
+                    fwd.To = inv.To
+                    fwd.From = room
+                    For Each i2 In fwd.SelectElements("x").SelectMany(Function(xx) xx.SelectElements(Of Invite)())
+                        i2.From = New Jid(FullJid)
+                    Next
+                    _server.Deliver(invitee, fwd)
+                Next
+                Return
+            End If
             Dim members = _server.RoomMembers(room)
             If Not members.Contains(User.UserID) Then
                 Dim err = StreamParser.ParseElement(msg.ToString())
@@ -344,7 +365,8 @@ Public Class ClientSession
             Send(err)
             Return
         End If
-        Dim delivered = _server.Deliver(target, msg)
+        ' to himself: to his other devices only
+        Dim delivered = _server.Deliver(target, msg, Me)
         PluginRequests.LogChat(_server, User, msg)
         ' a requested server receipt: delivered now, or kept for later
         If ev IsNot Nothing AndAlso msg.Id IsNot Nothing AndAlso (ev.ServerDelivered OrElse ev.Offline) Then
@@ -390,6 +412,9 @@ Public Class ClientSession
             For Each p In _server.OnlinePresences(Me)
                 Send(p)
             Next
+            For Each room In _server.RoomsOf(User)
+                Send(_server.RoomConfigIq(room, FullJid))
+            Next
         End If
     End Sub
 
@@ -417,7 +442,9 @@ Public Class ClientSession
             Dim id = If(iq.To Is Nothing, User.UserID, ChatServer.UserIdOf(iq.To))
             Dim u = _server.Db(Function(r) r.GetUser(id))
             If u Is Nothing Then
-                ReplyError(iq, 404, "No such user.")
+                Dim notFound As New VcardIq(IqType.result) With {.Id = iq.Id, .To = New Jid(FullJid), .From = iq.To}
+                notFound.SetAttribute("err", "1")
+                Send(notFound)
                 Return
             End If
             Dim reply As New VcardIq(IqType.result) With {.Id = iq.Id, .To = New Jid(FullJid), .From = New Jid(_server.KeyOf(u))}
@@ -429,6 +456,16 @@ Public Class ClientSession
             For Each kv In fields
                 If filter Is Nothing OrElse filter.ChildNodes.Count = 0 OrElse filter.HasTag(kv.Key) Then reply.Vcard.SetTag(kv.Key, If(kv.Value, ""))
             Next
+            ' the photo as ServerManager stores it: Client\Profile\Photos\<company>\<key>.jpg
+            If u.UserPhoto IsNot Nothing AndAlso (filter Is Nothing OrElse filter.ChildNodes.Count = 0 OrElse filter.HasTag("PHOTO")) Then
+                Dim file = Path.Combine(_server.DataDir, "Client", "Profile", "Photos", u.CompanyID.ToString(), u.UserPhoto.PhotoKey & ".jpg")
+                If IO.File.Exists(file) Then
+                    Dim photo As New OM.Packet.protocol.iq.Photo()
+                    photo.SetTag("TYPE", "image/jpeg")
+                    photo.SetTag("BINVAL", Convert.ToBase64String(IO.File.ReadAllBytes(file)))
+                    reply.Vcard.Photo = photo
+                End If
+            End If
             Send(reply)
             Return
         End If

@@ -3,15 +3,15 @@ Imports System.IO
 Imports System.Xml
 
 ''' <summary>
-''' Start: ChatServer.exe [--dir folder] [--port n] [--apiport n] [--csport n] [--domain name].
+''' Start: ChatServer.exe [--dir folder] [--port n] [--apiport n] [--csport n] [--udpport n] [--domain name].
 ''' The folder is ServerManager's (its ConfigOpt.xml and OMLS.db3); ports default to ConfigOpt's ApplicationPort (14121)
-''' and WebAPIPort (14125), and 14127 for ServerManager's admin channel.
+''' and WebAPIPort (14125), 14127 for ServerManager's admin channel and 14129 (UDP) for the clients' discovery.
 ''' </summary>
 Module Program
 
     Function Main(args As String()) As Integer
         Dim dir As String = AppDomain.CurrentDomain.BaseDirectory
-        Dim port As Integer = -1, apiPort As Integer = -1, csPort As Integer = 14127
+        Dim port As Integer = -1, apiPort As Integer = -1, csPort As Integer = 14127, udpPort As Integer = 14129
         Dim domain As String = ""
         For i = 0 To args.Length - 2
             Select Case args(i)
@@ -19,6 +19,7 @@ Module Program
                 Case "--port" : port = CInt(args(i + 1))
                 Case "--apiport" : apiPort = CInt(args(i + 1))
                 Case "--csport" : csPort = CInt(args(i + 1))
+                Case "--udpport" : udpPort = CInt(args(i + 1))
                 Case "--domain" : domain = args(i + 1)
             End Select
         Next
@@ -36,6 +37,8 @@ Module Program
         admin.Start(csPort)
         Dim api As New WebApi(server)
         api.Start(apiPort)
+        Dim discovery As New Discovery(server)
+        discovery.Start(udpPort)
         Console.WriteLine("Chat server on 127.0.0.1:{0}, web API on {1}, admin channel on {2}, data in {3}", server.Port, apiPort, admin.Port, dir)
         ' Runs until stdin closes or "quit" is typed.
         Do
@@ -46,6 +49,7 @@ Module Program
                 Exit Do
             End If
         Loop
+        discovery.Stop()
         api.Stop()
         admin.Stop()
         server.Stop()

@@ -6,7 +6,7 @@ Imports System.Threading
 Imports System.Web.Script.Serialization
 Imports OM.Packet.protocol.iq
 
-''' <summary>Signs ServerManager in (an admin's login or an API key's name and key) and carries out its change notices by pushing them to the signed-in clients.</summary>
+''' <summary>Signs ServerManager in (no credentials from this machine, an admin's login, or an API key's name and key) and carries out its change notices by pushing them to the signed-in clients.</summary>
 Public Class WebApi
 
     Private ReadOnly _server As ChatServer
@@ -64,7 +64,8 @@ Public Class WebApi
                     End SyncLock
                     If status = 200 Then
                         Dim q = ctx.Request.QueryString
-                        body = _json.Serialize(ManagerRequest(q("type"), q("arg1"), q("arg2"), q("arg3")))
+                        ' Json.NET keeps "<" and ">" as they are; ServerManager splits the status on "<D>".
+                        body = Newtonsoft.Json.JsonConvert.SerializeObject(ManagerRequest(q("type"), q("arg1"), q("arg2"), q("arg3")))
                     End If
                 Case Else
                     status = 404
@@ -89,7 +90,12 @@ Public Class WebApi
         Dim pass = CStr(If(cred.ContainsKey("Password"), cred("Password"), ""))
         Dim result As New Dictionary(Of String, Object) From {{"Successeded", False}}
         Dim u = _server.Db(Function(r) r.GetUserByLoginName(name))
-        If u IsNot Nothing AndAlso u.Active AndAlso (u.Role = "A" OrElse u.Role = "M") AndAlso u.Password = _server.Db(Function(r) r.SaltMd5AddSecret(pass)) Then
+        If name = "" AndAlso pass = "" Then
+            ' ServerManager on this machine signs in without credentials (the API listens on loopback only)
+            Dim companyID As Long = 0
+            Dim company = _server.Db(Function(r) r.GetDefaultCompany(companyID))
+            If company IsNot Nothing Then result = NewToken(company.CompanyID, "Server Manager", "A")
+        ElseIf u IsNot Nothing AndAlso u.Active AndAlso (u.Role = "A" OrElse u.Role = "M") AndAlso u.Password = _server.Db(Function(r) r.SaltMd5AddSecret(pass)) Then
             result = NewToken(u.CompanyID, u.DisplayName, u.Role)
         Else
             Dim companyID As Long = 0
@@ -145,17 +151,22 @@ Public Class WebApi
                 _server.PushRoster(users.Select(Function(u) New KeyValuePair(Of Long, RosterItem)(u.UserID, _server.RosterItemOf(u))).ToList())
                 Return "1"
             Case "chatroomupdate", "chatroomdelete"
-                ' members get the room's presence; removed users (arg3, comma-separated keys) and, on delete, everyone get it unavailable
+                ' members get the room's form again; removed users (arg3, comma-separated keys; on delete all members) get its presence unavailable
                 Dim room As New Jid(If(arg2, ""))
                 Dim removed = If(arg3, "").Split(","c).Where(Function(k) k.Trim() <> "").Select(Function(k) ChatServer.UserIdOf(New Jid(k))).ToList()
                 Dim members = If(type = "chatroomdelete", New List(Of Long), _server.RoomMembers(room))
-                For Each id In members.Union(removed)
-                    Dim pres As New Presence With {.From = room.BareJid}
+                Dim dbRoom = _server.Db(Function(r) r.GetChatRoomByRoomKey(room.Bare))
+                If dbRoom IsNot Nothing AndAlso type = "chatroomupdate" Then
+                    For Each id In members
+                        For Each s In _server.SessionsOf(id)
+                            s.Send(_server.RoomConfigIq(dbRoom, s.FullJid))
+                        Next
+                    Next
+                End If
+                For Each id In removed
+                    Dim pres As New Presence With {.From = room.BareJid, .Type = PresenceType.unavailable}
                     Dim x As New Element("x", "http://jabber.org/protocol/muc#user")
-                    If type = "chatroomdelete" OrElse Not members.Contains(id) Then
-                        pres.Type = PresenceType.unavailable
-                        If type = "chatroomdelete" Then x.AddChild(New Element("destroy"))
-                    End If
+                    If type = "chatroomdelete" Then x.AddChild(New Element("destroy"))
                     pres.AddChild(x)
                     pres.SetAttribute("chatroom", "1")
                     For Each s In _server.SessionsOf(id)
@@ -171,6 +182,12 @@ Public Class WebApi
                     m.SetAttribute("mt", "5")
                     m.SetAttribute("cmd", "53")
                     s.Send(m)
+                Next
+                Return "1"
+            Case "userinfo"
+                ' each client answers a vCard get with its user and machine details, which go on to the admin channel
+                For Each s In _server.Sessions()
+                    s.Send(New VcardIq(IqType.get) With {.From = New Jid(_server.Domain), .To = New Jid(s.FullJid)})
                 Next
                 Return "1"
             Case "clientsettings"

@@ -263,7 +263,11 @@ Module Program
         Dim ev = PeerParams(peer)
         ev("pin") = l.Pin
         ev("candidates") = New JArray(l.Candidate)
-        RaiseAgentEvent(_prefix & ".candidates", ev)
+        ' Gathering ends after the reply on the real agent, once the caller holds its call.
+        ThreadPool.QueueUserWorkItem(Sub()
+                                         Thread.Sleep(300)
+                                         RaiseAgentEvent(_prefix & ".candidates", ev)
+                                     End Sub)
         Return New JObject(New JProperty("pin", l.Pin), New JProperty("fingerprint", l.Fingerprint), New JProperty("candidates", New JArray(l.Candidate)))
     End Function
 

@@ -18,6 +18,13 @@ Public Class UserTests
     End Sub
 
     <Fact>
+    Public Sub StatusTextSpellsTheStatusNameInWords()
+        Assert.Equal("Do Not Disturb", UserStatus.DoNotDisturb.ToFullString())
+        Assert.Equal("Online Mobile", UserStatus.Online_Mobile.ToFullString())
+        Assert.Equal("Offline", UserStatusText.ToFullString(UserStatus.Offline))
+    End Sub
+
+    <Fact>
     Public Sub GroupCollectionLeavesCustomGroupsOutOfDepartments()
         GroupCollection.Add("Sales-T", New GroupInfo With {.Groupname = "Sales-T"})
         GroupCollection.Add("Friends-T", New GroupInfo With {.Groupname = "Friends-T", .IsCustomGroup = True})

@@ -46,7 +46,7 @@ Public Class AIChatTests
         provider.SendMessage(CStr(3), "how are the builds today")
         Assert.True(c.Done.WaitOne(15000))
         Assert.Equal("53", c.Chunks(0).type)
-        Assert.True(c.Chunks.Count(Function(x) x.type = "3" AndAlso x.s AndAlso Not x.d) > 3)
+        Assert.True(c.Chunks.Where(Function(x) x.type = "3" AndAlso x.s AndAlso Not x.d).Count() > 3)
         Assert.Contains("""how are the builds today""", c.Text())
         Assert.Contains("Answer briefly", c.Text())
     End Sub

@@ -1,24 +1,23 @@
 Imports System.Net
 Imports System.Net.Sockets
 
-''' <summary>Starts the AI service stand-in on a free port for the tests of a class.</summary>
-Public Class AIServiceFixture
+''' <summary>Starts a stand-in program from the test folder on a free port; it prints a line once it listens.</summary>
+Public MustInherit Class StandInFixture
     Implements IDisposable
 
-    Public ReadOnly Url As String
+    Public ReadOnly Port As Integer
     Private ReadOnly _process As Process
 
-    Public Sub New()
+    Protected Sub New(exeName As String)
         Dim probe As New TcpListener(IPAddress.Loopback, 0)
         probe.Start()
-        Dim port = CType(probe.LocalEndpoint, IPEndPoint).Port
+        Port = CType(probe.LocalEndpoint, IPEndPoint).Port
         probe.Stop()
-        Url = "http://127.0.0.1:" & port
-        Dim exe = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "AIService.exe")
-        Dim psi As New ProcessStartInfo(If(Type.GetType("Mono.Runtime") IsNot Nothing, "mono", exe), If(Type.GetType("Mono.Runtime") IsNot Nothing, """" & exe & """ " & port, CStr(port))) With {
+        Dim exe = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, exeName)
+        Dim onMono = Type.GetType("Mono.Runtime") IsNot Nothing
+        Dim psi As New ProcessStartInfo(If(onMono, "mono", exe), If(onMono, """" & exe & """ ", "") & Port) With {
             .UseShellExecute = False, .RedirectStandardOutput = True, .CreateNoWindow = True}
         _process = Process.Start(psi)
-        ' The stand-in prints one line once it listens.
         _process.StandardOutput.ReadLine()
     End Sub
 
@@ -27,5 +26,21 @@ Public Class AIServiceFixture
             _process.Kill()
         Catch
         End Try
+    End Sub
+End Class
+
+Public Class AIServiceFixture
+    Inherits StandInFixture
+    Public ReadOnly Url As String
+    Public Sub New()
+        MyBase.New("AIService.exe")
+        Url = "http://127.0.0.1:" & Port
+    End Sub
+End Class
+
+Public Class OboServerFixture
+    Inherits StandInFixture
+    Public Sub New()
+        MyBase.New("OboServer.exe")
     End Sub
 End Class

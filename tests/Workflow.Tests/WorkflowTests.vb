@@ -34,6 +34,10 @@ Public Class WorkflowTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         _module.SignOff()
+        Try
+            Directory.Delete(_dir, True)
+        Catch
+        End Try
     End Sub
 
     Private Function Sent() As List(Of Message)
@@ -102,6 +106,16 @@ Public Class WorkflowTests
         Dim db = OpenDb()
         Assert.Null(New OTWorkflow().GetWorkflow(db, 5))
         Assert.False(String.IsNullOrEmpty(New OTSettings().GetSettingValue(db, "workflow_sync_delete_date")))
+        db.Close()
+    End Sub
+
+    ''' <summary>A refused delete names the ids that are gone already: they leave the local list too.</summary>
+    <Fact>
+    Public Sub RefusedDeleteStillDropsTheIdsItNames()
+        _module.OnReceived(Reply("WORKFLOW", SYNC_REPLY))
+        _module.OnReceived(Reply("DELETEWORKFLOW", "{""success"":""False"",""message"":""5""}"))
+        Dim db = OpenDb()
+        Assert.Null(New OTWorkflow().GetWorkflow(db, 5))
         db.Close()
     End Sub
 

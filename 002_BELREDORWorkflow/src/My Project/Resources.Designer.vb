@@ -162,6 +162,24 @@ Namespace My.Resources
             End Get
         End Property
 
+        Friend ReadOnly Property workflow_sel() As Global.System.Drawing.Bitmap
+            Get
+                Return Blank()
+            End Get
+        End Property
+
+        Friend ReadOnly Property workflow_unsel() As Global.System.Drawing.Bitmap
+            Get
+                Return Blank()
+            End Get
+        End Property
+
+        Friend ReadOnly Property workflow_unsel_light() As Global.System.Drawing.Bitmap
+            Get
+                Return Blank()
+            End Get
+        End Property
+
     End Module
 
 End Namespace

@@ -8,7 +8,7 @@ Namespace OMDB.DTO
         Public Property GroupName As String
         Public Property ServerUserID As Long
         Public Property ServerCustomGroupId As Long
-        Public Property ParentServerCustomGroupId As Long
+        Public Property ParentServerCustomGroupId As Long?
         Public Property ChatroomKey As String
     End Class
 

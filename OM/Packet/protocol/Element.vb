@@ -31,7 +31,7 @@ Namespace Packet.protocol
         End Sub
 
         ''' <summary>The xmlns attribute.</summary>
-        Public Property [Namespace] As String
+        Public Overrides Property [Namespace] As String
             Get
                 If HasAttribute("xmlns") Then Return GetAttribute("xmlns")
                 Return If(ReadNamespace, "")
@@ -98,7 +98,12 @@ Namespace Packet.protocol
         End Sub
 
         Public Sub SetAttribute(name As String, value As Boolean)
-            SetAttribute(name, If(value, "true", "false"))
+            SetAttribute(name, value.ToString())
+        End Sub
+
+        ''' <summary>Any other value (a nullable, a date, a number) as its text; Nothing as empty.</summary>
+        Public Sub SetAttribute(name As String, value As Object)
+            SetAttribute(name, If(value Is Nothing, "", value.ToString()))
         End Sub
 
         Public Sub SetAttribute(name As String, value As Jid)
@@ -278,7 +283,7 @@ Namespace Packet.protocol
         End Sub
 
         ''' <summary>XML escaping; control characters go as character references (the stream reader accepts them).</summary>
-        Friend Shared Function Escape(s As String, isAttribute As Boolean) As String
+        Public Shared Function Escape(s As String, isAttribute As Boolean) As String
             If s Is Nothing Then Return ""
             Dim sb As New StringBuilder(s.Length + 8)
             For Each c As Char In s
@@ -296,6 +301,11 @@ Namespace Packet.protocol
                 End Select
             Next
             Return sb.ToString()
+        End Function
+
+        ''' <summary>A deep copy, of the same packet class.</summary>
+        Public Function Clone() As Object
+            Return StreamParser.ParseElement(ToString())
         End Function
 
         ''' <summary>Copies tag, attributes, text and children of another element into this one.</summary>

@@ -9,7 +9,7 @@ Namespace Packet.protocol
                 Case "message" : If IsClientNs(ns) Then Return New client.Message()
                 Case "presence" : If IsClientNs(ns) Then Return New client.Presence()
                 Case "iq" : If IsClientNs(ns) Then Return New client.IQ() With {.Id = Nothing}
-                Case "error" : If parent IsNot Nothing AndAlso TypeOf parent Is Stanza Then Return New client.Error()
+                Case "error" : If parent IsNot Nothing AndAlso TypeOf parent Is XElement Then Return New client.Error()
                 Case "features" : If ns = "http://etherx.jabber.org/streams" Then Return New stream.Features()
                 Case "x"
                     Select Case ns
@@ -18,6 +18,7 @@ Namespace Packet.protocol
                         Case x.VcardUpdate.Uri : Return New x.VcardUpdate()
                     End Select
                 Case "field" : If ns = x.Data.Uri Then Return New x.Field()
+                Case "value" : If ns = x.Data.Uri Then Return New x.Value()
                 Case "delay" : If ns = x.Delay.Uri Then Return New x.Delay()
                 Case "query"
                     Select Case ns

@@ -7,6 +7,8 @@ Namespace Packet.protocol
 
         Public Property Parent As Element
 
+        Public Overridable Property [Namespace] As String
+
         Public Overridable Property Value As String
             Get
                 Return _value

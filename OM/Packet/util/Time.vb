@@ -9,7 +9,7 @@ Namespace Packet.util
             Return d.ToUniversalTime().ToString("yyyy-MM-dd'T'HH:mm:ss.fff'Z'", CultureInfo.InvariantCulture)
         End Function
 
-        Public Shared Function [Date](s As String) As DateTime
+        Public Shared Function ISO_8601Date(s As String) As DateTime
             Dim d As DateTime
             If DateTime.TryParse(s, CultureInfo.InvariantCulture, DateTimeStyles.AdjustToUniversal Or DateTimeStyles.AssumeUniversal, d) Then Return d.ToLocalTime()
             Return DateTime.MinValue

@@ -36,7 +36,7 @@ Namespace Plugin.Func
         End Function
 
         Public Function CreateJID(key As String, resource As String) As Packet.Jid
-            Return Common.Func.CreateJID(key, resource)
+            Return Common.Modcommon.CreateJID(key, resource)
         End Function
 
         Public Sub FlushMemory()

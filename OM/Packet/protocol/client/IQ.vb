@@ -2,7 +2,7 @@ Namespace Packet.protocol.client
 
     ''' <summary>An iq stanza (request/response, matched by id); Query is its query child.</summary>
     Public Class IQ
-        Inherits Stanza
+        Inherits XElement
 
         Public Sub New()
             MyBase.New("iq")

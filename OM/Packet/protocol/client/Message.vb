@@ -2,7 +2,7 @@ Namespace Packet.protocol.client
 
     ''' <summary>A message stanza; commands ride on it as the mt/cmd attributes.</summary>
     Public Class Message
-        Inherits Stanza
+        Inherits XElement
 
         Public Sub New()
             MyBase.New("message")

@@ -2,7 +2,7 @@ Namespace Packet.protocol.client
 
     ''' <summary>A presence stanza: type, show (status) and status text (personal message).</summary>
     Public Class Presence
-        Inherits Stanza
+        Inherits XElement
 
         Public Sub New()
             MyBase.New("presence")

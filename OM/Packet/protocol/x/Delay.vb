@@ -12,7 +12,7 @@ Namespace Packet.protocol.x
 
         Public Property Stamp As DateTime
             Get
-                Return util.Time.Date(GetAttribute("stamp"))
+                Return util.Time.ISO_8601Date(GetAttribute("stamp"))
             End Get
             Set(value As DateTime)
                 SetAttribute("stamp", util.Time.ISO_8601Date(value))

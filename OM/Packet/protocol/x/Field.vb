@@ -17,8 +17,8 @@ Namespace Packet.protocol.x
             End Set
         End Property
 
-        Public Sub AddValue(value As String)
-            AddChild(New Element("value") With {.Value = value})
+        Public Sub AddValue(text As String)
+            AddChild(New Value(text))
         End Sub
 
         ''' <summary>The first value.</summary>

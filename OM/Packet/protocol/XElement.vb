@@ -1,7 +1,7 @@
 Namespace Packet.protocol
 
-    ''' <summary>Base of message, presence and iq: the to, from and id attributes.</summary>
-    Public Class Stanza
+    ''' <summary>Base of message, presence and iq (a stanza): the to, from and id attributes.</summary>
+    Public Class XElement
         Inherits Element
 
         Public Sub New()

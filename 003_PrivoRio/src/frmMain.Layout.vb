@@ -1,0 +1,414 @@
+Imports OM.Common
+Imports OM.Plugin
+
+''' <summary>
+''' The main window's layout: search box, tool rail, splitters, sizes and the kind of window a
+''' plug-in detail form is.
+''' </summary>
+Partial Public Class frmMain
+    Inherits frmResize
+    Implements IPluginHost
+
+#Region "Search box"
+
+    ''' <summary>Shows the search box with text in it and gives it the focus.</summary>
+    Public Sub ShowSearch(text As String)
+        Try
+            SearchControlsVisibleToggle(True)
+            txtSearch.Text = text
+            txtSearch.SelectionStart = txtSearch.TextLength
+            txtSearch.Focus()
+        Catch ex As Exception
+            LogData("ShowSearch", ex)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Hides the search box: clearText empties it, showList shows the contact list again, the
+    ''' last two keep the filter grid and the focus where they are.
+    ''' </summary>
+    Public Sub HideSearch(clearText As Boolean, showList As Boolean, keepFilter As Boolean, keepFocus As Boolean)
+        Try
+            If clearText Then txtSearch.Text = String.Empty
+            SearchControlsVisibleToggle(False)
+            If showList AndAlso Not keepFilter AndAlso IsUserForm() Then frmUsers.HideFilterUsers()
+            If Not keepFocus AndAlso IsUserForm() Then frmUsers.FocusUserGrid("")
+        Catch ex As Exception
+            LogData("HideSearch", ex)
+        End Try
+    End Sub
+
+    ''' <summary>The text box while searching, the "Search People or Message" label otherwise.</summary>
+    Private Sub SearchControlsVisibleToggle(isSearching As Boolean)
+        txtSearch.Visible = isSearching
+        lblCloseSearch.Visible = isSearching
+        lblSearch.Visible = Not isSearching
+    End Sub
+
+    Public Function GetSearchText() As String
+        Return If(txtSearch.Visible, txtSearch.Text, String.Empty)
+    End Function
+
+    Public Function HasSearchFocus() As Boolean
+        Return txtSearch.Focused
+    End Function
+
+    Public Function SearchFocusExists() As Boolean
+        Return txtSearch.Visible AndAlso txtSearch.Focused
+    End Function
+
+    Private Sub lblSearch_MouseClick(sender As Object, e As MouseEventArgs) Handles lblSearch.MouseClick
+        ShowSearch(String.Empty)
+    End Sub
+
+    Private Sub lblCloseSearch_Click(sender As Object, e As EventArgs) Handles lblCloseSearch.Click
+        HideSearch(True, True, False, False)
+    End Sub
+
+    Private Sub txtSearch_GotFocus(sender As Object, e As EventArgs) Handles txtSearch.GotFocus
+        _isLostSearchBoxFocus = False
+    End Sub
+
+    Private Sub txtSearch_LostFocus(sender As Object, e As EventArgs) Handles txtSearch.LostFocus
+        _isLostSearchBoxFocus = True
+        _lastSearchUserCursorPosition = CShort(Math.Min(txtSearch.SelectionStart, Short.MaxValue))
+        If String.IsNullOrEmpty(txtSearch.Text) Then SearchControlsVisibleToggle(False)
+    End Sub
+
+    ''' <summary>Enter opens the first result, Escape closes the search; other keys filter the list.</summary>
+    Private Sub txtSearch_KeyDown(sender As Object, e As KeyEventArgs) Handles txtSearch.KeyDown
+        Try
+            Select Case e.KeyCode
+                Case Keys.Escape
+                    HideSearch(True, True, False, False)
+                    e.SuppressKeyPress = True
+                Case Keys.Enter
+                    AssignAndDoSearch(txtSearch.Text)
+                    e.SuppressKeyPress = True
+            End Select
+        Catch ex As Exception
+            LogData("txtSearch_KeyDown", ex)
+        End Try
+    End Sub
+
+    Private Sub txtSearch_TextChanged(sender As Object, e As EventArgs) Handles txtSearch.TextChanged
+        BeginInvokeSearchBoxTextChanged()
+    End Sub
+
+    ''' <summary>The list is filtered after the key is handled, so fast typing filters once.</summary>
+    Private Sub BeginInvokeSearchBoxTextChanged()
+        Try
+            BeginInvoke(New MethodInvoker(Sub() If txtSearch.Visible Then AssignAndDoSearch(txtSearch.Text)))
+        Catch ex As Exception
+            LogData("BeginInvokeSearchBoxTextChanged", ex)
+        End Try
+    End Sub
+
+#End Region
+
+#Region "Personal message"
+
+    Private Sub lblPersonalmsg_Click(sender As Object, e As EventArgs) Handles lblPersonalmsg.Click
+        Try
+            txtPersonalmsg.Text = If(lblPersonalmsg.Text = ChangeLanguageForText(Constants.PERSONAL_MESSAGE), String.Empty, lblPersonalmsg.Text)
+            txtPersonalmsg.Visible = True
+            lblPersonalmsg.Visible = False
+            txtPersonalmsg.Focus()
+        Catch ex As Exception
+            LogData("lblPersonalmsg_Click", ex)
+        End Try
+    End Sub
+
+    ''' <summary>Leaving the box sends the personal message when it changed.</summary>
+    Private Sub txtPersonalmsg_LostFocus(sender As Object, e As EventArgs) Handles txtPersonalmsg.LostFocus
+        Try
+            txtPersonalmsg.Visible = False
+            lblPersonalmsg.Visible = True
+            Dim msg = txtPersonalmsg.Text.Trim()
+            If msg <> If(_xClient.PersonalMessage, String.Empty) Then Actions.SetAndSendPersonalMessage(msg)
+            lblPersonalmsg.Text = If(String.IsNullOrEmpty(msg), ChangeLanguageForText(Constants.PERSONAL_MESSAGE), msg)
+        Catch ex As Exception
+            LogData("txtPersonalmsg_LostFocus", ex)
+        End Try
+    End Sub
+
+    Private Sub txtPersonalmsg_KeyDown(sender As Object, e As KeyEventArgs) Handles txtPersonalmsg.KeyDown
+        If e.KeyCode = Keys.Enter OrElse e.KeyCode = Keys.Escape Then
+            If e.KeyCode = Keys.Escape Then txtPersonalmsg.Text = _xClient.PersonalMessage
+            e.SuppressKeyPress = True
+            ActiveControl = Nothing
+            txtPersonalmsg_LostFocus(sender, e)
+        End If
+    End Sub
+
+    Public Sub ChangePersonalMessage(message As String)
+        txtPersonalmsg.Text = message
+        txtPersonalmsg_LostFocus(txtPersonalmsg, EventArgs.Empty)
+    End Sub
+
+#End Region
+
+#Region "Window"
+
+    Private Sub lblMin_Click(sender As Object, e As EventArgs) Handles lblMin.Click
+        WindowState = FormWindowState.Minimized
+    End Sub
+
+    Private Sub lblMax_Click(sender As Object, e As EventArgs) Handles lblMax.Click, lblTopRest.DoubleClick, lblCmpname.DoubleClick
+        WindowState = If(WindowState = FormWindowState.Maximized, FormWindowState.Normal, FormWindowState.Maximized)
+        ChangeResizeImage()
+    End Sub
+
+    ''' <summary>The close button hides the window to the tray (FormClosing keeps it running).</summary>
+    Private Sub lblClose_Click(sender As Object, e As EventArgs) Handles lblClose.Click
+        Close()
+    End Sub
+
+    ''' <summary>The maximize button shows "restore" while maximized.</summary>
+    Private Sub ChangeResizeImage()
+        lblMax.Tag = If(WindowState = FormWindowState.Maximized, "Max", String.Empty)
+    End Sub
+
+    Private Sub OnFormResize(wParam As IntPtr)
+        ChangeResizeImage()
+    End Sub
+
+    ''' <summary>The update has been copied: nothing is left for the updater to clean up.</summary>
+    Private Sub AutoUpdateDispose()
+        LogData("AutoUpdate disposed")
+    End Sub
+
+    ''' <summary>Applies the saved size and place of the window (compact, with right pane, or default view).</summary>
+    Public Sub SetWindowSize()
+        Try
+            Actions.SetWindowSize()
+            If Not IsValidWindowPosition(Left, Top, Width, Height, Screen.FromControl(Me).WorkingArea) Then CenterToScreen()
+        Catch ex As Exception
+            LogData("SetWindowSize", ex)
+        End Try
+    End Sub
+
+    ''' <summary>True when the rectangle is on a screen (at least its title strip).</summary>
+    Private Function IsValidWindowPosition(left As Integer, top As Integer, width As Integer, height As Integer, area As Rectangle) As Boolean
+        Dim title As New Rectangle(left, top, width, 30)
+        Return Screen.AllScreens.Any(Function(s) s.WorkingArea.IntersectsWith(title))
+    End Function
+
+    Public Sub CheckWindowLocation()
+        If Not IsValidWindowPosition(Left, Top, Width, Height, Rectangle.Empty) Then CenterToScreen()
+    End Sub
+
+    Private Sub SetWindowMinimumSize()
+        MinimumSize = GetMinSizeForCollapsed()
+    End Sub
+
+    Private Sub SetMinSize()
+        SetWindowMinimumSize()
+    End Sub
+
+    Private Sub SetCenterPanel1MinSize()
+        stcCenter.Panel1MinSize = Math.Min(300, Math.Max(0, stcCenter.Width - stcCenter.Panel2MinSize - stcCenter.SplitterWidth))
+    End Sub
+
+    ''' <summary>The list keeps its saved width (registry DefaultViewWidth) when a chat is open beside it.</summary>
+    Public Sub SetMainSplitterDistance()
+        Try
+            If stcMain.Panel2Collapsed Then Exit Sub
+            Dim width As Integer
+            Integer.TryParse(CStr(RegistryHelper.GetValue(RegistrySection.Screen, RegistryKeyword.DefaultViewWidth, 0)), width)
+            If width > 0 AndAlso width < stcMain.Width - stcMain.Panel2MinSize Then stcMain.SplitterDistance = width
+        Catch ex As Exception
+            LogData("SetMainSplitterDistance", ex)
+        End Try
+    End Sub
+
+    Public Sub SetCenterSplitterDistance()
+        Try
+            If stcCenter.Panel2Collapsed Then Exit Sub
+            Dim width As Integer
+            Integer.TryParse(CStr(RegistryHelper.GetValue(RegistrySection.Screen, RegistryKeyword.MainRightWidth, 0)), width)
+            If width > 0 AndAlso width < stcCenter.Width - stcCenter.Panel1MinSize Then stcCenter.SplitterDistance = stcCenter.Width - width
+        Catch ex As Exception
+            LogData("SetCenterSplitterDistance", ex)
+        End Try
+    End Sub
+
+    Private Sub stcMain_SplitterMoved(sender As Object, e As SplitterEventArgs) Handles stcMain.SplitterMoved
+        If Not stcMain.Panel2Collapsed Then RegistryHelper.SetValue(RegistrySection.Screen, RegistryKeyword.DefaultViewWidth, stcMain.SplitterDistance)
+    End Sub
+
+    ''' <summary>Shows or hides the chat pane beside the list.</summary>
+    Public Sub HideChatPanel(show As Boolean)
+        stcMain.Panel2Collapsed = Not show
+        SetWindowMinimumSize()
+    End Sub
+
+    Public Sub HideChatPanelWithMinSize(hide As Boolean)
+        HideChatPanel(Not hide)
+        If hide Then Size = GetMinSizeForCollapsed()
+    End Sub
+
+    ''' <summary>Shows or hides the left rail of plug-in icons.</summary>
+    Public Sub ShowToolsBox(show As Boolean)
+        pnlTools.Visible = show
+        RegistryHelper.SetValue(RegistrySection.Settings, RegistryKeyword.ShowTools, show)
+    End Sub
+
+    Private Sub ToggleArrowColor(isLeft As Boolean)
+        lblArrow.Tag = If(isLeft, "LeftArrow", "RightArrow")
+        lblArrow.Invalidate()
+    End Sub
+
+    ''' <summary>The task-bar title: the product name, with the number of chats with unread messages while there are some.</summary>
+    Public Sub ChangeTitleInTaskBar(isActive As Boolean)
+        Try
+            Dim unread = UnreadMessageCollection.GetUserCount()
+            Text = If(unread > 0 AndAlso Not isActive, String.Format("({0}) {1}", unread, PRODUCT_NAME), PRODUCT_NAME)
+        Catch ex As Exception
+            LogData("ChangeTitleInTaskBar", ex)
+        End Try
+    End Sub
+
+    Public Sub CheckTaskBarTitle()
+        ChangeTitleInTaskBar(ContainsFocus)
+    End Sub
+
+    ''' <summary>Shrinks the company name font until it fits (bold when isBold).</summary>
+    Private Sub AdjustCompanyNameSize(isBold As Boolean)
+        Try
+            Dim size As Single = 13
+            Dim style = If(isBold, FontStyle.Bold, FontStyle.Regular)
+            Using g = lblCmpname.CreateGraphics()
+                Do While size > 8 AndAlso g.MeasureString(lblCmpname.Text, New Font(lblCmpname.Font.FontFamily, size, style)).Width > lblCmpname.Width
+                    size -= 0.5F
+                Loop
+            End Using
+            lblCmpname.Font = New Font(lblCmpname.Font.FontFamily, size, style)
+        Catch ex As Exception
+            LogData("AdjustCompanyNameSize", ex)
+        End Try
+    End Sub
+
+#End Region
+
+#Region "Kind of plug-in window"
+
+    Private Function IsPluginWindow(frm As Details, pluginName As String) As Boolean
+        Return frm IsNot Nothing AndAlso String.Equals(frm.PluginName, pluginName, StringComparison.OrdinalIgnoreCase)
+    End Function
+
+    Private Function IsChatWindow(frm As Details) As Boolean
+        Return TypeOf frm Is ChatMaster
+    End Function
+
+    Private Function IsMailWindow(frm As Details) As Boolean
+        Return IsPluginWindow(frm, "Mail")
+    End Function
+
+    Private Function IsNewMailWindow(frm As Details) As Boolean
+        Return IsMailWindow(frm) AndAlso String.IsNullOrEmpty(frm.Key)
+    End Function
+
+    Private Function IsDeskWindow(frm As Details) As Boolean
+        Return IsPluginWindow(frm, "Desk")
+    End Function
+
+    Private Function IsTaskWindow(frm As Details) As Boolean
+        Return IsPluginWindow(frm, "Task")
+    End Function
+
+    Private Function IsReminderWindow(frm As Details) As Boolean
+        Return IsPluginWindow(frm, "Reminder")
+    End Function
+
+    Private Function IsOboWindow(frm As Details) As Boolean
+        Return IsPluginWindow(frm, "Obo")
+    End Function
+
+    ''' <summary>True when something is typed (not yet sent) in the active chat's send box.</summary>
+    Private Function CheckActiveChatHaveTypingMessage() As Boolean
+        Try
+            Dim key As String = ICHAT_TABS.GetActiveChatKey()
+            If String.IsNullOrEmpty(key) Then Return False
+            Dim xArg = ICHAT_TABS.GetExtendsArg(key)
+            Return xArg IsNot Nothing AndAlso Not String.IsNullOrEmpty(xArg.SendBox)
+        Catch ex As Exception
+            LogData("CheckActiveChatHaveTypingMessage", ex)
+        End Try
+        Return False
+    End Function
+
+    ''' <summary>True when a chat tab is active (focus) in the chat pane.</summary>
+    Private Function CheckActiveTab(focus As Boolean) As Boolean
+        Try
+            If stcMain.Panel2Collapsed OrElse ICHAT_TABS Is Nothing Then Return False
+            Dim key As String = ICHAT_TABS.GetActiveChatKey()
+            If String.IsNullOrEmpty(key) Then Return False
+            If focus Then
+                Dim chat = GetChatForm(key)
+                If chat IsNot Nothing Then chat.SetSendFocus(True)
+            End If
+            Return True
+        Catch ex As Exception
+            LogData("CheckActiveTab", ex)
+        End Try
+        Return False
+    End Function
+
+#End Region
+
+#Region "Called by other screens"
+
+    ''' <summary>Switches between chats in the main window (tabbed, single) and chats in their own windows (popup).</summary>
+    Public Sub ChangeDefaultView()
+        Try
+            DEFAULTVIEW = WINDOW_VIEW <> WindowViewType.Popup
+            HideChatPanel(DEFAULTVIEW AndAlso ICHAT_TABS IsNot Nothing AndAlso ICHAT_TABS.IsTabExists)
+            If Not DEFAULTVIEW Then Size = GetMinSizeForCollapsed()
+        Catch ex As Exception
+            LogData("ChangeDefaultView", ex)
+        End Try
+    End Sub
+
+    ''' <summary>After the roster and the presences are in: the chat rooms and AI assistants join the list.</summary>
+    Public Sub UserProcess()
+        Try
+            frmUsers.AddChatRooms()
+            frmUsers.AddAIChats()
+            frmUsers.SetMessageCountforRecentTab()
+        Catch ex As Exception
+            LogData("UserProcess", ex)
+        End Try
+    End Sub
+
+    ''' <summary>Runs the search in the box again (a contact in the results changed).</summary>
+    Public Sub FilterUsersByName()
+        AssignAndDoSearch(txtSearch.Text)
+    End Sub
+
+    ''' <summary>Puts a name in the search box, followed by a space for the rest of the search.</summary>
+    Public Sub SetSpaceinSearchbox(name As String)
+        ShowSearch(name & " ")
+    End Sub
+
+    Public Sub SendOfflineMsgFromDB(userId As Long)
+        Actions.SendOfflineMsgFromDB(CInt(userId))
+    End Sub
+
+    ''' <summary>Prints a piece of a chat (its HTML) through a page that is not shown.</summary>
+    Public Sub PrintMessage(html As String)
+        Try
+            Dim browser As New WebBrowser With {.ScriptErrorsSuppressed = True}
+            AddHandler browser.DocumentCompleted, Sub()
+                                                      browser.ShowPrintDialog()
+                                                      browser.Dispose()
+                                                  End Sub
+            browser.DocumentText = "<html><body>" & html & "</body></html>"
+        Catch ex As Exception
+            LogData("PrintMessage", ex)
+        End Try
+    End Sub
+
+#End Region
+
+End Class

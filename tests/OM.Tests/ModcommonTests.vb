@@ -1,0 +1,96 @@
+Imports OM.Common
+Imports Xunit
+
+<Collection("Modcommon globals")>
+Public Class ModcommonTests
+
+    ''' <summary>The user id and server come out of keys and JIDs ("42@server/pc").</summary>
+    <Fact>
+    Public Sub UserIDAndServerKeyComeFromTheJid()
+        Assert.Equal("42", Modcommon.UserID("42@chat.local/pc"))
+        Assert.Equal("42", Modcommon.UserID(New OM.Packet.Jid("42@chat.local")))
+        Assert.Equal("chat.local", Modcommon.ServerKey("42@chat.local/pc"))
+        Assert.Equal("OT12", Modcommon.PluginKey("OT12"))
+    End Sub
+
+    ''' <summary>A date written with ToStandardDateString (the log tables' form) reads back the same; an empty one is MinValue.</summary>
+    <Fact>
+    Public Sub StandardDateStringReadsBack()
+        Dim dt As New Date(2024, 3, 5, 14, 7, 9, 123)
+        Assert.Equal(dt, dt.ToStandardDateString().ToDateTime())
+        Assert.Equal(dt, Modcommon.ConvertDateString(Modcommon.ToStandardDateString(dt)))
+        Assert.Equal(Date.MinValue, Modcommon.ToDateTime(""))
+        Assert.Equal(New Date(2024, 3, 1), Modcommon.CTableNameToDate("202403"))
+    End Sub
+
+    ''' <summary>Today shows only the time, yesterday with "Yesterday", other days with the month.</summary>
+    <Fact>
+    Public Sub FullDateTimeFormatFollowsTheDay()
+        Dim today As Date = Now.Date.AddHours(9)
+        Assert.Equal(today.ToShortTimeString(), today.ToFullDateTimeFormat())
+        Assert.StartsWith("Yesterday", today.AddDays(-1).ToFullDateTimeFormat())
+        Assert.Contains(today.AddDays(-40).ToString("MMM"), today.AddDays(-40).ToFullDateTimeFormat())
+    End Sub
+
+    ''' <summary>Texts are translated from the language table unless the language is English.</summary>
+    <Fact>
+    Public Sub LanguageTableTranslatesUnlessEnglish()
+        Dim lang As String = Modcommon.OM_LANGUAGE
+        OM.File.Util.LanguageText("Open Folder") = "Ordner öffnen"
+        Try
+            Modcommon.OM_LANGUAGE = "Deutsch"
+            Assert.Equal("Ordner öffnen", Modcommon.ChangeLanguageForText("Open Folder"))
+            Assert.Equal("Open Folder", Modcommon.ChangeEnglishText("Ordner öffnen"))
+            Assert.Equal("Not in the table", Modcommon.ChangeLanguageForText("Not in the table"))
+            Modcommon.OM_LANGUAGE = "English"
+            Assert.Equal("Open Folder", Modcommon.ChangeLanguageForText("Open Folder"))
+        Finally
+            Modcommon.OM_LANGUAGE = lang
+            OM.File.Util.LanguageText.Remove("Open Folder")
+        End Try
+    End Sub
+
+    ''' <summary>Colours go to "#RRGGBB" and back; an empty text is no colour.</summary>
+    <Fact>
+    Public Sub ColoursRoundTrip()
+        Assert.Equal("#1A88CE", Modcommon.FromColor("#1a88ce".ToColor()))
+        Assert.Equal(Color.Empty, Modcommon.ToColor(""))
+        Assert.Equal("rgba(26,136,206,0.2)", Modcommon.ToRGB(Modcommon.ToColor("#1A88CE"), "0.2"))
+    End Sub
+
+    ''' <summary>Server features are switched on by the server version the sign-in reports.</summary>
+    <Fact>
+    Public Sub ServerVersionGatesFeatures()
+        Dim v As Version = Modcommon.SERVER_VERSION
+        Try
+            Modcommon.SERVER_VERSION = Modcommon.ToVersion("1.9.22")
+            Assert.True(Modcommon.Is_Above_1_9_22_Server())
+            Assert.False(Modcommon.Is_Above_1_9_25_Server())
+            Modcommon.SERVER_VERSION = Modcommon.ToVersion("not a version")
+            Assert.False(Modcommon.Is_Above_1_4_3_Server())
+        Finally
+            Modcommon.SERVER_VERSION = v
+        End Try
+    End Sub
+
+    ''' <summary>Start-up puts the data and log folders (the databases' places) under AppData\PRODUCT_FOLDER_NAME and creates them.</summary>
+    <Fact>
+    Public Sub DefaultValuesMakeTheDataFolders()
+        Dim folder As String = Modcommon.PRODUCT_FOLDER_NAME
+        Modcommon.PRODUCT_FOLDER_NAME = "OMTests-" & Guid.NewGuid().ToString("N")
+        Try
+            Modcommon.SetDefaultValues()
+            Dim appData As String = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), Modcommon.PRODUCT_FOLDER_NAME)
+            Assert.Equal(appData, Modcommon.FILE_PATH)
+            Assert.StartsWith(appData, Modcommon.LOG_PATH)
+            Assert.True(IO.Directory.Exists(Modcommon.LOG_PATH))
+            Assert.True(IO.Directory.Exists(Modcommon.PROFILE_PATH))
+            Assert.True(IO.Directory.Exists(Modcommon.TEMP_PATH))
+            IO.Directory.Delete(appData, True)
+            IO.Directory.Delete(Modcommon.TEMP_APPDATA_PATH, True)
+        Finally
+            Modcommon.PRODUCT_FOLDER_NAME = folder
+        End Try
+    End Sub
+
+End Class

@@ -1,0 +1,185 @@
+Imports System.IO
+Imports System.Threading
+Imports OM.Client
+Imports OM.OMLSDB.DAL
+Imports OM.OMLSDB.DTO
+Imports OM.Packet
+Imports OM.Packet.protocol
+Imports OM.Packet.protocol.client
+Imports OM.Packet.protocol.iq
+Imports Xunit
+
+''' <summary>The client's connection code against the chat server stand-in, on a free port of this machine.</summary>
+Public Class XMPPClientTests
+    Implements IDisposable
+
+    Private ReadOnly _dir As String = Path.Combine(Path.GetTempPath(), "omchat-" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly _repo As LSRepository
+    Private ReadOnly _server As ChatServer.ChatServer
+
+    Public Sub New()
+        _repo = New LSRepository("D", Path.Combine(_dir, "OMLS.db3"))
+        Dim companyID = _repo.AddCompany(New Company With {.CompanyName = "Test"})
+        Dim groupID = _repo.AddGroup(New OM.OMLSDB.DTO.Group With {.CompanyID = companyID, .GroupName = "Sales"})
+        For Each name In {"ann", "bob"}
+            _repo.AddUser(New OM.OMLSDB.DTO.User With {.CompanyID = companyID, .DisplayName = name.ToUpper(), .LoginName = name, .Password = _repo.SaltMd5AddSecret(name & "pw"),
+                                                  .GroupId = groupID, .Role = "U", .Active = True, .CreatedDate = Now, .LastLoggedIN = Now})
+        Next
+        _server = New ChatServer.ChatServer(_repo, _dir, "test.local")
+        _server.Start(0)
+    End Sub
+
+    ''' <summary>A client as frmMain drives it: asks for the roster after sign-in and sends its presence when the roster has come.</summary>
+    Private Class TestClient
+        Public ReadOnly Client As New XMPPClient()
+        Public ReadOnly Roster As New List(Of RosterItem)
+        Public ReadOnly Presences As New List(Of Presence)
+        Public ReadOnly Messages As New List(Of Message)
+        Public AuthError As Element
+        Public State As ConnectionState
+
+        Public Sub New(port As Integer, user As String, password As String)
+            Client.ServerIP = "127.0.0.1"
+            Client.ServerIPs = "127.0.0.1:" & port
+            Client.ServerPort = port
+            Client.Username = user
+            Client.Password = password
+            AddHandler Client.OnLogin, Sub(s) Client.RequestRoster(False)
+            AddHandler Client.OnRosterItem, Sub(s, item) SyncAdd(Roster, item)
+            AddHandler Client.OnRosterEnd, Sub(s) Client.Send(New Presence(ShowType.NONE, "here"))
+            AddHandler Client.OnPresence, Sub(s, p) SyncAdd(Presences, p)
+            AddHandler Client.OnMessage, Sub(s, m) SyncAdd(Messages, m)
+            AddHandler Client.OnAuthError, Sub(s, e) AuthError = e
+            AddHandler Client.ServerStatusChange, Sub(s, st, d) State = st
+            Client.Connect()
+        End Sub
+
+        Private Shared Sub SyncAdd(Of T)(list As List(Of T), item As T)
+            SyncLock list
+                list.Add(item)
+            End SyncLock
+        End Sub
+    End Class
+
+    Private Shared Function WaitFor(cond As Func(Of Boolean)) As Boolean
+        Dim until = Now.AddSeconds(15)
+        While Now < until
+            If cond() Then Return True
+            Thread.Sleep(50)
+        End While
+        Return cond()
+    End Function
+
+    <Fact>
+    Public Sub TwoUsersSeeEachOtherAndExchangeAMessage()
+        Dim ann As New TestClient(_server.Port, "ann", "annpw")
+        Assert.True(WaitFor(Function() ann.Client.Authenticated AndAlso ann.Roster.Count > 0))
+        Dim bob As New TestClient(_server.Port, "bob", "bobpw")
+        Assert.True(WaitFor(Function() bob.Client.Authenticated AndAlso bob.Roster.Count > 0))
+        Try
+            Assert.Equal("ANN", ann.Client.Displayname)
+            Assert.Equal("BOB", Assert.Single(ann.Roster).Name)
+            Assert.Equal(bob.Client.MyJid.Bare, ann.Roster(0).Jid.Bare)
+            Assert.Equal("Sales", bob.Roster(0).GetGroups()(0).Name)
+
+            ' each gets the other's presence: Bob when his roster comes, Ann when Bob sends his
+            Assert.True(WaitFor(Function() bob.Presences.Any(Function(p) p.From.Bare = ann.Client.MyJid.Bare AndAlso p.Status = "here")))
+            Assert.True(WaitFor(Function() ann.Presences.Any(Function(p) p.From.Bare = bob.Client.MyJid.Bare)))
+
+            Dim msg As New Message(ann.Roster(0).Jid, MessageType.chat, "hello <Bob> & all")
+            msg.Id = Id.GetNextId()
+            msg.SetAttribute("mt", "1")
+            ann.Client.Send(msg)
+            Assert.True(WaitFor(Function() bob.Messages.Count > 0))
+            Dim got = bob.Messages(0)
+            Assert.Equal("hello <Bob> & all", got.Body)
+            Assert.Equal(MessageType.chat, got.Type)
+            Assert.Equal(msg.Id, got.Id)
+            Assert.Equal("1", got.GetAttribute("mt"))
+            Assert.Equal(ann.Client.MyJid.Bare, got.From.Bare)
+
+            ' signing out tells the other
+            bob.Client.Close()
+            Assert.True(WaitFor(Function() ann.Presences.Any(Function(p) p.From.Bare = bob.Client.MyJid.Bare AndAlso p.Type = PresenceType.unavailable)))
+        Finally
+            ann.Client.Close()
+            bob.Client.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub WrongPasswordIsRefused()
+        Dim c As New TestClient(_server.Port, "ann", "nope")
+        Assert.True(WaitFor(Function() c.State = ConnectionState.HandShakeFailed))
+        Assert.False(c.Client.Authenticated)
+        Assert.Equal("Invalid User Name or Password!", c.AuthError.GetTag("text"))
+    End Sub
+
+    <Fact>
+    Public Sub TwoStepSignInAsksForTheCodeAndKeepsTheLinkOnAWrongOne()
+        Dim ann = _repo.GetUserByLoginName("ann")
+        ann.Email = "ann@test.local"
+        _repo.UpdateUser(ann, False)
+        Dim c As New XMPPClient With {.ServerIP = "127.0.0.1", .ServerPort = _server.Port, .Username = "ann", .Password = "annpw", .NeedTwoWayAuthentication = True}
+        Dim errors As New List(Of Element)
+        AddHandler c.OnAuthError, Sub(s, e) errors.Add(e)
+        c.Connect()
+        Try
+            Assert.True(WaitFor(Function() errors.Count = 1))
+            Assert.Equal("challenge", errors(0).TagName)
+            Assert.Equal("ann@test.local", errors(0).Value)
+            c.SuccessAuthenticateCode("000")
+            Assert.True(WaitFor(Function() errors.Count = 2))
+            Assert.Equal("Authentication Code Mismatched!", errors(1).GetTag("text"))
+            Dim code = IO.File.ReadAllLines(Path.Combine(_dir, "AuthCodes.log")).Last().Split(" "c).Last()
+            c.SuccessAuthenticateCode(code)
+            Assert.True(WaitFor(Function() c.Authenticated))
+        Finally
+            c.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MessageToASignedOutUserArrivesAtHisNextSignIn()
+        Dim ann As New TestClient(_server.Port, "ann", "annpw")
+        Assert.True(WaitFor(Function() ann.Roster.Count > 0))
+        ann.Client.Send(New Message(ann.Roster(0).Jid, MessageType.chat, "while you were away"))
+        ann.Client.Close()
+        Dim bob As New TestClient(_server.Port, "bob", "bobpw")
+        Try
+            Assert.True(WaitFor(Function() bob.Messages.Count > 0))
+            Assert.Equal("while you were away", bob.Messages(0).Body)
+            Assert.NotNull(bob.Messages(0).XDelay)
+        Finally
+            bob.Client.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub NoServerGivesRetryWithTheSocketError()
+        Dim details As String = Nothing
+        Dim client As New XMPPClient With {.ServerIP = "127.0.0.1", .ServerPort = FreePort()}
+        AddHandler client.ServerStatusChange, Sub(s, st, d) If st = ConnectionState.Retry Then details = d
+        client.Connect()
+        Assert.True(WaitFor(Function() details IsNot Nothing))
+        Assert.Equal("connectionrefused", details.ToLower())
+    End Sub
+
+    Private Shared Function FreePort() As Integer
+        Dim l As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        l.Start()
+        Dim p = CType(l.LocalEndpoint, Net.IPEndPoint).Port
+        l.Stop()
+        Return p
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        _server.Stop()
+        _repo.Close()
+        Try
+            Directory.Delete(_dir, True)
+        Catch
+        End Try
+    End Sub
+
+End Class
