@@ -73,6 +73,10 @@ Public Class ServerPluginDetails
         End Get
     End Property
 
+    ''' <summary>The root of the plug-in's v2 API (the Wall); empty for a v1 plug-in.</summary>
+    <System.Xml.Serialization.XmlElement("ApiURL")>
+    Public Property ApiURL As String
+
     <System.Xml.Serialization.XmlElement("NotificationCountURL")>
     Public Property NotificationCountURL() As String
         Set(ByVal value As String)

@@ -21,7 +21,7 @@ Partial Friend NotInheritable Class Actions
             msg.SetAttribute("mt", MessageType.JSON)
             ' The request is a headline message whose JSON command selects pin messages and whose
             ' mode is GET.
-            msg.SetAttribute("cmd", Protocol.client.JSONMessageType.PinMessage)
+            msg.SetAttribute("cmd", JSONMessageType.PinMessage)
             msg.SetAttribute("sessionid", ExClient.Client.SessionID)
             msg.SetAttribute("mode", "GET")
             msg.SetAttribute("syncdate", syncDate)
@@ -334,9 +334,9 @@ Partial Friend NotInheritable Class Actions
             If curValue.ToUpper.Contains("[DEVICE]") Then
                 ' The path is rebuilt from the running executable, so a moved install gets its
                 ' current location. The quotes keep paths that contain spaces intact.
-                value = """" & Path.Combine(Path.GetDirectoryName(Application.ExecutablePath), PRODUCT_EXE_NAME & ".EXE") & """ /m [Device]"
+                value = """" & Path.Combine(Path.GetDirectoryName(System.Windows.Forms.Application.ExecutablePath), PRODUCT_EXE_NAME & ".EXE") & """ /m [Device]"
             Else
-                value = """" & Path.Combine(Path.GetDirectoryName(Application.ExecutablePath), PRODUCT_EXE_NAME & ".EXE") & """ /m"
+                value = """" & Path.Combine(Path.GetDirectoryName(System.Windows.Forms.Application.ExecutablePath), PRODUCT_EXE_NAME & ".EXE") & """ /m"
             End If
             RegistryHelper.SetValue(RegistryEnum.CurrentVersion, RegistryKeyword.PRIVORIO, value)
         Catch ex As Exception

@@ -199,7 +199,7 @@ Partial Friend NotInheritable Class Actions
                 nMsg.SetAttribute("rsid", remoteServerID)
             End If
             nMsg.Body = users
-            Dim omClient As ExClient = ExClient.Client()
+            Dim omClient As XMPPClient = ExClient.Client()
             omClient.Send(nMsg)
         Catch ex As Exception
         End Try
@@ -215,7 +215,7 @@ Partial Friend NotInheritable Class Actions
 
             nMsg.SetAttribute("cmd", CommandType.InviteGroupChatUsers)
             nMsg.Body = users
-            Dim omClient As ExClient = ExClient.Client()
+            Dim omClient As XMPPClient = ExClient.Client()
             omClient.Send(nMsg)
         Catch ex As Exception
         End Try
@@ -295,6 +295,24 @@ Partial Friend NotInheritable Class Actions
         End Try
     End Sub
 
+    ''' <summary>True when the photo saved under the key exists in PROFILE_PATH.</summary>
+    Private Shared Function CheckPhotoExists(photoKey As String) As Boolean
+        If String.IsNullOrEmpty(photoKey) Then Return False
+        Return IO.File.Exists(Path.Combine(PROFILE_PATH, photoKey))
+    End Function
+
+    ''' <summary>
+    ''' Shows the photo saved under the key in the user list. False (nothing shown) when the
+    ''' file is missing, so the caller fetches it.
+    ''' </summary>
+    Private Shared Function SetUserPhotoFromKey(userId As Long, photoKey As String) As Boolean
+        If Not CheckPhotoExists(photoKey) Then Return False
+        Dim img As Image = ImageFromFile(Path.Combine(PROFILE_PATH, photoKey))
+        If img Is Nothing Then Return False
+        frmUsers.SetUserPhoto(userId, img)
+        Return True
+    End Function
+
     Public Shared Function UpdatePhotoToDB(ByVal u As OM.OMDB.DTO.User, ByVal newPhotoKey As String, Optional ByVal saveToDb As Boolean = True) As Boolean
         ' This overload requests photos at the Five interval, while the user-ID overload uses One.
         Return UpdatePhotoToDB(u, newPhotoKey, EnumToDoIntervalTaskSeconds.Five, , saveToDb)
@@ -325,7 +343,7 @@ Partial Friend NotInheritable Class Actions
                     Else
                         ' The key is unchanged. A fetch is needed only if the user list cannot
                         ' show the photo or the photo file is missing.
-                        isNotification = Not frmUsers.SetUserPhoto(u.ServerUserID, u.UserPhoto.PhotoKey)
+                        isNotification = Not SetUserPhotoFromKey(u.ServerUserID, u.UserPhoto.PhotoKey)
                         If Not isNotification Then isNotification = Not CheckPhotoExists(newPhotoKey)
                     End If
                 Else
@@ -419,6 +437,44 @@ Partial Friend NotInheritable Class Actions
             AppendFile(ex)
         End Try
         Return Nothing
+    End Function
+
+    ''' <summary>The title of a group chat or room: its tab name, else the room's stored name, else the name given.</summary>
+    Public Shared Function GetGroupTitle(xArg As ExtendsChatArgs, isChatRoom As Boolean, Optional defaultName As String = "") As String
+        Try
+            If xArg IsNot Nothing AndAlso Not String.IsNullOrEmpty(xArg.Name) Then Return xArg.Name
+            If isChatRoom AndAlso xArg IsNot Nothing Then
+                Dim room = Modcommon.OMDB.GetChatRoom(xArg.Key)
+                If room IsNot Nothing Then Return room.GetRoomName
+            End If
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+        Return defaultName
+    End Function
+
+    ''' <summary>
+    ''' The photo file of a room (big or small copy) or of a plug-in group chat; empty when it has none.
+    ''' </summary>
+    Public Shared Function GetGroupPhotoPath(xArg As ExtendsChatArgs, isBig As Boolean, isChatRoom As Boolean, Optional key As String = "") As String
+        Try
+            If xArg IsNot Nothing Then
+                key = xArg.Key
+                isChatRoom = isChatRoom OrElse xArg.IsChatRoom
+            End If
+            If isChatRoom AndAlso Not String.IsNullOrEmpty(key) Then
+                Dim photoKey As String = Modcommon.OMDB.GetChatRoomPhoto(key)
+                If RoomProfileHelper.ProfileExists(photoKey) Then
+                    Return Path.Combine(If(isBig, CHATROOM_PHOTO_BIG_PATH, CHATROOM_PHOTO_SMALL_PATH), photoKey)
+                End If
+            ElseIf xArg IsNot Nothing AndAlso xArg.IsPluginGroupChat AndAlso Not String.IsNullOrEmpty(xArg.PluginName) Then
+                Dim imgFile = Path.Combine(TEMP_PATH, String.Format("{0}.png", xArg.PluginName))
+                If File.Exists(imgFile) Then Return imgFile
+            End If
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+        Return String.Empty
     End Function
 
     Public Shared Sub SaveDefaultViewSize(ByVal W As Short, ByVal H As Short, ByVal L As Point)

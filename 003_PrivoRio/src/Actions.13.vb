@@ -555,11 +555,11 @@ Partial Friend NotInheritable Class Actions
             ICHAT_TABS.DoggleSpellCheck()
 
             ' The toggle reaches chat tabs, announcement forms and mail forms alike.
-            For Each key In Util.AnnouncementForms.Keys
-                Util.AnnouncementForms.Item(key).RaiseDoggleSpellCheck()
+            For Each key In OM.File.Util.AnnouncementForms.Keys
+                OM.File.Util.AnnouncementForms.Item(key).RaiseDoggleSpellCheck()
             Next
-            For Each key In Util.MailForms.Keys
-                CType(Util.MailForms.Item(key), OM.Plugin.Details).RaiseDoggleSpellCheck()
+            For Each key In OM.File.Util.MailForms.Keys
+                CType(OM.File.Util.MailForms.Item(key), OM.Plugin.Details).RaiseDoggleSpellCheck()
             Next
         Catch ex As Exception
             OM.Common.Func.LogData(ex)
@@ -597,7 +597,7 @@ Partial Friend NotInheritable Class Actions
             For Each key In keys
                 ' Keys already queued as tasks or open as forms are skipped, so a repeated list
                 ' causes no duplicate joins.
-                If ToDoTask.CheckTaskExists(key) OrElse Util.GroupChatForms.Contains(key) Then Continue For
+                If ToDoTask.CheckTaskExists(key) OrElse OM.File.Util.GroupChatForms.Contains(key) Then Continue For
                 myMessage = New protocol.client.Message
 
                 roomJid = New Packet.Jid(key)

@@ -441,7 +441,7 @@ Partial Friend NotInheritable Class Actions
             ' The roster is applied on the UI thread asynchronously, so this method returns before
             ' it is processed. A Nothing user list throws in the loop and nothing is dispatched.
             frmMain.BeginInvoke(New MethodInvoker(Sub()
-                                                      ProcessMessage(ExClient.Client(), rosterIq)
+                                                      ProcessRoster(ExClient.Client(), rosterIq)
                                                   End Sub))
 
         Catch ex As Exception

@@ -1,3 +1,4 @@
+Imports PrivoRio.Extensions
 Imports mrousavy ' CustomizableMessageBox
 Imports mshtml
 Imports OM.Client
@@ -214,7 +215,7 @@ Partial Friend NotInheritable Class Actions
                 m.Type = MessageType.Message
             End If
             m.To = [to]
-            m.From = Client.MyJid
+            m.From = ExClient.Client.MyJid
             If remoteServerID > 0 Then
                 m.SetAttribute("remoteserver", "1")
                 m.SetAttribute("rsid", remoteServerID)
@@ -231,7 +232,7 @@ Partial Friend NotInheritable Class Actions
             m.XEvent.Voted = True
             ' The event id ties the vote to the poll message it answers.
             m.XEvent.Id = mid
-            Client.Send(m)
+            ExClient.Client.Send(m)
             Return reactMessage
         Catch ex As Exception
             OM.Common.Func.LogData(ex)
@@ -369,14 +370,14 @@ Partial Friend NotInheritable Class Actions
     Public Shared Sub OpenPollForm(xArg As ExtendsChatArgs, pollKey As String, Optional isView As Boolean = False, Optional messageID As String = "", Optional messageDate As Date = #1/1/1900#, Optional isFromViewLog As Boolean = False)
         Try
             Dim frmPoll As CreateViewPoll
-            If (Not DEFAULTVIEW AndAlso CheckPollExists(pollKey)) Then
+            If (Not DEFAULTVIEW AndAlso CollectionHelper.CheckPollExists(pollKey)) Then
                 ' Get form poll
-                frmPoll = GetPoll(pollKey)
+                frmPoll = CollectionHelper.GetPoll(pollKey)
                 frmPoll.SetMeActive()
                 frmPoll.QuestionFocus()
             Else
-                If CheckPollExists(pollKey) Then
-                    frmPoll = GetPoll(pollKey)
+                If CollectionHelper.CheckPollExists(pollKey) Then
+                    frmPoll = CollectionHelper.GetPoll(pollKey)
                     If frmPoll.TopLevel Then
                         frmPoll.SetMeActive()
                     Else
@@ -405,8 +406,8 @@ Partial Friend NotInheritable Class Actions
                 End If
                 ' Close or reuse old instance
                 If isView Then
-                    For Each pollKeyS As String In GetPollKeys()
-                        frmPoll = GetPoll(pollKeyS)
+                    For Each pollKeyS As String In CollectionHelper.GetPollKeys()
+                        frmPoll = CollectionHelper.GetPoll(pollKeyS)
                         If frmPoll.IsViewVotes Then
                             ' A vote view in the wrong host is closed and replaced: a docked one
                             ' when opened from the log, or a top-level one in the default view
@@ -462,7 +463,7 @@ Partial Friend NotInheritable Class Actions
     Public Shared Sub SendPinMessage(cForm As ChatMaster, xArg As ExtendsChatArgs, messageID As String, dt As String, Optional isClear As Boolean = False)
         Try
             Dim pinMessage As String
-            If xArg Is Nothing OrElse Not xArg.IsChatRoom OrElse Not Client.Authenticated OrElse Client.IsPeerClient Then Return
+            If xArg Is Nothing OrElse Not xArg.IsChatRoom OrElse Not ExClient.Client.Authenticated OrElse ExClient.Client.IsPeerClient Then Return
             If Not isClear Then
                 Dim messageDate As Date = Now
                 If Not String.IsNullOrEmpty(dt) Then
@@ -502,7 +503,7 @@ Partial Friend NotInheritable Class Actions
                 m.SetAttribute("rsid", xArg.RemoteServerID)
             End If
             m.Body = pinMessage
-            Client.Send(m)
+            ExClient.Client.Send(m)
         Catch ex As Exception
             OM.Common.Func.LogData(ex)
         End Try
@@ -513,7 +514,7 @@ Partial Friend NotInheritable Class Actions
     ''' </summary>
     Public Shared Sub ClearPinMessageInChat(xArg As ExtendsChatArgs)
         Try
-            If xArg Is Nothing OrElse Not Client.Authenticated OrElse Client.IsPeerClient Then Return
+            If xArg Is Nothing OrElse Not ExClient.Client.Authenticated OrElse ExClient.Client.IsPeerClient Then Return
             SetPinMessage(xArg, String.Empty, String.Empty, True)
         Catch ex As Exception
             OM.Common.Func.LogData(ex)

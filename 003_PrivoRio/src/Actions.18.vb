@@ -59,7 +59,7 @@ Partial Friend NotInheritable Class Actions
     Public Shared Sub SetPinMessage(xArg As ExtendsChatArgs, messageID As String, dt As String, Optional isClear As Boolean = False)
         Try
             ' Peer clients and unauthenticated sessions neither store nor send pins.
-            If xArg Is Nothing OrElse Not Client().Authenticated OrElse Client().IsPeerClient Then Exit Sub
+            If xArg Is Nothing OrElse Not ExClient.Client().Authenticated OrElse ExClient.Client().IsPeerClient Then Exit Sub
             Dim msgBody As String
             ' When isClear is set, msgBody stays Nothing, so Nothing is both stored and sent as
             ' the pin.
@@ -110,7 +110,7 @@ Partial Friend NotInheritable Class Actions
                 ICHAT_TABS.GetExtendsArg(My.Forms.ChatMaster, xArg.Key)
                 Dim chatFm = ICHAT_TABS.GetChatForm(xArg.Key)
                 chatFm.DisplayPinMessage(xArg, msgBody)
-                Client().Send(msg)
+                ExClient.Client().Send(msg)
             End If
 
         Catch ex As Exception
@@ -399,11 +399,11 @@ Partial Friend NotInheritable Class Actions
         Try
             Dim msg As New client.Message
             msg.Type = MessageType.chat
-            msg.From = Client().MyJid
+            msg.From = ExClient.Client().MyJid
             msg.SetAttribute("mt", MessagingType.Chat)
             msg.SetAttribute("cmd", ChatCommand.TerminalClient)
-            msg.Body = CBit(Client().IsTerminalClient)
-            Client().Send(msg)
+            msg.Body = CBit(ExClient.Client().IsTerminalClient)
+            ExClient.Client().Send(msg)
         Catch ex As Exception
             LogData(ex)
         End Try
@@ -437,7 +437,7 @@ Partial Friend NotInheritable Class Actions
             Select Case loadArgs.Role.ToUpper()
                 Case "ALL"
                 Case "MANAGERS"
-                    If Not Client().IsAdmin AndAlso Not Client().IsManager Then Exit Sub
+                    If Not ExClient.Client().IsAdmin AndAlso Not ExClient.Client().IsManager Then Exit Sub
                 Case Else
                     Exit Sub
             End Select
@@ -454,7 +454,7 @@ Partial Friend NotInheritable Class Actions
             forumMsg.Body = loadArgs.ReleaseNotes
             ' The notes go through local message processing as a forum notification and are not
             ' sent to the server.
-            ProcessMessage(Client(), forumMsg)
+            ProcessMessage(ExClient.Client(), forumMsg)
 
         Catch ex As Exception
             LogData(ex)

@@ -157,7 +157,7 @@ Partial Friend NotInheritable Class Actions
                             If pres.HasAttribute("profile") Then
                                 u.PersonalMessage = reversetext.Trim
                                 frmUsers.ChangePersonalMessageAndStatus(u, oldstatus)
-                                OMDB.UpdatePersonalMessage(u.UserId, u.PersonalMessage, False)
+                                Modcommon.OMDB.UpdatePersonalMessage(u.UserId, u.PersonalMessage, False)
                             End If
 
                             ' Without a real status change, nothing is removed from the list and
@@ -212,7 +212,7 @@ Partial Friend NotInheritable Class Actions
                         ' under key "UP". The rest of this presence is skipped.
                         If isapi AndAlso String.IsNullOrEmpty(pres.Status) Then
 
-                            Dim apipersonalmessage As String = OMDB.GetApiPersonalMessage(CInt(u.UserId))
+                            Dim apipersonalmessage As String = Modcommon.OMDB.GetApiPersonalMessage(CInt(u.UserId))
 
                             If apipersonalmessage IsNot Nothing AndAlso Not String.IsNullOrEmpty(apipersonalmessage) _
                                 AndAlso Not String.IsNullOrEmpty(u.PersonalMessage) AndAlso Not u.PersonalMessage.Equals(apipersonalmessage) Then
@@ -277,7 +277,7 @@ Partial Friend NotInheritable Class Actions
                         If Not bulkmode Then
 
                             If ispersonalmsg Then
-                                OMDB.UpdatePersonalMessage(u.UserId, u.PersonalMessage, isapi)
+                                Modcommon.OMDB.UpdatePersonalMessage(u.UserId, u.PersonalMessage, isapi)
                             End If
                         End If
 
@@ -347,7 +347,7 @@ Partial Friend NotInheritable Class Actions
                         Dim vupdate As OM.Packet.protocol.x.VcardUpdate = pres.SelectSingleElement(Of OM.Packet.protocol.x.VcardUpdate)()
 
                         If Not String.IsNullOrEmpty(vupdate.Photo) Then
-                            Dim p As OM.OMDB.DTO.Photo = OMDB.GetPhoto(u.UserId)
+                            Dim p As OM.OMDB.DTO.Photo = Modcommon.OMDB.GetPhoto(u.UserId)
                             Dim newkey As String = String.Empty
                             Dim oldkey As String = u.PhotoKey
                             If p IsNot Nothing Then

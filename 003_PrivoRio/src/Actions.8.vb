@@ -111,7 +111,7 @@ Partial Friend NotInheritable Class Actions
                         End If
                     End If
                 Next
-                If smatchUnread = "S" AndAlso Util.ChatForms.Count > 0 Then
+                If smatchUnread = "S" AndAlso OM.File.Util.ChatForms.Count > 0 Then
                     ICHAT_TABS.UpdateUnreadMessageToAllChats(UNREAD_MESSAGE_IDS)
                 End If
                 ' The array is replaced only when something was removed.
@@ -191,7 +191,7 @@ Partial Friend NotInheritable Class Actions
             requestLogs = ChatLogHelper.GetLastMessageID()
             message.Type = protocol.client.MessageType.offline_message
             message.From = ExClient.Client.MyJid
-            message.SetAttribute("mt", CInt(MessageType.get_cetnralmessage))
+            message.SetAttribute("mt", CInt(protocol.client.MessageType.get_cetnralmessage))
             If msgCountOnly Then
                 message.SetAttribute("mcnt", 1)
             End If

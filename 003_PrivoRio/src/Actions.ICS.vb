@@ -1,3 +1,4 @@
+Imports PrivoRio.Extensions
 Imports System.Xml.XPath
 Imports OM.Packet
 Imports OM.Snip
@@ -46,7 +47,7 @@ Partial Friend NotInheritable Class Actions
 
     Private Shared Sub ResponseDeviceInfo(ByVal m As Message)
         Try
-            Dim _user = GetUser(CInt(m.From.User))
+            Dim _user = TryCast(UserCollection.GetUser(CInt(m.From.User)), OM.User.LUser)
             If _user Is Nothing Then Exit Sub
             _user.RaiseEvent_OnDeviceInfo(m)
         Catch ex As Exception
@@ -57,7 +58,7 @@ Partial Friend NotInheritable Class Actions
 
     Public Shared Function GetChatRoomsKey() As String
         Try
-            Dim chatrooms As List(Of ChatRoom) = OMDB.GetChatRooms()
+            Dim chatrooms As List(Of OM.OMDB.DTO.ChatRoom) = OMDB.GetChatRooms()
             If Not chatrooms Is Nothing AndAlso chatrooms.Count > 0 Then Return String.Join(",", chatrooms.Select(Function(r) r.GetRoomKey).ToArray())
             Return Nothing
         Catch ex As Exception
@@ -68,7 +69,7 @@ Partial Friend NotInheritable Class Actions
 
     Public Shared Sub RequestUserPhotosAndUpdateToDB()
         Try
-            Dim ids() As Long = GetOfflineUsers.Select(Function(ou) ou.UserId).ToArray()
+            Dim ids() As Long = UserCollection.GetOfflineUsers.Select(Function(ou) ou.UserId).ToArray()
             Dim lusers() As OM.OMDB.DTO.User = OMDB.GetUserList(ids)
             Dim dbUser As OM.OMDB.DTO.User, user As LUser, userList As New List(Of OM.OMDB.DTO.Photo)
             If Not lusers Is Nothing Then
@@ -76,7 +77,7 @@ Partial Friend NotInheritable Class Actions
                     dbUser = lusers(i)
                     If Not dbUser Is Nothing Then
                         If dbUser.ServerUserID.Equals(ExClient.Client().UserId) Then Continue For
-                        user = GetUser(dbUser.ServerUserID)
+                        user = UserCollection.GetUser(dbUser.ServerUserID)
                         If Not user Is Nothing AndAlso UpdatePhotoToDB(dbUser, user.PhotoKey, False) Then
                             userList.Add(GetDTOPhoto(user, dbUser.ServerUserID, user.PhotoKey, ""))
                         End If

@@ -26,7 +26,7 @@ Partial Friend NotInheritable Class Actions
             Dim fullUserList = UserCollection.GetUsers()
             Dim dbUsers As List(Of OM.OMDB.DTO.User)
 
-            If Not Client().IsFullRefresh Then
+            If Not ExClient.Client().IsFullRefresh Then
                 Dim userList = Modcommon.OMDB.GetActiveUserList()
                 ' When not a full refresh, users whose key, name, group and personal message
                 ' already match an active DB row are dropped, so only new or changed users are
@@ -57,8 +57,8 @@ Partial Friend NotInheritable Class Actions
                                                .IsHidden = u.IsHidden}).ToList()
             ' The flag is cleared only after AddUser returns. If AddUser throws, the next call
             ' writes the full list again.
-            Modcommon.OMDB.AddUser(dbUsers, Client().IsFullRefresh)
-            Client().IsFullRefresh = False
+            Modcommon.OMDB.AddUser(dbUsers, ExClient.Client().IsFullRefresh)
+            ExClient.Client().IsFullRefresh = False
         Catch ex As Exception
         End Try
     End Sub
@@ -67,7 +67,7 @@ Partial Friend NotInheritable Class Actions
         Try
             Dim m As New Message
             m.Type = MessageType.superadmin
-            m.From = Client.MyJid
+            m.From = ExClient.Client.MyJid
             m.SetAttribute("mt", 5)
             m.SetAttribute("cmd", 152)
             SendMessage(m)
@@ -128,9 +128,9 @@ Partial Friend NotInheritable Class Actions
             frmMain.DockToRight()
 
             If xClient.IsRefreshRoster Then
-                Client().ReceivedPresense = True
+                ExClient.Client().ReceivedPresense = True
                 frmUsers.ChangeHidePhoto()
-                Client.IsUsersLoaded = True
+                ExClient.Client.IsUsersLoaded = True
                 frmUsers.userstable.AcceptChanges()
                 RequestTodayTomoLeaves()
             End If
@@ -266,8 +266,8 @@ Partial Friend NotInheritable Class Actions
                 Dim groupItem = DirectCast(item.GetGroups().Item(0), Group)
                 user.Groupname = groupItem.Name.Trim()
                 If isCurrentUser Then
-                    Client().Groupname = user.Groupname
-                    Client().Displayname = user.Name
+                    ExClient.Client().Groupname = user.Groupname
+                    ExClient.Client().Displayname = user.Name
                 End If
             End If
 

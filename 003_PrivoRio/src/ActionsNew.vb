@@ -325,7 +325,7 @@ continueProcess:
                                     ' and only the recent-chats row is updated in three cases:
                                     ' notifications off, snoozed, or the view-log search not
                                     ' finished.
-                                    If Not OMDB.GetChatRoomNotificationByRoomKey(roomname) OrElse isSnooze OrElse Not END_SEARCH_LOG Then
+                                    If Not Modcommon.OMDB.GetChatRoomNotificationByRoomKey(roomname) OrElse isSnooze OrElse Not END_SEARCH_LOG Then
                                         If Not FileTransfer1.SilentMode Then
                                             If isSnooze Then FileTransfer1.SnoozeUnread = True
                                             FileTransfer1.Acceptfile()
@@ -590,7 +590,7 @@ continueProcess:
                                 End If
 
                                 Dim PhotoKey As String
-                                Dim photo As OM.OMDB.DTO.Photo = OMDB.GetPhoto(uId)
+                                Dim photo As OM.OMDB.DTO.Photo = Modcommon.OMDB.GetPhoto(uId)
                                 If photo Is Nothing Then
                                     ' A new key is "U", then the user id, then MMddhhmmss. For
                                     ' example, user 42 on 14 March at 09:05:07 gives

@@ -173,6 +173,8 @@ Public Class RosterUsersFileResponse
     Public GroupUpdatedDate As String
     Public RefreshDate As String
     Public UsersCount As Integer
+    ''' <summary>When the server took the list (passed on to XMPPClient.sendRoster).</summary>
+    Public OnServerAt As String
 End Class
 
 Public Class RosterUserItem

@@ -311,7 +311,7 @@ Public Class ActivityLogHelper
             If messageIDs.Count > 0 Then
                 Dim values As String()
                 Dim sendMessageIDs = New List(Of String)
-                If Util.ChatForms.Count > 0 Then
+                If OM.File.Util.ChatForms.Count > 0 Then
                     For Each msgID In messageIDs
                         If Not String.IsNullOrEmpty(msgID.Trim()) Then
                             values = msgID.Split("|"c)

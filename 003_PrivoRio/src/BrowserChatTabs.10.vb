@@ -601,7 +601,7 @@ function hideloadimage(key) {
     Public Sub ReloadSeparateChildForms() Implements IChatTabs.ReloadSeparateChildForms
         Try
             Dim chats As BrowserChat() = BrowserChatCollection.GetChats()
-            Dim chatRoom As ChatRoom
+            Dim chatRoom As OM.OMDB.DTO.ChatRoom
             Dim msfm As ChatMaster = GetChatForm
             Dim detail As Details
             Dim pluginindex As Integer = 1
@@ -641,7 +641,7 @@ function hideloadimage(key) {
     Public Sub LoadSeparateChildForms() Implements IChatTabs.LoadSeparateChildForms
         Try
             Dim chats As BrowserChat() = BrowserChatCollection.GetChats()
-            Dim chatRoom As ChatRoom
+            Dim chatRoom As OM.OMDB.DTO.ChatRoom
             Dim msfm As ChatMaster = GetChatForm
             Dim detail As Details
             Dim pluginindex As Integer = 1
@@ -689,7 +689,7 @@ function hideloadimage(key) {
                 BrowserChatCollection.ClearAll()
                 For Each c In chats
                     If c.ExtendsArgs.IsChatRoom Then
-                        Dim chatRoom As ChatRoom = OMDB.GetChatRoom(c.ExtendsArgs.ChatRoomID)
+                        Dim chatRoom As OM.OMDB.DTO.ChatRoom = OMDB.GetChatRoom(c.ExtendsArgs.ChatRoomID)
                         OpenChatRoom(chatRoom, Nothing, False, False, "", "", "", False)
 
                     ElseIf c.ExtendsArgs.IsGroupChat Then
@@ -779,7 +779,7 @@ function hideloadimage(key) {
                 BrowserChatCollection.ClearAll()
                 For Each c In chats
                     If c.ExtendsArgs.IsChatRoom Then
-                        Dim chatRoom As ChatRoom = OMDB.GetChatRoom(c.ExtendsArgs.ChatRoomID)
+                        Dim chatRoom As OM.OMDB.DTO.ChatRoom = OMDB.GetChatRoom(c.ExtendsArgs.ChatRoomID)
                         OpenChatRoom(chatRoom, Nothing, False, False, "", "", "", False)
 
                     ElseIf c.ExtendsArgs.IsGroupChat Then

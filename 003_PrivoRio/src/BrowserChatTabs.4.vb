@@ -525,7 +525,7 @@ top: 59px;
                     ' The stored photo name is used only when its profile file exists; otherwise
                     ' the hash icon is shown.
                     Dim roomName As String = Modcommon.OMDB.GetChatRoomPhoto(xArg.Key)
-                    If ChatRoom.RoomProfileHelper.ProfileExists(roomName) = True Then
+                    If RoomProfileHelper.ProfileExists(roomName) = True Then
                         .Append(GetChatRoomImage(Path.Combine(CHATROOM_PHOTO_SMALL_PATH, roomName), "pull-left my-user-photo", "draggable='false'", ""))
                     Else
                         .Append(EmbedImageToHtmlImage(My.Resources.c_hash, "c_hash.png", , "pull-left my-user-photo", "draggable='false'", True))

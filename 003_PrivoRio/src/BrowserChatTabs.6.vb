@@ -425,7 +425,7 @@ Partial Public Class BrowserChatTabs
     ''' Opens or focuses a chat room. The room key serves as both the collection key and the tab
     ''' key.
     ''' </summary>
-    Public Function OpenChatRoom(cRoom As ChatRoom, Optional msg As Message = Nothing, Optional isBlinkWindow As Boolean = False,
+    Public Function OpenChatRoom(cRoom As OM.OMDB.DTO.ChatRoom, Optional msg As Message = Nothing, Optional isBlinkWindow As Boolean = False,
                                  Optional isOpen As Boolean = False, Optional SearchMessageDate As String = "",
                                  Optional SearchMessageId As String = "", Optional SearchMessage As String = "", Optional noScrolling As Boolean = False) As ChatMaster Implements IChatTabs.OpenChatRoom
         Try

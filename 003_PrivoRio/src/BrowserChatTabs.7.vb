@@ -439,9 +439,9 @@ Partial Public Class BrowserChatTabs
     ''' </summary>
     Private Function GetChatForm() As ChatMaster
         Try
-            If Util.ChatForms.Count > 0 Then
-                Return Util.ChatForms(
-                        DirectCast(Util.ChatForms.Keys, IEnumerable).Cast(Of Object)().ElementAtOrDefault(0))
+            If OM.File.Util.ChatForms.Count > 0 Then
+                Return OM.File.Util.ChatForms(
+                        DirectCast(OM.File.Util.ChatForms.Keys, IEnumerable).Cast(Of Object)().ElementAtOrDefault(0))
             End If
         Catch ex As Exception
             OM.Common.Func.LogData(ex)
@@ -621,7 +621,7 @@ Partial Public Class BrowserChatTabs
                                         ' as " [name]". Any failure while resolving it is logged,
                                         ' and the notice is not shown because it comes after this
                                         ' line in the same Try.
-                                        removedBy = UserCollection.GetUser(CInt(Modcommon.UserID(DirectCast(pres.SelectSingleElement("x").SelectSingleElement("item").SelectSingleElement("actor"), iq.RoomActor).Jid))).Name
+                                        removedBy = UserCollection.GetUser(CInt(Modcommon.UserID(DirectCast(pres.SelectSingleElement("x").SelectSingleElement("item").SelectSingleElement("actor"), OM.Packet.protocol.iq.RoomActor).Jid))).Name
                                         If Not String.IsNullOrEmpty(removedBy) Then
                                             removedBy = String.Format(" [{0}]", removedBy)
                                         End If

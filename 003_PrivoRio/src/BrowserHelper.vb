@@ -1094,4 +1094,230 @@ text-decoration: none;
         Return xElement.Value
     End Function
 
+#Region "Chat page helpers"
+
+    ''' <summary>Group announcements share one tab (the Announcement plug-in, when merged).</summary>
+    Public Shared Function IsMergeAnnouncement(xArg As ExtendsChatArgs) As Boolean
+        Return xArg IsNot Nothing AndAlso xArg.IsPlugin AndAlso xArg.PluginName = "Announcement" AndAlso IS_GROUP_ANNOUNCEMENTS
+    End Function
+
+    Public Shared Sub AddUserColor(xArg As ExtendsChatArgs, name As String)
+        AddUserColor(xArg, Nothing, name)
+    End Sub
+
+    ''' <summary>The plug-in screen shown in the chat's tab, found in the plug-ins' form lists by key.</summary>
+    Public Shared Function GetPluginDetail(xArg As ExtendsChatArgs) As OM.Plugin.Details
+        Try
+            If xArg Is Nothing OrElse String.IsNullOrEmpty(xArg.Key) Then Return Nothing
+            If AnnouncementForms.ContainsKey(xArg.Key) Then Return AnnouncementForms(xArg.Key)
+            For Each forms As Hashtable In {FileForms, PollForms, PropertyForms, MailForms, MeetingForms, NotesForms, ReminderForms, TaskForms, DeskForms, AiChatForms}
+                Dim f As OM.Plugin.Details = TryCast(forms(xArg.Key), OM.Plugin.Details)
+                If f IsNot Nothing Then Return f
+            Next
+            Dim obo As OM.Plugin.Details = TryCast(OboForm, OM.Plugin.Details)
+            If obo IsNot Nothing AndAlso obo.Key = xArg.Key Then Return obo
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+        Return Nothing
+    End Function
+
+    ''' <summary>Tab of a plug-in screen: its title and close mark, like a chat's tab.</summary>
+    Public Shared Function GetPluginTab(xArg As ExtendsChatArgs, pluginFrm As OM.Plugin.Details) As String
+        Dim sb As New System.Text.StringBuilder
+        sb.AppendFormat("<a class='mnuarrow' onclick='javascript:selectchattab(""{0}"")'>", xArg.Key)
+        sb.AppendFormat("<h6 class='user-name'>{0}</h6>", System.Net.WebUtility.HtmlEncode(If(pluginFrm IsNot Nothing, pluginFrm.Text, xArg.Name)))
+        sb.Append("<div class='tab-badge'><div class='tab-badge-num'></div></div>")
+        sb.Append("</a>")
+        sb.AppendFormat("<span class='close' onclick='javascript:closechattab(""{0}"",1)'>&times</span>", xArg.Key)
+        Return sb.ToString()
+    End Function
+
+    Public Shared Sub SetTabScrollTop(cMaster As ChatMaster, key As String, top As Long)
+        Try
+            If cMaster Is Nothing OrElse cMaster.IsWebBrowserDisposed(False) OrElse cMaster.webChat.Document Is Nothing Then Exit Sub
+            cMaster.webChat.Document.InvokeScript("setscrolltop", New Object() {"cb_" & key, top})
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+    Public Shared Function GetActiveTabScrollTop(cMaster As ChatMaster, key As String) As Long
+        Try
+            If cMaster Is Nothing OrElse cMaster.IsWebBrowserDisposed(False) OrElse cMaster.webChat.Document Is Nothing Then Return 0
+            Dim top As Object = cMaster.webChat.Document.InvokeScript("getscrolltop", New Object() {"cb_" & key})
+            If top Is Nothing Then Return 0
+            Return CLng(top)
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+        Return 0
+    End Function
+
+    Public Shared Sub SetActiveTabScrollBottom(cForm As ChatMaster, xArg As ExtendsChatArgs)
+        Try
+            If cForm Is Nothing OrElse xArg Is Nothing OrElse cForm.IsWebBrowserDisposed(False) OrElse cForm.webChat.Document Is Nothing Then Exit Sub
+            cForm.webChat.Document.InvokeScript("scrolltobottombody", New String() {"cb_" & xArg.Key})
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+    ''' <summary>A colour per group member for the name above his messages.</summary>
+    Public Shared Sub AddUserColor(xArg As ExtendsChatArgs, Optional u As OM.User.UserInfo = Nothing, Optional name As String = "")
+        Try
+            If xArg Is Nothing OrElse String.IsNullOrEmpty(name) OrElse xArg.Gcolor.ContainsKey(name) Then Exit Sub
+            If u Is Nothing Then u = UserCollection.GetUserByName(name)
+            xArg.Gcolor.Add(name, GetUserColor(If(u Is Nothing, 0L, u.UserId), name))
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+    Private Shared ReadOnly _userColors As String() = {"#868687", "#993300", "#3399ff", "#000033", "#996633"}
+
+    ''' <summary>One of the member colours, picked by user id (by name for unknown users).</summary>
+    Public Shared Function GetUserColor(userID As Long, name As String) As String
+        Dim n As Long = If(userID > 0, userID, If(String.IsNullOrEmpty(name), 0, name.Sum(Function(c) AscW(c))))
+        Return _userColors(CInt(n Mod _userColors.Length))
+    End Function
+
+    ''' <summary>
+    ''' Class of the status mark: online, idle or offline (the body's mark has the "-m" variant).
+    ''' st = None takes the user's own status.
+    ''' </summary>
+    Public Shared Function GetUserStatusHtmlClass(u As OM.User.UserInfo, Optional isBody As Boolean = False, Optional st As OM.User.UserStatus = OM.User.UserStatus.None) As String
+        If st = OM.User.UserStatus.None AndAlso u IsNot Nothing Then st = u.UserStatus
+        Dim kind As String
+        Select Case st
+            Case OM.User.UserStatus.Online, OM.User.UserStatus.Available, OM.User.UserStatus.Busy, OM.User.UserStatus.DoNotDisturb, OM.User.UserStatus.ND,
+                 OM.User.UserStatus.OnThePhone, OM.User.UserStatus.OnPhone, OM.User.UserStatus.InMeeting, OM.User.UserStatus.OnDuty,
+                 OM.User.UserStatus.ActiveOnClientBrowser, OM.User.UserStatus.ActiveOnMobileBrowser, OM.User.UserStatus.Mobile, OM.User.UserStatus.MobileOnline,
+                 OM.User.UserStatus.Online_Mobile, OM.User.UserStatus.OnlineFromMobile, OM.User.UserStatus.OnMobile
+                kind = "online"
+            Case OM.User.UserStatus.Away, OM.User.UserStatus.Idle, OM.User.UserStatus.AwayFromMobile
+                Return "useridle-icon"
+            Case Else
+                kind = "offline"
+        End Select
+        Return If(isBody, String.Format("user{0}-m-icon", kind), String.Format("user{0}-icon", kind))
+    End Function
+
+    ''' <summary>A user's status changed: his tab and pane in the chat page follow.</summary>
+    Public Shared Sub ChangeUserStatus(cForm As ChatMaster, u As OM.User.UserInfo, st As OM.User.UserStatus, xArg As ExtendsChatArgs)
+        Try
+            If cForm Is Nothing OrElse u Is Nothing OrElse cForm.IsWebBrowserDisposed(False) OrElse cForm.webChat.Document Is Nothing Then Exit Sub
+            If st = OM.User.UserStatus.None Then st = u.UserStatus
+            Dim key As String = If(xArg IsNot Nothing, xArg.Key, u.Key)
+            cForm.webChat.Document.InvokeScript("userstatuschange", New String() {key, Modcommon.GetUserListStatus(Nothing, st), GetUserStatusHtmlClass(u, False, st), GetUserStatusHtmlClass(u, True, st)})
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+    ''' <summary>Task-scheduled form of IChatTabs.ChangeTabTitleAndImage: key, title, image path.</summary>
+    Public Shared Sub ChangeTabTitleAndImage(args As String())
+        Try
+            If args Is Nothing OrElse args.Length < 3 Then Exit Sub
+            ICHAT_TABS.ChangeTabTitleAndImage(args(0), args(1), args(2))
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+    ''' <summary>The chat counts in the task-bar title of the main window until it is read.</summary>
+    Public Shared Sub AddTitleInTaskBar(key As String)
+        Try
+            TitlebarChatCount.AddUser(key)
+            frmMain.ChangeTitleInTaskBar(False)
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+    Public Shared Sub RemoveTitleInTaskBar(key As String)
+        Try
+            If Not TitlebarChatCount.CheckUserExists(key) Then Exit Sub
+            TitlebarChatCount.ReplaceUser(key)
+            frmMain.ChangeTitleInTaskBar(False)
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+    ''' <summary>Every chat window closes (the view changes between tabs and pop-ups).</summary>
+    Public Shared Sub CloseAllChatForms()
+        Try
+            For Each f As ChatMaster In ChatForms.Values.OfType(Of ChatMaster)().Concat(GroupChatForms.Values.OfType(Of ChatMaster)()).ToList()
+                If Not f.IsDisposed Then f.Close()
+            Next
+            ChatForms.Clear()
+            GroupChatForms.Clear()
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+    ''' <summary>Acknowledgement mark of a message (bullet picture with the given class).</summary>
+    Public Shared Function GetAckImg(cssClass As String) As String
+        Return String.Format("<span class='ack-bullet'>{0}</span>", HtmlHelper.GetBulletImage("Acknowledgement", cssClass))
+    End Function
+
+    ''' <summary>Places the "open file" links over the top left of a shown picture.</summary>
+    Public Shared Function GetOpenFileLeftTopStyle(width As Integer, height As Integer) As String
+        Dim p As Point = GetOpenFileLeftTop(width, height)
+        Return String.Format("position:absolute;left:{0}px;top:{1}px", p.X, p.Y)
+    End Function
+
+    ''' <summary>Where the "open file" links go over a picture of this size: its bottom right corner.</summary>
+    Public Shared Function GetOpenFileLeftTop(width As Integer, height As Integer) As Point
+        Return New Point(Math.Max(width - 80, 0), Math.Max(height - 24, 0))
+    End Function
+
+    ''' <summary>The larger of the two widths, for the width of a file's row.</summary>
+    Public Shared Function GetMaxSize(maxWidth As Integer, width As Integer) As Integer
+        Return Math.Max(maxWidth, width)
+    End Function
+
+    ''' <summary>A reaction emoji as a small picture.</summary>
+    Public Shared Function ReplaceEmojiSymbolToImageMini(emoji As String) As String
+        Return Modcommon.ReplaceEmojiSymbolToImage(emoji).Replace("class=""emojione""", "class=""emojione emoji-mini""")
+    End Function
+
+    ''' <summary>The pinned message's bar: name, text and date, the list carrying the message id.</summary>
+    Public Shared Function GetPinMessageInnerHtml(xArg As ExtendsChatArgs, key As String, displayName As String, messageID As String, message As String, messageDate As Date) As String
+        Dim sb As New System.Text.StringBuilder
+        sb.AppendFormat("<ul mid='{0}' onclick=""javascript:window.external.FocusToMessage('c_{0}', '{1}', 6, '', '')"">", messageID, key)
+        sb.AppendFormat("<li class='pin-name'>{0}</li>", System.Net.WebUtility.HtmlEncode(displayName))
+        sb.AppendFormat("<li class='pin-desc'>{0}</li>", Pathing.ConvertUrlsToLinks(Modcommon.ReplaceEmojiSymbolToImage(System.Net.WebUtility.HtmlEncode(message))))
+        sb.AppendFormat("<li class='pin-Date'>{0}</li>", messageDate.ToShortDateTimeFormat())
+        sb.Append("</ul>")
+        Return sb.ToString()
+    End Function
+
+    ''' <summary>Style of the name line above a bubble.</summary>
+    Public Shared Function GetNewBubbleHeaderCSS() As String
+        Return ".message-data{margin-bottom:2px;font-size:8pt;}.message-data-name{font-weight:bold;}.message-data-time{color:#a8aab1;padding-left:6px;}"
+    End Function
+
+#End Region
+
+    ''' <summary>The chat form of a key (see Modcommon.GetChatForm); Nothing when none is open.</summary>
+    Public Shared Function GetChatForm(chatKey As String) As ChatMaster
+        Return TryCast(Modcommon.GetChatForm(chatKey), ChatMaster)
+    End Function
+
+    ''' <summary>A plug-in takes a member out of a group chat (IPluginHost.RemoveUserFromGroupChat).</summary>
+    Public Shared Sub RemoveUserFromGroupChat(key As String, name As String)
+        Try
+            Dim cForm As ChatMaster = GetChatForm(key)
+            If cForm Is Nothing Then Exit Sub
+            Dim xArg As ExtendsChatArgs = ICHAT_TABS.GetExtendsArg(cForm, key)
+            If xArg Is Nothing OrElse Not (xArg.IsGroupChat OrElse xArg.IsChatRoom) Then Exit Sub
+            ExtendsGroupChat.RemoveUser(cForm, xArg, name)
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
 End Class

@@ -160,9 +160,13 @@ Public Class BrowserTabbedWindowView
 
     Public Overridable Sub SetUserPhotoOnChat(userID As Integer, img As Image) Implements IBrowserWindowView.SetUserPhotoOnChat
         Try
+            If img Is Nothing Then Exit Sub
+            ' The page shows the photo from a file.
+            Dim path As String = IO.Path.Combine(TEMP_PATH, String.Format("chatphoto_{0}.png", userID))
             For Each ch As BrowserChat In BrowserChatCollection.GetChats()
                 If ch.ChatForm Is Nothing OrElse ch.ExtendsArgs.ToUser Is Nothing OrElse ch.ExtendsArgs.ToUser.UserId <> userID Then Continue For
-                If ch.ChatForm.IsActiveChatTab(ch.Key) Then ch.ChatForm.lblPhoto.Image = img
+                If Not IO.File.Exists(path) Then img.Save(path, Imaging.ImageFormat.Png)
+                If ch.ChatForm.webChat.Document IsNot Nothing Then ch.ChatForm.webChat.Document.InvokeScript("changephoto", New String() {ch.Key, path})
             Next
         Catch ex As Exception
             LogData(ex)

@@ -298,7 +298,7 @@ Public Class ChatLogHelper
             Dim newLogs = dtoSendMessages.ToLookup(Function(m) m.UserID)
 
             Dim myID = ExClient.Client.UserId
-            For Each userID In chatUserIDs
+            For Each userID As Object In chatUserIDs
                 If userID IsNot Nothing Then
                     Dim cf As ChatMaster = Nothing
                     Dim ext As ExtendsChatArgs = Nothing

@@ -516,7 +516,7 @@ Partial Public Class ChatMaster
                 Func.DeleteFile(imageFull)
                 photoElement.Image.Save(imageFull, System.Drawing.Imaging.ImageFormat.Png)
 
-                frmUsers.ChangeImageInRecentTab(xArg.Key, imageFull)
+                frmUsers.ChangeImageInRecentTab(xArg.Key, ImageFromFile(imageFull))
             End If
 
             If DEFAULTVIEW Then ICHAT_TABS.ChangeTabTitleAndImage(xArg.Key, Me.Text, imageFull)

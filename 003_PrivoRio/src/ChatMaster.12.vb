@@ -478,9 +478,7 @@ Partial Public Class ChatMaster
                 If u IsNot Nothing Then ICHAT_TABS.OpenChatWindow(u, msg)
                 Exit Sub
             End If
-            Dim xArg As ExtendsChatArgs = ICHAT_TABS.GetExtendsArg(cForm, details.Key)
-            If xArg Is Nothing Then Exit Sub
-            cForm.AddAndProcessMessage(xArg, msg)
+            cForm.ProcessMessage(msg, details.Key, Nothing)
         Catch ex As Exception
             LogData("ReceiveMessage", ex)
         End Try
@@ -605,6 +603,24 @@ Partial Public Class ChatMaster
     End Sub
 
 #End Region
+
+    ''' <summary>
+    ''' A message for one of this form's chats (received, or a local one to show, like a reply just
+    ''' sent): queued and shown in turn. Without xArg the chat is found by key, or by the message.
+    ''' </summary>
+    Public Sub ProcessMessage(msg As Message, key As String, xArg As ExtendsChatArgs)
+        Try
+            If msg Is Nothing Then Exit Sub
+            If xArg Is Nothing Then
+                If String.IsNullOrEmpty(key) Then key = Actions.GetMessageTypeDetails(msg).Key
+                xArg = ICHAT_TABS.GetExtendsArg(Me, key)
+            End If
+            If xArg Is Nothing Then Exit Sub
+            AddAndProcessMessage(xArg, msg)
+        Catch ex As Exception
+            LogData("ProcessMessage", ex)
+        End Try
+    End Sub
 
 #Region "Html append"
 
@@ -1048,6 +1064,120 @@ Partial Public Class ChatMaster
             webChat.Document.Body.Document.GetElementById(String.Concat("b_", id)).InnerHtml = HtmlHelper.GetBulletImage("Not delivered yet!", "non-delivered")
         Catch ex As Exception
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' A deletion (an edit with an empty body) from the other side or the own other device: the
+    ''' bubble shows that the message was removed. The log row goes in SaveLogFirst.
+    ''' </summary>
+    Private Sub DeleteMessage(xArg As ExtendsChatArgs, msg As Message, isIncoming As Boolean)
+        Try
+            If msg.XReplace Is Nothing OrElse String.IsNullOrEmpty(msg.XReplace.Id) Then Exit Sub
+            Dim elementID As String = "c_" & msg.XReplace.Id
+            If xArg.EditMsgID = elementID Then CancelEditMessage()
+            If IsWebBrowserDisposed(True) OrElse webChat.Document Is Nothing Then Exit Sub
+            Dim ele As HtmlElement = webChat.Document.GetElementById(elementID)
+            If ele Is Nothing Then Exit Sub
+            Dim name As String = StringHelper.GetNameHtml(ele.InnerHtml)
+            Dim emo As String = CStr(ICHAT_DESIGN.GetBubbleBulletMessage("", "edit_bullet", "", HtmlHelper.GetBulletImage("", "delete"), "edit-bubble-emotion delete-bubble-emotion", False, #1/1/1900#, "", "", False))
+            ele.InnerHtml = name & emo & ChangeLanguageForText("This message has been removed")
+            ele.Style = ICHAT_DESIGN.GetDeleteMessageInlineStyle()
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+    ''' <summary>Read messages keep their orange time a few seconds, then turn to read.</summary>
+    Private Sub StartOrangeTimer(xArg As ExtendsChatArgs)
+        Try
+            If _tmrOrange IsNot Nothing Then Exit Sub
+            _tmrOrange = New System.Timers.Timer(3000) With {.AutoReset = False}
+            AddHandler _tmrOrange.Elapsed, Sub()
+                                               If IsDisposed Then Exit Sub
+                                               BeginInvoke(New MethodInvoker(Sub() ICHAT_TABS.EndOrangeTimer(Me, xArg)))
+                                           End Sub
+            _tmrOrange.Start()
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+    Public Function GetBrowserDocumentText() As String
+        Return ICHAT_TABS.GetBrowserDocumentText()
+    End Function
+
+    ''' <summary>The single-window view lists the chats with new messages on the page.</summary>
+    Public Sub SingleViewDisplayNewMessageNotification()
+        Try
+            If Not IS_SINGLE_WINDOW_VIEW OrElse IsWebBrowserDisposed(True) OrElse webChat.Document Is Nothing Then Exit Sub
+            webChat.Document.InvokeScript("displaynewmessagenotification")
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+    ''' <summary>Scrolling upward: the earlier messages load once the scrolling has rested a second.</summary>
+    Public Sub StartPreviousMessageTimer(xArg As ExtendsChatArgs)
+        Try
+            If xArg Is Nothing OrElse _tmrPrevMessage IsNot Nothing Then Exit Sub
+            _tmrPrevMessage = New System.Timers.Timer(1000) With {.AutoReset = False}
+            AddHandler _tmrPrevMessage.Elapsed, Sub()
+                                                    _tmrPrevMessage = Nothing
+                                                    If IsDisposed OrElse Not IsHandleCreated Then Exit Sub
+                                                    BeginInvoke(New MethodInvoker(Sub() WebChat_OnScroll(xArg)))
+                                                End Sub
+            _tmrPrevMessage.Start()
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+    ''' <summary>Scrolled to the end of a tab: its arrows go and its new messages count as read.</summary>
+    Public Sub OnWebTabScrollToBottom(xArg As ExtendsChatArgs)
+        Try
+            If xArg Is Nothing Then Exit Sub
+            StopBlinkingArrow(xArg, True, True)
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+    ''' <summary>A line of the chat's own (a member left, a status) shown on the right side.</summary>
+    Public Sub ShowMessageToRightSide(xArg As ExtendsChatArgs, message As String, Optional saveLog As Boolean = False, Optional messageDate As Date = #1/1/1900#, Optional messageID As String = "")
+        Try
+            If xArg Is Nothing Then Exit Sub
+            If messageDate.Year <= 1900 Then messageDate = Now
+            AppendHtml(xArg.Key, ICHAT_DESIGN.GetNotificationMessage(messageID, System.Net.WebUtility.HtmlEncode(message), messageDate), messageID)
+            If saveLog Then Actions.SaveLog(messageDate, ExClient.Client().Displayname, xArg.Key, message, messageID, xArg.IsChatRoom, isRightSideNotify:=True)
+            ScrollToBottom(xArg, False, False)
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+    ''' <summary>The status mark (online, idle, offline) of a group member, as an image source.</summary>
+    Public Function GetStatusImagePath(u As OM.User.UserInfo) As String
+        Select Case BrowserHelper.GetUserStatusHtmlClass(u)
+            Case "useronline-icon"
+                Return HtmlHelper.EmbedImageToSourcePath(My.Resources.useronline1, "useronline1.png")
+            Case "useridle-icon"
+                Return HtmlHelper.EmbedImageToSourcePath(My.Resources.useridle2, "useridle2.png")
+            Case Else
+                Return HtmlHelper.EmbedImageToSourcePath(My.Resources.useroffline1, "useroffline1.png")
+        End Select
+    End Function
+
+    ''' <summary>Files of a drag that ended elsewhere are forgotten.</summary>
+    Public Sub ClearDroppingFiles()
+        dropFiles = Nothing
+    End Sub
+
+    Public Sub AddUnReadMessageID(xArg As ExtendsChatArgs, messageIDs As System.Text.StringBuilder)
+        AddUnReadMessageID(xArg, messageIDs.ToString())
+    End Sub
+
+    Public Sub AddAllUnReadMessageID(xArg As ExtendsChatArgs, messageIDs As System.Text.StringBuilder)
+        AddAllUnReadMessageID(xArg, messageIDs.ToString())
     End Sub
 
 End Class

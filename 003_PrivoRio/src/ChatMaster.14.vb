@@ -16,7 +16,7 @@ Partial Public Class ChatMaster
         Try
             Dim msg As String = String.Empty
             Dim isNotifyAPI As Boolean = IsAPINotify(clientMessage)
-            Dim isAPIAlert As Boolean = IsAPIAlert(clientMessage)
+            Dim isAPIAlert As Boolean = CBool(Actions.IsAPIAlert(clientMessage))
             Dim isDisturb As Boolean = UserServices.GetCurrentUser.UserStatus = UserStatus.ND
             Dim isNoXArg As Boolean = (xArg Is Nothing)
             If clientMessage IsNot Nothing Then msg = clientMessage.Body
@@ -30,7 +30,7 @@ Partial Public Class ChatMaster
                     ' change unless the message mentions the user's display name; the match
                     ' ignores case.
                     If Not xArg.IsNotification OrElse xArg.IsSnooze OrElse IS_PAUSE_NOTIFY = True Then ' Snooze bypass pause
-                        If Contains(msg, ExClient.Client.Displayname, StringComparison.OrdinalIgnoreCase) = False Then Exit Sub
+                        If Modcommon.Contains(msg, ExClient.Client.Displayname, StringComparison.OrdinalIgnoreCase) = False Then Exit Sub
                     End If
                 End If
             End If
@@ -130,7 +130,7 @@ Partial Public Class ChatMaster
                                 Else
                                     ' When the main window is already active, the chat is marked
                                     ' active rather than raised. This needs _sendKey to be set.
-                                    If (Not isNoXArg AndAlso xArg.IsNotification AndAlso Not xArg.IsSnooze AndAlso IS_PAUSE_NOTIFY = False) OrElse Contains(msg, ExClient.Client.Displayname, StringComparison.OrdinalIgnoreCase) Then
+                                    If (Not isNoXArg AndAlso xArg.IsNotification AndAlso Not xArg.IsSnooze AndAlso IS_PAUSE_NOTIFY = False) OrElse Modcommon.Contains(msg, ExClient.Client.Displayname, StringComparison.OrdinalIgnoreCase) Then
                                         ActiveChatHelper.SetActiveKey(_sendKey.BareJid.ToString(), True)
                                     End If
                                 End If
@@ -240,7 +240,7 @@ Partial Public Class ChatMaster
             If xArg IsNot Nothing Then
                 If Not xArg.IsNotification OrElse xArg.IsSnooze OrElse IS_PAUSE_NOTIFY = True Then ' Snooze bypass pause
                     If xArg.IsChatRoom Then
-                        If Not String.IsNullOrEmpty(message) AndAlso Contains(message, ExClient.Client.Displayname, StringComparison.OrdinalIgnoreCase) = False Then Exit Sub
+                        If Not String.IsNullOrEmpty(message) AndAlso Modcommon.Contains(message, ExClient.Client.Displayname, StringComparison.OrdinalIgnoreCase) = False Then Exit Sub
                     End If
                 End If
             End If

@@ -591,4 +591,9 @@ Partial Public Class ChatMaster
 
 #End Region
 
+    ''' <summary>A file bubble that carries a description (edited in place, not rebuilt).</summary>
+    Private Function IsContainsFileDescription(elem As HtmlElement) As Boolean
+        Return elem IsNot Nothing AndAlso elem.InnerHtml IsNot Nothing AndAlso elem.InnerHtml.Contains("file-description")
+    End Function
+
 End Class

@@ -661,4 +661,42 @@ Partial Public Class ChatMaster
 #Region "Global_Variable"
 
 #End Region
+    ''' <summary>The page's background (white again once the highlighted chat was clicked).</summary>
+    Private Sub ChangeBackgroundforChat(clr As Color)
+        Try
+            If IsWebBrowserDisposed(True) OrElse webChat.Document Is Nothing Then Exit Sub
+            webChat.Document.BackColor = clr
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+    ''' <summary>Shift+Enter in the search box: the chat's log window.</summary>
+    Private Sub ViewLog_click()
+        Try
+            Dim xArg As ExtendsChatArgs = GetExtendsArg()
+            If xArg Is Nothing Then Exit Sub
+            Actions.OpenViewLogForm(xArg, xArg.Name, txtSearchLog.Text)
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Scrolled to the top (or a search that needs more): the previous page of the chat's log is
+    ''' loaded above the shown messages.
+    ''' </summary>
+    Private Function WebChat_OnScroll(xArg As ExtendsChatArgs, Optional isFromSearch As Boolean = False) As Boolean
+        Try
+            If xArg Is Nothing Then Return False
+            If ICHAT_TABS.GetBodyScrollTop(Me, xArg) = 0 OrElse isFromSearch Then
+                LoadSmoothChatLogs(xArg, xArg.HistoryFromDate, xArg.HistoryFirstMessageID, False, isFromSearch, False)
+            End If
+            Return True
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+        Return False
+    End Function
+
 End Class

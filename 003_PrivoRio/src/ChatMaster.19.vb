@@ -650,4 +650,24 @@ Partial Public Class ChatMaster
         End Try
     End Sub
 
+    ''' <summary>
+    ''' A user dragged onto a one-to-one chat: a new group chat is opened with both users (the
+    ''' dragged one and the chat's other user) invited, as the contact list does for a custom group.
+    ''' </summary>
+    Private Sub CreateGroupChatByDragDrop(xArg As ExtendsChatArgs, dragText As String)
+        Try
+            If xArg Is Nothing OrElse xArg.ToUser Is Nothing OrElse String.IsNullOrEmpty(dragText) Then Exit Sub
+            Dim dragged As LUser = UserCollection.GetUserByName(dragText.Split(TEXT_SEPARATOR)(0))
+            If dragged Is Nothing OrElse dragged.UserId = xArg.ToUser.UserId Then Exit Sub
+            Dim roomKey As Jid = CreateRoomKey()
+            Dim gc As ChatMaster = ICHAT_TABS.OpenGroupChat(roomKey, True, True, False, True, "", False, True, "", False)
+            If gc Is Nothing Then Exit Sub
+            Dim gArg As ExtendsChatArgs = ICHAT_TABS.GetExtendsArg(gc, roomKey.Bare)
+            ExtendsGroupChat.InviteUser(gc, gArg, xArg.ToUser.JKey, True)
+            ExtendsGroupChat.InviteUser(gc, gArg, dragged.JKey, True)
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
 End Class

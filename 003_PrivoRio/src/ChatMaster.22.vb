@@ -178,7 +178,7 @@ Partial Public Class ChatMaster
         Try
             ' The voice-call key is tried before the popup's own chat. Within one chat, video is
             ' tried before voice, so a live call always decides the layout over the popup's chat.
-            For Each tag In New String() {VOICECALL_KEY, _rdProHostPopupKey}
+            For Each tag As String In New String() {VOICECALL_KEY, _rdProHostPopupKey}
                 If String.IsNullOrEmpty(tag) Then Continue For
                 Dim xArg = ICHAT_TABS.GetExtendsArg(tag)
                 If xArg Is Nothing Then Continue For
@@ -408,7 +408,7 @@ Partial Public Class ChatMaster
             Dim parts As New List(Of String)
             ' Fields come out in this fixed order. Absent keys are skipped and keys outside this
             ' list never reach the log.
-            For Each key In New String() {"P", "R", "A", "C", "F", "B", "os", "ip", "port",
+            For Each key As String In New String() {"P", "R", "A", "C", "F", "B", "os", "ip", "port",
                                           "fp", "cand"}
                 If f.ContainsKey(key) Then parts.Add(key & "=" & f(key))
             Next
@@ -535,7 +535,7 @@ Partial Public Class ChatMaster
             If theirPopup Is Nothing OrElse theirPopup.IsDisposed Then Return
 
             Dim theyAreIn As New List(Of frmVideoIcon)()
-            For Each tag In New String() {VOICECALL_KEY, REMOTEDESK_KEY, _rdProHostPopupKey}
+            For Each tag As String In New String() {VOICECALL_KEY, REMOTEDESK_KEY, _rdProHostPopupKey}
                 If String.IsNullOrEmpty(tag) Then Continue For
                 Dim xArg As ExtendsChatArgs = ICHAT_TABS.GetExtendsArg(tag)
                 If xArg Is Nothing Then Continue For

@@ -263,7 +263,7 @@ Partial Public Class ChatMaster
         End Try
     End Sub
 
-    Public Sub ChangeVoicechatImage(xArg As ExtendsChatArgs, voicechattag As String, Optional checkusersinchannel As Boolean = False, Optional vsender As Boolean = False)
+    Public Sub ChangeVoicechatImage(xArg As ExtendsChatArgs, Optional voicechattag As String = "", Optional checkusersinchannel As Boolean = False, Optional vsender As Boolean = False)
         Try
             ' The tag and RDPro popup are updated before the displayed-chat check, so chats not on
             ' screen still keep their state.
@@ -625,5 +625,33 @@ Partial Public Class ChatMaster
             OM.Common.Func.LogData(ex)
         End Try
     End Sub
+
+#Region "Call glue"
+
+    ''' <summary>A call request still unanswered rings.</summary>
+    Private Sub StartRingingForVoiceCall()
+        If CALLREQUEST Then Playring()
+    End Sub
+
+    ''' <summary>The other side's call request was cancelled (by type "voice" or "video") before it was answered.</summary>
+    Public Sub CancelVideoVoiceRequest(xArg As ExtendsChatArgs, type As String, name As String)
+        Try
+            If xArg Is Nothing Then Exit Sub
+            StopRinging()
+            StopVoiceRequestTimer()
+            xArg.reqPanel = False
+            reqPanel.Visible = False
+            If String.Equals(type, "video", StringComparison.OrdinalIgnoreCase) Then
+                ChangeVideochatImage(xArg, String.Empty, False, False)
+            Else
+                ChangeVoicechatImage(xArg, String.Empty, False, False)
+            End If
+            ClearCallingMessage(xArg)
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+#End Region
 
 End Class

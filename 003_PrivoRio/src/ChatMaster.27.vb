@@ -787,4 +787,65 @@ END_PROCESS:
 #End Region
 
 
+    ''' <summary>The new text wrapped as reply JSON with the message shown in the reply control.</summary>
+    Private Function GetReplyJsonMessage(newMessage As String) As String
+        Try
+            If _replyControl Is Nothing Then Return newMessage
+            Dim quoted As String = StringHelper.ReplaceEmojiCodeToUniCode(If(_replyControl.IsQuoteSelection, CStr(_replyControl.lblMessage.Tag), _replyControl.lblMessage.Text))
+            If _replyControl.IsDriveFile Then quoted = CStr(_replyControl.lblMessage.Tag)
+            Return StringHelper.GetReplyJsonMessage(newMessage, _replyControl.lblName.Text, _replyControl.MessageDate, quoted, _replyControl.IsFile, "", "", "", False, _replyControl.ReplyPrivateKey, "", _replyControl.IsDriveFile, _replyControl.IsQuoteSelection, "")
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+        Return newMessage
+    End Function
+
+    ''' <summary>A sealed chat: nothing of it is kept in the logs.</summary>
+    Public Function IsSecureChat(xArg As ExtendsChatArgs) As Boolean
+        Return xArg IsNot Nothing AndAlso xArg.IsSeal
+    End Function
+
+    ''' <summary>The selected-message details of the message shown under id c_ + messageID.</summary>
+    Public Function GetSelectMessageDetailsByMessageID(messageID As String) As SelectMessageArg
+        Try
+            Dim ele As HtmlElement = GetElementByID("c_" & messageID.Replace("c_", ""))
+            If ele IsNot Nothing Then Return GetSelectMessageDetails(ele)
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+        Return New SelectMessageArg
+    End Function
+
+    ''' <summary>A file's forward link: the file message is forwarded as the menu would.</summary>
+    Public Sub QuickForward(fileHash As String, messageID As String)
+        Try
+            DoForwardMessaege(GetSelectMessageDetailsByMessageID(messageID))
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The element of a message parsed from its markup alone (outside the page), for reading its
+    ''' details; Nothing when the page can't be had.
+    ''' </summary>
+    Public Function GetIHtmlDocument(html As String) As mshtml.IHTMLElement
+        Try
+            Using browser As New WebBrowser With {.ScriptErrorsSuppressed = True}
+                browser.DocumentText = html
+                If browser.Document Is Nothing Then Return Nothing
+                browser.Document.OpenNew(True)
+                browser.Document.Write(html)
+                Dim doc As mshtml.IHTMLDocument2 = TryCast(browser.Document.DomDocument, mshtml.IHTMLDocument2)
+                If doc Is Nothing OrElse browser.Document.Body Is Nothing Then Return Nothing
+                Dim first As HtmlElement = browser.Document.Body.FirstChild
+                If first Is Nothing Then Return Nothing
+                Return TryCast(first.DomElement, mshtml.IHTMLElement)
+            End Using
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+        Return Nothing
+    End Function
+
 End Class

@@ -764,7 +764,7 @@ Partial Public Class ChatMaster
                 ' One-to-one chats and chat rooms save the text as a draft instead of asking,
                 ' except for announcements and valid chat commands.
                 If Not xArg.IsGroupChat AndAlso Not xArg.PluginName = "Announcement" AndAlso Not IsValidChatCommand() Then
-                    OMDB.UpdateDraftMessage(UserID(xArg.Key), sendboxtext, xArg.Key, xArg.IsChatRoom)
+                    Modcommon.OMDB.UpdateDraftMessage(UserID(xArg.Key), sendboxtext, xArg.Key, xArg.IsChatRoom)
                     ChangeDraftmsginRecentTab(xArg, xArg.Key, sendboxtext, True)
                     Return False
                 End If

@@ -29,6 +29,7 @@ Partial Public Class ChatMaster
 
     Dim _waterMarkText As String = "Add Caption.... (press enter to send)"
     Private WithEvents _snipImageEditor As ImageEditor
+    Private Shared _snipEditorOwner As ChatMaster
     Private ReadOnly _lock As New Object()
     Private Filez As String = ""
     Private isrecording As Boolean = False

@@ -629,4 +629,31 @@ Partial Public Class ChatMaster
     End Sub
 #End Region
 
+    ''' <summary>The reactions logged for the chat are shown with it, so the kept ones go.</summary>
+    Public Sub RemoveReactLogs(xArg As ExtendsChatArgs)
+        Try
+            If xArg Is Nothing Then Exit Sub
+            If xArg.IsGroupChat OrElse xArg.IsChatRoom Then
+                ChatLogHelper.RemoveReactLogs(0, xArg.Key)
+            ElseIf xArg.ToUser IsNot Nothing Then
+                ChatLogHelper.RemoveReactLogs(xArg.ToUser.UserId)
+            End If
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+    ''' <summary>The form with no chat left: send box, reply and search are emptied.</summary>
+    Private Sub ClearForm(Optional xArg As ExtendsChatArgs = Nothing)
+        Try
+            If IsDisposed Then Exit Sub
+            txtSend.Clear()
+            HideReplyMessage(False)
+            CloseSearchPanel()
+            If xArg IsNot Nothing Then StopAutoCloseTimer(xArg)
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
 End Class

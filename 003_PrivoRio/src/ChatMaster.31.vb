@@ -78,7 +78,7 @@ Partial Public Class ChatMaster
         End Try
     End Sub
 
-    Private Sub ShowPluginContainer(val As Boolean)
+    Private Sub ShowPluginContainer(Optional val As Boolean = False)
         Try
             If pnlPluginContainer.Visible <> val Then
                 pnlPluginContainer.Visible = val
@@ -427,7 +427,7 @@ Partial Public Class ChatMaster
 
     Private Sub txtSend_DragDrop(sender As Object, e As System.Windows.Forms.DragEventArgs) Handles txtSend.DragDrop
         Try
-            ClearActiveKey()
+            ActiveChatHelper.ClearActiveKey()
 
             LogData("DROP-DIAG drop on message box key=" & _sendKey.Bare & " " & DescribeDrag(e.Data))
 
@@ -535,7 +535,7 @@ Partial Public Class ChatMaster
 
     Private Sub txtSend_DragOver(sender As Object, e As System.Windows.Forms.DragEventArgs) Handles txtSend.DragOver
         Try
-            ClearActiveKey()
+            ActiveChatHelper.ClearActiveKey()
 
             If e.Data.GetDataPresent("FileGroupDescriptor") Then
                 e.Effect = DragDropEffects.Copy

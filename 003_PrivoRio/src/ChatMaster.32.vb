@@ -718,7 +718,7 @@ Partial Public Class ChatMaster
 
     Private Sub mnuAllowEnter_Click(sender As Object, e As System.EventArgs) Handles mnuAllowEnter.Click
         Try
-            Dim setting = New List(Of Settings)
+            Dim setting = New List(Of OM.OMDB.DTO.Settings)
 
             ' Flips the setting, keeps the menu check in step with it, and saves it under
             ' "AllowEnter".
@@ -730,7 +730,7 @@ Partial Public Class ChatMaster
                 mnuAllowEnter.CheckState = CheckState.Checked
             End If
 
-            setting.Add(New Settings() With {.Type = "AllowEnter", .Value = ALLOW_ENTER})
+            setting.Add(New OM.OMDB.DTO.Settings() With {.Type = "AllowEnter", .Value = ALLOW_ENTER})
             OMDB.SaveSettings(setting)
         Catch ex As Exception
             LogData(ex)
@@ -778,5 +778,29 @@ Partial Public Class ChatMaster
         End Try
     End Sub
 #End Region
+
+    ''' <summary>True when the chat body is scrolled to its end.</summary>
+    Private Function IsScrolledToBottom(xArg As ExtendsChatArgs) As Boolean
+        Dim scrollRect As Rectangle = ICHAT_TABS.GetBodyScrollRectangle(Me, xArg)
+        Dim bodyRect As Rectangle = ICHAT_TABS.GetBodyClientRectangle(Me, xArg)
+        Return scrollRect.Top >= scrollRect.Height - bodyRect.Height
+    End Function
+
+    ''' <summary>The reply arrow goes once the user has scrolled down to the end himself.</summary>
+    Private Sub HideReplyArrowOnScroll(xArg As ExtendsChatArgs)
+        Try
+            If IsScrolledToBottom(xArg) Then StopBlinkingArrow(xArg, True, False)
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+    Private Sub HideScrollBottomArrowOnScroll(xArg As ExtendsChatArgs)
+        Try
+            If IsScrolledToBottom(xArg) Then StopBlinkingArrow(xArg, False, True)
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
 
 End Class

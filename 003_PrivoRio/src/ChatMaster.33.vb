@@ -646,4 +646,88 @@ Partial Public Class ChatMaster
         End Try
     End Sub
 
+#Region "Screen clip"
+
+    ''' <summary>
+    ''' A clip of the screen for the chat key: the whole screen is taken and shown in the snip
+    ''' editor, which hands the clip back through the host (OpenChatForm → OnSendImageFromSnip).
+    ''' </summary>
+    Public Sub ScreenClipper(chatKey As String, isPrintScreen As Boolean)
+        Try
+            Dim bounds As Rectangle = Screen.PrimaryScreen.Bounds
+            Dim shot As New Bitmap(bounds.Width, bounds.Height)
+            Using g As Graphics = Graphics.FromImage(shot)
+                g.CopyFromScreen(bounds.Location, Point.Empty, bounds.Size)
+            End Using
+            If isPrintScreen Then
+                Clipboard.SetImage(shot)
+                Exit Sub
+            End If
+            Dim editor As ImageEditor = GetSnipEditor(chatKey)
+            If editor Is Nothing Then
+                editor = New ImageEditor With {.ChatKey = chatKey, .Host = frmMain}
+                SetSnipEditor(chatKey, editor)
+            End If
+            editor.Image = shot
+            _snipImageEditor = editor
+            _snipEditorOwner = Me
+            editor.Show()
+            editor.BringToFront()
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+    ''' <summary>The host asks for a new clip for this chat.</summary>
+    Public Sub OnNewScreenClipper(chatKey As String)
+        ScreenClipper(chatKey, False)
+    End Sub
+
+    ''' <summary>
+    ''' A finished clip (a picture file) for the chat: sent at once, or shown as a file waiting for
+    ''' its caption (a reply to replyMessageID).
+    ''' </summary>
+    Public Sub OnSendImageFromSnip(filename As String, chatKey As String, send As Boolean, Optional replyMessageID As String = "", Optional displayName As String = "", Optional messageDate As Date = #1/1/1900#)
+        Try
+            Dim xArg As ExtendsChatArgs = ICHAT_TABS.GetExtendsArg(Me, chatKey)
+            If xArg Is Nothing OrElse Not IO.File.Exists(filename) Then Exit Sub
+            If send Then
+                SendDropFile(filename, String.Empty, xArg)
+            Else
+                WaitFileWithCaptionAndSend(filename, replyMessageID, displayName, messageDate)
+            End If
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+    ''' <summary>The chat's snip editor goes with the chat.</summary>
+    Private Sub RemoveScreenClipperHander(chatKey As String)
+        Try
+            Dim editor As ImageEditor = GetSnipEditor(chatKey)
+            If editor Is Nothing Then Exit Sub
+            SetSnipEditor(chatKey, Nothing)
+            If _snipImageEditor Is editor Then _snipImageEditor = Nothing
+            editor.Close()
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+    ''' <summary>The picture on the clipboard goes to the chat as a file waiting for its caption.</summary>
+    Private Sub SendPrintScreen()
+        Try
+            If Not Clipboard.ContainsImage() OrElse FILE_BLOCK Then Exit Sub
+            Dim path As String = IO.Path.Combine(TEMP_PATH, String.Format("Screenshot_{0:yyyyMMdd_HHmmss}.png", Now))
+            Using img As Image = Clipboard.GetImage()
+                img.Save(path, Imaging.ImageFormat.Png)
+            End Using
+            WaitFileWithCaptionAndSend(path)
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+#End Region
+
 End Class

@@ -527,6 +527,28 @@ Partial Public Class ChatMaster
         ReminderMessage("10mins", False)
     End Sub
 
+    ''' <summary>
+    ''' A reminder of the selected message after the period ("5mins" ... "1hr"; "Custom" lets the
+    ''' reminder form ask), made by the Meeting plug-in like a new reminder.
+    ''' </summary>
+    Private Sub ReminderMessage(period As String, isForAll As Boolean)
+        Try
+            Dim selected = GetSelectMessageDetails(False)
+            If Not selected.IsValid Then Exit Sub
+            Dim xArg = GetExtendsArg()
+            Dim m As New OM.Packet.protocol.client.Message
+            m.Id = selected.MessageID
+            m.Body = StringHelper.FullReplaceMessage(selected.Content)
+            m.SetAttribute("newreminder", 1)
+            m.SetAttribute("period", period)
+            m.SetAttribute("forall", If(isForAll, 1, 0))
+            If xArg IsNot Nothing Then m.SetAttribute("key", xArg.Key)
+            PluginServices.SendMessageToPlugin("Meeting", m)
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
     Public Sub MoveToNextTab()
         Try
             ICHAT_TABS.MoveToNextTab(Me, GetExtendsArg())
@@ -615,5 +637,45 @@ Partial Public Class ChatMaster
         End Try
     End Sub
 
+
+    Public Sub ShowSmiley(Optional isReact As Boolean = False, Optional messageID As String = "", Optional dt As String = "", Optional posX As Integer = 0, Optional posY As Integer = 0, Optional isMyMsg As Boolean = False)
+        Try
+            ' A new picker on every call; the field keeps the latest one.
+            _emoji = New Emoji(Me, isReact, messageID, dt, posX, posY, isMyMsg, Nothing, Nothing)
+            _emoji.Show()
+            _emoji.BringToFront()
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+    Public Function HideEmojiWindow() As Boolean
+        Try
+            If _emoji IsNot Nothing Then _emoji.CloseEmoji()
+        Catch ex As Exception
+        End Try
+        Return True
+    End Function
+
+    ''' <summary>The tool icons follow a change of the tool settings.</summary>
+    Public Sub ChangeChatToolIcons()
+        Try
+            Dim xArg As ExtendsChatArgs = GetExtendsArg()
+            DisplayChatToolIcons(xArg)
+            DisplayChatToolMoreIcons(xArg)
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
+    ''' <summary>Spelling is checked as one types while the spell-check setting is on.</summary>
+    Public Sub DoggleSpellCheck()
+        NHunspellTextBoxExtender1.SpellAsYouType = SPELL_CHECK
+    End Sub
+
+    Private Function GetUserKey(name As String) As OM.Packet.Jid
+        Dim u As LUser = UserCollection.GetUserByName(name)
+        Return If(u Is Nothing, Nothing, u.JKey)
+    End Function
 
 End Class

@@ -411,7 +411,7 @@ Private Shared Function NonWindowsRoomMember(ByVal channel As String) As String
 End Function
 
 Private Shared Sub RefreshVoiceTooltipFor(ByVal key As String)
-    PostP2PVoiceUi(Sub() Tooltip.RefreshVoiceTooltip(key))
+    PostP2PVoiceUi(Sub() RefreshVoiceTooltip(key))
 End Sub
 
 Private Shared Function GetP2PVoice(ByVal key As String) As P2PVoiceCall
@@ -530,7 +530,7 @@ Private Function StartP2PVoiceAsCallee(ByVal xArg As ExtendsChatArgs, ByVal answ
         SyncLock _p2pVoiceLock
             _p2pVoiceCalls(key) = c
         End SyncLock
-        ThreadPool.QueueUserWorkItem(Sub() P2PVoiceAccept(key, c, c.Voice, shell, offer.Candidates))
+        ThreadPool.QueueUserWorkItem(Sub() P2PVoiceAccept(key, c, offer.Pin, shell, offer.Candidates))
         P2PVoiceLog("callee accepting P2P key=" & key & " caller=[" & offer.Candidates & "]")
         Return True
     Catch ex As Exception
@@ -565,7 +565,7 @@ Private Shared Sub OnP2PVoiceEvent(ByVal sender As RdProVoice, ByVal name As Str
             Dim reason = RdProVoice.Text(params("reason"))
             ' Read before marshaling, so it reflects the engine state when the call ended.
             Dim wasConnected = sender.Connected
-            RunP2PVoiceOnUi(Sub() CallEnded(c, reason, wasConnected))
+            RunP2PVoiceOnUi(Sub() OnP2PVoiceEnded(c, reason, wasConnected))
     End Select
 End Sub
 

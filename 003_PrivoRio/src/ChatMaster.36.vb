@@ -369,7 +369,7 @@ Partial Public Class ChatMaster : Inherits OM.Plugin.Details
       P2PVoiceLog("room join key=" & xArg.Key & " channel=" & channel)
 
       'a join that no one answers in time times out
-      c.JoinTimer = New Threading.Timer(Sub() P2PRoomJoinTimeout(), Nothing, 15000, Threading.Timeout.Infinite)
+      c.JoinTimer = New Threading.Timer(Sub() P2PRoomJoinTimeout(c), Nothing, 15000, Threading.Timeout.Infinite)
       Return True
     Catch ex As Exception
       OM.Common.Func.LogData("StartP2PRoomVoice", ex)

@@ -453,7 +453,7 @@ Partial Public Class ChatMaster
             Case "vcall.ended"
                 Dim reason As String = sender.EndReason
                 Dim connected As Boolean = sender.Connected
-                RunP2PVoiceOnUi(Sub() HandleP2PVideoEnded(c, reason, connected))
+                RunP2PVoiceOnUi(Sub() OnP2PVideoEnded(c, reason, connected))
             Case "vcall.muted"
                 Dim muted As Boolean = False
                 Try

@@ -469,7 +469,7 @@ Partial Public Class ChatMaster
             If xArg.MessageType = MessageType.Chat AndAlso xArg.ToUser IsNot Nothing Then
                 If xArg.UnreadMessages IsNot Nothing AndAlso xArg.UnreadMessages.Count > 0 Then
                     Select Case xArg.ToUser.UserStatus
-                        Case User.UserStatus.ActiveOnClientBrowser, User.UserStatus.ActiveOnMobileBrowser, User.UserStatus.Online
+                        Case OM.User.UserStatus.ActiveOnClientBrowser, OM.User.UserStatus.ActiveOnMobileBrowser, OM.User.UserStatus.Online
                             ' Scheduled only for users who are online or active on a browser; the
                             ' entry is keyed by "UNREAD_" plus the user ID.
                             ToDoIntervalTask.Add("UNREAD_" & xArg.ToUser.UserId, AddressOf BeginInvokeUpdateUnreadMessage, 3)

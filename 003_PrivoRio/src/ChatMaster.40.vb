@@ -168,6 +168,8 @@ Public Partial Class ChatMaster : Inherits OM.Plugin.Details
         Public FellBack As Boolean
         Public Fallback As System.Action
         Public Expire As System.Threading.Timer
+        Public Offered As Boolean         '  the request went out with P2P candidates
+        Public Request As OM.Packet.protocol.client.Message   '  caller's request until it is sent
 
         ' Browser RTC peer state for the same attempt when dual lanes are in
         ' play. The native UDP peer remains optional.
@@ -209,6 +211,13 @@ Public Partial Class ChatMaster : Inherits OM.Plugin.Details
             ' Read once; a Nothing Voice makes this a no-op.
             Dim voiceNow As BELREDOR.RDPro.RdProVoice = Voice
             If voiceNow IsNot Nothing Then voiceNow.SetMuted(muted)
+        End Sub
+
+        '  a connected call ends for good (remote hang-up after its grace, or a lost link):
+        '  the call shell ends the voice call, which tears the P2P leg down
+        Public Sub EndCallWithReason()
+            Dim shellNow As OM.RD.RemoteDesktop = Shell
+            ChatMaster.RunP2PVoiceOnUi(Sub() If shellNow IsNot Nothing Then shellNow.EndVoiceCall() Else HangUp())
         End Sub
 
         Public Function HasPeer() As Boolean
@@ -349,6 +358,7 @@ Public Partial Class ChatMaster : Inherits OM.Plugin.Details
         Public Fallback As System.Action
         Public Expire As System.Threading.Timer
         Public PopupShell As OM.RD.RemoteDesktop  '  self-video popup shell
+        Public Caller As Boolean                  '  this side requested the call
 
         Public Sub HangUp()
             ' LocalEnd is set before the registry removal and the video hang-up.

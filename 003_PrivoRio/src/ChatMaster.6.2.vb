@@ -197,7 +197,7 @@ Partial Public Class ChatMaster
                         toDate = xArg.HistoryFromDate.AddDays(-1)
                         ' Table names are "M" + yyyy + MM. The Substring(1, 4) and Substring(5, 2)
                         ' parsing below relies on this. InvariantCulture keeps MM as two digits.
-                        monthTableName = String.Format("M{0}{1}", historyMonth.Year, historyMonth.ToString("MM", Globalization.CultureInfo.InvariantCulture))
+                        monthTableName = String.Format("M{0}{1}", historyMonth.Year, historyMonth.ToString("MM", System.Globalization.CultureInfo.InvariantCulture))
                         scrollMessageID = xArg.HistoryFirstMessageID
                         firstMessageID = xArg.HistoryFirstMessageID
                     Else

@@ -294,7 +294,7 @@ Partial Public Class ChatMaster
             xArg.HistoryFirstMessageID = lastMsgIDCopy
 
             If isHistory Then
-                If isInitialLoad AndAlso Not xArg.IsSearchMessage() AndAlso
+                If isInitialLoad AndAlso Not xArg.IsSearchMessage AndAlso
                     LoadChatRoomLogsFromServer(xArg, fromDate, lastMsgIDCopy) = False Then
                     HidePrevMessageLoader(xArg, lastMsgIDCopy)
                 End If

@@ -10,6 +10,11 @@ Partial Public Class ChatMaster
         Public bhl As String
     End Class
 
+    Partial Friend NotInheritable Class iu
+        ''' <summary>The room call the closures of one peer (iu, PeerAnswerClosure, PeerLinkEndedClosure) act on.</summary>
+        Public bie As P2PVideoRoomCall
+    End Class
+
     Partial Friend NotInheritable Class ir
         ''' <summary>The peer entry this dial attempt put in the room.</summary>
         Public bhu As P2PVideoRoomPeer

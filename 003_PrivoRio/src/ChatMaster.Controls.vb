@@ -709,6 +709,10 @@ Partial Public Class ChatMaster
 
 #Region "Control handlers"
 
+    Private _docMouseDown As mshtml.HTMLDocumentEvents2_onmousedownEventHandler
+    Private _docClick As mshtml.HTMLDocumentEvents2_onclickEventHandler
+    Private _docDoubleClick As mshtml.HTMLDocumentEvents2_ondblclickEventHandler
+
     ''' <summary>
     ''' Called by the tab host once the form shows the chat: the page's mouse events and the
     ''' theme change are hooked (removed first, so a form hosting several tabs hooks them once).
@@ -718,12 +722,16 @@ Partial Public Class ChatMaster
             RemoveControlsHandler(xArg)
             AddHandler OM.Common.Template.OnThemeChange, AddressOf OnThemeChange
             If webChat.Document Is Nothing OrElse webChat.Document.DomDocument Is Nothing Then Exit Sub
-            _htmlDocument = TryCast(webChat.Document.DomDocument, IHTMLDocument2)
+            _htmlDocument = TryCast(webChat.Document.DomDocument, mshtml.IHTMLDocument2)
             Dim doc = TryCast(webChat.Document.DomDocument, mshtml.HTMLDocumentEvents2_Event)
             If doc Is Nothing Then Exit Sub
-            AddHandler doc.onmousedown, AddressOf WebChat_mousedown
-            AddHandler doc.onclick, AddressOf WebChat_mouseclick
-            AddHandler doc.ondblclick, AddressOf WebChat_mousedoubleclick
+            ' The handlers are kept, so RemoveWebbrowserControlHandler can take the same ones off.
+            _docMouseDown = AddressOf WebChat_mousedown
+            _docClick = AddressOf WebChat_mouseclick
+            _docDoubleClick = AddressOf WebChat_mousedoubleclick
+            AddHandler doc.onmousedown, _docMouseDown
+            AddHandler doc.onclick, _docClick
+            AddHandler doc.ondblclick, _docDoubleClick
         Catch ex As Exception
             LogData(ex)
         End Try
@@ -742,10 +750,10 @@ Partial Public Class ChatMaster
     Private Sub RemoveWebbrowserControlHandler()
         Try
             Dim doc = TryCast(_htmlDocument, mshtml.HTMLDocumentEvents2_Event)
-            If doc Is Nothing Then Exit Sub
-            RemoveHandler doc.onmousedown, AddressOf WebChat_mousedown
-            RemoveHandler doc.onclick, AddressOf WebChat_mouseclick
-            RemoveHandler doc.ondblclick, AddressOf WebChat_mousedoubleclick
+            If doc Is Nothing OrElse _docMouseDown Is Nothing Then Exit Sub
+            RemoveHandler doc.onmousedown, _docMouseDown
+            RemoveHandler doc.onclick, _docClick
+            RemoveHandler doc.ondblclick, _docDoubleClick
         Catch ex As Exception
             LogData(ex)
         End Try
@@ -1059,7 +1067,17 @@ Partial Public Class ChatMaster
     End Sub
 
     Private Sub txtSend_Resize(sender As Object, e As EventArgs) Handles txtSend.Resize
-        InitSendBoxSlimScrollBar()
+        CheckLength()
+    End Sub
+
+    ''' <summary>The send box's slim scroll bar follows the text's length (after typing, a resize or a new font).</summary>
+    Public Sub CheckLength()
+        Try
+            InitSendBoxSlimScrollBar()
+            _slimScrollSend.SyncBar()
+        Catch ex As Exception
+            LogData(ex)
+        End Try
     End Sub
 
     ''' <summary>
@@ -1081,5 +1099,12 @@ Partial Public Class ChatMaster
 
 #End Region
 
+
+    ''' <summary>While the screen is shared with the chat, its keys go to the share (no buzz on Ctrl+G).</summary>
+    Private Function IsRemoteSharingRunning() As Boolean
+        Dim xArg As ExtendsChatArgs = GetExtendsArg()
+        If xArg Is Nothing Then Return False
+        Return (xArg.RD IsNot Nothing AndAlso xArg.RD.RemoteDesktop) OrElse xArg.RDProTag = "G"
+    End Function
 
 End Class

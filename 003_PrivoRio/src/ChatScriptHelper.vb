@@ -126,7 +126,7 @@ Public NotInheritable Class ChatScriptHelper
                     MessageBox.Show(ChangeLanguageForText("File not found"), PRODUCT_NAME)
                     Return
                 End If
-                ToDoDelegateArgTask.Add(String.Format("OpenDownloadFile_{0}", fileHash), AddressOf HtmlHelper.OpenFile)
+                ToDoDelegateArgTask.Add(String.Format("OpenDownloadFile_{0}", fileHash), Sub(m) HtmlHelper.OpenFile(m.Body))
                 DownloadFile(key, createdTime, fileHash, fileName, fromName, sessionID, messageID, fileID, parentKey)
             End If
 
@@ -1170,9 +1170,9 @@ Public NotInheritable Class ChatScriptHelper
                     .Type = protocol.client.MessageType.chat
                     .To = CreateJID(cKey)
                     .Id = messageID
-                    .SetAttribute("cmd", XMLCommandCode.ListOfUsersReadMessage)
+                    .SetAttribute("cmd", protocol.client.XMLCommandCode.ListOfUsersReadMessage)
                     .SetAttribute("mt", protocol.client.TypeOfMessage.Chat)
-                    .SetAttribute("dt", mTime.UTCFormatDate)
+                    .SetAttribute("dt", StringHelper.UTCFormatDate(mTime))
                     If viewlog Then .SetAttribute("viewlog", "1")
                 End With
                 ExClient.Client.Send(m)
@@ -1647,5 +1647,11 @@ Public NotInheritable Class ChatScriptHelper
     End Function
 
 #End Region
+
+    ''' <summary>The bubbles' own font again (no family or size of the user's).</summary>
+    Private Sub SetDefaultBubbleFont()
+        CHAT_BUBBLE_FONTFAMILY = String.Empty
+        CHAT_BUBBLE_FONTSIZE = String.Empty
+    End Sub
 
 End Class

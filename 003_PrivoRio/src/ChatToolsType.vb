@@ -15,5 +15,6 @@ Enum ChatToolsType
     VIDEO_CHAT = 8
     AUDIO_RECORD = 9
     VIDEO_CONFERENCE = 10
+    AUTO_DETECT = 11
 
 End Enum

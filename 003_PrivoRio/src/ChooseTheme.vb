@@ -198,6 +198,27 @@ Public Class ChooseTheme
         End Try
     End Sub
 
+    ''' <summary>Escape on the page closes the form: the page's key presses go to WebBrowser_keypress.</summary>
+    Private Sub AddMessageHandler()
+        Try
+            Dim doc = TryCast(webTheme.Document?.DomDocument, mshtml.HTMLDocumentEvents2_Event)
+            If doc Is Nothing Then Exit Sub
+            RemoveHandler doc.onkeypress, AddressOf WebBrowser_keypress
+            AddHandler doc.onkeypress, AddressOf WebBrowser_keypress
+        Catch ex As Exception
+            OM.Common.Func.LogData(ex)
+        End Try
+    End Sub
+
+    Private Sub RemoveMessageHandler()
+        Try
+            Dim doc = TryCast(webTheme.Document?.DomDocument, mshtml.HTMLDocumentEvents2_Event)
+            If doc IsNot Nothing Then RemoveHandler doc.onkeypress, AddressOf WebBrowser_keypress
+        Catch ex As Exception
+            OM.Common.Func.LogData(ex)
+        End Try
+    End Sub
+
     Private Function WebBrowser_keypress(ByVal pEvtObj As mshtml.IHTMLEventObj) As Boolean
         Try
             ' Escape closes the dialog; other keys do nothing here.

@@ -163,6 +163,24 @@ Public Class CreateViewPoll
         End Try
     End Sub
 
+    Private Sub AddHandlers()
+        Try
+            AddHandler Template.OnThemeChange, AddressOf OnThemeChange
+            AddHandler ExClient.Client.OnMessage, AddressOf OnThreadMessageReceived
+        Catch ex As Exception
+            Func.LogData(ex)
+        End Try
+    End Sub
+
+    Private Sub RemoveHandlers()
+        Try
+            RemoveHandler Template.OnThemeChange, AddressOf OnThemeChange
+            RemoveHandler ExClient.Client.OnMessage, AddressOf OnThreadMessageReceived
+        Catch ex As Exception
+            Func.LogData(ex)
+        End Try
+    End Sub
+
     Private Sub OnThreadMessageReceived(sender As Object, ByVal msg As Message)
         Try
             ' BeginInvoke needs a window handle. Messages that arrive before the form is created,
@@ -291,7 +309,7 @@ Public Class CreateViewPoll
             'Get user log for the message
             Dim messageLog As UserLog = OMLOGDB.GetLogMessage(OMLOGDB.CTableName(Me._messageDate), 0, Me._messageID)
             If messageLog.IsChatRoom Then
-                Dim room As ChatRoom = OMDB.GetChatRoom(Me.ProjectKey)
+                Dim room As OM.OMDB.DTO.ChatRoom = OMDB.GetChatRoom(Me.ProjectKey)
                 If room IsNot Nothing Then Me._projectName = room.GetRoomName
             End If
             'Get project header display and photo
@@ -376,7 +394,7 @@ Public Class CreateViewPoll
 
     Public Sub SetBGColor()
         IS_CUSTOM_PADDING = True
-        MyBase.SetBGColor(IS_DARK_THEME, ACTIVE_BG_COLOR2, POPUP_INACTIVE_BG_COLOR)
+        MyBase.SetBGColor(IS_DARK_THEME, ACTIVE_BG_COLOR2, POPUP_INACTIVE_BG_COLOR, "")
     End Sub
 
     Private Sub SetProjectHeader()

@@ -426,6 +426,27 @@ Public Class CustomBackground
         End Try
     End Sub
 
+    ''' <summary>Escape on the page closes the form: the page's key presses go to WebBrowser_keypress.</summary>
+    Private Sub AddMessageHandler()
+        Try
+            Dim doc = TryCast(webTheme.Document?.DomDocument, mshtml.HTMLDocumentEvents2_Event)
+            If doc Is Nothing Then Exit Sub
+            RemoveHandler doc.onkeypress, AddressOf WebBrowser_keypress
+            AddHandler doc.onkeypress, AddressOf WebBrowser_keypress
+        Catch ex As Exception
+            OM.Common.Func.LogData(ex)
+        End Try
+    End Sub
+
+    Private Sub RemoveMessageHandler()
+        Try
+            Dim doc = TryCast(webTheme.Document?.DomDocument, mshtml.HTMLDocumentEvents2_Event)
+            If doc IsNot Nothing Then RemoveHandler doc.onkeypress, AddressOf WebBrowser_keypress
+        Catch ex As Exception
+            OM.Common.Func.LogData(ex)
+        End Try
+    End Sub
+
     Private Function WebBrowser_keypress(ByVal pEvtObj As IHTMLEventObj) As Boolean
         Dim flag As Boolean
         Try
@@ -488,7 +509,7 @@ Public Class CustomBackground
         End Try
     End Sub
 
-    Public Sub SetModified(val As Boolean)
+    Public Sub SetModified(Optional val As Boolean = True)
         Try
             _isModified = val
         Catch ex As Exception

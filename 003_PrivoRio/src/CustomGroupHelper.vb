@@ -47,6 +47,18 @@ Public Class CustomGroupHelper
             LogData(ex)
         End Try
     End Sub
+    ''' <summary>A reply to a ManageData message (mt): the custom groups sent, or the answer to a change.</summary>
+    Public Shared Sub ProcessManageData(m As protocol.client.Message)
+        Try
+            Select Case CInt(m.GetAttribute("cmd"))
+                Case ManageDataCommand.GetCustomGroups : ProcessCustomGroups(m)
+                Case ManageDataCommand.AddCustomGroup, ManageDataCommand.AddCustomGroupUsers : AddCustomGroupResponseFromServer(m)
+            End Select
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
     Public Shared Sub ProcessCustomGroups(m As protocol.client.Message)
         Try
             ' The body holds records separated by ";". Each record has fields separated by "||":

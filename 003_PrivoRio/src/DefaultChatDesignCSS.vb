@@ -1070,4 +1070,14 @@ Public Class DefaultChatViewCSS
         ' Value returns the plain CSS text, not tagged markup.
         Return bodyDesign.Value
     End Function
+    ''' <summary>The member's photo beside his messages in a group chat.</summary>
+    Public Shared Function GetGroupChatUserProfileCSS() As String
+        Return ".gc-user-photo{width:24px;height:24px;border-radius:12px;float:left;margin:1px 6px 0 0;}"
+    End Function
+
+    ''' <summary>The log window shows the rows without animation.</summary>
+    Public Shared Function GetViewlogCSS() As String
+        Return ".viewlog .msg_body{margin-left:16px;}.viewlog .animated{animation:none;}"
+    End Function
+
 End Class

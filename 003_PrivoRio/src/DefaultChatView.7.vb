@@ -46,7 +46,7 @@ Partial Public Class DefaultChatView
                 fileUri = New Uri(filepath, True).AbsoluteUri
             End If
 
-            Dim filenamesize = Modcommon.GetTextSize(file) + 5
+            Dim filenamesize = Modcommon.GetTextSize(file).Width + 5
             Dim fileHtml As String = HttpUtility.HtmlEncode(file)
             If fileLocalUri.Contains("'") OrElse fileLocalUri.Contains("%E2%80%99") OrElse fileLocalUri.Contains("’") Then
                 fileUri = Func.ConvertCharacterToHTML(fileUri)

@@ -59,6 +59,12 @@ Partial Public Class DownloadLogsHelper
         ToDisplayName = 44
     End Enum
 
+    ''' <summary>Reads a date of the server's log text into result; result stays as it was when the text holds no date.</summary>
+    Private Shared Sub ConvertDateTimeStringAndAssign(text As String, ByRef result As DateTime)
+        Dim d As Date = ToDateTime(text)
+        If d <> Date.MinValue Then result = d
+    End Sub
+
     Public Shared Function ConvertToLocalTime(ByVal dt As String) As DateTime
         Try
             Dim ndt As DateTime

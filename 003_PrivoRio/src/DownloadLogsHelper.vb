@@ -300,7 +300,7 @@ Public Class DownloadLogsHelper
             End If
             ' Each subfolder name is used as the room key. Cancel is checked per folder here and
             ' per file inside ProcessFiles.
-            For Each dir In IO.Directory.GetDirectories(extractDir)
+            For Each dir As String In IO.Directory.GetDirectories(extractDir)
                 If _isCancel Then Exit For
                 allFiles = GetLogFiles(dir)
                 Dim roomKey As String = IO.Path.GetFileName(dir)

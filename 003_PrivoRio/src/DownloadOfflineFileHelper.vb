@@ -167,6 +167,18 @@ Public Class DownloadOfflineFileHelper
         End Try
     End Sub
 
+    ''' <summary>The name the file can be saved under in its folder: its own, or "name (n).ext" when that is taken.</summary>
+    Private Shared Function CheckFilename(fullPath As String) As String
+        Dim folder As String = Path.GetDirectoryName(fullPath)
+        Dim name As String = Path.GetFileName(fullPath)
+        Dim n As Integer = 1
+        While File.Exists(Path.Combine(folder, name))
+            name = String.Format("{0} ({1}){2}", Path.GetFileNameWithoutExtension(fullPath), n, Path.GetExtension(fullPath))
+            n += 1
+        End While
+        Return name
+    End Function
+
     Private Shared Function GetOfflineFileInfo(fileName As String) As OfflineFileInfo
         Try
             Dim infoPath As String = Path.Combine(Path.GetDirectoryName(fileName), "Info", String.Format("{0}.txt", Path.GetFileNameWithoutExtension(fileName)))

@@ -98,6 +98,10 @@ Public Class ExtendsChatArgs
     Public VoiceChatTag As String = ""
     Public MuteChatTag As String = ""
     Public remotedesktopTag As String = ""
+    ''' <summary>RD-Pro screen-share icon state of the chat: "G" sharing/viewing, "R" ringing, "RE" rejoinable, "" idle.</summary>
+    Public RDProTag As String = ""
+    ''' <summary>Set when a view request rings on this chat.</summary>
+    Public PlayRing As Boolean
     Public RD As OM.RD.RemoteDesktop
     Public RDB As OM.RD.RemoteDesktop
     Public RDV As OM.RD.RemoteDesktop

@@ -18,7 +18,7 @@ Public Class ExtendsGroupChat
             ' The form is registered under the chat key only when no web chat form exists for that
             ' key.
             If (Not ICHAT_TABS.IsWebChatFormExsits(xArg.Key)) Then
-                OM.Packet.Util.ChatForms.Add(xArg.Key, cForm)
+                OM.File.Util.ChatForms.Add(xArg.Key, cForm)
             End If
             If xArg.Key IsNot Nothing AndAlso xArg.NeedAddPresence Then
                 ' A recent tab for a group chat that was exited does not re-enter the room.
@@ -126,7 +126,7 @@ Public Class ExtendsGroupChat
             smsg.Type = protocol.client.MessageType.normal
             smsg.From = arg.XArg.sendKey
             smsg.To = fullJID
-            smsg.SetAttribute("mt", MessageType.COMMAND)
+            smsg.SetAttribute("mt", MESSAGE_TYPE.Command)
             smsg.SetAttribute("cmd", Command.GetUserDetails)
             ToDoTask.Add(ExClient.Client(), fullJID.Bare, smsg, arg.NeedVCardInfo, False, 0)
         Catch ex As Exception
@@ -423,7 +423,7 @@ Public Class ExtendsGroupChat
             p.Type = protocol.client.MessageType.normal
             p.To = xArg.sendKey
             p.From = ExClient.Client().MyJid
-            p.SetAttribute("mt", MessageType.COMMAND)
+            p.SetAttribute("mt", MESSAGE_TYPE.Command)
             p.SetAttribute("cmd", Command.GroupChatChangeNotification)
             p.Body = CStr(CBit(xArg.IsNotification))
             ExClient.Client().Send(p)

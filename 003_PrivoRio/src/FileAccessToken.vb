@@ -41,7 +41,7 @@ Public Class FileAccessToken
 
     Public Sub AddToken(token As String) Implements IAccessToken.AddToken
         Try
-            Dim enc_token = EncryptSecure(token, TOKEN_ENCRYPT_KEY)
+            Dim enc_token = Encrypt(token, TOKEN_ENCRYPT_KEY)
             ' WriteAllText replaces the whole file, so only the latest token is kept.
             IO.File.WriteAllText(_tokenPath, enc_token)
         Catch ex As Exception

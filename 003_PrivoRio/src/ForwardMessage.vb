@@ -833,6 +833,11 @@ Public Class ForwardMessage
         End Try
     End Sub
 
+    ''' <summary>A new key for a file sent to several users at once: a fresh group JID on the conference service.</summary>
+    Private Shared Function CreateGroupFileKey() As Jid
+        Return Modcommon.CreateRoomKey()
+    End Function
+
     Private Sub AddHandlers()
         Try
             AddHandler OM.Common.Template.OnThemeChange, AddressOf OnThemeChange
@@ -885,7 +890,7 @@ Public Class ForwardMessage
     End Sub
 
     Public Sub SetBGColor()
-        MyBase.SetBGColor(Template.IS_DARK_THEME, Template.ACTIVE_BG_COLOR2, Template.POPUP_INACTIVE_BG_COLOR)
+        MyBase.SetBGColor(Template.IS_DARK_THEME, Template.ACTIVE_BG_COLOR2, Template.POPUP_INACTIVE_BG_COLOR, "")
     End Sub
 #End Region
 

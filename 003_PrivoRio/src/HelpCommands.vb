@@ -127,4 +127,15 @@ Public Class HelpCommands
         Me.Dispose()
 
     End Sub
+    ''' <summary>An empty help page (LoadHelpCommands fills its body); Escape in it closes the window.</summary>
+    Private Sub HelpCommands_Load(sender As Object, e As EventArgs)
+        Try
+            webHelp.DocumentText = "<html><body></body></html>"
+            Dim doc = TryCast(If(webHelp.Document Is Nothing, Nothing, webHelp.Document.DomDocument), HTMLDocumentEvents2_Event)
+            If doc IsNot Nothing Then AddHandler doc.onkeypress, AddressOf webHelp_onkeypress
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
 End Class

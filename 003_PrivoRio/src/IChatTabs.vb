@@ -93,7 +93,7 @@ Public Interface IChatTabs
     ''' <summary>
     ''' msg defaults to Nothing, so an implementation must handle a call with no message.
     ''' </summary>
-    Function OpenChatRoom(ByVal cRoom As ChatRoom,
+    Function OpenChatRoom(ByVal cRoom As OM.OMDB.DTO.ChatRoom,
                         Optional ByVal msg As OM.Packet.protocol.client.Message = Nothing, Optional isBlinkWindow As Boolean = False, Optional isOpen As Boolean = False, Optional ByVal SearchMessageDate As String = "", Optional ByVal SearchMessageId As String = "", Optional ByVal SearchMessage As String = "", Optional ByVal noScrolling As Boolean = False) As ChatMaster
 
     ''' <summary>

@@ -14,6 +14,12 @@ Public NotInheritable Class IPRangeHelper
         Return Nothing
     End Function
 
+    ''' <summary>Title of a network's icon in the chat page: its number, "" for none.</summary>
+    Public Shared Function GetNerworkName(networkID As Short) As String
+        If networkID <= 0 Then Return String.Empty
+        Return String.Format("{0} {1}", ChangeLanguageForText("Network"), networkID)
+    End Function
+
     ''' <summary>The server address to use from a ";"-list of servers (host[:port]): the first one given.</summary>
     Public Shared Function GetValidIP(serverIPs As String) As String
         If String.IsNullOrEmpty(serverIPs) Then Return serverIPs

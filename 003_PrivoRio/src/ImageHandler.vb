@@ -138,6 +138,14 @@ Public Class ImageHandler
         End Try
     End Function
 
+    ''' <summary>A glyph of the resources for the active theme: its "_dark" copy in the dark theme when there is one.</summary>
+    Public Shared Function GetThemeGlyph(name As String) As Image
+        Dim img As Image = Nothing
+        If Template.IS_DARK_THEME Then img = TryCast(My.Resources.ResourceManager.GetObject(name & "_dark"), Image)
+        If img Is Nothing Then img = TryCast(My.Resources.ResourceManager.GetObject(name), Image)
+        Return img
+    End Function
+
     ''' <summary>
     ''' Returns Nothing when the file is missing or loading fails.
     ''' </summary>

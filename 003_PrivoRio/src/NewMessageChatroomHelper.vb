@@ -110,12 +110,12 @@ Public Class NewMessageChatroomHelper
                         ' Edits, reactions and votes always pass. Any other message passes only if
                         ' its MessageID is not already in this batch, and only if it is either
                         ' absent from OFFLINE_FILE_LIST or is itself a file.
-                        If item.IsEdit OrElse item.IsReactMessage OrElse item.IsVoteMessage OrElse (dtoUserLogs.Count(Function(log) log.MessageID = item.MessageID) = 0 AndAlso (Not OFFLINE_FILE_LIST.Contains(item.MessageID) OrElse item.IsFile)) Then
+                        If item.IsEdit OrElse item.IsReactMessage OrElse item.IsVoteMessage OrElse (Not dtoUserLogs.Any(Function(log) log.MessageID = item.MessageID) AndAlso (Not OFFLINE_FILE_LIST.Contains(item.MessageID) OrElse item.IsFile)) Then
                             If OFFLINE_FILE_LIST.Contains(item.MessageID) Then
                                 AssignOfflineFilePath(item)
                             End If
                             '-------Check & add to Document & Media Auto download workflow.
-                            AddAutoDownloadWorkflowFile(item)
+                            ChatLogHelper.AddAutoDownloadWorkflowFile(item)
                             dtoUserLogs.Add(item)
                         End If
                     End If
@@ -304,7 +304,7 @@ Public Class NewMessageChatroomHelper
                     ' For a muted or snoozed room, the window opens only if some message contains
                     ' the user's display name.
                     If OMDB.GetChatRoomNotificationByRoomKey(groupKey) = False OrElse CollectionHelper.CheckSnoozeExists(groupKey) Then
-                        If ulogs.Count(Function(m) Not IsNothing(m.Message) AndAlso m.Message.Contains(ExClient.Client().Displayname)) = 0 Then Continue For
+                        If Not ulogs.Any(Function(m) Not IsNothing(m.Message) AndAlso m.Message.Contains(ExClient.Client().Displayname)) Then Continue For
                     End If
                     ChatRoom.CreateChatRoomForm(groupKey, Nothing, True)
                     c = ICHAT_TABS.GetGroupChatForm(groupKey)

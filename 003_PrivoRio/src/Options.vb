@@ -15,6 +15,7 @@ Friend Class VoiceChatOptions
     <Settings(type:="echocancel")> Public Property echocancel As Boolean = True
     <Settings(type:="mastervolume")> Public Property mastervolume As String = "6000"
     <Settings(type:="voiceactivationlevel")> Public Property voiceactivationlevel As String = "1"
+    <Settings(type:="noisesuppression")> Public Property noisesuppression As String = "2"
 End Class
 
 ''' <summary>

@@ -14,6 +14,11 @@ Public MustInherit Class OutputPlugin
         webOutputPlugin.BringToFront()
     End Sub
 
+    ''' <summary>The plug-in's name: its icon in the tools panel and its key in PluginServices.</summary>
+    Public Property PluginName As String
+    ''' <summary>The padding the form has as a window of its own.</summary>
+    Public Property WindowPadding As Padding
+
     ''' <summary>Loads the plug-in's page again.</summary>
     Public MustOverride Sub RefreshUrl()
 
@@ -34,6 +39,38 @@ Public MustInherit Class OutputPlugin
             Activate()
         Catch ex As Exception
             LogData("OutputPlugin-OpenPlugin", ex)
+        End Try
+    End Sub
+
+    ''' <summary>Makes the plug-in a window of its own, shown or kept hidden until its icon is clicked.</summary>
+    Public Sub StandAloneOpenAndHidden(needHidden As Boolean)
+        Try
+            Parent?.Controls.Remove(Me)
+            Dock = DockStyle.None
+            TopLevel = True
+            Padding = WindowPadding
+            ShowBorder(True)
+            ToggleSystemTrayIcon(True)
+            If needHidden Then Hide() Else OpenPlugin()
+        Catch ex As Exception
+            LogData("OutputPlugin-StandAloneOpenAndHidden", ex)
+        End Try
+    End Sub
+
+    ''' <summary>Moves the plug-in out of the main window into its own window, or back.</summary>
+    Public Sub ToggleWindow()
+        Try
+            If TopLevel Then
+                PluginServices.RemoveStandAlonePlugin(PluginName)
+                Hide()
+                Dim icon As Control = frmMain.GetControlFromPluginTools(PluginName)
+                If icon IsNot Nothing Then frmMain.ShowServerPlugin(icon)
+            Else
+                PluginServices.AddStandAlonePlugin(PluginName)
+                StandAloneOpenAndHidden(False)
+            End If
+        Catch ex As Exception
+            LogData("OutputPlugin-ToggleWindow", ex)
         End Try
     End Sub
 

@@ -268,9 +268,9 @@ NotInheritable Class PluginServices
         Try
             ' If a window is already registered under this name, nothing happens, so repeated
             ' calls never open a second wall window.
-            Dim fPlugin As OfficeWall = GetPlugin(plugin)
+            Dim fPlugin As OfficeWallApi = GetPlugin(plugin)
             If fPlugin Is Nothing Then
-                fPlugin = New OfficeWall
+                fPlugin = New OfficeWallApi
                 AddStandAlonePlugin(plugin)
                 AddPlugin(plugin, fPlugin)
                 fPlugin.LoadWall(True, "new_window=1")
@@ -439,6 +439,11 @@ NotInheritable Class PluginServices
     ''' <summary>
     ''' Returns Nothing both when the name is absent and when the lookup or cast throws.
     ''' </summary>
+    ''' <summary>A new office wall form (the server's Output Wall plug-in).</summary>
+    Public Shared Function CreateWallPlugin() As OutputPlugin
+        Return New OfficeWallApi()
+    End Function
+
     Public Shared Function GetPlugin(ByVal name As String) As OutputPlugin
         Try
             Return DirectCast(PluginForms.Item(name), OutputPlugin)

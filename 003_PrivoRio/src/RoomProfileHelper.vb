@@ -236,16 +236,16 @@ Friend NotInheritable Class RoomProfileHelper
 
 	Private Shared Sub ProcessFiles(ByVal allFiles() As IO.FileInfo)
 		Try
-			Dim rooms As List(Of ChatRoom) = OMDB.GetChatRooms(GetRooms())
-			Dim allRooms As New Dictionary(Of String, ChatRoom)
+			Dim rooms As List(Of DTO.ChatRoom) = OMDB.GetChatRooms(GetRooms())
+			Dim allRooms As New Dictionary(Of String, DTO.ChatRoom)
 			' Rooms are indexed by both old and new key, so a file named with either finds the
 			' room.
-			For Each room As ChatRoom In rooms
+			For Each room As DTO.ChatRoom In rooms
 				If Not String.IsNullOrEmpty(room.ChatRoomKey) Then allRooms(room.ChatRoomKey) = room
 				If Not String.IsNullOrEmpty(room.NewChatRoomKey) Then allRooms(room.NewChatRoomKey) = room
 			Next
 
-			Dim updateRooms As New List(Of ChatRoom)
+			Dim updateRooms As New List(Of DTO.ChatRoom)
 			For Each photoFile As IO.FileInfo In allFiles
 				Dim d() As String = Split(photoFile.Name, "@D@")
 				If d.Length < 2 Then Continue For
@@ -257,7 +257,7 @@ Friend NotInheritable Class RoomProfileHelper
 				' Rejecting non-plain names keeps the combined paths inside the photo folders.
 				If Not IsPlainFileName(photoKey) Then Continue For
 
-				Dim room As ChatRoom = Nothing
+				Dim room As DTO.ChatRoom = Nothing
 				allRooms.TryGetValue(roomKey, room)
 
 				' A room whose photo key changed has its old photo removed.
@@ -283,7 +283,7 @@ Friend NotInheritable Class RoomProfileHelper
 					OM.Common.Func.LogData(bigPath, ex)
 				End Try
 
-				updateRooms.Add(New ChatRoom With {.ChatRoomKey = roomKey, .PhotoKey = photoKey})
+				updateRooms.Add(New DTO.ChatRoom With {.ChatRoomKey = roomKey, .PhotoKey = photoKey})
 
 				Dim smallImage As Image = SaveRoomSmallPhoto(photoKey)
 				EventHandlers.RaiseSetRoomPhoto(roomKey, smallImage, smallPath)

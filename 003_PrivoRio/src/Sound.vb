@@ -55,7 +55,7 @@ Public Class Sound
     Private Sub Sound_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
             ChangeLanguage()
-            Dim sound As SoundOptions = GetSoundOptions()
+            Dim sound As SoundOptions = UserSettings.GetSoundOptions()
             txtLogin.Text = sound.LoginSound
             txtLogout.Text = sound.LogoutSound
             txtMessage.Text = sound.MessageSound
@@ -82,7 +82,7 @@ Public Class Sound
         ' Only the message sound is copied into this global; the login and logout sounds are only
         ' saved through SetSoundOptions.
         CHAT_MESSAGE_SOUND = txtMessage.Text
-        SetSoundOptions(sound)
+        UserSettings.SetSoundOptions(sound)
         Me.Close()
     End Sub
 

@@ -74,6 +74,8 @@ Public Class StatusNotificationHelper
 	Public Shared Sub ShowStatusNotification(ByVal userID As Long, ByVal message As String)
 		Try
 			If Not SHOW_POPUP_MESSAGE Then Return
+			' Only the users the tab's filter takes (all, or those in custom groups).
+			If _statusNotification IsNot Nothing AndAlso Not _statusNotification.IsValid(userID) Then Return
 			If ExClient.Client.UserStatus = OM.Packet.protocol.client.ShowType.Offline Then Return
 
 			' No pop-ups or sounds during the first 5 minutes after login.

@@ -54,7 +54,7 @@ Public Class StringHelper
         End Try
     End Function
 
-    Public Shared Function ReplaceToPRE(content As String, format As String, Optional isRTLLanguage As Boolean = False) As String
+    Public Shared Function ReplaceToPRE(content As String, Optional format As String = "", Optional isRTLLanguage As Boolean = False) As String
         content = StringHelper.ReplaceMessage(content)
         ' RTL is detected from the text only when the caller did not already pass True.
         If Not isRTLLanguage Then
@@ -1401,6 +1401,14 @@ Public Class StringHelper
         Return content
     End Function
     ''' <summary>Text cut to maxLength characters, the cut marked with "...".</summary>
+    ''' <summary>A department as the pickers show it, "Sales (12)", back to its own name "Sales".</summary>
+    Public Shared Function ConvertToGroupName(name As String) As String
+        If String.IsNullOrEmpty(name) Then Return name
+        Dim i As Integer = name.LastIndexOf(" (")
+        If i > 0 AndAlso name.EndsWith(")") Then Return name.Substring(0, i)
+        Return name
+    End Function
+
     Public Shared Function ThreeDots(content As String, maxLength As Integer) As String
         If String.IsNullOrEmpty(content) OrElse content.Length <= maxLength Then Return content
         Return content.Substring(0, maxLength) & "..."

@@ -120,7 +120,7 @@ Public Class SyncLog
                 Dim clientLastSyncMessageID = m.GetAttribute("lastsyncid")
 
                 'For older client, get the lastsyncid from config table
-                If String.IsNullOrEmpty(clientLastSyncMessageID) Then clientLastSyncMessageID = OMDB.GetSettingsValue("LastSyncMessageID ", "", True)
+                If String.IsNullOrEmpty(clientLastSyncMessageID) Then clientLastSyncMessageID = Modcommon.OMDB.GetSettingsValue("LastSyncMessageID ", "", True)
 
                 ' A local count equal to the server's total since this ID means every message
                 ' after the last sync point has arrived.
@@ -169,7 +169,7 @@ Public Class SyncLog
     'For chatroom messages
     Private Shared Sub RequestChatroomCountOnly()
         Try
-            ChatRoom.RequestChatroomMessage(OMDB.GetChatRoomsKey(), True, True, 0)
+            ChatRoom.RequestChatroomMessage(Modcommon.OMDB.GetChatRoomsKey(), True, True, 0)
         Catch ex As Exception
             OM.Common.Func.LogData(ex)
         End Try
@@ -187,7 +187,7 @@ Public Class SyncLog
             Dim lastSyncMessageID = m.GetAttribute("lastsyncid")
 
             'Currently synced log from server not updated in local DB
-            Dim chatRooms = OMDB.GetChatRooms()
+            Dim chatRooms = Modcommon.OMDB.GetChatRooms()
             Dim updatedChatRooms As List(Of OM.OMDB.DTO.LastChatRoomLog) = OMLOGDB.GetChatRoomMessageCountAfterMessageID(lastSyncMessageID, chatRooms)
 
             ' Each server entry reads "key|lastMessageID|count" and entries are joined by ";".

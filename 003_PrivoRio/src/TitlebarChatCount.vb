@@ -13,6 +13,12 @@ Friend NotInheritable Class TitlebarChatCount
         End SyncLock
     End Function
 
+    Public Shared Sub AddUser(key As String)
+        SyncLock _lock
+            If key IsNot Nothing Then _keys.Add(key)
+        End SyncLock
+    End Sub
+
     Public Shared Sub ReplaceUser(key As String)
         SyncLock _lock
             _keys.Remove(key)

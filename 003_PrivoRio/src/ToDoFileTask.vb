@@ -174,7 +174,7 @@ Friend NotInheritable Class ToDoFileTask
                         'change msg.body if file renamed'
                         Dim jmsg = JsonToObject(Of JsonMessage)(tInfo.UserMessage.Body)
                         If jmsg IsNot Nothing Then
-                            Dim msgList = OM.File.ModCommon.DequeueMessageFiles(jmsg.FileID)
+                            Dim msgList = MessageFileCollection.DequeueMessageFiles(jmsg.FileID)
                             If msgList IsNot Nothing Then
                                 Dim isModify As Boolean = False
                                 Dim jMsgDetail As OM.Common.JsonMessageDetails

@@ -50,7 +50,7 @@ Public Class UpdateVersion
         ShowOk(True)
     End Sub
 
-    Public Sub tu(version As String, isOffline As String)
+    Public Sub ShowUpdate(version As String, isOffline As String)
         _version = version
         ' CBool accepts "True", "False" or numeric text and throws on anything else, which the
         ' caller must avoid.

@@ -124,6 +124,12 @@ Partial Public Class UserProperties
 #End Region
 
 
+    ''' <summary>How far back the history of a network is loaded (Nothing before its first answer).</summary>
+    Private Function GetUserStatusScrollDetails(networkID As Integer) As UserStatusScrollDetails
+        If _scrollDetails Is Nothing Then Return Nothing
+        Return _scrollDetails.FirstOrDefault(Function(s) s.NetworkID = networkID)
+    End Function
+
 #Region "Loading status"
     ' ----- LOADING STATUS -----
     Private _pnlLoadingBar As Panel

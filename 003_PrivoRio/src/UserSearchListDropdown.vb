@@ -16,6 +16,30 @@ Public Class UserSearchListDropdown
         SameDepartmentOnly = 2
     End Enum
 
+    ''' <summary>What the designer sets SearchType to: a search of names (all users and rooms).</summary>
+    Public Enum SearchTypeEnum
+        Name = SearchUserType.All
+    End Enum
+
+    ''' <summary>The view log's choice: any user, or (a manager's central log) the own department only.</summary>
+    Public Enum UserSearchTypeFilter
+        All = SearchUserType.All
+        PrivateLogOnly = SearchUserType.SameDepartmentOnly
+    End Enum
+
+    ''' <summary>The list's background for the current theme (the dark theme's list colour, else white).</summary>
+    Public Sub ApplyTheme()
+        Try
+            Dim back As Color = If(Template.IS_DARK_THEME, Template.LEFT_BG_COLOR, Color.White)
+            Me.BackColor = back
+            dgvUsers.BackgroundColor = back
+            dgvUsers.GridColor = back
+            dgvUsers.DefaultCellStyle.BackColor = back
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
+
     Dim _searchPersons As New List(Of SearchPerson)
     Dim _isEscaped As Boolean
     Public IsPauseTextChange As Boolean

@@ -599,7 +599,7 @@ Public Class ViewLog
                         _prevGroupchatdate = ToDateTime(gmsgLogLst(0).CreatedTime).ToString("dd", CultureInfo.InvariantCulture)
                         If Log.IsChatRoom Then
                             Try
-                                Dim objChatRoom As ChatRoom = OMDB.GetChatRoom(Log.GroupChatKey)
+                                Dim objChatRoom As OM.OMDB.DTO.ChatRoom = OMDB.GetChatRoom(Log.GroupChatKey)
                                 If objChatRoom IsNot Nothing Then gchatusers = objChatRoom.ChatRoomName
                             Catch ex As Exception
                             End Try
@@ -1157,6 +1157,13 @@ Public Class ViewLog
     ''' <summary>
     ''' Forwards unchanged to the design's file HTML builder.
     ''' </summary>
+    ''' <summary>The chat key of a user id (the user's key, or the id on the signed-in server when the user is unknown).</summary>
+    Private Shared Function ToUserKey(userID As Long) As String
+        Dim u = UserCollection.GetUser(userID)
+        If u IsNot Nothing AndAlso Not String.IsNullOrEmpty(u.Key) Then Return u.Key
+        Return Modcommon.CreateJID(CStr(userID)).Bare
+    End Function
+
     Public Function GetFileLogHtml(chatKey As String, createdTime As Date, filename As String, filepath As String, filemode As String, fromname As String, filehash As String, Optional isGroupFile As Boolean = False, Optional imageWidth As Long = 0, Optional imageHeight As Long = 0, Optional userID As Long = 0, Optional fileType As String = "", Optional messageID As String = "", Optional fileID As String = "", Optional parentKey As String = "", Optional errorMessage As String = "") As String
         Return Modcommon.ICHAT_DESIGN.GetViewFileLogHtml(chatKey, createdTime, filename, filepath, filemode, fromname, filehash, isGroupFile, imageWidth, imageHeight, userID, fileType, messageID, fileID, parentKey, errorMessage)
     End Function

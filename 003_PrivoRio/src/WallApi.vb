@@ -388,7 +388,7 @@ Public NotInheritable Class WallApi
         If Not EnsureAuth(errorText) Then Return WallApiResult.Failed(errorText)
 
         ' The serializer's default length limit is lifted so a long post is not refused.
-        Dim serializer As New Script.Serialization.JavaScriptSerializer With {.MaxJsonLength = Int32.MaxValue}
+        Dim serializer As New System.Web.Script.Serialization.JavaScriptSerializer With {.MaxJsonLength = Int32.MaxValue}
         ' A JSON array or a bare value is not a post and is turned away here.
         Dim post As Dictionary(Of String, Object) = TryCast(serializer.DeserializeObject(postJson), Dictionary(Of String, Object))
         If post Is Nothing Then Return WallApiResult.Failed("The post could not be read.")
@@ -546,7 +546,7 @@ Public NotInheritable Class WallApi
             ' upload.
             If r.Status < 200 OrElse r.Status > 299 OrElse String.IsNullOrEmpty(r.Body) Then Return String.Empty
 
-            Dim serializer As New Script.Serialization.JavaScriptSerializer With {.MaxJsonLength = Int32.MaxValue}
+            Dim serializer As New System.Web.Script.Serialization.JavaScriptSerializer With {.MaxJsonLength = Int32.MaxValue}
             Dim data As Object() = TryCast(serializer.DeserializeObject(r.Body), Object())
             If data Is Nothing Then Return String.Empty
 
@@ -715,14 +715,14 @@ Public NotInheritable Class WallApi
     End Function
 
     Private Shared Function ToJson(value As Object) As String
-        Return New Script.Serialization.JavaScriptSerializer().Serialize(value)
+        Return New System.Web.Script.Serialization.JavaScriptSerializer().Serialize(value)
     End Function
 
     Private Shared Function GetData(r As WallApiResult) As Dictionary(Of String, Object)
         Try
             ' Only 2xx bodies are read, and only their "data" object is returned.
             If r.Status < 200 OrElse r.Status > 299 OrElse String.IsNullOrEmpty(r.Body) Then Return Nothing
-            Dim serializer As New Script.Serialization.JavaScriptSerializer With {.MaxJsonLength = Int32.MaxValue}
+            Dim serializer As New System.Web.Script.Serialization.JavaScriptSerializer With {.MaxJsonLength = Int32.MaxValue}
             Dim root As Dictionary(Of String, Object) = TryCast(serializer.DeserializeObject(r.Body), Dictionary(Of String, Object))
             If root Is Nothing OrElse Not root.ContainsKey("data") Then Return Nothing
             Return TryCast(root("data"), Dictionary(Of String, Object))
@@ -745,7 +745,7 @@ Public NotInheritable Class WallApi
     Private Shared Function GetErrorText(r As WallApiResult) As String
         Try
             If Not String.IsNullOrEmpty(r.Body) Then
-                Dim serializer As New Script.Serialization.JavaScriptSerializer With {.MaxJsonLength = Int32.MaxValue}
+                Dim serializer As New System.Web.Script.Serialization.JavaScriptSerializer With {.MaxJsonLength = Int32.MaxValue}
                 Dim root As Dictionary(Of String, Object) = TryCast(serializer.DeserializeObject(r.Body), Dictionary(Of String, Object))
                 Dim message As String = GetString(root, "message")
                 If Not String.IsNullOrEmpty(message) Then Return message

@@ -111,7 +111,7 @@ Public Class WallImagePopup
 
     Private Sub WallImagePopup_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles Me.FormClosed
         Try
-            webImage.Dispose(True)
+            webImage.Dispose()
             Dispose(True)
         Catch ex As Exception
             LogData(ex)

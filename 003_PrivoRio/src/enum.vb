@@ -10,6 +10,10 @@ Public Enum UpdateRDType
     ''' </summary>
     Camera
     CaptureFormat
+    ''' <summary>The volume change that is also pushed to the calls already running (RDHelper).</summary>
+    SOUND_VOLUME = MasterVolumn
+    ''' <summary>Changes nothing.</summary>
+    None = -1
 End Enum
 
 ''' <summary>

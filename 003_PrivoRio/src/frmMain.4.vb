@@ -208,9 +208,9 @@ Partial Public Class frmMain
             Case "OM.Reminders.frmReminder"
                 ' Calendar defaults to a separate window and the task board to docked when no
                 ' setting is stored. Report and Obo templates are always separate.
-                Return CStrToBoolean(OMDB.GetSettingsValue("SeparateWindowCalendar", CStr(True), False))
+                Return CStrToBoolean(Modcommon.OMDB.GetSettingsValue("SeparateWindowCalendar", CStr(True), False))
             Case "OM.Task.TaskList"
-                Return CStrToBoolean(OMDB.GetSettingsValue("SeparateWindowTaskBoard", CStr(False), False))
+                Return CStrToBoolean(Modcommon.OMDB.GetSettingsValue("SeparateWindowTaskBoard", CStr(False), False))
             Case "BELREDOR.Report.TempList", "BELREDOR.Obo.TempList", "BELREDOR.Workflow.TempList"
                 Return True
             Case Else
@@ -460,7 +460,7 @@ Partial Public Class frmMain
             ' Does nothing unless the right side is both shown and expanded.
             If stcCenter.Panel2Collapsed OrElse Not IS_EXPAND_RIGHT_SIDE_PLUGIN Then Exit Sub
 
-            Dim pluginName As String = OMDB.GetSettingsValue("RightSidePluginName", "", False)
+            Dim pluginName As String = Modcommon.OMDB.GetSettingsValue("RightSidePluginName", "", False)
             If String.IsNullOrEmpty(pluginName) Then Exit Sub
 
             Dim c As Control = GetControlFromPluginTools(pluginName)

@@ -126,14 +126,14 @@ Partial Public Class frmMain
     End Sub
     Private Sub SaveRightSidePlugin(ByVal pluginName As String)
         Try
-            OMDB.SaveSettingstoDB("RightSidePluginName", pluginName)
+            Modcommon.OMDB.SaveSettingstoDB("RightSidePluginName", pluginName)
         Catch ex As Exception
             OM.Common.Func.LogData(ex)
         End Try
     End Sub
     Private Sub SaveIsDockRight(ByVal val As Boolean)
         Try
-            OMDB.SaveSettingstoDB("IsDockRight", val)
+            Modcommon.OMDB.SaveSettingstoDB("IsDockRight", val)
         Catch ex As Exception
             OM.Common.Func.LogData(ex)
         End Try

@@ -199,7 +199,7 @@ Partial Public Class frmMain
 
             ' True only when the current status is UserStatus.Set; every idle-dependent branch
             ' below reads this one snapshot.
-            Dim idlestatus As Boolean = UserServices.GetCurrentUser().UserStatus = UserStatus.[Set]
+            Dim idlestatus As Boolean = UserServices.GetCurrentUser().UserStatus = OM.User.UserStatus.[Set]
 
             ' In DEFAULTVIEW the main window itself is minimized or raised; otherwise the separate
             ' chat window fchat is restored, raised or minimized.
@@ -211,7 +211,7 @@ Partial Public Class frmMain
                 ' Away with CHAT_IDLE set always minimizes the main window and only flashes; the
                 ' early Return skips the popup settings and the flash at the end because it
                 ' flashes here already.
-                If CHAT_IDLE AndAlso UserServices.GetCurrentUser().UserStatus = UserStatus.Away Then
+                If CHAT_IDLE AndAlso UserServices.GetCurrentUser().UserStatus = OM.User.UserStatus.Away Then
                     HIDE_MIN = True
                     If Me.WindowState <> FormWindowState.Minimized Then
                         Me.SendToBack()
@@ -298,7 +298,7 @@ Partial Public Class frmMain
             Else
                 ' A buzz brings the window up in every status except Busy, before any popup
                 ' setting is consulted.
-                If ew AndAlso Not UserServices.GetCurrentUser().UserStatus = UserStatus.Busy Then
+                If ew AndAlso Not UserServices.GetCurrentUser().UserStatus = OM.User.UserStatus.Busy Then
                     If fchat.WindowState = FormWindowState.Minimized Then
                         ' Tag "M" on the chat panel restores a minimized window straight to
                         ' maximized instead of normal size.
@@ -345,7 +345,7 @@ Partial Public Class frmMain
                                     End If
 
                                 Case "Non-Disturb Display".ToUpper()
-                                    If UserServices.GetCurrentUser().UserStatus <> UserStatus.[Set] Then
+                                    If UserServices.GetCurrentUser().UserStatus <> OM.User.UserStatus.[Set] Then
                                         WinMod.SetMinimizedNoFocusWindow(fchat.Handle)
                                         If fchat.WindowState <> FormWindowState.Minimized Then
                                             fchat.WindowState = FormWindowState.Minimized

@@ -366,19 +366,19 @@ Partial Public Class frmMain
   ''' </summary>
   Public Sub SendMessage(m As OM.Packet.protocol.client.Message) Implements IPluginHost.SendMessage
     Try
-      Me.BeginInvoke(New MethodInvoker(Sub() StreamHandler.XMPPClient().Send(m)))
+      Me.BeginInvoke(New MethodInvoker(Sub() Actions.SendMessage(m)))
     Catch ex As Exception
       Func.LogData(ex)
     End Try
   End Sub
 
   ''' <summary>
-  ''' The whole queue is handed to MessageQueueManager on the UI thread. This also runs
+  ''' The whole queue is handed to Actions.SendMessage on the UI thread. This also runs
   ''' asynchronously and is not awaited.
   ''' </summary>
   Public Sub SendMessage(elements As System.Collections.Generic.Queue(Of OM.Packet.protocol.client.Message)) Implements IPluginHost.SendMessage
     Try
-      Me.BeginInvoke(New MethodInvoker(Sub() MessageQueueManager.Send(elements)))
+      Me.BeginInvoke(New MethodInvoker(Sub() Actions.SendMessage(elements)))
     Catch ex As Exception
       Func.LogData(ex)
     End Try
@@ -402,7 +402,7 @@ Partial Public Class frmMain
 
   Public Sub RemoveUserFromGroupChat(key As String, name As String) Implements IPluginHost.RemoveUserFromGroupChat
     Try
-      Me.BeginInvoke(New MethodInvoker(Sub() GroupChatManagement.NotifyRemoveUser(key, name)))
+      Me.BeginInvoke(New MethodInvoker(Sub() BrowserHelper.RemoveUserFromGroupChat(key, name)))
     Catch ex As Exception
       Func.LogData(ex)
     End Try

@@ -99,7 +99,7 @@ Partial Public Class frmMain
         End Try
     End Sub
 
-    Private Sub OnPresence(sender As Object, pres As Presence)
+    Public Sub OnPresence(sender As Object, pres As Presence)
         Try
             BeginInvoke(New MethodInvoker(Sub() Actions.ProcessPresence(_xClient, pres)))
         Catch ex As Exception
@@ -107,7 +107,7 @@ Partial Public Class frmMain
         End Try
     End Sub
 
-    Private Sub OnIq(sender As Object, iq As IQ)
+    Public Sub OnIq(sender As Object, iq As IQ)
         Try
             BeginInvoke(New MethodInvoker(Sub() Actions.ProcessIQ(_xClient, iq)))
         Catch ex As Exception
@@ -118,7 +118,7 @@ Partial Public Class frmMain
     ''' <summary>
     ''' Messages for plug-ins and helpers go through MessageGrabber; the rest is handled as chat.
     ''' </summary>
-    Private Sub OnMessage(sender As Object, msg As Message)
+    Public Sub OnMessage(sender As Object, msg As Message)
         Try
             BeginInvoke(New MethodInvoker(Sub() ProcessMessage(msg)))
         Catch ex As Exception
@@ -128,8 +128,7 @@ Partial Public Class frmMain
 
     Private Sub ProcessMessage(msg As Message)
         Try
-            MessageGrabber.OnElement(msg)
-            ChatMaster.ReceiveMessage(msg)
+            Actions.ProcessMessage(_xClient, msg)
         Catch ex As Exception
             LogData("ProcessMessage", ex)
         End Try
@@ -181,6 +180,7 @@ Partial Public Class frmMain
             End If
 
             OpenDBConnection()
+            OpenChatForsmileyLoading()
             SetDBPathToPlugins()
             APPLICATION_FIRST_LOAD = False
             LoadForms(FrmType.User, True, False)
@@ -191,6 +191,7 @@ Partial Public Class frmMain
             _xClient.RequestRoster(False)
             PluginServices.OpenStandAlonePlugins()
             StatusNotificationHelper.Init()
+            SystemIdleTimer.Start()
         Catch ex As Exception
             LogData("LoginSucceeded", ex)
         End Try
@@ -209,6 +210,7 @@ Partial Public Class frmMain
             ExClient.Signout = True
             lblServer.Tag = "S"
             EndTimer()
+            SystemIdleTimer.Stop()
             RegistryHelper.SetValue(RegistrySection.Security, RegistryKeyword.LinkserverPassword, String.Empty)
             UserServices.RaiseEvent_OnSignOff(UserServices.GetCurrentUser())
             If _xClient IsNot Nothing AndAlso _xClient.HasConnection() Then _xClient.Close()

@@ -202,8 +202,30 @@ Partial Public Class frmMain
         MinimumSize = GetMinSizeForCollapsed()
     End Sub
 
-    Private Sub SetMinSize()
+    ''' <summary>The collapsed minimum size; a window smaller than it grows to it unless resizeWindow is False (minimized).</summary>
+    Private Sub SetMinSize(Optional resizeWindow As Boolean = True)
         SetWindowMinimumSize()
+        If resizeWindow AndAlso (Width < MinimumSize.Width OrElse Height < MinimumSize.Height) Then Size = MinimumSize
+    End Sub
+
+    ''' <summary>The pop-up for a note shared with the user (Notes plug-in); a click closes it.</summary>
+    Private Sub ShowNewNotesAlert(noteID As String, noteTitle As String)
+        Try
+            Dim popup As New Notification(String.Format("{0}: {1}", ChangeLanguageForText("New Note"), noteTitle), 100) With {.Key = noteID, .Mmail = True, .Notes = True}
+            popup.Notify(False)
+        Catch ex As Exception
+            LogData("ShowNewNotesAlert", ex)
+        End Try
+    End Sub
+
+    ''' <summary>The "tasks available" pop-up with the number of tasks.</summary>
+    Private Sub ShowTaskListAlert(text As String, taskCount As String)
+        Try
+            Dim popup As New Notification(String.Format("{0} ({1})", text, taskCount), 100)
+            popup.Notify(False)
+        Catch ex As Exception
+            LogData("ShowTaskListAlert", ex)
+        End Try
     End Sub
 
     Private Sub SetCenterPanel1MinSize()
@@ -406,6 +428,107 @@ Partial Public Class frmMain
             browser.DocumentText = "<html><body>" & html & "</body></html>"
         Catch ex As Exception
             LogData("PrintMessage", ex)
+        End Try
+    End Sub
+
+#End Region
+
+#Region "Chats started from other screens"
+
+    ''' <summary>Keeps a message that could not be sent (no connection) in the offline table until it can (Actions.SaveOfflineMessage).</summary>
+    Public Sub Saveofflinemsg(createdTime As DateTime, FromID As Long, ToID As Long, ToName As String, FromName As String, messageId As String, Message As String,
+                              Optional format As String = "", Optional subject As String = "", Optional priority As String = "", Optional readusers As String = "", Optional isunread As Boolean = False,
+                              Optional isannouncement As Boolean = False, Optional ismail As Boolean = False, Optional isfile As Boolean = False, Optional filesattached As String = "",
+                              Optional filename As String = "", Optional filepath As String = "", Optional filesize As String = "", Optional filemode As String = "", Optional pluginid As Long = 0,
+                              Optional autoclose As String = "", Optional mtype As Boolean = True, Optional ccusers As String = "",
+                              Optional plugin As String = "", Optional serverkey As String = "", Optional ischatroom As Boolean = False, Optional sid As String = "", Optional isEdit As Boolean = False,
+                              Optional isRetryFile As Boolean = False, Optional replyId As String = "", Optional isAcknowledgement As Boolean = False, Optional isHtml As Boolean = False, Optional isReactedMessage As Boolean = False, Optional actionType As String = "")
+        Actions.SaveOfflineMessage(createdTime, FromID, ToID, ToName, FromName, messageId, Message, format, subject, priority, readusers, isunread, isannouncement, ismail, isfile, filesattached,
+                                   filename, filepath, filesize, filemode, pluginid, autoclose, mtype, ccusers, plugin, serverkey, ischatroom, sid, isEdit, isRetryFile, replyId, isAcknowledgement, isHtml, isReactedMessage, actionType)
+    End Sub
+
+    ''' <summary>
+    ''' Opens (or brings up) the chat window of a group chat: isNew adds the own presence to the room,
+    ''' isOpen shows it at once, isBlink only blinks it; tabName (the one the chat is with) names a
+    ''' group chat that is really a one-to-one chat across servers (isRSSingleChat).
+    ''' </summary>
+    Public Function CreatGroupChat(roomJid As OM.Packet.Jid, isNew As Boolean, isOpen As Boolean, Optional chatHeader As String = "",
+                                   Optional isBlink As Boolean = False, Optional tabName As String = "", Optional isRSSingleChat As Boolean = False) As ChatMaster
+        Try
+            Return ICHAT_TABS.OpenGroupChat(roomJid, isNew, True, isBlink, isOpen, chatHeader, False, False, tabName, isRSSingleChat)
+        Catch ex As Exception
+            LogData("CreatGroupChat", ex)
+        End Try
+        Return Nothing
+    End Function
+
+#End Region
+
+#Region "Chat windows"
+
+    ''' <summary>The chat tabs and the chat design exist before the first chat opens, so its page (and smileys) load at once.</summary>
+    Public Sub OpenChatForsmileyLoading()
+        Try
+            If ICHAT_TABS Is Nothing Then ICHAT_TABS = New BrowserChatTabs()
+            If ICHAT_DESIGN Is Nothing Then SetChatView()
+        Catch ex As Exception
+            LogData("OpenChatForsmileyLoading", ex)
+        End Try
+    End Sub
+
+    ''' <summary>A plug-in's detail form in a window of its own; index places the n-th such window a little lower and to the right.</summary>
+    Public Sub ShowSeparateForm(detail As OM.Plugin.Details, index As Integer, isBlink As Boolean)
+        Try
+            If detail Is Nothing Then Exit Sub
+            detail.IsPopupView = True
+            detail.TopLevel = True
+            detail.StartPosition = FormStartPosition.Manual
+            Dim area = Screen.FromControl(Me).WorkingArea
+            detail.Location = New Point(area.Left + 60 + 30 * index, area.Top + 60 + 30 * index)
+            If isBlink AndAlso Not detail.Visible Then
+                detail.Show()
+                FlashBeginChatAlways(detail.Handle)
+            Else
+                detail.Show()
+                detail.Activate()
+            End If
+        Catch ex As Exception
+            LogData("ShowSeparateForm", ex)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' "/remind me|all|user text in N mins | at H[:MM] am|pm": at that time the reminder shows in the
+    ''' chat (ShowReminderNotification). A time it cannot read is reported in the chat.
+    ''' </summary>
+    Public Sub AddReminderinchat(chatUser As String, chatText As String, actualText As String, chatKey As String)
+        Try
+            Dim due As Date
+            Dim m = System.Text.RegularExpressions.Regex.Match(chatText, "\bin\s+(\d+)\s*mins?\b", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+            If m.Success Then
+                due = Now.AddMinutes(CInt(m.Groups(1).Value))
+            Else
+                m = System.Text.RegularExpressions.Regex.Match(chatText, "\b(?:at|on)\s+(\d{1,2})(?::(\d{2}))?\s*(am|pm)\b", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+                If Not m.Success Then
+                    GetChatForm(chatKey)?.ShowUserNotify(ChangeLanguageForText("Invalid Reminder"))
+                    Exit Sub
+                End If
+                Dim hour = CInt(m.Groups(1).Value) Mod 12 + If(m.Groups(3).Value.ToLower = "pm", 12, 0)
+                Dim minute = If(m.Groups(2).Success, CInt(m.Groups(2).Value), 0)
+                due = Today.AddHours(hour).AddMinutes(minute)
+                If due < Now Then due = due.AddDays(1)
+            End If
+            Dim reminder = String.Format("{0}: {1}", ChangeLanguageForText("Reminder"), actualText)
+            Dim t As New System.Windows.Forms.Timer With {.Interval = CInt(Math.Max(1000, (due - Now).TotalMilliseconds))}
+            AddHandler t.Tick, Sub()
+                                   t.Stop()
+                                   t.Dispose()
+                                   ShowReminderNotification(chatKey, reminder)
+                               End Sub
+            t.Start()
+            GetChatForm(chatKey)?.ShowUserNotify(String.Format("{0} {1:t}", ChangeLanguageForText("Reminder set for"), due))
+        Catch ex As Exception
+            LogData("AddReminderinchat", ex)
         End Try
     End Sub
 

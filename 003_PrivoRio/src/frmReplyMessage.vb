@@ -269,8 +269,8 @@ Public Class frmReplyMessage
 
         Try
             If txt Is Nothing OrElse String.IsNullOrEmpty(txt.Trim) Then Exit Sub
-            Client().IsActive = True
-            msg.From = Client().MyJid
+            ExClient.Client().IsActive = True
+            msg.From = ExClient.Client().MyJid
             ' A private reply needs replyprivatekey from Init. If it is Nothing, .Bare below
             ' throws, the catch logs it, and nothing is sent.
             If _isReplyPrivate Then msg.To = _ReplyPrivatekey Else msg.To = _key
@@ -317,7 +317,7 @@ Public Class frmReplyMessage
                 form.ProcessMessage(msg, sendToKey, Nothing)
             End If
 
-            Client().Send(msg)
+            ExClient.Client().Send(msg)
         Catch ex As Exception
             Func.LogData(ex)
         End Try

@@ -428,6 +428,18 @@ Partial Public Class frmSettings
 #End Region
 
 
+    ''' <summary>A call request still unanswered rings again after a test sound (a new sound cuts the ring).</summary>
+    Private Sub StartRingingForVoiceCall()
+        Try
+            If Not CALLREQUEST OrElse ICHAT_TABS Is Nothing OrElse String.IsNullOrEmpty(CALLREQUEST_KEY) Then Exit Sub
+            Dim chat As ChatMaster = If(ICHAT_TABS.IsChatFormExsits(CALLREQUEST_KEY), ICHAT_TABS.GetChatForm(CALLREQUEST_KEY),
+                                        If(ICHAT_TABS.IsGroupChatFormExsits(CALLREQUEST_KEY), ICHAT_TABS.GetGroupChatForm(CALLREQUEST_KEY), Nothing))
+            If chat IsNot Nothing Then chat.Playring()
+        Catch ex As Exception
+            Func.LogData(ex)
+        End Try
+    End Sub
+
 #Region "Load ReactEmoji"
 
     Private Sub ThreadLoadReactEmoji()
@@ -439,6 +451,27 @@ Partial Public Class frmSettings
             Func.LogData(ex)
         End Try
     End Sub
+
+    ''' <summary>The reaction emoji editor: the page with the six emojis, its styles and script; clicks reach EmojiEditScriptHelper.</summary>
+    Private Sub LoadReactEmoji()
+        Try
+            If _emojiEditScript Is Nothing Then _emojiEditScript = New EmojiEditScriptHelper(Me)
+            webEditEmoji.ObjectForScripting = _emojiEditScript
+            BrowserControlDocumentWrite()
+            AssignStyleSheet(webEditEmoji)
+        Catch ex As Exception
+            Func.LogData(ex)
+        End Try
+    End Sub
+
+    ''' <summary>The editor's row of emojis: one line of boxes, the chosen one framed.</summary>
+    Private Function GetEditEmojiStyles() As String
+        Return "body{margin:0;overflow:hidden;font-family:'Segoe UI'}" &
+               "#emoji-box ul{list-style:none;margin:4px;padding:0;white-space:nowrap}" &
+               "#emoji-box li{display:inline-block;width:28px;height:28px;margin:2px;text-align:center;cursor:pointer;border:1px solid transparent;border-radius:4px}" &
+               "#emoji-box li:hover,#emoji-box li.selected{border-color:#5CB85C}" &
+               "#emoji-box img.emojione{width:22px;height:22px;margin-top:3px}"
+    End Function
 
     Private Sub BrowserControlDocumentWrite()
         Try

@@ -11,6 +11,7 @@ Partial Public Class frmSettings
 
     Dim _isDraggingGroup As Boolean = False
     Public _selectedlabelname As String = ""
+    Private _selectedbutton As Control
     Private _selectedlabelimg As Image = New Bitmap(My.Resources.DisplayDetails, New Size(18, 18))
     Public _video As Boolean = False
     Dim _voice As Boolean = False
@@ -376,5 +377,26 @@ Partial Public Class frmSettings
             LogData(ex)
         End Try
     End Sub
+
+    ''' <summary>The name width shared by the hidden users' and groups' chips: the widest name, at most the panel allows.</summary>
+    Public Function GetusercontrolWidth() As Integer
+        Dim w As Integer = 0
+        For Each c In FLPHideUser.Controls.OfType(Of OM.Common.CurveUser)().Concat(FLPhidegroup.Controls.OfType(Of OM.Common.CurveUser)())
+            w = Math.Max(w, TextRenderer.MeasureText(c.lblDisplayname.Text, c.lblDisplayname.Font).Width)
+        Next
+        Return Math.Min(w, Math.Max(0, FLPHideUser.ClientSize.Width - 40))
+    End Function
+
+    ''' <summary>Where the settings window sits on the screen (its client origin when it is shown inside the main window).</summary>
+    Private Function GetFormLocation() As Point
+        Return If(TopLevel, Location, PointToScreen(Point.Empty))
+    End Function
+
+    ''' <summary>True when a list view's items are taller than the list, so its vertical scroll bar shows.</summary>
+    Private Shared Function IsVScrollVisible(handle As IntPtr) As Boolean
+        Dim lsv = TryCast(Control.FromHandle(handle), ListView)
+        If lsv Is Nothing OrElse lsv.Items.Count = 0 Then Return False
+        Return lsv.GetItemRect(lsv.Items.Count - 1).Bottom > lsv.ClientSize.Height OrElse lsv.TopItem IsNot lsv.Items(0)
+    End Function
 
 End Class

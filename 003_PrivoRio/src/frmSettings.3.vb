@@ -241,7 +241,7 @@ Partial Public Class frmSettings
 
             SuspendLayout()
             ' Only non-default DPI scales the 600 height and enlarges the photo to 120x120.
-            If CURRENT_DPI = DPI_Setting.Default Then
+            If CURRENT_DPI = DPIType.DPI_96 Then
                 Me.Height = 600
             Else
                 Me.Height = DPIHelper.GetDPIHeight(600)
@@ -489,18 +489,18 @@ Partial Public Class frmSettings
                     container.SetFontSize(8.5)
 
                     AddHandler container.RemoveUser,
-                            Sub(tb As CurveUser)
+                            Sub(displayName As String)
                                 ' The loop exits right after Remove, because continuing to
                                 ' enumerate a collection that has changed would throw.
                                 For Each item In txthidegroup.SelectedUsers
-                                    If item.Name = tb.Text Then
+                                    If item.Name = displayName Then
                                         txthidegroup.SelectedUsers.Remove(item)
                                         Exit For
                                     End If
                                 Next
-                                OMDB.RemoveHideUserGroup(0, tb.Text)
+                                OMDB.RemoveHideUserGroup(0, displayName)
                                 FLPhidegroup.Controls.Remove(container)
-                                Me.txthidegroup.AddSuggestions()
+                                Me.txthidegroup.LoadUsers()
                                 FLPhidegroup.Controls.Cast(Of System.Windows.Forms.Control).ToList.ForEach(Sub(c) DirectCast(c, CurveUser).UserNameWidth = Me.GetusercontrolWidth)
                                 ' After a removal, widths are recalculated and the last remaining
                                 ' item loses its bottom margin.
@@ -517,16 +517,16 @@ Partial Public Class frmSettings
                     container.SetFontSize(8.5)
 
                     AddHandler container.RemoveUser,
-                            Sub(tb As CurveUser)
+                            Sub(displayName As String)
                                 For Each item In txtHideUser.SelectedUsers
-                                    If item.Name = tb.Text Then
+                                    If item.Name = displayName Then
                                         txtHideUser.SelectedUsers.Remove(item)
                                         Exit For
                                     End If
                                 Next
-                                OMDB.RemoveHideUserGroup(UserCollection.GetUser(tb.Text).UserId)
+                                OMDB.RemoveHideUserGroup(UserCollection.GetUser(displayName).UserId)
                                 FLPHideUser.Controls.Remove(container)
-                                Me.txtHideUser.AddSuggestions()
+                                Me.txtHideUser.LoadUsers()
                                 FLPHideUser.Controls.Cast(Of System.Windows.Forms.Control).ToList.ForEach(Sub(c) DirectCast(c, CurveUser).UserNameWidth = Me.GetusercontrolWidth)
                                 DirectCast(FLPHideUser.Controls(FLPHideUser.Controls.Count - 1), CurveUser).BottomMargin = 0
                             End Sub
@@ -558,7 +558,7 @@ Partial Public Class frmSettings
             ' The list is rebuilt from scratch on each call.
             flpChatRooms.Controls.Clear()
 
-            Dim chatrooms As List(Of ChatRoom) = Modcommon.OMDB.GetChatRooms
+            Dim chatrooms As List(Of OM.OMDB.DTO.ChatRoom) = Modcommon.OMDB.GetChatRooms
             For Each room In chatrooms
 
                 Dim chatroomusers As List(Of ChatRoomUser) = Modcommon.OMDB.GetChatRoomUsers(room.ChatRoomID)

@@ -107,7 +107,7 @@ Partial Public Class frmSettings
 				displayoption = True OrElse
 				displaychat = True OrElse
 				darkTheme = True) Then
-				SendClientSettings(False, True, presetmessage, Escapemessage, customStatus, displayoption, displaychat, False, darkTheme)
+				SyncClientSettings.SendClientSettings(False, True, presetmessage, Escapemessage, customStatus, displayoption, displaychat, False, darkTheme)
 			End If
 		Catch ex As Exception
 			LogData("Applysettings", ex)
@@ -120,7 +120,7 @@ Partial Public Class frmSettings
 				' The Tag is cleared on the UI thread before the work is queued, so repeated calls
 				' send only once. The send runs on a pool thread.
 				chkDarkTheme.Tag = String.Empty
-				ThreadPool.QueueUserWorkItem(Sub() SendDisplayOptionSettings())
+				ThreadPool.QueueUserWorkItem(Sub() SyncClientSettings.SendDisplayOptionSettings())
 			End If
 		Catch ex As Exception
 			LogData(ex)
@@ -495,7 +495,7 @@ Partial Public Class frmSettings
 			If Not String.IsNullOrEmpty(generalOptions.IdleMinute) Then
 				' With the idle toggle off the interval is set to 0. With it on, "10" becomes 10
 				' through Val. An empty entry leaves the interval unchanged.
-				SetIdleInterval(CType(IIf(togIdle.Checked, Val(generalOptions.IdleMinute), 0), Short))
+				SystemIdleTimer.SetIdleInterval(CType(IIf(togIdle.Checked, Val(generalOptions.IdleMinute), 0), Short))
 			End If
 			generalOptions.Language = cboLanguage.CBox.Text
 			generalOptions.OfflineUser = chkOfflineUser.Checked

@@ -158,7 +158,6 @@ Partial Public Class frmUsers
     Public Sub ShowAllUsers()
         Try
             ALL_USERS_TAB_SELECTED = True
-            SHOW_FAVOURITE_USERS = False
             RECENT_TAB_SELECTED = False
             ReloadTab()
         Catch ex As Exception
@@ -170,12 +169,16 @@ Partial Public Class frmUsers
         ShowAllUsers()
     End Sub
 
-    Public Sub ShowFavouriteUsers(Optional reload As Boolean = True)
+    ''' <summary>
+    ''' The favourites tab (the custom groups); with selectTab False only refreshed while it is the
+    ''' tab shown (SHOW_FAVOURITE_USERS is the setting that offers the tab).
+    ''' </summary>
+    Public Sub ShowFavouriteUsers(Optional selectTab As Boolean = True)
         Try
+            If Not selectTab AndAlso (ALL_USERS_TAB_SELECTED OrElse RECENT_TAB_SELECTED) Then Exit Sub
             ALL_USERS_TAB_SELECTED = False
-            SHOW_FAVOURITE_USERS = True
             RECENT_TAB_SELECTED = False
-            If reload Then ReloadTab()
+            ReloadTab()
         Catch ex As Exception
             LogData("ShowFavouriteUsers", ex)
         End Try
@@ -184,7 +187,7 @@ Partial Public Class frmUsers
     ''' <summary>The server confirmed a change of a custom group (ToDoDelegateArgTask): the favourites are shown again.</summary>
     Private Sub ShowFavouriteUsers(m As OM.Packet.protocol.client.Message)
         Try
-            BeginInvoke(New MethodInvoker(Sub() ShowFavouriteUsers(True)))
+            BeginInvoke(New MethodInvoker(Sub() ShowFavouriteUsers(False)))
         Catch ex As Exception
             LogData("ShowFavouriteUsers", ex)
         End Try
@@ -201,24 +204,76 @@ Partial Public Class frmUsers
         End Try
     End Sub
 
-    ''' <summary>Rebuilds the grid for the selected tab from the users already received.</summary>
+    ''' <summary>
+    ''' Rebuilds the grid for the selected tab: All (departments or names, then chat rooms and
+    ''' assistants), Favourite (the custom groups, "Favorites" first) or Recent (the chats with a
+    ''' last message, newest first).
+    ''' </summary>
     Private Sub ReloadTab()
-        userstable.Rows.Clear()
-        Hideuserstable.Rows.Clear()
-        InitializeUserGrid(True)
-        If ExClient.Client IsNot Nothing AndAlso ExClient.Client.Authenticated Then
-            LoadCurrentUser()
-            For Each u In UserCollection.GetUsers()
-                Dim lu = TryCast(u, LUser)
-                If lu IsNot Nothing AndAlso lu.UserId <> ExClient.Client.UserId Then AddUsersToGrid(lu, False)
+        Try
+            If dgvFilterUsers.Visible Then HideFilterUsers()
+            If ExClient.Client() IsNot Nothing AndAlso ExClient.Client().Authenticated Then
+                If RECENT_TAB_SELECTED AndAlso SHOW_RECENT_USERS Then
+                    ClearUsers()
+                    BeginBulkLoad()
+                    LoadRecentChats()
+                    EndBulkLoad()
+                    SortRecentGrid()
+                    SetGridRowCount()
+                ElseIf SHOW_FAVOURITE_USERS AndAlso Not ALL_USERS_TAB_SELECTED AndAlso Not RECENT_TAB_SELECTED Then
+                    ClearUsers()
+                    BeginBulkLoad()
+                    InitializeUserGrid(True)
+                    ShowCustomGroupsInfavorites()
+                    ShowAllUsersCount()
+                    EndBulkLoad()
+                Else
+                    Hideuserandgroups()
+                End If
+            End If
+            dgvUsers.Invalidate()
+            lblAllUser.Invalidate() : lblFavouriteUser.Invalidate() : lblRecent.Invalidate()
+            SetNoUserText()
+            ' the tab shown is kept for the next start (Actions.LoadDefaultMainOptions reads it)
+            Dim opts = UserSettings.GetDisplayOptions()
+            opts.AllUsersTab = ALL_USERS_TAB_SELECTED
+            opts.RecentTab = RECENT_TAB_SELECTED
+            UserSettings.SetDisplayOptions(opts)
+            RaiseTabChangedEvent()
+        Catch ex As Exception
+            LogData("ReloadTab", ex)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The recent tab's rows: each contact, chat room and assistant with a message in the log
+    ''' (with "Show Only Opened Chats", only those whose chat is open).
+    ''' </summary>
+    Private Sub LoadRecentChats()
+        InitializeUserGrid(False)
+        For Each info In UserCollection.GetUsers()
+            Dim u = TryCast(info, LUser)
+            If u Is Nothing OrElse u.UserId = ExClient.Client().UserId Then Continue For
+            If SHOWONLY_OPENEDCHATS AndAlso Not ICHAT_TABS.IsChatFormExsits(u.Key) Then Continue For
+            Dim log = OMLOGDB.GetRecentSingleChat(u.UserId)
+            If log Is Nothing Then Continue For
+            Dim incoming = "R".Equals(log.Type)
+            AddRecentUser(u, If(log.IsFile.GetValueOrDefault() AndAlso String.IsNullOrEmpty(log.Message), log.FileName, log.Message),
+                          incoming, incoming AndAlso log.IsUnread.GetValueOrDefault(), log.FromName, CDate(log.CreatedTime))
+        Next
+        For Each room In OMDB.GetChatRooms()
+            If room.LeaveRoom.GetValueOrDefault() Then Continue For
+            If SHOWONLY_OPENEDCHATS AndAlso Not ICHAT_TABS.IsGroupChatFormExsits(room.GetRoomKey) Then Continue For
+            Dim log = OMLOGDB.GetRecentLog(room.GetRoomKey)
+            If log IsNot Nothing Then AddRecentChatRoom(room, If(log.IsFile.GetValueOrDefault() AndAlso String.IsNullOrEmpty(log.Message), log.FileName, log.Message),
+                                                        "R".Equals(log.Type), log.IsUnread.GetValueOrDefault(), log.FromName, CDate(log.CreatedTime))
+        Next
+        If ALLOW_AI_ASSISTANTS Then
+            For Each c In OMDB.GetActiveAIChats()
+                Dim key = OM.Plugin.Func.GetPluginGroupChatKey("Obo", CStr(c.AIChatID))
+                If OMLOGDB.GetRecentLog(key) IsNot Nothing Then AddAIChatToRecentGrid(key)
             Next
         End If
-        SortGrid()
-        dgvUsers.RowCount = userstable.Rows.Count
-        dgvUsers.Invalidate()
-        lblAllUser.Invalidate() : lblFavouriteUser.Invalidate() : lblRecent.Invalidate()
-        SetNoUserText()
-        RaiseTabChangedEvent()
     End Sub
 
     Private Sub lblAllUser_Click(sender As Object, e As EventArgs) Handles lblAllUser.Click
@@ -293,7 +348,7 @@ Partial Public Class frmUsers
     End Sub
 
     ''' <summary>EventHandlers.SetUserPhoto is raised off the UI thread.</summary>
-    Private Sub ThreadSetUserPhoto(userId As Long, img As Image)
+    Private Sub ThreadSetUserPhoto(userId As Integer, img As Image)
         Try
             BeginInvoke(New MethodInvoker(Sub() SetUserPhoto(userId, img)))
         Catch ex As Exception
@@ -368,7 +423,10 @@ Partial Public Class frmUsers
             AddChatRoomGroup()
             For Each r In rooms
                 If r.LeaveRoom.GetValueOrDefault() Then Continue For
-                AddChatRoomsToGrid(r.ChatRoomKey, r.ChatRoomName, r.ChatRoomID, "", CStr(r.UserCount), r.ChatRoomNotification.GetValueOrDefault(True), False,
+                ' The own role in the room, and the other members as its count (as the settings list shows them).
+                Dim members = OMDB.GetChatRoomUsers(r.ChatRoomID)
+                Dim me1 = members.FirstOrDefault(Function(m) m.ServerUserID = ExClient.Client().UserId)
+                AddChatRoomsToGrid(r.ChatRoomKey, r.ChatRoomName, r.ChatRoomID, If(me1 Is Nothing, "", me1.Role), CStr(members.Count - If(me1 Is Nothing, 0, 1)), r.ChatRoomNotification.GetValueOrDefault(True), False,
                                    r.LeaveRoom.GetValueOrDefault(), r.AdminOnlyChat.GetValueOrDefault(), r.PhotoKey)
             Next
             SortGrid()
@@ -386,16 +444,26 @@ Partial Public Class frmUsers
         End Try
     End Sub
 
-    ''' <summary>The AI assistants set up by the user, under the "AI Assistants" header (key "aichat_" + id).</summary>
+    ''' <summary>The AI assistants set up by the user, under the "AI Assistants" header, keyed as the Obo plug-in keys their chats.</summary>
     Public Sub AddAIChats()
         Try
-            If Not ALLOW_AI_ASSISTANTS Then Exit Sub
+            If Not ALLOW_AI_ASSISTANTS OrElse RECENT_TAB_SELECTED Then Exit Sub
             Dim chats As List(Of OM.OMDB.DTO.AIChat) = OMDB.GetActiveAIChats()
             If chats Is Nothing OrElse chats.Count = 0 Then Exit Sub
             AddUserGroup("AI Assistants")
             AddUserToDataTable("AI Assistants", "AI")
             For Each c In chats
-                AddUserToDataTable(c.AIChatName, "AIU", UserStatus.Offline, "aichat_" & c.AIChatID, "AI Assistants")
+                Dim key = OM.Plugin.Func.GetPluginGroupChatKey("Obo", CStr(c.AIChatID))
+                Dim name As String = String.Empty
+                Dim imgPath = Actions.GetAiChatImagePath(key, name)
+                Dim rcitem As New RecentInfo With {.key = key, .ChatRoomID = c.AIChatID, .ChatRoomName = c.AIChatName, .ModelName = c.ModelName}
+                If Not String.IsNullOrEmpty(imgPath) AndAlso IO.File.Exists(imgPath) Then
+                    rcitem.cellImg = CropToCircle(ImageHandler.GetProfileImage(imgPath, 36, 36), 21)
+                Else
+                    rcitem.cellImg = ProviderImageHelper.GetDefaultImage(TEMP_AI_CHAT_PATH)
+                End If
+                RecentCollection.Add(key, rcitem)
+                AddUserToDataTable(c.AIChatName, "AIU", UserStatus.Offline, key, "AI Assistants", CStr(c.AIChatID))
             Next
             SortGrid()
             dgvUsers.RowCount = userstable.Rows.Count
@@ -421,7 +489,16 @@ Partial Public Class frmUsers
 
     Public Sub UpdateAiChatInGrid(key As String, name As String, serverUrl As String, providerName As String, modelName As String)
         Try
-            ChangeUserTable(key, JoinValuesOfDataTable(name, "AIU", UserStatus.Offline.ToString, key, "AI Assistants", "", "", "False", "False", 0), "AIU")
+            Dim recent = RecentCollection.GetRecent(key)
+            If recent IsNot Nothing Then
+                recent.ChatRoomName = name
+                recent.ModelName = modelName
+            End If
+            Dim index = GetRowIndex(key)
+            If index < 0 Then Exit Sub
+            Dim parts = Split(CStr(userstable.Rows(index)(0)), TXTSEPARATOR)
+            parts(0) = name
+            ChangeUserTable(key, String.Join(TXTSEPARATOR, parts), "AIU")
         Catch ex As Exception
             LogData("UpdateAiChatInGrid", ex)
         End Try
@@ -462,20 +539,65 @@ Partial Public Class frmUsers
                                        Optional arg22 As Boolean = False, Optional isReactMessage As Boolean = False)
         Try
             If String.IsNullOrEmpty(key) Then Exit Sub
-            NewRecentUsersHelper.AddRecentUser(key, False, isGroupChat OrElse isChatRoom)
-            If Not isActive AndAlso Not isOutgoing Then SetRecentTabToOrangecolor(key)
-            If RECENT_TAB_SELECTED Then
-                If isGroupChat OrElse isChatRoom Then
-                    AddGroupchatToRecentGrid(key, isActive, lastMessage, isGroupChat, isChatRoom, isOutgoing, isVoiceCall)
+            Dim isUnread = Not isActive AndAlso Not isOutgoing AndAlso Not String.IsNullOrEmpty(lastMessage)
+            If isUnread Then
+                NewRecentUsersHelper.AddRecentUser(key, False, isGroupChat OrElse isChatRoom)
+                SetRecentTabToOrangecolor(key)
+            End If
+            If RECENT_TAB_SELECTED AndAlso SHOW_RECENT_USERS Then
+                If isChatRoom Then
+                    Dim room = OMDB.GetChatRoom(key)
+                    If room IsNot Nothing Then AddRecentChatRoom(room, lastMessage, Not isOutgoing, isUnread, displayName, Now)
+                ElseIf isGroupChat Then
+                    AddGroupchatToRecentGrid(key, True, isActive, lastMessage, isGroupChat, False, isOutgoing, isVoiceCall)
                 Else
-                    SortRecentGrid()
+                    Dim u = TryCast(UserCollection.GetUser(UserID(key)), LUser)
+                    If u IsNot Nothing Then AddRecentUser(u, lastMessage, Not isOutgoing, isUnread, displayName, Now)
                 End If
-                UpdateCellValue(key)
+                SortRecentGrid()
+                SetGridRowCount()
+                dgvUsers.Invalidate()
+                SetNoUserText()
             End If
             SetRecentTabCount()
         Catch ex As Exception
             LogData("ChangeRecentTabUserGrid", ex)
         End Try
+    End Sub
+
+    ''' <summary>A contact's row in the recent tab with its last message (the row text stays, RecentInfo carries the message).</summary>
+    Private Sub AddRecentUser(u As LUser, lastMessage As String, incoming As Boolean, isUnread As Boolean, fromName As String, updated As Date)
+        Dim recent = RecentCollection.GetRecent(u.Key)
+        If recent Is Nothing Then
+            recent = New RecentInfo With {.key = u.Key, .isrecenttab = True,
+                                          .cellImg = CropToCircle(GetUserPhoto(CInt(u.UserId), u.UserStatus, True, False, True, True, 2, True, "", ""), 21)}
+        End If
+        If Not String.IsNullOrEmpty(lastMessage) Then recent.lastmsg = FormatLastMessage(Nothing, lastMessage)
+        recent.incoming = incoming
+        recent.FromName = fromName
+        recent.IsUnread = isUnread
+        recent.NewMessage = isUnread OrElse (recent.NewMessage AndAlso incoming)
+        recent.MessageUpdatedDate = updated
+        RecentCollection.Add(u.Key, recent)
+        AddUserToDataTable(u.Name, If(UserHelper.IsOnlineUser(u.UserStatus), "U", "OU"), u.UserStatus, u.Key, u.Groupname, "", "", False, True, True)
+    End Sub
+
+    ''' <summary>A chat room's row in the recent tab (kind CU, as the chat rooms of the all tab).</summary>
+    Private Sub AddRecentChatRoom(room As OM.OMDB.DTO.ChatRoom, lastMessage As String, incoming As Boolean, isUnread As Boolean, fromName As String, updated As Date)
+        Dim key = room.GetRoomKey
+        Dim recent = RecentCollection.GetRecent(key)
+        If recent Is Nothing Then
+            recent = New RecentInfo With {.key = key, .isrecenttab = True, .isChatRoom = True, .ChatRoomID = CStr(room.ChatRoomID), .ChatRoomName = room.GetRoomName}
+            recent.cellImg = If(RoomProfileHelper.ProfileExists(room.PhotoKey),
+                                CropToCircle(ImageFromFile(IO.Path.Combine(CHATROOM_PHOTO_SMALL_PATH, room.PhotoKey), False, False), 21), My.Resources.c_hash)
+        End If
+        If Not String.IsNullOrEmpty(lastMessage) Then recent.lastmsg = FormatLastMessage(Nothing, lastMessage)
+        recent.incoming = incoming
+        recent.FromName = fromName
+        recent.NewMessage = isUnread OrElse (recent.NewMessage AndAlso incoming)
+        recent.MessageUpdatedDate = updated
+        RecentCollection.Add(key, recent)
+        AddUserToDataTable(room.GetRoomName, "CU", OM.User.UserStatus.Offline, key, "Chat Rooms", CStr(room.ChatRoomID), "", False, True, True)
     End Sub
 
     Public Sub AddOpenChatwindowToRecentGrid(key As String, isGroupChat As Boolean, isChatRoom As Boolean, isOutgoing As Boolean, isActive As Boolean)
@@ -648,10 +770,25 @@ Partial Public Class frmUsers
     ''' <summary>Opens the chat with the contact of the row (-1: the current row).</summary>
     Private Sub ShowChat(dgv As DataGridView, rowIndex As Integer)
         Try
-            Dim key = GetRowKey(dgv, rowIndex)
-            If String.IsNullOrEmpty(key) Then Exit Sub
-            Dim u = UserCollection.GetUser(UserID(key))
-            If u IsNot Nothing Then Actions.OpenChatWindow(CType(u, LUser))
+            If rowIndex < 0 AndAlso dgv.CurrentRow IsNot Nothing Then rowIndex = dgv.CurrentRow.Index
+            Dim cell = TryCast(If(rowIndex >= 0 AndAlso rowIndex < dgv.RowCount, dgv.Item(0, rowIndex), Nothing), TextAndImageCell)
+            If cell Is Nothing OrElse String.IsNullOrEmpty(cell.ckey) Then Exit Sub
+            Select Case CStr(cell.Tag)
+                Case "CU"
+                    ChatRoom.CreateChatRoomForm(ExClient.Client(), CLng(cell.chatroomid))
+                Case "AIU"
+                    ' the assistant's chat opens in the Obo plug-in
+                    Dim m As New OM.Packet.protocol.client.Message With {.Id = OM.Plugin.Func.GetKeyFromPluginGroupChatKey("Obo", cell.ckey)}
+                    m.SetAttribute("openchat", "1")
+                    PluginServices.SendMessageToPlugin("Obo", m)
+                Case "GC"
+                    ICHAT_TABS.OpenGroupChat(New OM.Packet.Jid(cell.ckey), True, True, False, True, "", False, False, "", False)
+                Case Else
+                    Dim u = TryCast(UserCollection.GetUser(UserID(cell.ckey)), LUser)
+                    If u Is Nothing OrElse u.UserId = ExClient.Client().UserId Then Exit Sub
+                    Actions.OpenChatWindow(u)
+            End Select
+            If dgvFilterUsers.Visible Then HideFilterUsers()
         Catch ex As Exception
             LogData("ShowChat", ex)
         End Try
@@ -744,6 +881,7 @@ Partial Public Class frmUsers
     Private Sub ShowMenuInUserlist(dgv As DataGridView, rowIndex As Integer, x As Integer, y As Integer)
         Try
             If rowIndex < 0 OrElse rowIndex >= dgv.RowCount Then Exit Sub
+            SetUserMenuItems(TryCast(dgv.Item(0, rowIndex), TextAndImageCell))
             Dim r = dgv.GetRowDisplayRectangle(rowIndex, False)
             mnuUser.Show(dgv, If(x = 0 AndAlso y = 0, New Point(r.Left + 20, r.Bottom), New Point(x, y)))
         Catch ex As Exception

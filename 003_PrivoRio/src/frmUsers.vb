@@ -112,9 +112,7 @@ Partial Public Class frmUsers
     Private _cellFontSubtitle As Font
 
 
-    ''' <summary>
-    ''' The event is Private, so only code inside this class can raise it or attach handlers to it.
-    ''' </summary>
+    ''' <summary>Raised when the All / Favourite / Recent tab changes (StatusNotificationHelper listens).</summary>
     Public Event TabChanged As TabChangedEventHandler
 
     Private _recentRefreshTimer As Timer

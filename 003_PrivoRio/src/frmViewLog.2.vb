@@ -28,8 +28,8 @@ Partial Public Class frmViewLog
                 ' The central log shows another user's history only when the user key resolves to
                 ' a positive id. Otherwise the signed-in user's own id is used. After an exception
                 ' this property returns Nothing.
-                If _isCentralLogTabSelected AndAlso UserID(UserKey) > 0 Then
-                    logId = UserID(UserKey)
+                If _isCentralLogTabSelected AndAlso Modcommon.UserID(UserKey) > 0 Then
+                    logId = Modcommon.UserID(UserKey)
                 End If
                 Return logId
             Catch ex As Exception
@@ -44,8 +44,8 @@ Partial Public Class frmViewLog
                 Dim currentUserId As Long = ExClient.Client.UserId
                 ' This follows the same rule as LogUserID. If the central-log user is not in
                 ' UserCollection, the signed-in user's display name is kept.
-                If _isCentralLogTabSelected AndAlso UserID(UserKey) > 0 Then
-                    Dim usr As LUser = UserCollection.GetUser(UserID(UserKey))
+                If _isCentralLogTabSelected AndAlso Modcommon.UserID(UserKey) > 0 Then
+                    Dim usr As LUser = UserCollection.GetUser(Modcommon.UserID(UserKey))
                     If usr IsNot Nothing Then
                         displayname = usr.Name
                     End If
@@ -212,7 +212,7 @@ Partial Public Class frmViewLog
         Close()
         Dispose(True)
     End Sub
-    Public Sub ChangeIsTodayLogLoad(st As Boolean)
+    Public Sub ChangeIsTodayLogLoad(Optional st As Boolean = False)
         ' The argument is not read. Any call turns off the initial log load in frmViewLog_Load.
         IsTodayLog = False
     End Sub
@@ -313,6 +313,28 @@ Partial Public Class frmViewLog
         End Try
     End Sub
 
+
+    ''' <summary>Theme and bubble changes and the user picked in the search box reach the form until it closes.</summary>
+    Private Sub AddHandlers()
+        Try
+            RemoveHandlers()
+            AddHandler Template.OnThemeChange, AddressOf OnThemeChange
+            AddHandler Template.OnChatBubbleChange, AddressOf OnChatBubbleChange
+            AddHandler cboSearchUser.DropDownSelectedValue, AddressOf OnUserSearchDropDownSelectedValue
+        Catch ex As Exception
+            Func.LogData(ex)
+        End Try
+    End Sub
+
+    Private Sub RemoveHandlers()
+        Try
+            RemoveHandler Template.OnThemeChange, AddressOf OnThemeChange
+            RemoveHandler Template.OnChatBubbleChange, AddressOf OnChatBubbleChange
+            RemoveHandler cboSearchUser.DropDownSelectedValue, AddressOf OnUserSearchDropDownSelectedValue
+        Catch ex As Exception
+            Func.LogData(ex)
+        End Try
+    End Sub
 
     Private Sub AppendStyleSheet()
         Try
@@ -461,5 +483,5 @@ Partial Public Class frmViewLog
     Public MsgType As String = ""
     Private _isMyLogTabSelected As Boolean = True
     Private _isCentralLogTabSelected As Boolean = False
-    Private customshow As Boolean = False
+    Friend customshow As Boolean = False
 End Class

@@ -28,7 +28,7 @@ Partial Public Class frmViewLog
 
             If Not String.IsNullOrEmpty(key) Then
                 If isGroupChat Then
-                    Dim room As ChatRoom = Modcommon.OMDB.GetChatRoom(key)
+                    Dim room As OM.OMDB.DTO.ChatRoom = Modcommon.OMDB.GetChatRoom(key)
                     If room IsNot Nothing Then displayName = room.GetRoomName
                 Else
                     Dim user As LUser = UserCollection.GetUser(Modcommon.UserID(key))
@@ -56,7 +56,7 @@ Partial Public Class frmViewLog
                 ' Forces a four-digit year whatever the culture uses. "M/d/yy" becomes "M/d/yyyy",
                 ' and "dd.MM.yyyy" first shrinks to "dd.MM.yy" and then grows back. Without the
                 ' first Replace, "yyyy" would turn into "yyyyyyyy".
-                Dim dateFormat As String = Globalization.CultureInfo.CurrentCulture.DateTimeFormat.ShortDatePattern.Replace("yyyy", "yy").Replace("yy", "yyyy")
+                Dim dateFormat As String = System.Globalization.CultureInfo.CurrentCulture.DateTimeFormat.ShortDatePattern.Replace("yyyy", "yy").Replace("yy", "yyyy")
                 ' The placeholder order {0}{2}{1} puts the culture's date separator between the
                 ' two dates, e.g. " days:(start<sep>end)".
                 stringBuilder.AppendFormat(" days:({0}{2}{1})", startDate.ToString(dateFormat), endDate.ToString(dateFormat), Func.GetDateSeparator())

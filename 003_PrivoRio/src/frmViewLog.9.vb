@@ -205,8 +205,8 @@ Partial Public Class frmViewLog
             IsAnnouncementSearch = False
             IsGroupChatSearch = False
 
-            webViewLog.Dispose(True)
-            WebFilterText.Dispose(True)
+            webViewLog.Dispose()
+            WebFilterText.Dispose()
 
         Catch ex As Exception
             LogData(ex)

@@ -254,6 +254,18 @@ Public NotInheritable Class RdProVideo
                                                End Sub)
     End Sub
 
+''' <summary>
+    ''' Shows the call popup (mute / end) of this call for the chat form of <paramref name="chatKey"/>;
+    ''' the popup's Mute calls onMute, its End calls onEnd. Runs on the form's thread.
+    ''' </summary>
+    Public Function AttachFormCallPopup(ByVal chatKey As String, ByVal onMute As Action(Of Boolean), ByVal onEnd As Action) As OM.RD.RemoteDesktop
+        Dim shell As New OM.RD.RemoteDesktop With {.Jchannel = chatKey}
+        shell.PrepareP2PVideo(String.Empty, onEnd, onMute)
+        shell.ActivatePopup(String.Empty, True, False, False, "Video Call")
+        RdProLog.Write("VIDEO P2P popup shown key=" + Key)
+        Return shell
+    End Function
+
     Public Sub Dispose()
         Dim a As RdAgentClient = Nothing
         SyncLock _lock

@@ -1,6 +1,6 @@
 Imports OM.Common
 
-Public Class BubbleChatViewCSS
+Partial Public Class BubbleChatViewCSS
     Public Shared Function GetMainCSS() As String
         Dim mainCss As XElement = <css>
                                       .message {

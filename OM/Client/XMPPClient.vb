@@ -160,7 +160,7 @@ Namespace Client
                 ' retry="1": a wrong authentication code; the code may be sent again on this connection.
                 If e.GetAttribute("retry") = "1" Then Return
                 Dim reason = If(e.GetTag("text"), e.Value)
-                MyBase.CloseConnection()
+                EndLink()
                 SetState(ConnectionState.HandShakeFailed, reason)
             ElseIf e.TagName = "challenge" Then
                 RaiseEvent OnAuthError(Me, e)
@@ -185,8 +185,8 @@ Namespace Client
             If Field(f, 3) <> "" Then Username = Field(f, 3)
             Displayname = Field(f, 4)
             Groupname = Field(f, 5)
-            PersonalMessage = Field(f, 9)
-            Status = Field(f, 10)
+            If Field(f, 9) <> "" Then PersonalMessage = Field(f, 9)
+            If Field(f, 10) <> "" Then Status = Field(f, 10)
             Role = Field(f, 12)
             If Field(f, 49) <> "" Then AccessKey = Field(f, 49)
             MyJid = New Jid(UserKey)

@@ -143,8 +143,13 @@ Namespace Client
                 If tcp IsNot Nothing Then tcp.Close()
                 Return
             End If
+            If eps.Count = 0 Then
+                SetState(ConnectionState.ServerIPAdress, "")
+                XmppConnectionState = ConnectionState.Disconnected
+                Return
+            End If
             If tcp Is Nothing Then
-                SetState(ConnectionState.Retry, If(eps.Count = 0, "No server", lastError))
+                SetState(ConnectionState.Retry, lastError)
                 XmppConnectionState = ConnectionState.Disconnected
                 Return
             End If
@@ -247,10 +252,15 @@ Namespace Client
         ''' <summary>Drops a connect attempt that hangs, without the Closed event, so a new Connect can start.</summary>
         Public Sub AbortStalledConnect(reason As String)
             Common.Func.LogData("AbortStalledConnect: " & reason)
+            EndLink()
+            XmppConnectionState = ConnectionState.Disconnected
+        End Sub
+
+        ''' <summary>Closes the link without any event.</summary>
+        Protected Sub EndLink()
             _closing = True
             Interlocked.Increment(_generation)
             DropSocket()
-            XmppConnectionState = ConnectionState.Disconnected
         End Sub
 
         Private Sub DropSocket()

@@ -86,6 +86,12 @@ Namespace Common
             Return symbol
         End Function
 
+        ''' <summary>The emoticon at a place of the picker (1 = the first), or Nothing past the last.</summary>
+        Public Function GetEmotion(index As Integer) As EmotionInfo
+            If index < 1 OrElse index > _symbols.GetLength(0) Then Return Nothing
+            Return New EmotionInfo With {.Symbol = _symbols(index - 1, 0), .Caption = _symbols(index - 1, 1).Replace("_", " ")}
+        End Function
+
     End Module
 
 End Namespace

@@ -36,7 +36,7 @@ Namespace Common
         End Sub
 
         ''' <summary>Flashes count times (until the window comes to the front).</summary>
-        Public Shared Sub Flash(hwnd As IntPtr, count As UInteger)
+        Public Shared Sub Flash(hwnd As IntPtr, Optional count As UInteger = FLASH_COUNT)
             Send(hwnd, FLASHW_ALL Or FLASHW_TIMERNOFG, count)
         End Sub
 

@@ -36,16 +36,17 @@ Namespace Common
             End Try
         End Sub
 
-        ''' <summary>The log of this program: %AppData%\PRODUCT_FOLDER_NAME\(product name).log.</summary>
+        ''' <summary>
+        ''' The log of this program: %AppData%\PRODUCT_FOLDER_NAME\(product name).log, the product name read as
+        ''' My.Application.Info.ProductName reads it (the program's AssemblyProduct, else empty), as Information opens it.
+        ''' </summary>
         Public Function GetLogFilePath() As String
             Dim productName As String = ""
             Dim asm As Reflection.Assembly = Reflection.Assembly.GetEntryAssembly()
             If asm IsNot Nothing Then
                 Dim attrs As Object() = asm.GetCustomAttributes(GetType(Reflection.AssemblyProductAttribute), False)
                 If attrs.Length > 0 Then productName = CType(attrs(0), Reflection.AssemblyProductAttribute).Product
-                If String.IsNullOrEmpty(productName) Then productName = asm.GetName().Name
             End If
-            If String.IsNullOrEmpty(productName) Then productName = "OM"
             Return Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData),
                                 Modcommon.PRODUCT_FOLDER_NAME, productName & ".log")
         End Function

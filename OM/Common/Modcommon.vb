@@ -228,6 +228,8 @@ Namespace Common
         Public IS_SINGLE_WINDOW_VIEW As Boolean
         Public IS_SSL_VOIP_SERVER As Boolean
         Public IS_SSL_WEB_API As Boolean
+        ''' <summary>The port of the server's Web API (from the sign-in details; 14125 by default).</summary>
+        Public WEB_API_PORT As Integer = 14125
         Public IS_SYNC_LOG As Boolean
         Public IS_WINDOWS_10 As Boolean = True
         Public IS_WORKFLOW_ENABLED As Boolean = True
@@ -437,6 +439,13 @@ Namespace Common
             Return New Packet.Jid(full)
         End Function
 
+        ''' <summary>A JID of a user id on the given server, with the resource when there is one.</summary>
+        Public Function CreateJID(key As String, server As String, resource As String) As Packet.Jid
+            Dim full As String = String.Format("{0}@{1}", key, server)
+            If Not String.IsNullOrEmpty(resource) Then full &= "/" & resource
+            Return New Packet.Jid(full)
+        End Function
+
         ''' <summary>A new group-chat (room) JID on the conference service of the server.</summary>
         Public Function CreateRoomKey(Optional connection As Object = Nothing) As Packet.Jid
             Return New Packet.Jid(String.Format("{0}@conference.{1}", GetUniqueAlphaNumericID(), MyServer()))
@@ -616,6 +625,11 @@ Namespace Common
             End Select
         End Function
 
+        ''' <summary>The date alone as the logs keep it (yyyy-MM-dd), e.g. a message's CreatedDateOnly.</summary>
+        Public Function ToShortDate(dt As Date) As String
+            Return dt.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture)
+        End Function
+
         ''' <summary>The month shown under the day in a chat's date header ("Mar" this year, "Mar 2023" before).</summary>
         <Extension()>
         Public Function ToDateHeaderFormat(dt As Date) As String
@@ -683,6 +697,14 @@ Namespace Common
         End Function
 
         ''' <summary>An image read from a file without keeping the file locked; Nothing when it is missing or unreadable.</summary>
+        ''' <summary>The picture of a file drawn at the given size (Nothing when it can't be read).</summary>
+        Public Function ImageFromFile(filePath As String, size As Size) As Image
+            Using img As Image = ImageFromFile(filePath)
+                If img Is Nothing Then Return Nothing
+                Return New Bitmap(img, size)
+            End Using
+        End Function
+
         Public Function ImageFromFile(filePath As String, Optional isBig As Boolean = False, Optional keepOriginal As Boolean = False) As Image
             Try
                 If String.IsNullOrEmpty(filePath) OrElse Not IO.File.Exists(filePath) Then Return Nothing
@@ -791,7 +813,7 @@ Namespace Common
         End Function
 
         ''' <summary>Makes the tab of the key the active one in its chat window.</summary>
-        Public Sub SetActiveChatWindow(chatKey As String, arrowClick As Boolean)
+        Public Sub SetActiveChatWindow(chatKey As String, Optional arrowClick As Boolean = False)
             Try
                 If ICHAT_TABS IsNot Nothing Then ICHAT_TABS.ChangeActiveTab(chatKey, True, arrowClick)
             Catch ex As Exception
@@ -1133,6 +1155,10 @@ Namespace Common
             End Try
         End Function
 
+        Public Function ObjectToJson(Of T)(obj As T) As String
+            Return JsonConvert.SerializeObject(obj)
+        End Function
+
         Public Function ToObjectToString(obj As Object) As String
             Return JsonConvert.SerializeObject(obj)
         End Function
@@ -1163,6 +1189,22 @@ Namespace Common
                         i += If(Char.IsSurrogatePair(m.Value, i), 2, 1)
                     End While
                     Return String.Format("<img class=""emojione"" alt=""{0}"" src=""{1}/{2}.png"" />", m.Value, folder, String.Join("-", codes))
+                End Function)
+        End Function
+
+        ''' <summary>The emoji characters of a text as their code points (hex, "-" joined, as the emoji pictures are named).</summary>
+        Public Function ReplaceEmojiSymbolToUnicode(text As String) As String
+            If String.IsNullOrEmpty(text) Then Return text
+            Return _emoji.Replace(text,
+                Function(m)
+                    Dim codes As New List(Of String)
+                    Dim i As Integer = 0
+                    While i < m.Value.Length
+                        Dim cp As Integer = Char.ConvertToUtf32(m.Value, i)
+                        If cp <> &HFE0F Then codes.Add(cp.ToString("x"))
+                        i += If(Char.IsSurrogatePair(m.Value, i), 2, 1)
+                    End While
+                    Return String.Join("-", codes)
                 End Function)
         End Function
 
@@ -1225,6 +1267,13 @@ Namespace Common
         End Function
 
 #End Region
+
+
+        ''' <summary>The server's Web API address, "http(s)://server:WEB_API_PORT"; ip replaces the signed-in server.</summary>
+        Public Function GetWebApiUrl(Optional ip As String = "") As String
+            Dim host As String = If(String.IsNullOrEmpty(ip), Client.ExClient.Client()?.ServerIP, ip)
+            Return String.Format("{0}://{1}:{2}", If(IS_SSL_WEB_API, "https", "http"), host, WEB_API_PORT)
+        End Function
 
     End Module
 

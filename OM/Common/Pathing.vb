@@ -1,4 +1,3 @@
-Imports System.Runtime.InteropServices
 Imports System.Text
 Imports System.Text.RegularExpressions
 
@@ -93,31 +92,13 @@ Namespace Common
         ''' <summary>A path as it is copied to others: a mapped network drive is written as its \\server\share path.</summary>
         Public Function CopyLocalPath(path As String) As String
             If String.IsNullOrEmpty(path) Then Return path
-            Return ToUNCPath(path.Trim())
+            Return UNCHelper.GetUNCPath(path.Trim())
         End Function
 
         ''' <summary>Paths on mapped network drives in the text written as \\server\share paths (when CONVERT_TO_NETWORK_PATH).</summary>
         Public Function ConvertUNCPath(text As String) As String
             If String.IsNullOrEmpty(text) OrElse Not CONVERT_TO_NETWORK_PATH Then Return text
-            Return Regex.Replace(text, "\b[a-zA-Z]:\\[^\s<>""'|?*]*", Function(m) ToUNCPath(m.Value))
-        End Function
-
-        <DllImport("mpr.dll", CharSet:=CharSet.Unicode)>
-        Private Function WNetGetConnection(localName As String, remoteName As StringBuilder, ByRef length As Integer) As Integer
-        End Function
-
-        Private Function ToUNCPath(path As String) As String
-            Try
-                If path.Length < 2 OrElse path(1) <> ":"c Then Return path
-                Dim drive As New IO.DriveInfo(path.Substring(0, 1))
-                If drive.DriveType <> IO.DriveType.Network Then Return path
-                Dim sb As New StringBuilder(512)
-                Dim len As Integer = sb.Capacity
-                If WNetGetConnection(path.Substring(0, 2), sb, len) = 0 Then Return sb.ToString().TrimEnd("\"c) & path.Substring(2)
-            Catch ex As Exception
-                ' Not a mapped drive here.
-            End Try
-            Return path
+            Return Regex.Replace(text, "\b[a-zA-Z]:\\[^\s<>""'|?*]*", Function(m) UNCHelper.GetUNCPath(m.Value))
         End Function
 
         ''' <summary>A file path as a file:/// URI the pages can load.</summary>

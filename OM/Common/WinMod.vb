@@ -20,6 +20,11 @@ Namespace Common
             Return IsActiveWindow(New IntPtr(hwnd))
         End Function
 
+        ''' <summary>Active, and the user is at the machine (not idle).</summary>
+        Public Function IsActiveWindowWithoutIdle(hwnd As IntPtr) As Boolean
+            Return IsActiveWindow(hwnd) AndAlso Not Modcommon.IsUserIdle()
+        End Function
+
         ''' <summary>True when the program's main (first) window is the active one.</summary>
         Public Function IsActiveMainWindow() As Boolean
             If Application.OpenForms.Count = 0 Then Return False

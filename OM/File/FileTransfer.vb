@@ -18,6 +18,9 @@ Namespace File
         Public Const TYPE_RECEIVE As Integer = 1
         ''' <summary>Seconds an offer waits for an answer before TimeOut is set.</summary>
         Private Const ANSWER_SECONDS As Integer = 120
+        ''' <summary>The file's bytes travel in blocks of this size, each in an IQ (in-band bytestream), relayed by the server.</summary>
+        Private Const BLOCK_SIZE As Integer = 12288
+        Private Const IBB_NS As String = "http://jabber.org/protocol/ibb"
 
         Public Event FileCompleted(fTransfer As FileTransfer)
         Public Event FileProgress(progress As Short)
@@ -75,8 +78,24 @@ Namespace File
         Public Property IsCompleted As Boolean
 
         ''' <summary>What to do with a file of a special kind once it is here (update, logs, profiles...).</summary>
-        Private _onReceived As [Delegate]()
+        Private _onUpdate As Action(Of String)
+        Private _onElement As Action(Of Packet.protocol.Element)
+        Private _onDownloadLogs As DownloadLogsHandler
+        Private _onOfflineFiles As Action(Of String)
+        Private _onProfiles As Action(Of String)
+        Private _onRoomProfiles As Action(Of String)
         Private _answerTimer As Threading.Timer
+        ''' <summary>The connection the transfer was made on (the signed-in client when it was set up).</summary>
+        Private _client As XMPPClient
+        ''' <summary>The received file while its blocks come in.</summary>
+        Private _receiveStream As IO.FileStream
+        Private _received As Long
+
+        Private ReadOnly Property Connection As XMPPClient
+            Get
+                Return If(_client, ExClient.Client())
+            End Get
+        End Property
 
         ''' <summary>The file's size in bytes.</summary>
         Public ReadOnly Property GetFileSize As Long
@@ -89,6 +108,7 @@ Namespace File
 
         ''' <summary>A file announced in a message (drive and plug-in files): its sender, name and hash.</summary>
         Public Sub Init(m As Message)
+            _client = ExClient.Client()
             _from = m.From
             _to = m.To
             FType = TYPE_RECEIVE
@@ -101,15 +121,27 @@ Namespace File
             Long.TryParse(m.GetAttribute("size"), _fileLength)
         End Sub
 
+        ''' <summary>Takes downloaded logs: the file, whether it is the central log, its sender, files still to come, report log, plug-in.</summary>
+        Public Delegate Sub DownloadLogsHandler(downloadFile As String, isViewCentralLog As Boolean, fromJid As Jid, remainingFilesCount As Short, isReportLog As Boolean, pluginID As String)
+
         ''' <summary>
-        ''' A file offered by an IQ with stream initiation. The handlers take files of a special kind
-        ''' (in the order: update, element, download logs, offline files, profiles, room profiles).
+        ''' A file offered by an IQ with stream initiation. The handlers take files of a special kind:
+        ''' a client update, an element for a plug-in, downloaded logs, files received while offline,
+        ''' user photos and room photos.
         ''' </summary>
-        Public Sub Init(iq As IQ, ParamArray onReceived As [Delegate]())
+        Public Sub Init(iq As IQ, Optional onUpdate As Action(Of String) = Nothing, Optional onElement As Action(Of Packet.protocol.Element) = Nothing,
+                        Optional onDownloadLogs As DownloadLogsHandler = Nothing, Optional onOfflineFiles As Action(Of String) = Nothing,
+                        Optional onProfiles As Action(Of String) = Nothing, Optional onRoomProfiles As Action(Of String) = Nothing)
+            _client = ExClient.Client()
             _from = iq.From
             _to = iq.To
             FType = TYPE_RECEIVE
-            _onReceived = onReceived
+            _onUpdate = onUpdate
+            _onElement = onElement
+            _onDownloadLogs = onDownloadLogs
+            _onOfflineFiles = onOfflineFiles
+            _onProfiles = onProfiles
+            _onRoomProfiles = onRoomProfiles
             Dim si = TryCast(iq.SelectSingleElement(GetType(SI)), SI)
             If si IsNot Nothing Then
                 SID = si.Id
@@ -120,7 +152,9 @@ Namespace File
             End If
             OrgFileName = FileName
             Hash = If(iq.GetAttribute("hash"), iq.Id)
-            SaveHash = Hash
+            ' A forwarded or re-sent file keeps the ID of its first message (orghash) in the log.
+            SaveHash = If(iq.HasAttribute("orghash"), iq.GetAttribute("orghash"), Hash)
+            Folder = IO.Path.Combine(Common.Modcommon.FILE_PATH, "Received Files")
             MessageID = iq.GetAttribute("msgid")
             IsChatRoom = iq.HasAttribute("chatroom")
             IsDownloadFile = iq.HasAttribute("downloadfile")
@@ -136,9 +170,9 @@ Namespace File
 
         ''' <summary>A file to send: to the receiver (user, group or room), the local path and how it is shown and logged.</summary>
         Public Sub Init(toJid As Jid, localPath As String, folder As String, isShowInChat As Boolean, id As String, isChatRoom As Boolean,
-                        toUsers As String, toUsersWithStatus As String, groupType As Integer, hash As String, isShowTab As Boolean,
-                        sid As String, isPlugin As Boolean, chatRoomKey As String, pluginID As String, mailType As String,
-                        sessionID As String, isRetry As Boolean, isSecureChat As Boolean,
+                        Optional toUsers As String = "", Optional toUsersWithStatus As String = "", Optional groupType As Integer = 1, Optional hash As String = "", Optional isShowTab As Boolean = False,
+                        Optional sid As String = "", Optional isPlugin As Boolean = False, Optional chatRoomKey As String = "", Optional pluginID As String = "", Optional mailType As String = "",
+                        Optional sessionID As String = "", Optional isRetry As Boolean = False, Optional isSecureChat As Boolean = False,
                         Optional flag20 As Boolean = False, Optional isSilent As Boolean = False, Optional flag22 As Boolean = False,
                         Optional isGroupChatReply As Boolean = False, Optional flag24 As Boolean = False, Optional isRidAttr As Boolean = False,
                         Optional createdTime As Date = #1/1/1900#, Optional fileID As String = "", Optional parentHash As String = "",
@@ -147,7 +181,8 @@ Namespace File
                         Optional flag35 As Boolean = False, Optional flag36 As Boolean = False, Optional arg37 As String = "",
                         Optional arg38 As String = "", Optional flag39 As Boolean = False, Optional remoteServerID As Long = 0)
             _to = toJid
-            _from = ExClient.Client()?.MyJid
+            _client = ExClient.Client()
+            _from = _client?.MyJid
             FType = TYPE_SEND
             FileName = localPath
             OrgFileName = IO.Path.GetFileName(localPath)
@@ -192,8 +227,8 @@ Namespace File
                 If Not String.IsNullOrEmpty(MessageID) Then iq.SetAttribute("msgid", MessageID)
                 If Not String.IsNullOrEmpty(FileDescription) Then iq.SetAttribute("description", FileDescription)
                 If IsChatRoom Then iq.SetAttribute("chatroom", "1")
-                ExClient.Client().IqGrabber.Add(iq.Id, AddressOf OnIqCallback, Nothing)
-                ExClient.Client().Send(iq)
+                Connection.IqGrabber.Add(iq.Id, AddressOf OnIqCallback, Nothing)
+                Connection.Send(iq)
                 RaiseEvent FileStatus("Waiting")
                 StartTimer(True)
             Catch ex As Exception
@@ -214,6 +249,7 @@ Namespace File
                     SetFailed(If(iq.Error Is Nothing, "Failed", iq.Error.Message))
                 ElseIf iq.Type = IqType.result Then
                     RaiseEvent FileStatus("Accepted")
+                    Threading.ThreadPool.QueueUserWorkItem(Sub() SendData())
                 End If
             Catch ex As Exception
                 Common.Func.LogData("FileTransfer-OnIq", ex)
@@ -224,9 +260,14 @@ Namespace File
         Public Sub Acceptfile()
             Try
                 StopTimer()
+                Dim path As String = GetFullPath(CreatedTime)
+                IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(path))
+                _receiveStream = New IO.FileStream(path, IO.FileMode.Create, IO.FileAccess.Write)
+                _received = 0
+                AddHandler Connection.OnIq, AddressOf OnDataIq
                 Dim iq As New IQ(IqType.result, _to, _from)
                 iq.Id = SID
-                ExClient.Client().Send(iq)
+                Connection.Send(iq)
                 RaiseEvent FileStatus("Accepted")
             Catch ex As Exception
                 Common.Func.LogData("FileTransfer-Acceptfile", ex)
@@ -242,7 +283,7 @@ Namespace File
                 Dim iq As New IQ(IqType.error, _to, _from)
                 iq.Id = SID
                 iq.Error = New [Error] With {.Code = 406, .Message = "Cancelled"}
-                ExClient.Client()?.Send(iq)
+                Connection?.Send(iq)
                 RaiseEvent FileStatus("Cancelled")
             Catch ex As Exception
                 Common.Func.LogData("FileTransfer-CancelReceivingFile", ex)
@@ -253,6 +294,89 @@ Namespace File
             StopTimer()
             Cancelled = True
             RaiseEvent FileStatus("Cancelled")
+        End Sub
+
+        ''' <summary>The sender, once the file is accepted: its bytes block by block, then the close (with the size sent).</summary>
+        Private Sub SendData()
+            Dim sent As Long
+            Try
+                Using fs As IO.FileStream = IO.File.OpenRead(GetFullPath())
+                    Dim buffer(BLOCK_SIZE - 1) As Byte
+                    Dim seq As Integer
+                    Do
+                        Dim n As Integer = fs.Read(buffer, 0, buffer.Length)
+                        If n <= 0 OrElse Cancelled Then Exit Do
+                        Dim iq As New IQ(IqType.set, _from, _to) With {.Id = String.Format("{0}_{1}", SID, seq)}
+                        Dim data As New protocol.Element("data", Convert.ToBase64String(buffer, 0, n), IBB_NS)
+                        data.SetAttribute("sid", SID)
+                        data.SetAttribute("seq", seq)
+                        iq.AddChild(data)
+                        Connection.Send(iq)
+                        seq += 1
+                        sent += n
+                        SetProgress(sent)
+                    Loop
+                End Using
+            Catch ex As Exception
+                Common.Func.LogData("FileTransfer-SendData", ex)
+                SetFailed(ex.Message)
+            End Try
+            Try
+                Dim close As New IQ(IqType.set, _from, _to) With {.Id = SID & "_close"}
+                Dim el As New protocol.Element("close", IBB_NS)
+                el.SetAttribute("sid", SID)
+                el.SetAttribute("size", sent)
+                If Cancelled OrElse Failed Then el.SetAttribute("cancel", "1")
+                close.AddChild(el)
+                Connection.Send(close)
+            Catch ex As Exception
+                Common.Func.LogData("FileTransfer-SendData", ex)
+            End Try
+            If Not Cancelled AndAlso Not Failed Then CloseFile(True)
+        End Sub
+
+        ''' <summary>
+        ''' The receiver: a block of this transfer is written, a close ends it; the file is complete
+        ''' only when every byte the sender sent is here.
+        ''' </summary>
+        Public Sub OnDataIq(sender As Object, iq As IQ)
+            Try
+                Dim data = iq.SelectSingleElement("data", IBB_NS)
+                Dim close = iq.SelectSingleElement("close", IBB_NS)
+                Dim el = If(data, close)
+                If el Is Nothing OrElse el.GetAttribute("sid") <> SID Then Exit Sub
+                If data IsNot Nothing Then
+                    Dim bytes As Byte() = Convert.FromBase64String(data.Value)
+                    _receiveStream.Write(bytes, 0, bytes.Length)
+                    _received += bytes.Length
+                    SetProgress(_received)
+                    Exit Sub
+                End If
+                RemoveHandler Connection.OnIq, AddressOf OnDataIq
+                _receiveStream.Dispose()
+                Dim size As Long
+                Long.TryParse(close.GetAttribute("size"), size)
+                If close.HasAttribute("cancel") Then
+                    Cancelled = True
+                    IO.File.Delete(GetFullPath(CreatedTime))
+                    RaiseEvent FileStatus("Cancelled")
+                    CloseFile(False)
+                ElseIf _received <> size Then
+                    SetFailed("Incomplete")
+                    CloseFile(False)
+                Else
+                    CloseFile(True)
+                End If
+            Catch ex As Exception
+                Common.Func.LogData("FileTransfer-OnDataIq", ex)
+            End Try
+        End Sub
+
+        Private Sub SetProgress(done As Long)
+            Dim pct As Short = CShort(If(_fileLength > 0, Math.Min(100, done * 100 \ _fileLength), 100))
+            If pct = PProgress Then Exit Sub
+            PProgress = pct
+            RaiseEvent FileProgress(pct)
         End Sub
 
         ''' <summary>Waits ANSWER_SECONDS for an answer; waitAnswer False just keeps the offer open until the user answers.</summary>
@@ -302,6 +426,52 @@ Namespace File
             End Try
         End Sub
 
+        ''' <summary>
+        ''' Writes the file's row into the month's log table: sent ("S") or received ("R"), in a
+        ''' single chat (UserID = the other side) or in a group chat or room (GroupChatKey), with
+        ''' its state (fileMode: "Pending", "offline", "file received"...). Silent files and a
+        ''' switched-off log write nothing.
+        ''' </summary>
+        Public Sub SaveLog(fileMode As String, orderID As Short, createdTime As Date, isUnread As Boolean)
+            Try
+                If SilentMode OrElse Not Settings.ChatLogSave Then Exit Sub
+                Dim isSend As Boolean = FType = TYPE_SEND
+                Dim other As Jid = If(isSend, _to, _from)
+                Dim myName As String = If(Connection?.Displayname, String.Empty)
+                Dim log As New OMDB.DTO.UserLog With {
+                    .MessageID = SaveHash, .CreatedTime = Common.Modcommon.ToStandardDateString(createdTime),
+                    .Type = If(isSend, "S", "R"), .Message = IO.Path.GetFileName(FileName),
+                    .IsFile = True, .FileName = IO.Path.GetFileName(FileName), .FilePath = GetFullPath(createdTime),
+                    .FileSize = _fileLength, .FileMode = fileMode, .FileDescription = FileDescription,
+                    .ReplyMessageID = ReplyMessageID, .IsUnread = isUnread, .OrderId = orderID,
+                    .RemoteServerID = RemoteServerID}
+                If IsChatRoom OrElse IsGroupFile OrElse other.ToString().Contains("conference.") Then
+                    log.IsGroupChat = True
+                    log.IsChatRoom = IsChatRoom
+                    log.GroupChatKey = other.Bare
+                    log.FromName = If(isSend, myName, GetName(other.Resource))
+                Else
+                    log.UserID = CLng(Val(Common.Modcommon.UserID(other)))
+                    Dim otherName As String = GetName(Common.Modcommon.UserID(other))
+                    log.FromName = If(isSend, myName, otherName)
+                    log.ToName = If(isSend, otherName, myName)
+                End If
+                Common.Modcommon.OMLOGDB.InsertUserLogTable(Common.Modcommon.OMLOGDB.CTableName(createdTime), log)
+            Catch ex As Exception
+                Common.Func.LogData("FileTransfer-SaveLog", ex)
+            End Try
+        End Sub
+
+        ''' <summary>The user's name for a user id (a room member's resource); the id itself when the user is unknown.</summary>
+        Private Shared Function GetName(userID As String) As String
+            Dim id As Long
+            If Long.TryParse(userID, id) Then
+                Dim u = User.UserServices.GetUser(id)
+                If u IsNot Nothing Then Return u.Name
+            End If
+            Return If(userID, String.Empty)
+        End Function
+
         ''' <summary>The transfer ended: completed (all bytes here) or not.</summary>
         Public Sub CloseFile(isCompleted As Boolean)
             StopTimer()
@@ -310,6 +480,7 @@ Namespace File
                 PProgress = 100
                 RaiseEvent FileProgress(100)
                 RaiseEvent FileCompleted(Me)
+                If IsDownloadLogs AndAlso _onDownloadLogs IsNot Nothing Then _onDownloadLogs(GetFullPath(CreatedTime), False, _from, 0, False, PluginID)
             End If
         End Sub
 

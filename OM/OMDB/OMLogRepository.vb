@@ -105,19 +105,6 @@ Namespace OMDB
             Return list
         End Function
 
-        Private Shared Function ToViewLog(l As UserLog) As UserViewLog
-            Dim v As New UserViewLog
-            For Each p In GetType(UserViewLog).GetProperties()
-                Dim s = GetType(UserLog).GetProperty(p.Name)
-                If s IsNot Nothing AndAlso p.CanWrite AndAlso s.PropertyType Is p.PropertyType Then p.SetValue(v, s.GetValue(l, Nothing), Nothing)
-            Next
-            v.FilesAttached = l.Files_Attached_Path
-            Dim d = ToDate(l.CreatedTime)
-            v.CreatedDate = d
-            v.CreatedDateOnly = d.ToString("yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture)
-            Return v
-        End Function
-
         Private Shared Function ToDate(s As String) As Date
             Dim d As Date
             If Date.TryParse(s, Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, d) Then Return d
@@ -136,7 +123,15 @@ Namespace OMDB
 
         ''' <summary>Gives every unset field of the message its empty value.</summary>
         Public Sub ReplaceUserLogNullValues(log As UserLog)
-            For Each p In GetType(UserLog).GetProperties()
+            ReplaceNullValues(log)
+        End Sub
+
+        Public Sub ReplaceUserLogNullValues(log As UserViewLog)
+            ReplaceNullValues(log)
+        End Sub
+
+        Private Shared Sub ReplaceNullValues(log As Object)
+            For Each p In log.GetType().GetProperties()
                 If Not p.CanWrite OrElse p.GetValue(log, Nothing) IsNot Nothing Then Continue For
                 Dim u = Nullable.GetUnderlyingType(p.PropertyType)
                 If p.PropertyType Is GetType(String) Then
@@ -382,6 +377,14 @@ Namespace OMDB
         End Function
 
         ''' <summary>Deletes the AI chat's messages from before the given date.</summary>
+        ''' <summary>Deletes every message older than beforeDate, then the month tables left empty (the view log's Clear History).</summary>
+        Public Sub DeleteLogsBefore(beforeDate As Date)
+            For Each t In MonthTables()
+                _db.Execute("DELETE FROM " & t & " WHERE CreatedTime<@p0", DateText(beforeDate))
+            Next
+            ClearTable()
+        End Sub
+
         Public Sub DeleteOboLogs(key As String, beforeDate As Date)
             For Each t In MonthTables()
                 _db.Execute("DELETE FROM " & t & " WHERE GroupChatKey=@p0 AND CreatedTime<@p1", key, DateText(beforeDate))
@@ -555,7 +558,7 @@ Namespace OMDB
                                          Optional isStarredMsg As Boolean = False, Optional isLink As Boolean = False, Optional isImage As Boolean = False, Optional isWordExcelPdf As Boolean = False,
                                          Optional isAudioVideo As Boolean = False, Optional isPoll As Boolean = False, Optional isEdit As Boolean = False) As List(Of UserViewLog)
             Return Search(tableName, startDate, endDate, searchText, "(@p4=0 OR UserID=@p4) AND IsChatRoom=0", userID, isFile, isAnnouncement, isGroupChat, searchType, isStarredMsg,
-                          isLink, isImage, isWordExcelPdf, isAudioVideo, isPoll, isEdit).Select(AddressOf ToViewLog).ToList()
+                          isLink, isImage, isWordExcelPdf, isAudioVideo, isPoll, isEdit).Select(Function(l) CType(l, UserViewLog)).ToList()
         End Function
 
         Public Function GetLogRoomforDate(tableName As String, startDate As Date, endDate As Date, searchText As String, roomKey As String,
@@ -563,7 +566,7 @@ Namespace OMDB
                                           Optional isStarredMsg As Boolean = False, Optional isLink As Boolean = False, Optional isImage As Boolean = False, Optional isWordExcelPdf As Boolean = False,
                                           Optional isAudioVideo As Boolean = False, Optional isPoll As Boolean = False, Optional isEdit As Boolean = False) As List(Of UserViewLog)
             Return Search(tableName, startDate, endDate, searchText, "(@p4='' OR GroupChatKey=@p4) AND IsChatRoom=1", If(roomKey, ""), isFile, isAnnouncement, isGroupChat, searchType, isStarredMsg,
-                          isLink, isImage, isWordExcelPdf, isAudioVideo, isPoll, isEdit).Select(AddressOf ToViewLog).ToList()
+                          isLink, isImage, isWordExcelPdf, isAudioVideo, isPoll, isEdit).Select(Function(l) CType(l, UserViewLog)).ToList()
         End Function
 
         Public Function GetLogSearchMsgforDate(tableName As String, startDate As Date, endDate As Date, searchText As String, userID As Long, Optional displayName As String = "",
@@ -582,7 +585,7 @@ Namespace OMDB
         End Function
 
         Public Function GetUsersRank() As List(Of Long)
-            Return AllLogs("IsGroupChat=0 AND IsChatRoom=0 AND UserID>0").GroupBy(Function(l) l.UserID).OrderByDescending(Function(g) g.Count()).Select(Function(g) g.Key).ToList()
+            Return AllLogs("IsGroupChat=0 AND IsChatRoom=0 AND UserID>0").GroupBy(Function(l) l.UserID.GetValueOrDefault()).OrderByDescending(Function(g) g.Count()).Select(Function(g) g.Key).ToList()
         End Function
 
         Public Function GetUnreadMailCount() As Integer
@@ -611,13 +614,18 @@ Namespace OMDB
                 Select(Function(g) g.OrderBy(Function(l) l.CreatedTime).Last().MessageID).ToArray()
         End Function
 
+        ''' <summary>Received messages asking for an acknowledgement that the user has not given yet.</summary>
+        Public Function GetUnacknowledgedMessages() As List(Of UserLog)
+            Return AllLogs("IsAcknowledgement=1 AND IFNULL(IsAcknowledged,0)=0 AND Type='R'")
+        End Function
+
         Public Function GetAcknowledgementGroupChatLastReadMessageID() As LastChatRoomLog
             Dim l = AllLogs("IsAcknowledgement=1 AND IsAcknowledged=1 AND IsGroupChat=1").OrderByDescending(Function(x) x.CreatedTime).FirstOrDefault()
             Return If(l Is Nothing, Nothing, ToRoomLog(l))
         End Function
 
         Private Shared Function ToRoomLog(l As UserLog) As LastChatRoomLog
-            Return New LastChatRoomLog With {.MessageID = l.MessageID, .GroupChatKey = l.GroupChatKey, .DisplayName = l.FromName, .UserID = l.UserID,
+            Return New LastChatRoomLog With {.MessageID = l.MessageID, .GroupChatKey = l.GroupChatKey, .DisplayName = l.FromName, .UserID = l.UserID.GetValueOrDefault(),
                                              .TableName = l.TableName, .Type = l.Type, .ReadDate = ToDate(l.CreatedTime)}
         End Function
 
@@ -631,7 +639,7 @@ Namespace OMDB
             Dim l = If(String.IsNullOrEmpty(messageID), AllLogs("1=1").OrderByDescending(Function(x) x.CreatedTime).FirstOrDefault(),
                        AllLogs("MessageID=@p0", messageID).FirstOrDefault())
             If l Is Nothing Then Return Nothing
-            Return New ActivityLog With {.MessageID = l.MessageID, .UserID = l.UserID, .DisplayName = l.FromName, .GroupChatKey = l.GroupChatKey, .Type = l.Type, .UpdatedDate = ToDate(l.CreatedTime)}
+            Return New ActivityLog With {.MessageID = l.MessageID, .UserID = l.UserID.GetValueOrDefault(), .DisplayName = l.FromName, .GroupChatKey = l.GroupChatKey, .Type = l.Type, .UpdatedDate = ToDate(l.CreatedTime)}
         End Function
 
         ''' <summary>The newest message that is not one of the given (offline) IDs.</summary>
@@ -747,6 +755,14 @@ Namespace OMDB
             _db.Insert("GroupChatUser", u)
         End Sub
 
+        ''' <summary>The members of a group, each added once.</summary>
+        Public Sub AddGroupChatUser(users As List(Of GroupChatUser))
+            If users Is Nothing Then Exit Sub
+            For Each u As GroupChatUser In users
+                AddGroupChatUser(u)
+            Next
+        End Sub
+
         Public Sub DeleteGroupChatUser(key As String, displayName As String)
             _db.Execute("DELETE FROM GroupChatUser WHERE GroupChatKey=@p0 AND DisplayName=@p1", key, displayName)
         End Sub
@@ -797,7 +813,7 @@ Namespace OMDB
         Public Function SaveStarredMessage(table As String, userID As Long, groupChatKey As String, messageID As String, isOffline As Boolean) As UserLog
             Dim l = GetLogMessage(table, 0, messageID, "", False, False, True)
             If l Is Nothing Then Return Nothing
-            SaveStarredMessage(New StarredMessages With {.MessageID = l.MessageID, .UserID = l.UserID, .GroupchatKey = l.GroupChatKey, .Type = l.Type,
+            SaveStarredMessage(New StarredMessages With {.MessageID = l.MessageID, .UserID = l.UserID.GetValueOrDefault(), .GroupchatKey = l.GroupChatKey, .Type = l.Type,
                                .CreatedTime = ToDate(l.CreatedTime), .UpdatedTime = Now, .FromName = l.FromName, .Message = l.Message,
                                .IsGroupchat = l.IsGroupChat, .IsChatroom = l.IsChatRoom, .IsFile = l.IsFile, .IsOffline = isOffline})
             Return l
@@ -843,7 +859,7 @@ Namespace OMDB
         Public Function GetStarredMessageKey(messageID As String, table As String) As StarredMessages
             Dim l = GetLogMessage(table, 0, messageID, "", False, False, True)
             If l Is Nothing Then Return Nothing
-            Return New StarredMessages With {.MessageID = l.MessageID, .UserID = l.UserID, .GroupchatKey = l.GroupChatKey}
+            Return New StarredMessages With {.MessageID = l.MessageID, .UserID = l.UserID.GetValueOrDefault(), .GroupchatKey = l.GroupChatKey}
         End Function
 
 #End Region

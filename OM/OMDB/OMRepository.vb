@@ -20,7 +20,7 @@ Namespace OMDB
             _db.EnsureTable("Settings", GetType(Settings), key:="Type")
             _db.EnsureTable("Users", GetType(DTO.User), key:="ServerUserID")
             _db.EnsureTable("Photo", GetType(Photo), key:="ServerUserID")
-            _db.EnsureTable("ChatRoom", GetType(ChatRoom), "ChatRoomID", skip:="UserCount")
+            _db.EnsureTable("ChatRoom", GetType(ChatRoom), "ChatRoomID", skip:="ChatRoomUsersCount")
             _db.EnsureTable("ChatRoomUser", GetType(ChatRoomUser), "ChatRoomUserID", skip:="ChatRoomKey,UserDisplayName")
             _db.EnsureTable("CustomGroup", GetType(CustomGroup), "CustomGroupID")
             _db.EnsureTable("CustomGroupUser", GetType(CustomGroupUser), "CustomGroupUserID", skip:="ServerCustomGroupId")
@@ -273,12 +273,17 @@ Namespace OMDB
             Return _db.Query(Of ChatRoom)("SELECT * FROM ChatRoom ORDER BY ChatRoomName")
         End Function
 
+        ''' <summary>The rooms of one server: the user's own (0) or a remote server.</summary>
+        Public Function GetChatRooms(remoteServerID As Long) As List(Of ChatRoom)
+            Return _db.Query(Of ChatRoom)("SELECT * FROM ChatRoom WHERE IFNULL(RemoteServerID,0)=@p0 ORDER BY ChatRoomName", remoteServerID)
+        End Function
+
         Public Function GetChatRooms(keys As IEnumerable(Of String)) As List(Of ChatRoom)
             Return GetChatRooms().Where(Function(r) keys.Contains(r.ChatRoomKey)).ToList()
         End Function
 
         Public Function GetChatRoomsWithCount() As List(Of ChatRoom)
-            Return _db.Query(Of ChatRoom)("SELECT r.*, (SELECT COUNT(*) FROM ChatRoomUser u WHERE u.ChatRoomID=r.ChatRoomID) AS UserCount FROM ChatRoom r ORDER BY ChatRoomName")
+            Return _db.Query(Of ChatRoom)("SELECT r.*, (SELECT COUNT(*) FROM ChatRoomUser u WHERE u.ChatRoomID=r.ChatRoomID) AS ChatRoomUsersCount FROM ChatRoom r ORDER BY ChatRoomName")
         End Function
 
         Public Function GetChatRoomsKey() As String()

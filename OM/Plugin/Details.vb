@@ -18,6 +18,13 @@ Namespace Plugin
         Public Event DeactivePluginForm(key As String)
         Public Event EnablePanelForDragDrop(enable As Boolean)
         Public Event SetMoveTabNotification(className As String, newTabCount As Integer, containsMoreTab As Boolean, containsNewTab As Boolean)
+        ''' <summary>The host switched spell checking on or off; editors re-read the setting.</summary>
+        Public Event DoggleSpellCheck()
+
+        ''' <summary>Tells this screen the spell-check setting was toggled.</summary>
+        Public Sub RaiseDoggleSpellCheck()
+            RaiseEvent DoggleSpellCheck()
+        End Sub
 
         Private _pluginHost As IPluginHost
         Protected _defaultView As Boolean

@@ -11,7 +11,7 @@ Namespace RD
         Private ReadOnly _timer As New Timer With {.Interval = 200}
         Private _enabled As Boolean = True
 
-        Public Event RemoteUserImageChanged()
+        Public Event RemoteUserImageChanged(rdUserID As Integer)
 
         ''' <summary>Set on every input from the remote user.</summary>
         Public Property LastAccessingTime As Date = Now
@@ -39,7 +39,7 @@ Namespace RD
         Private Sub Timer_Tick(sender As Object, e As EventArgs)
             If Not _enabled Then Return
             Location = Cursor.Position + New Size(16, 16)
-            If (Now - LastAccessingTime).TotalSeconds >= IDLE_SECONDS Then RaiseEvent RemoteUserImageChanged()
+            If (Now - LastAccessingTime).TotalSeconds >= IDLE_SECONDS Then RaiseEvent RemoteUserImageChanged(CInt(UserID))
         End Sub
 
         ''' <summary>Stops following the pointer.</summary>

@@ -48,6 +48,19 @@ Namespace RD
             _btnMute.Visible = visible
         End Sub
 
+        ''' <summary>Shows how the call is carried ("P2P" or the voice server) in the title.</summary>
+        Public Sub SetConnectionInfo(kind As String, text As String)
+            Me.Text = text
+            Tag = kind
+        End Sub
+
+        ''' <summary>The call window leaves its place by the chat and stands as a window of its own.</summary>
+        Public Sub detachwindow()
+            TopMost = False
+            ShowInTaskbar = True
+            If Not Visible Then Show()
+        End Sub
+
         Public Sub ChangeMuteMicvideo(isMuted As Boolean)
             _btnMute.Text = If(isMuted, "Unmute", "Mute")
         End Sub

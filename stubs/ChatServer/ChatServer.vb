@@ -177,6 +177,14 @@ Public Class ChatServer
 #End Region
 
 #Region "Presence"
+    Public Function PersonalMessageOf(userID As Long) As String
+        Dim text As String = Nothing
+        SyncLock _personalMessages
+            _personalMessages.TryGetValue(userID, text)
+        End SyncLock
+        Return If(text, "")
+    End Function
+
     Public Sub SetPersonalMessage(userID As Long, text As String)
         SyncLock _personalMessages
             _personalMessages(userID) = text

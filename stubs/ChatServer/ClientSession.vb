@@ -217,7 +217,7 @@ Public Class ClientSession
         Dim b = Function(v As Boolean?, dflt As Boolean) If(v.GetValueOrDefault(dflt), "1", "0")
         Dim d As New List(Of String) From {
             u.CompanyID.ToString(), u.UserID.ToString(), u.UserKey, u.LoginName, u.DisplayName, If(u.GroupName, ""),
-            If(u.Gender, ""), If(u.Email, ""), If(u.MobilePhone, ""), "", "", If(company Is Nothing, "", company.CompanyName), If(u.Role, "U"),
+            If(u.Gender, ""), If(u.Email, ""), If(u.MobilePhone, ""), _server.PersonalMessageOf(u.UserID), "", If(company Is Nothing, "", company.CompanyName), If(u.Role, "U"),
             b(If(g Is Nothing, Nothing, g.BlockFile), False), "127.0.0.1",
             If(cs IsNot Nothing AndAlso cs.Idle, cs.IdleMinutes.ToString(), "0"),
             b(If(cs Is Nothing, Nothing, CType(cs.ChangePassword, Boolean?)), True), b(If(cs Is Nothing, Nothing, CType(cs.ChangePhone, Boolean?)), True),
@@ -319,6 +319,8 @@ Public Class ClientSession
     Private Sub OnMessage(msg As Message)
         msg.From = New Jid(FullJid)
         If PluginRequests.Handle(_server, Me, msg) Then Return
+        If StatusHistoryRequests.Handle(_server, Me, msg) Then Return
+        If CustomGroups.Handle(_server, Me, msg) Then Return
         If msg.To Is Nothing Then Return
         Dim ev = msg.XEvent
         If ChatServer.IsRoom(msg.To) Then

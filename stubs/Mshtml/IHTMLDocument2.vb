@@ -5,6 +5,8 @@ Namespace mshtml
         ReadOnly Property body As IHTMLElement
         ReadOnly Property selection As IHTMLSelectionObject
         ReadOnly Property readyState As String
+        Property title As String
+        Function getElementById(v As String) As IHTMLElement
         Function createElement(eTag As String) As IHTMLElement
         Function getElementsByTagName(v As String) As IHTMLElementCollection
     End Interface

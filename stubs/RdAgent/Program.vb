@@ -273,7 +273,12 @@ Module Program
 
     Private Sub DialCall(peer As String, pin As String, cands As List(Of String), timeoutSecs As Integer)
         Try
-            OnCallLinked(PeerLink.Dial(cands, pin, peer, timeoutSecs))
+            Dim link = PeerLink.Dial(cands, pin, peer, timeoutSecs)
+            ' The dialing side's own candidates (the answer of a call) are gathered once its link stands.
+            Dim ev = PeerParams(peer)
+            ev("candidates") = New JArray(link.Local)
+            RaiseAgentEvent(_prefix & ".candidates", ev)
+            OnCallLinked(link)
         Catch ex As Exception
             Dim ev = PeerParams(peer)
             ev("reason") = ex.Message

@@ -93,4 +93,17 @@ Public Class ModcommonTests
         End Try
     End Sub
 
+    ''' <summary>A default text format (Segoe UI, 10, theme colour, no flags) is not sent; Arabic text turns the box right-to-left.</summary>
+    <Fact>
+    Public Sub TextFormatAndDirectionRules()
+        Template.Init()
+        Assert.True(Modcommon.IsDefaultFontStyle("Segoe UI|10||"))
+        Assert.True(Modcommon.IsDefaultFontStyle("Segoe UI|10|" & Modcommon.FromColor(Template.FORE_COLOR) & "|"))
+        Assert.False(Modcommon.IsDefaultFontStyle("Segoe UI|10||B"))
+        Assert.False(Modcommon.IsDefaultFontStyle("Arial|12|#FF0000|"))
+        Assert.Equal(RightToLeft.Yes, Modcommon.CheckRTL("مرحبا hello", False))
+        Assert.Equal(RightToLeft.No, Modcommon.CheckRTL("مرحبا hello", True))
+        Assert.Equal(RightToLeft.No, Modcommon.CheckRTL("hello", False))
+    End Sub
+
 End Class

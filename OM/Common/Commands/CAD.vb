@@ -16,6 +16,8 @@ Namespace Common.Commands
         GetDriveFiles = 177
         RB_VIDEO_CALL = 178
         RB_DESKTOP_SHARE_SUBSCRIPTION = 179
+        ''' <summary>The server's web plug-ins (Output Wall...) of the user and the Wall's token (ServerPluginServices).</summary>
+        ServerPlugins = 180
     End Enum
 
 End Namespace

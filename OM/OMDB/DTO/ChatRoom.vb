@@ -2,7 +2,7 @@ Namespace OMDB.DTO
 
     ''' <summary>A chat room the user belongs to.</summary>
     Public Class ChatRoom
-        Public Property UserCount As Integer
+        Public Property ChatRoomUsersCount As Integer
         Public Property ChatRoomID As Long
         Public Property ChatRoomName As String
         Public Property ChatRoomKey As String

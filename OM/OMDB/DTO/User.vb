@@ -17,6 +17,13 @@ Namespace OMDB.DTO
         Public Property DraftMessage As String
         Public Property PinMessage As String
         Public Property SortOrder As Integer
+
+        ''' <summary>The server's user ID (ServerUserID).</summary>
+        Public ReadOnly Property UserID As Long
+            Get
+                Return ServerUserID
+            End Get
+        End Property
     End Class
 
 End Namespace

@@ -3,7 +3,7 @@ Namespace OMDB.DTO
     ''' <summary>A chat message row of a monthly log table.</summary>
     Public Class UserLog
         Public Property MessageID As String
-        Public Property UserID As Long
+        Public Property UserID As Long?
         Public Property Message As String
         Public Property ReplyMessageID As String
         Public Property CreatedTime As String

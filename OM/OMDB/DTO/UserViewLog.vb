@@ -3,7 +3,7 @@ Namespace OMDB.DTO
     ''' <summary>A chat message row as the log viewers show it.</summary>
     Public Class UserViewLog
         Public Property MessageID As String
-        Public Property UserID As Long
+        Public Property UserID As Long?
         Public Property Message As String
         Public Property ReplyMessageID As String
         Public Property CreatedTime As String
@@ -50,6 +50,54 @@ Namespace OMDB.DTO
         Public Property VotedUsers As String
         Public Property ReactedUsers As String
         Public Property TableName As String
+
+        ''' <summary>The names an older log viewer reads.</summary>
+        Public ReadOnly Property LogTime As Date
+            Get
+                Return CreatedDate
+            End Get
+        End Property
+
+        Public ReadOnly Property MsgText As String
+            Get
+                Return Message
+            End Get
+        End Property
+
+        Public ReadOnly Property MsgType As String
+            Get
+                Return Type
+            End Get
+        End Property
+
+        ''' <summary>A stored message as the viewers show it (a copy).</summary>
+        Public Shared Widening Operator CType(l As UserLog) As UserViewLog
+            If l Is Nothing Then Return Nothing
+            Dim v As New UserViewLog
+            CopySameNamed(l, v)
+            v.FilesAttached = l.Files_Attached_Path
+            Dim d As Date
+            If Date.TryParse(l.CreatedTime, Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, d) Then
+                v.CreatedDate = d
+                v.CreatedDateOnly = d.ToString("yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture)
+            End If
+            Return v
+        End Operator
+
+        Public Shared Widening Operator CType(v As UserViewLog) As UserLog
+            If v Is Nothing Then Return Nothing
+            Dim l As New UserLog
+            CopySameNamed(v, l)
+            If String.IsNullOrEmpty(l.Files_Attached_Path) Then l.Files_Attached_Path = v.FilesAttached
+            Return l
+        End Operator
+
+        Private Shared Sub CopySameNamed(src As Object, dst As Object)
+            For Each p In dst.GetType().GetProperties()
+                Dim s = src.GetType().GetProperty(p.Name)
+                If s IsNot Nothing AndAlso p.CanWrite AndAlso s.PropertyType Is p.PropertyType Then p.SetValue(dst, s.GetValue(src, Nothing), Nothing)
+            Next
+        End Sub
     End Class
 
 End Namespace

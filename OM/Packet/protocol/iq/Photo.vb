@@ -20,6 +20,23 @@ Namespace Packet.protocol.iq
             End Get
         End Property
 
+        ''' <summary>The format named by TYPE (image/png, image/jpeg, ...); Nothing when unknown.</summary>
+        Public ReadOnly Property ImageFormat As Imaging.ImageFormat
+            Get
+                Dim t = GetTag("TYPE")
+                If String.IsNullOrEmpty(t) Then Return Nothing
+                Select Case t.ToLowerInvariant().Replace("image/", "").Trim()
+                    Case "png" : Return Imaging.ImageFormat.Png
+                    Case "jpeg", "jpg" : Return Imaging.ImageFormat.Jpeg
+                    Case "gif" : Return Imaging.ImageFormat.Gif
+                    Case "bmp" : Return Imaging.ImageFormat.Bmp
+                    Case "icon", "x-icon" : Return Imaging.ImageFormat.Icon
+                    Case "tiff" : Return Imaging.ImageFormat.Tiff
+                    Case Else : Return Nothing
+                End Select
+            End Get
+        End Property
+
         Public Sub SetImage(img As Image, format As Imaging.ImageFormat)
             Using ms As New MemoryStream()
                 img.Save(ms, format)

@@ -1,7 +1,7 @@
 Namespace ChatCommands
 
     ''' <summary>A registered chat command.</summary>
-    Public Class ChatCommand
+    Public Class CommandInfo
         Public Property Name As String
         Public Property Help As String
         Public Property ShowInHelp As Boolean

@@ -1,0 +1,128 @@
+Imports System.IO
+Imports System.Threading
+Imports OM.Client
+Imports OM.Common
+Imports OM.File
+Imports OM.OMLSDB.DAL
+Imports OM.OMLSDB.DTO
+Imports OM.Packet
+Imports OM.Packet.protocol
+Imports OM.Packet.protocol.advanced
+Imports OM.Packet.protocol.client
+Imports Xunit
+
+''' <summary>A file sent in a chat: offered, accepted and carried block by block through the chat server stand-in.</summary>
+Public Class FileTransferTests
+    Implements IDisposable
+
+    Private ReadOnly _dir As String = Path.Combine(Path.GetTempPath(), "omfile-" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly _repo As LSRepository
+    Private ReadOnly _server As ChatServer.ChatServer
+
+    Public Sub New()
+        _repo = New LSRepository("D", Path.Combine(_dir, "OMLS.db3"))
+        Dim companyID = _repo.AddCompany(New Company With {.CompanyName = "Test"})
+        Dim groupID = _repo.AddGroup(New OM.OMLSDB.DTO.Group With {.CompanyID = companyID, .GroupName = "Sales"})
+        For Each name In {"ann", "bob"}
+            _repo.AddUser(New OM.OMLSDB.DTO.User With {.CompanyID = companyID, .DisplayName = name.ToUpper(), .LoginName = name, .Password = _repo.SaltMd5AddSecret(name & "pw"),
+                                                  .GroupId = groupID, .Role = "U", .Active = True, .CreatedDate = Now, .LastLoggedIN = Now})
+        Next
+        _server = New ChatServer.ChatServer(_repo, _dir, "test.local")
+        _server.Start(0)
+    End Sub
+
+    Private Function SignIn(user As String) As XMPPClient
+        Dim c As New XMPPClient With {.ServerIP = "127.0.0.1", .ServerIPs = "127.0.0.1:" & _server.Port, .ServerPort = _server.Port,
+                                      .Username = user, .Password = user & "pw"}
+        c.Connect()
+        Assert.True(WaitFor(Function() c.Authenticated))
+        Return c
+    End Function
+
+    Private Shared Function WaitFor(cond As Func(Of Boolean)) As Boolean
+        Dim until = Now.AddSeconds(20)
+        While Now < until
+            If cond() Then Return True
+            Thread.Sleep(50)
+        End While
+        Return cond()
+    End Function
+
+    <Fact>
+    Public Sub AFileSentToAnotherUserArrivesWholeInTheReceivedFilesFolder()
+        Dim ann = SignIn("ann")
+        Dim bob = SignIn("bob")
+        Try
+            Modcommon.FILE_PATH = Path.Combine(_dir, "bob")
+            Dim source = Path.Combine(_dir, "report.bin")
+            Dim bytes(50000) As Byte
+            Call New Random(7).NextBytes(bytes)
+            IO.File.WriteAllBytes(source, bytes)
+
+            Dim received As FileTransfer = Nothing
+            AddHandler bob.OnIq, Sub(s, iq)
+                                     If iq.Type = IqType.set AndAlso iq.HasTag(GetType(SI)) Then
+                                         received = New FileTransfer()
+                                         received.Init(iq)
+                                         received.Acceptfile()
+                                     End If
+                                 End Sub
+
+            ExClient.Init(ann)
+            Dim sent As New FileTransfer()
+            sent.Init(New Jid(bob.MyJid.Bare), source, "", True, "m1", False)
+            ExClient.Init(bob)
+            sent.ThreadSendSiIq()
+
+            Assert.True(WaitFor(Function() received IsNot Nothing AndAlso received.IsCompleted))
+            Assert.True(sent.IsCompleted)
+            Dim target = received.GetFullPath(received.CreatedTime)
+            Assert.StartsWith(Path.Combine(_dir, "bob", "Received Files"), target)
+            Assert.Equal("report.bin", Path.GetFileName(target))
+            Assert.Equal(bytes, IO.File.ReadAllBytes(target))
+        Finally
+            ann.Close()
+            bob.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AFileWhoseBlocksFallShortOfWhatWasSentFailsAndAForwardKeepsItsFirstID()
+        Modcommon.FILE_PATH = Path.Combine(_dir, "me")
+        ExClient.Init(New XMPPClient With {.UserId = 1, .MyJid = New Jid("1@test.local")})
+        Dim offer As New IQ(IqType.set, New Jid("2@test.local/pc"), New Jid("1@test.local"))
+        offer.AddChild(New SI With {.Id = "s9", .File = New SiFile With {.Name = "a.txt", .Size = 6}})
+        offer.SetAttribute("hash", "h2")
+        offer.SetAttribute("orghash", "h1")
+        Dim ft As New FileTransfer()
+        ft.Init(offer)
+        ft.Acceptfile()
+
+        Dim block As New IQ(IqType.set, offer.From, offer.To)
+        Dim data As New Element("data", Convert.ToBase64String(Text.Encoding.ASCII.GetBytes("abc")), "http://jabber.org/protocol/ibb")
+        data.SetAttribute("sid", "s9")
+        block.AddChild(data)
+        ft.OnDataIq(Nothing, block)
+        Dim close As New IQ(IqType.set, offer.From, offer.To)
+        Dim el As New Element("close", "http://jabber.org/protocol/ibb")
+        el.SetAttribute("sid", "s9")
+        el.SetAttribute("size", 6)
+        close.AddChild(el)
+        ft.OnDataIq(Nothing, close)
+
+        Assert.False(ft.IsCompleted)
+        Assert.True(ft.Failed)
+        Assert.Equal("h1", ft.SaveHash)
+        Assert.Equal("h2", ft.Hash)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        _server.Stop()
+        _repo.Close()
+        Try
+            Directory.Delete(_dir, True)
+        Catch
+        End Try
+    End Sub
+
+End Class

@@ -1,0 +1,56 @@
+Imports System.IO
+Imports OM.Client
+Imports OM.Common
+Imports OM.OMDB
+Imports OM.Packet
+Imports OM.Packet.protocol.client
+Imports Xunit
+
+''' <summary>The chat window's jobs that run without a page engine: receiving a message, the bubble HTML of a sent one.</summary>
+Public Class ChatWindowTests
+
+    Private Shared Sub SignIn(dir As String)
+        Modcommon.OMLOGDB = New OMLogRepository(Path.Combine(dir, "OMLog.db3"))
+        Modcommon.CHATLOG_SAVE = True
+        ExClient.Init(New XMPPClient With {.UserId = 1, .UserKey = "1@chat.local", .Displayname = "Me", .MyJid = New Jid("1@chat.local")})
+        Modcommon.ICHAT_TABS = New PrivoRio.BrowserChatTabs()
+    End Sub
+
+    <Fact>
+    Public Sub AReceivedMessageIsLoggedAsReceivedBeforeItsChatIsShown()
+        Dim dir = Path.Combine(Path.GetTempPath(), "pr-chat-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        SignIn(dir)
+        Dim msg As New Message With {.Type = MessageType.chat, .From = New Jid("2@chat.local/pc"), .To = New Jid("1@chat.local"), .Body = "hello there", .Id = "m1"}
+
+        PrivoRio.ChatMaster.ReceiveMessage(msg)
+
+        Dim row = Modcommon.OMLOGDB.GetLogMessage(Modcommon.OMLOGDB.CTableName(Now), 2, "m1")
+        Assert.NotNull(row)
+        Assert.Equal("hello there", row.Message)
+        Assert.Equal("R", row.Type)
+        Assert.True(msg.HasAttribute("saveddb"))
+    End Sub
+
+    <Fact>
+    Public Sub PlugInMessagesAreNotLoggedAsChat()
+        Dim dir = Path.Combine(Path.GetTempPath(), "pr-chat-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        SignIn(dir)
+        Dim msg As New Message With {.Type = MessageType.chat, .From = New Jid("2@chat.local/pc"), .To = New Jid("1@chat.local"), .Body = "{}", .Id = "p1"}
+        msg.SetAttribute("pluginid", "Report")
+
+        PrivoRio.ChatMaster.ReceiveMessage(msg)
+
+        Assert.Null(Modcommon.OMLOGDB.GetLogMessage(Modcommon.OMLOGDB.CTableName(Now), 2, "p1"))
+    End Sub
+
+    <Fact>
+    Public Sub AnOutgoingBubbleCarriesTheMessageIdAndText()
+        Dim xArg As New PrivoRio.ExtendsChatArgs With {.Key = "2@chat.local"}
+        Dim html As String = New PrivoRio.BubbleChatView().GetOutgoingMessage(xArg, "m7", False, "Me", Now, "bullet", "height:12pt", "", "", "see you at 5")
+        Assert.Contains("see you at 5", html)
+        Assert.Contains("c_m7", html)
+    End Sub
+
+End Class

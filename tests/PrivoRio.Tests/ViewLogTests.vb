@@ -1,0 +1,37 @@
+Imports System.IO
+Imports OM.Client
+Imports OM.Common
+Imports OM.OMDB
+Imports OM.OMDB.DTO
+Imports OM.Packet
+Imports Xunit
+
+''' <summary>The view log ("View Log" from the main menu or a chat): the logged messages of a date range, as its page shows them.</summary>
+Public Class ViewLogTests
+
+    <Fact>
+    Public Sub TheMessagesOfTheChosenMonthAreShownAndThoseOfOtherMonthsAreNot()
+        Dim dir = Path.Combine(Path.GetTempPath(), "pr-vl-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        Modcommon.OMLOGDB = New OMLogRepository(Path.Combine(dir, "OMLog.db3"))
+        Modcommon.ICHAT_DESIGN = New PrivoRio.DefaultChatView()
+        ExClient.Init(New XMPPClient With {.UserId = 1, .UserKey = "1@chat.local", .Displayname = "Me", .MyJid = New Jid("1@chat.local")})
+        Dim dec As New Date(2026, 12, 3, 9, 15, 0)
+        Dim nov As New Date(2026, 11, 20, 16, 0, 0)
+        For Each row In {New UserLog With {.MessageID = "d1", .UserID = 2, .Type = "R", .FromName = "BOB", .ToName = "Me", .Message = "budget for january", .CreatedTime = ToStandardDateString(dec)},
+                         New UserLog With {.MessageID = "d2", .UserID = 2, .Type = "S", .FromName = "Me", .ToName = "BOB", .Message = "sent it already", .CreatedTime = ToStandardDateString(dec.AddMinutes(3))},
+                         New UserLog With {.MessageID = "n1", .UserID = 2, .Type = "R", .FromName = "BOB", .ToName = "Me", .Message = "old november note", .CreatedTime = ToStandardDateString(nov)}}
+            Modcommon.OMLOGDB.InsertUserLogTable(Modcommon.OMLOGDB.CTableName(ToDateTime(row.CreatedTime)), row)
+        Next
+
+        Dim view As New PrivoRio.ViewLog(1, "Me", Nothing)
+        view.AppendLogforDate(Modcommon.OMLOGDB.CTableName(dec), New Date(2026, 12, 1), New Date(2026, 12, 31, 23, 59, 59))
+        Dim html As String = view.GetLogList()
+
+        Assert.Contains("budget for january", html)
+        Assert.Contains("sent it already", html)
+        Assert.DoesNotContain("old november note", html)
+        Assert.True(html.IndexOf("budget for january") < html.IndexOf("sent it already"))
+    End Sub
+
+End Class
