@@ -16,6 +16,8 @@ Public Class DownloadLogsFileWorker
         Try
             _fTransfer = fTransfer
             SetFileHandler()
+            ' The logs come from the server: taken at once, as drive files are.
+            _fTransfer.Acceptfile()
             DownloadLogsHelper.SetDownloadLogStatusEnum(DownloadLogStatusEnum.StartLogDownload)
             If IsValidForm() Then
                 DownloadLogForm().ChangeProgressTitle(DownloadLogStatusEnum.StartLogDownload)

@@ -82,7 +82,7 @@ Partial Public Class DownloadLogsHelper
     ''' row gives Nothing. Rows with 2 to 5 columns throw on a missing index; the error is logged
     ''' and the partly filled object is still returned.
     ''' </summary>
-    Public Shared Function LineToUserLog(ByVal aLine As String(), ByVal curUserName As String)
+    Public Shared Function LineToUserLog(ByVal aLine As String(), ByVal curUserName As String) As UserLog
         Dim ul = New UserViewLog()
         Try
             Dim userID As Long

@@ -45,6 +45,7 @@ Partial Public Class UserProperties
             AddHandler _user.OnDeviceHistory, AddressOf OnDeviceHistory
             ToggleLoadingStatus(True)
             RequestStatusHistory(_xmppClient, _user.JKey, #1/1/1900#, #1/1/1900#, CStr(_user.NetworkID))
+            _isDeviceHistoryRequested = True
             RequestDeviceHistory(_user.UserId)
             _scrollFillTimer.Start()
             _isLoaded = True

@@ -481,7 +481,7 @@ Partial Public Class frmUsers
             Dim dw As DataView = userstable.DefaultView
             Dim rc As New CDataGridViewRecentComparer(userstable)
 
-            dw = userstable.AsEnumerable().OrderBy(Function(x) x.Field(Of String)("cellgrid"), rc).AsDataView()
+            dw = userstable.AsEnumerable().OrderBy(Function(x) x.Field(Of String)("cellgrid"), rc).CopyToDataTable().DefaultView
 
             ' A sorted copy replaces userstable, so any code still holding the old table sees it
             ' unsorted and no longer updated. AddUserToDataTable restores the primary key on the
@@ -498,7 +498,7 @@ Partial Public Class frmUsers
             Dim dw As DataView = userstable.DefaultView
             Dim rc As New CDataGridViewRecentOpenedChatComparer(userstable)
 
-            dw = userstable.AsEnumerable().OrderBy(Function(x) x.Field(Of String)("cellgrid"), rc).AsDataView()
+            dw = userstable.AsEnumerable().OrderBy(Function(x) x.Field(Of String)("cellgrid"), rc).CopyToDataTable().DefaultView
 
             userstable = dw.ToTable()
         Catch ex As Exception
@@ -524,7 +524,8 @@ Partial Public Class frmUsers
             Dim dw As DataView = userstable.DefaultView
             Dim rc As New CDataGridViewComparer(False)
 
-            dw = userstable.AsEnumerable().OrderBy(Function(x) x.Field(Of String)("cellgrid"), rc).AsDataView()
+            ' The sorted rows are copied (Mono has no AsDataView for row queries); an empty table throws here and stays.
+            dw = userstable.AsEnumerable().OrderBy(Function(x) x.Field(Of String)("cellgrid"), rc).CopyToDataTable().DefaultView
             userstable = dw.ToTable()
 
         Catch ex As Exception

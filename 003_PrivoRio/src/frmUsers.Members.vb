@@ -860,17 +860,12 @@ Partial Public Class frmUsers
         End Try
     End Sub
 
-    ''' <summary>Opens or closes the group of a header row; closed groups are remembered (HideGroupHelper).</summary>
+    ''' <summary>Opens or closes the group of a header row (HideUserRow / ShowUserRow keep the closed groups).</summary>
     Private Sub ExpandHideGroups(dgv As DataGridView, rowIndex As Integer, groupName As String, tag As Object)
         Try
-            If HideGroupHelper.CheckGroupExists(groupName) Then
-                HideGroupHelper.RemoveGroup(groupName)
-                ExpandUserInDataTable(groupName)
-            Else
-                HideGroupHelper.AddGroup(groupName)
-                HideUserInDataTable(groupName)
-            End If
-            dgv.RowCount = userstable.Rows.Count
+            Dim isOpen = If(groupName = "Offline Users", Not _hideofflineusers, Not HideGroupHelper.CheckGroupExists(groupName.Trim()))
+            If isOpen Then HideUserRow(dgv, groupName) Else ShowUserRow(dgv, groupName)
+            SetGridRowCount()
             dgv.Invalidate()
         Catch ex As Exception
             LogData("ExpandHideGroups", ex)

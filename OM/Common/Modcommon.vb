@@ -834,12 +834,12 @@ Namespace Common
             End Try
         End Sub
 
-        ''' <summary>Sets the chat design the pages are built with: compact (DefaultChatDesign) or bubbles (BubbleChatDesign).</summary>
+        ''' <summary>Sets the chat design the pages are built with: compact (DefaultChatView) or bubbles (BubbleChatView).</summary>
         Public Sub SetChatView()
             Try
                 Dim asm As Reflection.Assembly = Reflection.Assembly.GetEntryAssembly()
                 If asm Is Nothing Then Exit Sub
-                Dim design As String = If(COMPACT_CHAT_VIEW, "DefaultChatDesign", "BubbleChatDesign")
+                Dim design As String = If(COMPACT_CHAT_VIEW, "DefaultChatView", "BubbleChatView")
                 Dim t As Type = asm.GetTypes().FirstOrDefault(Function(x) x.Name = design)
                 If t IsNot Nothing Then ICHAT_DESIGN = Activator.CreateInstance(t)
             Catch ex As Exception

@@ -87,6 +87,9 @@ Namespace File
         Private _answerTimer As Threading.Timer
         ''' <summary>The connection the transfer was made on (the signed-in client when it was set up).</summary>
         Private _client As XMPPClient
+        ''' <summary>Downloaded logs asked for the central log viewer or the Report plug-in (not for the local log).</summary>
+        Private _isViewCentralLog As Boolean
+        Private _isReportLog As Boolean
         ''' <summary>The received file while its blocks come in.</summary>
         Private _receiveStream As IO.FileStream
         Private _received As Long
@@ -155,6 +158,8 @@ Namespace File
             ' A forwarded or re-sent file keeps the ID of its first message (orghash) in the log.
             SaveHash = If(iq.HasAttribute("orghash"), iq.GetAttribute("orghash"), Hash)
             Folder = IO.Path.Combine(Common.Modcommon.FILE_PATH, "Received Files")
+            ' The message's time (dt, UTC) picks the month folder, as the chat shows it.
+            If iq.HasAttribute("dt") Then CreatedTime = Packet.util.Time.ISO_8601Date(iq.GetAttribute("dt"))
             MessageID = iq.GetAttribute("msgid")
             IsChatRoom = iq.HasAttribute("chatroom")
             IsDownloadFile = iq.HasAttribute("downloadfile")
@@ -162,6 +167,9 @@ Namespace File
             SilentMode = iq.HasAttribute("silent")
             IsDriveFile = iq.HasAttribute("drivefile")
             IsDownloadLogs = iq.HasAttribute("downloadlogs")
+            _isViewCentralLog = iq.HasAttribute("viewcentrallog")
+            _isReportLog = iq.HasAttribute("report")
+            If iq.HasAttribute("pluginid") Then PluginID = iq.GetAttribute("pluginid")
             UserOfflineFile = iq.HasAttribute("userofflinefile")
             IsServerDownFile = iq.HasAttribute("serverfirst")
             FileDescription = iq.GetAttribute("description")
@@ -224,6 +232,7 @@ Namespace File
                 Dim si As New SI With {.Id = SID, .File = New SiFile With {.Name = OrgFileName, .Size = _fileLength}}
                 iq.AddChild(si)
                 iq.SetAttribute("hash", Hash)
+                iq.SetAttribute("dt", Packet.util.Time.ISO_8601Date(CreatedTime))
                 If Not String.IsNullOrEmpty(MessageID) Then iq.SetAttribute("msgid", MessageID)
                 If Not String.IsNullOrEmpty(FileDescription) Then iq.SetAttribute("description", FileDescription)
                 If IsChatRoom Then iq.SetAttribute("chatroom", "1")
@@ -284,6 +293,12 @@ Namespace File
                 iq.Id = SID
                 iq.Error = New [Error] With {.Code = 406, .Message = "Cancelled"}
                 Connection?.Send(iq)
+                ' Stopped while its blocks came in: the part already written goes.
+                If _receiveStream IsNot Nothing Then
+                    RemoveHandler Connection.OnIq, AddressOf OnDataIq
+                    _receiveStream.Dispose()
+                    IO.File.Delete(GetFullPath(CreatedTime))
+                End If
                 RaiseEvent FileStatus("Cancelled")
             Catch ex As Exception
                 Common.Func.LogData("FileTransfer-CancelReceivingFile", ex)
@@ -480,7 +495,7 @@ Namespace File
                 PProgress = 100
                 RaiseEvent FileProgress(100)
                 RaiseEvent FileCompleted(Me)
-                If IsDownloadLogs AndAlso _onDownloadLogs IsNot Nothing Then _onDownloadLogs(GetFullPath(CreatedTime), False, _from, 0, False, PluginID)
+                If IsDownloadLogs AndAlso _onDownloadLogs IsNot Nothing Then _onDownloadLogs(GetFullPath(CreatedTime), _isViewCentralLog, _from, 0, _isReportLog, PluginID)
             End If
         End Sub
 

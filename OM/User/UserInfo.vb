@@ -7,7 +7,16 @@ Namespace User
     Public Class UserInfo
         Public Property UserId As Long
         Public Property Name As String
+        ''' <summary>The user's chat key: the bare address (id@server) of JKey unless set otherwise.</summary>
         Public Property Key As String
+            Get
+                Return If(_key, If(JKey Is Nothing, Nothing, JKey.Bare))
+            End Get
+            Set(value As String)
+                _key = value
+            End Set
+        End Property
+        Private _key As String
         Public Property JKey As Jid
         Public Property Groupname As String
         Public Property UserStatus As UserStatus = UserStatus.Offline

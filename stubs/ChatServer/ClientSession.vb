@@ -320,6 +320,7 @@ Public Class ClientSession
         msg.From = New Jid(FullJid)
         If PluginRequests.Handle(_server, Me, msg) Then Return
         If StatusHistoryRequests.Handle(_server, Me, msg) Then Return
+        If LogDownloadRequests.Handle(_server, Me, msg) Then Return
         If CustomGroups.Handle(_server, Me, msg) Then Return
         If msg.To Is Nothing Then Return
         Dim ev = msg.XEvent
@@ -381,6 +382,7 @@ Public Class ClientSession
 
 #Region "iq"
     Private Sub OnIq(iq As IQ)
+        If LogDownloadRequests.HandleIq(Me, iq) Then Return
         iq.From = New Jid(FullJid)
         Dim q = iq.Query
         If TypeOf q Is Roster AndAlso iq.Type = IqType.get Then

@@ -6,6 +6,9 @@ Imports OM.Packet
 Imports OM.Packet.protocol.client
 Imports Xunit
 
+' The program keeps its state in shared globals (Modcommon, ExClient), so the tests of this project run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>The chat window's jobs that run without a page engine: receiving a message, the bubble HTML of a sent one.</summary>
 Public Class ChatWindowTests
 
