@@ -778,8 +778,12 @@ Partial Public Class ChatMaster
         Return False
     End Function
 
-    ''' <summary>The derived form runs the master's load work when the host places it.</summary>
+    ''' <summary>
+    ''' The derived form runs the master's load work when the host places it; the chat commands
+    ''' typed in the send box are registered then (once).
+    ''' </summary>
     Protected Sub MasterInitiate()
+        SystemCommands.Init()
         ChatMaster_Load(Me, EventArgs.Empty)
     End Sub
 

@@ -572,8 +572,9 @@ LabelOutOf404:
         Try
 
             For Each itm As DataGridViewRow In dgvGUsers.SelectedRows
-                dgvGUsers.Rows.Remove(itm)
+                ' deselected while still in its grid (Mono refuses it on a removed row)
                 itm.Selected = False
+                dgvGUsers.Rows.Remove(itm)
                 dgvGroupusers.Rows.Add(itm)
 
                 ' usersList holds chat members waiting to be removed. Moving one back in cancels

@@ -59,14 +59,25 @@ Partial Public Class frmMain
     End Sub
 
     ''' <summary>
-    ''' BeginInvoke queues the work on the form's UI thread and returns at once. The Try only
-    ''' catches a failure to queue, such as a form without a handle. Exceptions inside the queued
-    ''' delegate are not caught here.
+    ''' Puts the alert dot on the plug-in's icon in the tool bar (pnlTools): the filled dot, the
+    ''' hollow one (isWithoutAttention), red or green. The work is queued on the UI thread and the
+    ''' caller does not wait. saveNotificationCount is accepted for the callers; the dot itself is
+    ''' not stored, a plug-in sets it again when it loads.
     ''' </summary>
     Public Sub SetAlertIcon(pluginName As String, Optional saveNotificationCount As Boolean = True, Optional isWithoutAttention As Boolean = False, Optional isRedNotification As Boolean = False, Optional isGreenNotification As Boolean = False) Implements IPluginHost.SetAlertIcon
         Try
             Me.BeginInvoke(New MethodInvoker(Sub()
-                                                 SetAlertIcon(pluginName, saveNotificationCount, isWithoutAttention, isRedNotification, isGreenNotification)
+                                                 Dim icon = FindPluginIcon(pluginName)
+                                                 If icon Is Nothing Then Exit Sub
+                                                 If isRedNotification Then
+                                                     icon.ShowRedNotification()
+                                                 ElseIf isGreenNotification Then
+                                                     icon.ShowGreenNotification()
+                                                 ElseIf isWithoutAttention Then
+                                                     icon.ShowNotificationWithoutAttention()
+                                                 Else
+                                                     icon.ShowNotification()
+                                                 End If
                                              End Sub))
         Catch ex As Exception
             LogData(ex)
@@ -74,18 +85,31 @@ Partial Public Class frmMain
     End Sub
 
     ''' <summary>
-    ''' The removal is queued on the UI thread and the caller does not wait for it. Only pluginName
-    ''' is handed to the queued call.
+    ''' Takes the alert dot off the plug-in's icon. The removal is queued on the UI thread and the
+    ''' caller does not wait for it.
     ''' </summary>
     Public Sub RemoveAlertIcon(pluginName As String, Optional saveNotificationCount As Boolean = True) Implements IPluginHost.RemoveAlertIcon
         Try
             Me.BeginInvoke(New MethodInvoker(Sub()
-                                                 RemoveAlertIcon(pluginName)
+                                                 Dim icon = FindPluginIcon(pluginName)
+                                                 If icon IsNot Nothing Then icon.HideNotification()
                                              End Sub))
         Catch ex As Exception
             LogData(ex)
         End Try
     End Sub
+
+    ''' <summary>The tool-bar icon of the plug-in, matched by PluginName or control name; Nothing when there is none.</summary>
+    Private Function FindPluginIcon(pluginName As String) As PluginImage
+        If String.IsNullOrEmpty(pluginName) Then Return Nothing
+        For Each c As Control In pnlTools.Controls
+            Dim icon = TryCast(c, PluginImage)
+            If icon Is Nothing Then Continue For
+            If String.Equals(icon.PluginName, pluginName, StringComparison.OrdinalIgnoreCase) OrElse
+               String.Equals(icon.Name, pluginName, StringComparison.OrdinalIgnoreCase) Then Return icon
+        Next
+        Return Nothing
+    End Function
 
     Public Function GetCurrentUserRole() As String Implements IPluginHost.GetCurrentUserRole
         Return ExClient.Client().Role

@@ -172,31 +172,28 @@ Partial Public Class frmUsers
         mnuSortName.Checked = SORT_VIEW = SortType.Name
         mnuSortGender.Visible = False
         mnuShowProfilePicture.Checked = Not HIDE_PHOTO
+        ' a separator shows only below items that show
+        ToolStripSeparatorU.Visible = mnuChat.Visible
+        ToolStripSeparator2.Visible = mnuGroupChat.Visible
+        ToolStripSeparator4.Visible = mnuAlertOnStatusChange.Visible OrElse mnuFavoriteGroup.Visible OrElse mnuMyGroup.Visible
+        sepMnuGroup.Visible = mnuEditGroup.Visible OrElse mnuAddAIChat.Visible OrElse mnuEditAIChat.Visible
+        mnuRoomSep.Visible = isRoom
     End Sub
 
 #End Region
 
 #Region "Tabs"
 
-    ''' <summary>The tab's text, underlined while it is the selected tab; the recent tab shows its unread count.</summary>
+    ''' <summary>The recent tab shows the number of its unread chats (kept in its Tag).</summary>
     Private Sub TabLabel_Paint(sender As Object, e As PaintEventArgs) Handles lblAllUser.Paint, lblFavouriteUser.Paint, lblRecent.Paint
         Try
             Dim lbl = DirectCast(sender, Label)
-            Dim selected = (lbl Is lblAllUser AndAlso ALL_USERS_TAB_SELECTED) OrElse
-                           (lbl Is lblFavouriteUser AndAlso SHOW_FAVOURITE_USERS AndAlso Not ALL_USERS_TAB_SELECTED AndAlso Not RECENT_TAB_SELECTED) OrElse
-                           (lbl Is lblRecent AndAlso RECENT_TAB_SELECTED)
-            If selected Then
-                Using p As New Pen(Template.SELECT_BLUE_COLOR, 2)
-                    e.Graphics.DrawLine(p, 0, lbl.Height - 1, lbl.Width, lbl.Height - 1)
-                End Using
-            End If
-            If lbl Is lblRecent AndAlso lbl.Tag IsNot Nothing AndAlso CInt(lbl.Tag) > 0 Then
-                Dim count = CStr(lbl.Tag)
-                Dim size = TextRenderer.MeasureText(count, lbl.Font)
-                Dim r As New Rectangle(lbl.Width - size.Width - 6, 1, size.Width + 4, size.Height)
-                e.Graphics.FillEllipse(Brushes.OrangeRed, r)
-                TextRenderer.DrawText(e.Graphics, count, lbl.Font, r, Color.White, TextFormatFlags.HorizontalCenter Or TextFormatFlags.VerticalCenter)
-            End If
+            If lbl IsNot lblRecent OrElse lbl.Tag Is Nothing OrElse CInt(lbl.Tag) <= 0 Then Exit Sub
+            Dim count = CStr(lbl.Tag)
+            Dim size = TextRenderer.MeasureText(count, lbl.Font)
+            Dim r As New Rectangle(lbl.Width - size.Width - 6, 1, size.Width + 4, size.Height)
+            e.Graphics.FillEllipse(Brushes.OrangeRed, r)
+            TextRenderer.DrawText(e.Graphics, count, lbl.Font, r, Color.White, TextFormatFlags.HorizontalCenter Or TextFormatFlags.VerticalCenter)
         Catch ex As Exception
             LogData("TabLabel_Paint", ex)
         End Try
@@ -204,11 +201,18 @@ Partial Public Class frmUsers
 
     Private Sub TabLabel_MouseHover(sender As Object, e As EventArgs) Handles lblAllUser.MouseHover, lblFavouriteUser.MouseHover, lblRecent.MouseHover
         DirectCast(sender, Label).Cursor = Cursors.Hand
-        DirectCast(sender, Label).ForeColor = Template.SELECT_BLUE_COLOR
     End Sub
 
     Private Sub TabLabel_MouseLeave(sender As Object, e As EventArgs) Handles lblAllUser.MouseLeave, lblFavouriteUser.MouseLeave, lblRecent.MouseLeave
-        DirectCast(sender, Label).ForeColor = Template.FORE_COLOR
+        DirectCast(sender, Label).Cursor = Cursors.Default
+    End Sub
+
+    ''' <summary>The selected tab's label is blue, the others grey (as Actions.LoadDefaultMainOptions sets them).</summary>
+    Private Sub SetTabColors()
+        Dim selected = Color.FromArgb(3, 50, 204)
+        lblAllUser.ForeColor = If(ALL_USERS_TAB_SELECTED, selected, Color.Gray)
+        lblRecent.ForeColor = If(RECENT_TAB_SELECTED, selected, Color.Gray)
+        lblFavouriteUser.ForeColor = If(Not ALL_USERS_TAB_SELECTED AndAlso Not RECENT_TAB_SELECTED, selected, Color.Gray)
     End Sub
 
     ''' <summary>"No recent chats" / "No users": a click goes back to all contacts.</summary>

@@ -232,7 +232,7 @@ Partial Public Class frmUsers
                 End If
             End If
             dgvUsers.Invalidate()
-            lblAllUser.Invalidate() : lblFavouriteUser.Invalidate() : lblRecent.Invalidate()
+            SetTabColors()
             SetNoUserText()
             ' the tab shown is kept for the next start (Actions.LoadDefaultMainOptions reads it)
             Dim opts = UserSettings.GetDisplayOptions()

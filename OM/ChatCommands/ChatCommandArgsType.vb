@@ -5,8 +5,6 @@ Namespace ChatCommands
         Text
         User
         [String]
-        List
-        Flag
         DataGridView
     End Enum
 

@@ -51,10 +51,6 @@ Namespace Common
                                 Modcommon.PRODUCT_FOLDER_NAME, productName & ".log")
         End Function
 
-        Public Sub AppendFile(source As String, ex As Exception)
-            LogData(source, ex)
-        End Sub
-
         Public Sub AppendFile(ex As Exception)
             LogData(ex)
         End Sub
@@ -122,23 +118,16 @@ Namespace Common
             End Try
         End Function
 
-        ''' <summary>Reads a Base64 (URL-safe or plain) text back to a string; the input when it is not Base64.</summary>
         Public Function Base64String(value As String) As String
-            Try
-                Dim s As String = value.Replace("-"c, "+"c).Replace("_"c, "/"c)
-                s = s.PadRight(s.Length + (4 - s.Length Mod 4) Mod 4, "="c)
-                Return Encoding.UTF8.GetString(Convert.FromBase64String(s))
-            Catch ex As Exception
-                Return value
-            End Try
+            Return OMCommon.Func.Base64String(value)
         End Function
 
         Public Function StringToBytes(text As String) As Byte()
-            Return Encoding.UTF8.GetBytes(text)
+            Return OMCommon.Func.StringToBytes(text)
         End Function
 
         Public Function BytesToString(bytes As Byte()) As String
-            Return Encoding.UTF8.GetString(bytes)
+            Return OMCommon.Func.BytesToString(bytes)
         End Function
 
         ''' <summary>Turns the markdown of an AI reply into HTML: code blocks, inline code, bold, italic, headings, lists, links.</summary>

@@ -12,7 +12,6 @@ Namespace Common
     Public Module HtmlHelper
 
         Private ReadOnly _imageExtensions As String() = {".jpg", ".jpeg", ".png", ".gif", ".bmp"}
-        Private ReadOnly _audioExtensions As String() = {".mp3", ".wav", ".ogg", ".m4a", ".wma"}
 
 #Region "Images"
 

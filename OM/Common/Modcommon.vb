@@ -248,10 +248,8 @@ Namespace Common
         Public MAIN_WIDTH As String = ""
         Public MESSAGE_SOUND As String = ""
         Public MESSAGE_SOUND_DEVICE As String = ""
-        Public MINTABWIDTH As Integer = 150
         Public MSG_NOTIFY_BOTTOM As Boolean = True
         Public MUTE_MIC As String = ""
-        Public NEWCHATCOUNT As String = ""
         Public NON_DISTURB_MAXIMUM_TIME As Integer
         Public NON_DISTURB_MINIMUM_TIME As Integer
         Public OFFLINEUSER_SEPARATEGROUP As Boolean = True

@@ -8,13 +8,10 @@ Namespace Common
         ''' <summary>The group's own name when Name carries a member count.</summary>
         Public Property OriginalName As String
         Public Property UserKey As String
-        Public Property Key As String
         Public Property Role As String
         Public Property Rank As Integer
         Public Property IsGroup As Boolean
         Public Property IsCustomGroup As Boolean
-        Public Property CustomGroupID As Long
         Public Property IsChatRoom As Boolean
-        Public Property IsFilterUser As Boolean
     End Class
 End Namespace

@@ -7,8 +7,6 @@ Namespace Common
         TextOnly
         ''' <summary>Plain cells, image left of the text.</summary>
         ImageAndText
-        ''' <summary>Plain cells, image left of the text, centred vertically.</summary>
-        Vertical
         ''' <summary>Plain cells whose image the grid paints itself.</summary>
         Image
         ''' <summary>Group-member cells.</summary>

@@ -274,6 +274,7 @@ Public Class ClientSession
 
 #Region "Presence and messages"
     Private Sub OnPresence(pres As Presence)
+        If ChatRoomRequests.HandlePresence(_server, Me, pres) Then Return
         pres.From = New Jid(FullJid)
         If pres.To IsNot Nothing AndAlso ChatServer.IsRoom(pres.To) Then
             ' joining or leaving a group chat
@@ -383,6 +384,7 @@ Public Class ClientSession
 #Region "iq"
     Private Sub OnIq(iq As IQ)
         If LogDownloadRequests.HandleIq(Me, iq) Then Return
+        If ChatRoomRequests.HandleIq(_server, Me, iq) Then Return
         iq.From = New Jid(FullJid)
         Dim q = iq.Query
         If TypeOf q Is Roster AndAlso iq.Type = IqType.get Then

@@ -10,7 +10,6 @@ Namespace mshtml
         Property outerHTML As String
         ReadOnly Property all As Object
         Function getAttribute(strAttributeName As String, Optional lFlags As Integer = 0) As Object
-        Sub setAttribute(strAttributeName As String, AttributeValue As Object, Optional lFlags As Integer = 1)
         Sub insertAdjacentHTML(where As String, html As String)
         Function appendChild(newChild As Object) As Object
     End Interface

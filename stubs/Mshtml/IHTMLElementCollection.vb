@@ -1,7 +1,6 @@
 ' Stands in for mshtml.IHTMLElementCollection (Windows' element list interface).
 Namespace mshtml
     Public Interface IHTMLElementCollection
-        ReadOnly Property length As Integer
         Default ReadOnly Property item(index As Object) As Object
     End Interface
 End Namespace
