@@ -197,12 +197,25 @@ Partial Friend NotInheritable Class Actions
         Try
             Modcommon.OMLOGDB.AddOfflineMsg(New DTO.OfflineMessage With {.CreatedTime = createdTime, .FromID = FromID, .UserID = ToID, .PluginID = pluginid, .FromName = FromName, .ToName = ToName, .CCusers = ccusers, .Message = Message, .Format = format, .MessageID = messageId, _
                                                           .Subject = subject, .MType = mtype, .Priority = priority, .ReadUsers = readusers, .IsUnread = isunread, .IsMail = ismail, .IsFile = isfile, .IsAnnouncement = isannouncement, .FilesAttached = filesattached, _
-                                                          .AutoClose = autoclose, .FileName = filename, .FilePath = filepath, .FileSize = filesize, .Serverkey = serverkey, .IsChatRoom = ischatroom, .Plugin = plugin,
+                                                          .AutoClose = OfflineFlag(autoclose), .FileName = filename, .FilePath = filepath, .FileSize = OfflineFileSize(filesize), .Serverkey = serverkey, .IsChatRoom = ischatroom, .Plugin = plugin,
                                                           .FileMode = filemode, .SID = sid, .IsEdit = isEdit, .IsRetryFile = isRetryFile, .ReplyMessageID = replyId, .IsAcknowledgement = isAcknowledgement, .IsHtml = isHtml, .IsReactMessage = isReactedMessage, .ActionType = actionType})
         Catch Ex As Exception
             Func.LogData(Ex)
         End Try
     End Sub
+
+    ''' <summary>The offline table keeps the close attribute ("1"/"true" or empty) as a flag.</summary>
+    Private Shared Function OfflineFlag(value As String) As Boolean?
+        If String.IsNullOrEmpty(value) Then Return Nothing
+        Return value = "1" OrElse value.Equals("true", StringComparison.OrdinalIgnoreCase)
+    End Function
+
+    ''' <summary>The file size as the offline table keeps it (bytes), nothing when not a number.</summary>
+    Private Shared Function OfflineFileSize(value As String) As Long?
+        Dim n As Long
+        If Long.TryParse(value, n) Then Return n
+        Return Nothing
+    End Function
 
     Public Shared Sub EditOfflineLog(userID As Long, messageId As String, message As String, Optional isReactedMessage As Boolean = False)
         Try

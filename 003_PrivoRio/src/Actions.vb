@@ -80,7 +80,6 @@ Partial Friend NotInheritable Class Actions
         Try
             Dim start = Now
             Dim roster = TryCast(rosters.Query, Roster)
-            LogData("DBGROSTER query=" & If(rosters.Query Is Nothing, "nothing", rosters.Query.GetType().FullName) & " n=" & If(roster Is Nothing, -1, roster.Items.Count) & " xml=" & rosters.ToString())
             Dim refreshRost = False
             Application.DoEvents()
             If rosters.Type = IqType.[set] Then
@@ -152,7 +151,6 @@ Partial Friend NotInheritable Class Actions
     Public Shared Sub ProcessRoster(xClient As XMPPClient, item As RosterItem, Optional displayInGrid As Boolean = True, Optional saveToDb As Boolean = False, Optional needSortGrid As Boolean = True)
         Try
             If item.Jid Is Nothing Then Return
-            LogData("DBGITEM " & item.ToString())
 
             Dim uid As Integer = Modcommon.UserID(item.Jid)
             Dim isCurrentUser As Boolean = uid = ExClient.Client.UserId

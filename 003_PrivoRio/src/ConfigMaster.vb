@@ -9,8 +9,9 @@ Friend Class ConfigMaster
 
     Public Const CONFIG_FILE_NAME As String = "ConfigOpt.xml"
 
+    ''' <summary>ConfigOpt.xml in the program's folder (the application base: PrivoRio.exe's folder, or a test run's output folder).</summary>
     Public Shared Function GetPath() As String
-        Return Path.Combine(Application.StartupPath, CONFIG_FILE_NAME)
+        Return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, CONFIG_FILE_NAME)
     End Function
 
     ''' <summary>

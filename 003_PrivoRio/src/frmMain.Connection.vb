@@ -192,7 +192,6 @@ Partial Public Class frmMain
             PluginServices.OpenStandAlonePlugins()
             StatusNotificationHelper.Init()
             SystemIdleTimer.Start()
-            DebugDump.Schedule(Me)
         Catch ex As Exception
             LogData("LoginSucceeded", ex)
         End Try

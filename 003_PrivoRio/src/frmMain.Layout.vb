@@ -441,10 +441,10 @@ Partial Public Class frmMain
                               Optional isannouncement As Boolean = False, Optional ismail As Boolean = False, Optional isfile As Boolean = False, Optional filesattached As String = "",
                               Optional filename As String = "", Optional filepath As String = "", Optional filesize As String = "", Optional filemode As String = "", Optional pluginid As Long = 0,
                               Optional autoclose As String = "", Optional mtype As Boolean = True, Optional ccusers As String = "",
-                              Optional plugin As String = "", Optional serverkey As String = "", Optional ischatroom As Boolean = False, Optional sid As String = "", Optional isEdit As Boolean = False,
+                              Optional plugin As String = "", Optional serverkey As String = "", Optional ischatroom As Boolean = False, Optional sid As String = "",
                               Optional isRetryFile As Boolean = False, Optional replyId As String = "", Optional isAcknowledgement As Boolean = False, Optional isHtml As Boolean = False, Optional isReactedMessage As Boolean = False, Optional actionType As String = "")
         Actions.SaveOfflineMessage(createdTime, FromID, ToID, ToName, FromName, messageId, Message, format, subject, priority, readusers, isunread, isannouncement, ismail, isfile, filesattached,
-                                   filename, filepath, filesize, filemode, pluginid, autoclose, mtype, ccusers, plugin, serverkey, ischatroom, sid, isEdit, isRetryFile, replyId, isAcknowledgement, isHtml, isReactedMessage, actionType)
+                                   filename, filepath, filesize, filemode, pluginid, autoclose, mtype, ccusers, plugin, serverkey, ischatroom, sid, False, isRetryFile, replyId, isAcknowledgement, isHtml, isReactedMessage, actionType)
     End Sub
 
     ''' <summary>

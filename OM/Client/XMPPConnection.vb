@@ -24,6 +24,7 @@ Namespace Client
         Private _generation As Integer
         Private _successIpIndex As Integer = -1
         Private _closing As Boolean
+        Private _thread As Thread
 
         Public Property ServerIP As String = ""
         ''' <summary>";"-separated host[:port] entries tried in turn.</summary>
@@ -78,6 +79,7 @@ Namespace Client
                                             Common.Func.LogData(ex)
                                         End Try
                                     End Sub) With {.IsBackground = True, .Name = "XMPPConnection"}
+                _thread = t
                 t.Start()
             Catch ex As Exception
                 Common.Func.LogData(ex)
@@ -246,6 +248,9 @@ Namespace Client
             _closing = True
             Interlocked.Increment(_generation)
             DropSocket()
+            ' the reader thread ends once its socket is closed
+            Dim t = _thread
+            If t IsNot Nothing AndAlso t IsNot Thread.CurrentThread Then t.Join(1000)
             SetState(ConnectionState.Closed, "")
         End Sub
 

@@ -11,13 +11,6 @@ Namespace Common
         Private Const SHOW_TICKS As Integer = 80
 
         Public ReadOnly Property ChatForm As Object
-        Public ReadOnly Property Message As Packet.protocol.client.Message
-        Public ReadOnly Property CallerName As String
-        Public ReadOnly Property Channel As String
-        Public ReadOnly Property IsVideo As Boolean
-        Public ReadOnly Property OrgMessage As String
-        Public ReadOnly Property PluginName As String
-        Public ReadOnly Property IsRemoteDesktop As Boolean
 
         Public Sub New(text As String, chatKey As String, count As Integer, chatForm As Object, msg As Packet.protocol.client.Message,
                        isCallRequest As Boolean, isMail As Boolean, isNotes As Boolean, isUnreadMails As Boolean,
@@ -27,13 +20,6 @@ Namespace Common
             Key = If(String.IsNullOrEmpty(chatKey), GetUniqueAlphaNumericID(), chatKey)
             StackIndex = Math.Max(0, count)
             Me.ChatForm = chatForm
-            Message = msg
-            Me.CallerName = callerName
-            Me.Channel = channel
-            Me.IsVideo = isVideo
-            Me.OrgMessage = orgMessage
-            Me.PluginName = pluginName
-            Me.IsRemoteDesktop = isRemoteDesktop
             _callrequest = isCallRequest
             Mmail = isMail
             Notes = isNotes

@@ -35,8 +35,6 @@ Namespace RD
         Public Property Videochat As Boolean
         Public Property Senderr As Boolean
         Public Property Jchannel As String = String.Empty
-        Public Property ServerIP As String = String.Empty
-        Public Property IsSSL As Boolean
         Public Property IsMuted As Boolean
         Public ReadOnly Property Users As New List(Of String)
 
@@ -51,14 +49,12 @@ Namespace RD
         Private _p2pVideoMute As Action(Of Boolean)
 
         ''' <summary>
-        ''' Joins the channel of a call: the voice server is the chat server (ssl when asked),
-        ''' the channel is the call's key. isRD / isVideo / isVoice say what the call carries.
+        ''' Joins the channel of a call: the channel is the call's key. isRD / isVideo / isVoice
+        ''' say what the call carries.
         ''' </summary>
         Public Sub ConnectToServer(ssl As Boolean, serverIP As String, isSender As Boolean, myName As String, toName As String, channel As String,
                                    isRD As Boolean, isVideo As Boolean, isVoice As Boolean, handle As Object, isRoom As Boolean,
                                    port As Integer, isTest As Boolean, isNewServer As Boolean)
-            Me.IsSSL = ssl
-            Me.ServerIP = serverIP
             Senderr = isSender
             Jchannel = channel
             RemoteDesktop = isRD

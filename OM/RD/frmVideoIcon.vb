@@ -19,10 +19,7 @@ Namespace RD
         Private ReadOnly _btnRD As New Button With {.Text = "Stop sharing", .Dock = DockStyle.Left, .Width = 90}
         Private ReadOnly _chkCursor As New CheckBox With {.Text = "Share cursor", .Dock = DockStyle.Left, .Width = 100}
 
-        Public ReadOnly Property ChatKey As String
-
         Public Sub New(chatKey As String, isMuted As Boolean, x As Integer, y As Integer, isCall As Boolean, isRD As Boolean, allowCursor As Boolean, voiceChatTag As String)
-            Me.ChatKey = chatKey
             FormBorderStyle = FormBorderStyle.FixedToolWindow
             TopMost = True
             ShowInTaskbar = False

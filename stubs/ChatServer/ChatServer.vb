@@ -16,6 +16,7 @@ Public Class ChatServer
     Public Event VcardReceived(iq As IQ)
 
     Private _listener As TcpListener
+    Private _acceptThread As Thread
     Private ReadOnly _sessions As New List(Of ClientSession)
     ''' <summary>Members of group chats that are not rooms of the database: room jid to user ids (joined by presence).</summary>
     Private ReadOnly _adhocRooms As New Dictionary(Of String, HashSet(Of Long))(StringComparer.OrdinalIgnoreCase)
@@ -38,17 +39,20 @@ Public Class ChatServer
     Public Sub Start(port As Integer)
         _listener = New TcpListener(IPAddress.Loopback, port)
         _listener.Start()
-        Dim t As New Thread(AddressOf AcceptLoop) With {.IsBackground = True, .Name = "ChatServer.Accept"}
-        t.Start()
+        _acceptThread = New Thread(AddressOf AcceptLoop) With {.IsBackground = True, .Name = "ChatServer.Accept"}
+        _acceptThread.Start()
     End Sub
 
+    ''' <summary>Stops listening and closes every session, waiting for their threads to end.</summary>
     Public Sub [Stop]()
         Try
             _listener.Stop()
         Catch
         End Try
+        _acceptThread?.Join(2000)
         For Each s In Sessions()
             s.Close()
+            s.Wait()
         Next
     End Sub
 
@@ -167,6 +171,7 @@ Public Class ChatServer
     Public Sub PushRoster(items As List(Of KeyValuePair(Of Long, RosterItem)))
         For Each s In Sessions()
             Dim visible = VisibleUsers(s.User).Select(Function(u) u.UserID).ToList()
+            visible.Add(s.User.UserID)
             Dim riq As New RosterIq(IqType.set)
             For Each it In items
                 If visible.Contains(it.Key) OrElse it.Value.Subscription = SubscriptionType.remove Then riq.Roster.AddRosterItem(it.Value)

@@ -21,6 +21,7 @@ Public Class ClientSession
     Private _pendingUser As User
     Private _pendingCode As String
     Private _deviceID As String = ""
+    Private _thread As Thread
 
     Public Property User As User
     Public Property Resource As String = ""
@@ -40,8 +41,13 @@ Public Class ClientSession
     End Property
 
     Public Sub Start()
-        Dim t As New Thread(AddressOf Run) With {.IsBackground = True, .Name = "ClientSession"}
-        t.Start()
+        _thread = New Thread(AddressOf Run) With {.IsBackground = True, .Name = "ClientSession"}
+        _thread.Start()
+    End Sub
+
+    ''' <summary>Waits a little for the session's thread to end after Close.</summary>
+    Public Sub Wait()
+        If _thread IsNot Nothing AndAlso _thread IsNot Thread.CurrentThread Then _thread.Join(2000)
     End Sub
 
     Private Sub Run()
@@ -409,6 +415,8 @@ Public Class ClientSession
 
     Private Sub SendRoster(request As IQ)
         Dim riq As New RosterIq(IqType.result) With {.Id = request.Id, .To = New Jid(FullJid)}
+        ' the user himself first (the client fills its own row from it), then whom he may see
+        riq.Roster.AddRosterItem(_server.RosterItemOf(User))
         For Each u In _server.VisibleUsers(User)
             riq.Roster.AddRosterItem(_server.RosterItemOf(u))
         Next

@@ -36,6 +36,7 @@ Public Class XMPPClientTests
         Public ReadOnly Presences As New List(Of Presence)
         Public ReadOnly Messages As New List(Of Message)
         Public AuthError As Element
+        Public RosterDone As Boolean
         Public State As ConnectionState
 
         Public Sub New(port As Integer, user As String, password As String)
@@ -46,7 +47,10 @@ Public Class XMPPClientTests
             Client.Password = password
             AddHandler Client.OnLogin, Sub(s) Client.RequestRoster(False)
             AddHandler Client.OnRosterItem, Sub(s, item) SyncAdd(Roster, item)
-            AddHandler Client.OnRosterEnd, Sub(s) Client.Send(New Presence(ShowType.NONE, "here"))
+            AddHandler Client.OnRosterEnd, Sub(s)
+                                               RosterDone = True
+                                               Client.Send(New Presence(ShowType.NONE, "here"))
+                                           End Sub
             AddHandler Client.OnPresence, Sub(s, p) SyncAdd(Presences, p)
             AddHandler Client.OnMessage, Sub(s, m) SyncAdd(Messages, m)
             AddHandler Client.OnAuthError, Sub(s, e) AuthError = e
@@ -73,20 +77,22 @@ Public Class XMPPClientTests
     <Fact>
     Public Sub TwoUsersSeeEachOtherAndExchangeAMessage()
         Dim ann As New TestClient(_server.Port, "ann", "annpw")
-        Assert.True(WaitFor(Function() ann.Client.Authenticated AndAlso ann.Roster.Count > 0))
+        Assert.True(WaitFor(Function() ann.Client.Authenticated AndAlso ann.RosterDone))
         Dim bob As New TestClient(_server.Port, "bob", "bobpw")
-        Assert.True(WaitFor(Function() bob.Client.Authenticated AndAlso bob.Roster.Count > 0))
+        Assert.True(WaitFor(Function() bob.Client.Authenticated AndAlso bob.RosterDone))
         Try
             Assert.Equal("ANN", ann.Client.Displayname)
-            Assert.Equal("BOB", Assert.Single(ann.Roster).Name)
-            Assert.Equal(bob.Client.MyJid.Bare, ann.Roster(0).Jid.Bare)
-            Assert.Equal("Sales", bob.Roster(0).GetGroups()(0).Name)
+            ' each roster holds the user himself and the other
+            Assert.Equal({"ANN", "BOB"}, ann.Roster.Select(Function(i) i.Name).OrderBy(Function(n) n).ToArray())
+            Dim bobItem = ann.Roster.Single(Function(i) i.Name = "BOB")
+            Assert.Equal(bob.Client.MyJid.Bare, bobItem.Jid.Bare)
+            Assert.Equal("Sales", bob.Roster.Single(Function(i) i.Name = "ANN").GetGroups()(0).Name)
 
             ' each gets the other's presence: Bob when his roster comes, Ann when Bob sends his
             Assert.True(WaitFor(Function() bob.Presences.Any(Function(p) p.From.Bare = ann.Client.MyJid.Bare AndAlso p.Status = "here")))
             Assert.True(WaitFor(Function() ann.Presences.Any(Function(p) p.From.Bare = bob.Client.MyJid.Bare)))
 
-            Dim msg As New Message(ann.Roster(0).Jid, MessageType.chat, "hello <Bob> & all")
+            Dim msg As New Message(bobItem.Jid, MessageType.chat, "hello <Bob> & all")
             msg.Id = Id.GetNextId()
             msg.SetAttribute("mt", "1")
             ann.Client.Send(msg)
@@ -142,8 +148,8 @@ Public Class XMPPClientTests
     <Fact>
     Public Sub MessageToASignedOutUserArrivesAtHisNextSignIn()
         Dim ann As New TestClient(_server.Port, "ann", "annpw")
-        Assert.True(WaitFor(Function() ann.Roster.Count > 0))
-        ann.Client.Send(New Message(ann.Roster(0).Jid, MessageType.chat, "while you were away"))
+        Assert.True(WaitFor(Function() ann.RosterDone))
+        ann.Client.Send(New Message(ann.Roster.Single(Function(i) i.Name = "BOB").Jid, MessageType.chat, "while you were away"))
         ann.Client.Close()
         Dim bob As New TestClient(_server.Port, "bob", "bobpw")
         Try
