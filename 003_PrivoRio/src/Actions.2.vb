@@ -73,7 +73,7 @@ Partial Friend NotInheritable Class Actions
                 End If
             End If
 
-            If pres.Type = protocol.client.PresenceType.none OrElse pres.HasAttribute("profile") Then
+            If pres.Type = protocol.client.PresenceType.none OrElse pres.Type = protocol.client.PresenceType.available OrElse pres.HasAttribute("profile") Then
 
                 ' PersonalMessage must be non-null here because Equals is called on it just below.
                 If u IsNot Nothing AndAlso u.PersonalMessage Is Nothing Then
@@ -185,7 +185,8 @@ Partial Friend NotInheritable Class Actions
 
                         End If
                     End If
-                Case protocol.client.PresenceType.none
+                Case protocol.client.PresenceType.none, protocol.client.PresenceType.available
+                    ' An online presence carries no type attribute, which OM.Packet reads as available.
 
                     If IsRoom Then
                         Dim toid As String = pres.From.Bare

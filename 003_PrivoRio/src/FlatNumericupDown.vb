@@ -13,7 +13,8 @@ Public Class FlatNumericupDown
 
     Protected Overrides Sub OnBackColorChanged(e As EventArgs)
         MyBase.OnBackColorChanged(e)
-        Nbox.BackColor = BackColor
+        ' the inner box cannot be transparent (UpDownBase refuses it): it keeps its own colour then
+        If BackColor.A = 255 Then Nbox.BackColor = BackColor
     End Sub
 
     Protected Overrides Sub OnPaint(e As PaintEventArgs)

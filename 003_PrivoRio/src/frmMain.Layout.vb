@@ -75,15 +75,21 @@ Partial Public Class frmMain
         If String.IsNullOrEmpty(txtSearch.Text) Then SearchControlsVisibleToggle(False)
     End Sub
 
-    ''' <summary>Enter opens the first result, Escape closes the search; other keys filter the list.</summary>
+    ''' <summary>
+    ''' Escape closes the search. Enter, Up and Down go to the contact list's key handler (the
+    ''' filter grid while it is shown), which completes an @-command, searches the log for the
+    ''' text or opens the chat of the current row. AssignAndDoSearch (plug-ins) ends here too.
+    ''' </summary>
     Private Sub txtSearch_KeyDown(sender As Object, e As KeyEventArgs) Handles txtSearch.KeyDown
         Try
             Select Case e.KeyCode
                 Case Keys.Escape
                     HideSearch(True, True, False, False)
                     e.SuppressKeyPress = True
-                Case Keys.Enter
-                    AssignAndDoSearch(txtSearch.Text)
+                Case Keys.Enter, Keys.Up, Keys.Down
+                    If Not IsUserForm() Then Exit Sub
+                    Dim grid As DataGridView = If(frmUsers.dgvFilterUsers.Visible, frmUsers.dgvFilterUsers, frmUsers.dgvUsers)
+                    frmUsers.dgvUsers_KeyDown(grid, e)
                     e.SuppressKeyPress = True
             End Select
         Catch ex As Exception
@@ -91,20 +97,29 @@ Partial Public Class frmMain
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Typing in the box. Known gap: filtering the contact list by name while typing is not
+    ''' written (no list filter exists in frmUsers yet); Enter searches the log for the text.
+    ''' An empty box shows the whole list again.
+    ''' </summary>
     Private Sub txtSearch_TextChanged(sender As Object, e As EventArgs) Handles txtSearch.TextChanged
-        BeginInvokeSearchBoxTextChanged()
-    End Sub
-
-    ''' <summary>The list is filtered after the key is handled, so fast typing filters once.</summary>
-    Private Sub BeginInvokeSearchBoxTextChanged()
         Try
-            BeginInvoke(New MethodInvoker(Sub() If txtSearch.Visible Then AssignAndDoSearch(txtSearch.Text)))
+            If String.IsNullOrEmpty(txtSearch.Text) AndAlso IsUserForm() Then frmUsers.HideFilterUsers()
         Catch ex As Exception
-            LogData("BeginInvokeSearchBoxTextChanged", ex)
+            LogData("txtSearch_TextChanged", ex)
         End Try
     End Sub
 
 #End Region
+
+    ''' <summary>The box's text is handled again after the current message (Korean input waits for the IME).</summary>
+    Private Sub BeginInvokeSearchBoxTextChanged()
+        Try
+            BeginInvoke(New MethodInvoker(Sub() txtSearch_TextChanged(txtSearch, EventArgs.Empty)))
+        Catch ex As Exception
+            LogData("BeginInvokeSearchBoxTextChanged", ex)
+        End Try
+    End Sub
 
 #Region "Personal message"
 
@@ -392,9 +407,15 @@ Partial Public Class frmMain
         End Try
     End Sub
 
-    ''' <summary>After the roster and the presences are in: the chat rooms and AI assistants join the list.</summary>
+    ''' <summary>
+    ''' After the roster and the first own presence are in (Actions.SetReceivedPresense): the contact
+    ''' rows gathered while loading are sorted and shown (the grid is virtual, its row count follows
+    ''' userstable), then the chat rooms and AI assistants join the list.
+    ''' </summary>
     Public Sub UserProcess()
         Try
+            frmUsers.SortGrid()
+            frmUsers.ChangeGridRowCount()
             frmUsers.AddChatRooms()
             frmUsers.AddAIChats()
             frmUsers.SetMessageCountforRecentTab()
@@ -405,7 +426,7 @@ Partial Public Class frmMain
 
     ''' <summary>Runs the search in the box again (a contact in the results changed).</summary>
     Public Sub FilterUsersByName()
-        AssignAndDoSearch(txtSearch.Text)
+        BeginInvokeSearchBoxTextChanged()
     End Sub
 
     ''' <summary>Puts a name in the search box, followed by a space for the rest of the search.</summary>

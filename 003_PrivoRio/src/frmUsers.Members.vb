@@ -229,6 +229,10 @@ Partial Public Class frmUsers
                     EndBulkLoad()
                 Else
                     Hideuserandgroups()
+                    ' the own row (Hideuserandgroups lists the others only)
+                    LoadCurrentUser()
+                    SortGrid()
+                    SetGridRowCount()
                 End If
             End If
             dgvUsers.Invalidate()

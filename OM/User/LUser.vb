@@ -22,16 +22,35 @@ Namespace User
         Public Property HostIP4 As String
         Public Property SystemUserName As String
 
-        ''' <summary>Raises OnLastStatus with each new value.</summary>
+        ''' <summary>
+        ''' The show value of the user's last available presence ("" online, away, xa, dnd, chat,
+        ''' invisible, RemoteMobile ...). Setting it also sets UserStatus, as the presence handler
+        ''' reads UserStatus right after (an unavailable presence sets UserStatus itself), and
+        ''' raises OnLastStatus with the new value.
+        ''' </summary>
         Public Overrides Property Status As String
             Get
                 Return MyBase.Status
             End Get
             Set(value As String)
                 MyBase.Status = value
+                UserStatus = StatusOfShow(value)
                 RaiseEvent OnLastStatus(Me, value)
             End Set
         End Property
+
+        ''' <summary>The list status for a presence show value; an empty or unknown value is online.</summary>
+        Public Shared Function StatusOfShow(show As String) As UserStatus
+            Select Case If(show, "").Trim().ToLowerInvariant()
+                Case "away" : Return UserStatus.Away
+                Case "xa" : Return UserStatus.Idle
+                Case "dnd" : Return UserStatus.DoNotDisturb
+                Case "invisible" : Return UserStatus.Invisible
+                Case "offline" : Return UserStatus.Offline
+                Case "remotemobile", "mobile_online" : Return UserStatus.OnlineFromMobile
+                Case Else : Return UserStatus.Online
+            End Select
+        End Function
 
         Public Sub RaiseEvent_OnDeviceInfo(m As Message)
             RaiseEvent OnDeviceInfo(m)

@@ -197,10 +197,13 @@ Public Class ChatServer
     End Sub
 
     ''' <summary>Sends a user's presence to everyone signed in who may see him.</summary>
+    ''' <summary>
+    ''' The presence goes to everyone who may see the user and, as XMPP servers do, back to the user's own
+    ''' sessions (the sender included): PrivoRio's first own presence finishes its initial load (ReceivedPresense).
+    ''' </summary>
     Public Sub BroadcastPresence(from As ClientSession, pres As Presence)
         For Each s In Sessions()
-            If s Is from OrElse s.User.UserID = from.User.UserID Then Continue For
-            If CanSee(s.User, from.User.UserID) Then s.Send(pres)
+            If s Is from OrElse s.User.UserID = from.User.UserID OrElse CanSee(s.User, from.User.UserID) Then s.Send(pres)
         Next
     End Sub
 

@@ -56,4 +56,19 @@ Public Class ChatWindowTests
         Assert.Contains("c_m7", html)
     End Sub
 
+    <Fact>
+    Public Sub AMessageSentWhileDisconnectedIsQueuedOffline()
+        Dim dir = Path.Combine(Path.GetTempPath(), "pr-chat-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        SignIn(dir)
+
+        ' The chat window passes the close attribute and the file size as text, empty for a typed message.
+        PrivoRio.Actions.SaveOfflineMessage(Now, 1, 2, "Bob", "Me", "o1", "are you there?", "", "", "", "", True, False, False, False, "", "", "", "", "", 0L, "", True)
+
+        Dim queued = Modcommon.OMLOGDB.GetOfflineMsg(1)
+        Assert.Single(queued)
+        Assert.Equal("o1", queued(0).MessageID)
+        Assert.Equal("are you there?", queued(0).Message)
+    End Sub
+
 End Class
