@@ -23,8 +23,8 @@ Partial Public Class ChatMaster
         Try
             RemoveWebbrowserControlHandler()
             BrowserControlDocumentWrite()
-            ' Taken after the document is written so it refers to the new DOM.
-            _htmlDocument = TryCast(webChat.Document.DomDocument, IHTMLDocument2)
+            ' Taken after the document is written so it refers to the new DOM (none where the browser has no engine).
+            _htmlDocument = TryCast(webChat.Document?.DomDocument, IHTMLDocument2)
             LoadStyleSheet(webChat)
 
             ' Set only when empty, so an existing scripting object is not replaced when this runs

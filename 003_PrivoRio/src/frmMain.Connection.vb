@@ -179,7 +179,11 @@ Partial Public Class frmMain
                 RegistryHelper.SetValue(RegistrySection.Security, RegistryKeyword.LinkserverPassword, String.Empty)
             End If
 
+            ' A new session: the queues for work that waits on the roster, and the recent list.
+            ToDoTask.Init()
+            RecentCollection.Init()
             OpenDBConnection()
+            Actions.LoadDefaultMainOptions()
             OpenChatForsmileyLoading()
             SetDBPathToPlugins()
             APPLICATION_FIRST_LOAD = False

@@ -165,28 +165,15 @@ Partial Public Class frmUsers
 
     Public Function CheckUserOfflineInTable(key As String, celltype As String) As Boolean
         Try
-
-            ' Matches rows whose dataType differs from celltype, in both the visible and the
-            ' hidden table.
-            Dim rowuusers = From row In userstable Where Not row!dataType = celltype AndAlso row!Key = key.ToString
-            Dim rowuhideusers = From row In Hideuserstable Where Not row!dataType = celltype AndAlso row!Key = key.ToString
-            If rowuusers.Count > 0 Then
-                Return True
-            End If
-            If rowuhideusers.Count > 0 Then
-                Return True
-            End If
-            ' Second pass: every "a" in the key becomes a space before matching statuskey, for
-            ' example "ab" becomes " b".
-            key = key.Replace("a", " ")
-            Dim rowstatususers = From row In userstable Where Not row!dataType = celltype AndAlso row!statuskey = key.ToString
-            Dim rowstatushideusers = From row In Hideuserstable Where Not row!dataType = celltype AndAlso row!statuskey = key.ToString
-            If rowstatususers.Count > 0 Then
-                Return True
-            End If
-            If rowstatushideusers.Count > 0 Then
-                Return True
-            End If
+            ' A row of this key and kind (fields 3 and 1 of cellgrid), in the visible or the hidden
+            ' table. (The table keeps one "cellgrid" column; the dataType/Key/statuskey columns
+            ' this read before do not exist, so it never found the user.)
+            For Each table In {userstable, Hideuserstable}
+                For Each row As DataRow In table.Rows
+                    Dim parts = Split(CStr(row("cellgrid")), TXTSEPARATOR)
+                    If parts.Length > 3 AndAlso parts(1) = celltype AndAlso parts(3) = key Then Return True
+                Next
+            Next
             Return False
         Catch ex As Exception
             LogData(ex)

@@ -122,7 +122,8 @@ Partial Public Class frmUsers
         Try
             userstable.Rows.Clear()
             Hideuserstable.Rows.Clear()
-            dgvUsers.RowCount = 0
+            ' the grid's column, the table and the default groups are made if not yet (row count 0 needs AllowUserToAddRows off)
+            InitializeUserGrid(True)
             dgvFilterUsers.Rows.Clear()
             SetNoUserText()
         Catch ex As Exception
@@ -228,11 +229,17 @@ Partial Public Class frmUsers
                     ShowAllUsersCount()
                     EndBulkLoad()
                 Else
-                    Hideuserandgroups()
-                    ' the own row (Hideuserandgroups lists the others only)
+                    ' as at sign-in: the own row first, then the others, the chat rooms and assistants
+                    ClearUsers()
+                    BeginBulkLoad()
                     LoadCurrentUser()
-                    SortGrid()
-                    SetGridRowCount()
+                    For Each info In UserCollection.GetUsers()
+                        Dim u = TryCast(info, LUser)
+                        If u IsNot Nothing AndAlso u.UserId <> ExClient.Client().UserId Then AddUsersToGrid(u, False, True)
+                    Next
+                    AddChatRooms()
+                    AddAIChats()
+                    EndBulkLoad()
                 End If
             End If
             dgvUsers.Invalidate()
@@ -266,7 +273,6 @@ Partial Public Class frmUsers
                           incoming, incoming AndAlso log.IsUnread.GetValueOrDefault(), log.FromName, CDate(log.CreatedTime))
         Next
         For Each room In OMDB.GetChatRooms()
-            If room.LeaveRoom.GetValueOrDefault() Then Continue For
             If SHOWONLY_OPENEDCHATS AndAlso Not ICHAT_TABS.IsGroupChatFormExsits(room.GetRoomKey) Then Continue For
             Dim log = OMLOGDB.GetRecentLog(room.GetRoomKey)
             If log IsNot Nothing Then AddRecentChatRoom(room, If(log.IsFile.GetValueOrDefault() AndAlso String.IsNullOrEmpty(log.Message), log.FileName, log.Message),
@@ -424,9 +430,11 @@ Partial Public Class frmUsers
         Try
             Dim rooms As List(Of OM.OMDB.DTO.ChatRoom) = OMDB.GetChatRooms()
             If rooms Is Nothing OrElse rooms.Count = 0 Then Exit Sub
+            If dgvUsers.ColumnCount = 0 Then InitializeUserGrid(True)
             AddChatRoomGroup()
+            ' the header counts the rooms added below (AddChatRoomsToGrid adds one each)
+            GroupCollection.GetGroup("Chat Rooms").UsersListCount = 0
             For Each r In rooms
-                If r.LeaveRoom.GetValueOrDefault() Then Continue For
                 ' The own role in the room, and the other members as its count (as the settings list shows them).
                 Dim members = OMDB.GetChatRoomUsers(r.ChatRoomID)
                 Dim me1 = members.FirstOrDefault(Function(m) m.ServerUserID = ExClient.Client().UserId)
@@ -454,6 +462,7 @@ Partial Public Class frmUsers
             If Not ALLOW_AI_ASSISTANTS OrElse RECENT_TAB_SELECTED Then Exit Sub
             Dim chats As List(Of OM.OMDB.DTO.AIChat) = OMDB.GetActiveAIChats()
             If chats Is Nothing OrElse chats.Count = 0 Then Exit Sub
+            If dgvUsers.ColumnCount = 0 Then InitializeUserGrid(True)
             AddUserGroup("AI Assistants")
             AddUserToDataTable("AI Assistants", "AI")
             For Each c In chats
