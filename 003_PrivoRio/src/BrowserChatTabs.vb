@@ -9,7 +9,8 @@ Partial Public Class BrowserChatTabs
     Private ReadOnly _lock As Object = New Object()
 
     Public Sub New()
-        ' Sets the view during construction, before any caller can use it.
+        ' Sets the view and the registry of open chats during construction, before any caller can use them.
+        BrowserChatCollection.Init()
         Init()
     End Sub
 

@@ -784,6 +784,8 @@ Partial Public Class ChatMaster
     ''' </summary>
     Protected Sub MasterInitiate()
         SystemCommands.Init()
+        ' The load work BeginInvokes; where the page's browser has no engine nothing has made the handle yet.
+        If Not IsHandleCreated Then CreateHandle()
         ChatMaster_Load(Me, EventArgs.Empty)
     End Sub
 
