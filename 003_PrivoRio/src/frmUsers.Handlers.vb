@@ -61,9 +61,9 @@ Partial Public Class frmUsers
 
     ''' <summary>
     ''' A left click on a header opens or closes its group; on a contact, chat room or assistant it
-    ''' opens the chat (with "single click to chat" at once, else on the second click).
+    ''' opens the chat (with "single click to chat" at once, else on the second click, which may come as a double click).
     ''' </summary>
-    Private Sub dgvUsers_CellMouseClick(sender As Object, e As DataGridViewCellMouseEventArgs) Handles dgvUsers.CellMouseClick, dgvFilterUsers.CellMouseClick
+    Private Sub dgvUsers_CellMouseClick(sender As Object, e As DataGridViewCellMouseEventArgs) Handles dgvUsers.CellMouseClick, dgvFilterUsers.CellMouseClick, dgvUsers.CellMouseDoubleClick, dgvFilterUsers.CellMouseDoubleClick
         Try
             If e.Button <> MouseButtons.Left OrElse _ctrlkeyheld Then Exit Sub
             Dim dgv = DirectCast(sender, DataGridView)
