@@ -65,6 +65,8 @@ Partial Public Class frmUsers
             ' listed under it.
             If Modcommon.SORT_VIEW = Modcommon.SortType.Groups Then
                 AddUserToDataTable(ExClient.Client().Groupname, "G", OM.User.UserStatus.Offline, "", "", "", "", False, False, False, 0)
+                ' The own group may not be in the collection yet (empty roster), so the own row is counted.
+                AddUserGroup(ExClient.Client().Groupname)
                 Dim ownGroup As UserGroup = GroupCollection.GetGroup(ExClient.Client().Groupname)
                 If ownGroup IsNot Nothing Then
                     ownGroup.UsersListCount = 0

@@ -444,6 +444,8 @@ Partial Public Class frmUsers
                 If selectedrow = 0 Then dgvUsers.ClearSelection()
 
             Else
+                ' The signed-in user is listed and counted online by LoadCurrentUser, never offline.
+                If guser.UserId = ExClient.Client().UserId Then Exit Sub
                 If RECENT_TAB_SELECTED = False AndAlso (ALL_USERS_TAB_SELECTED OrElse SHOW_FAVOURITE_USERS = False) AndAlso IsGroupExists("Offline Users", indx) = False Then
                     AddUserToDataTable("Offline Users", "O")
                     GroupCollection.GetGroup("Offline Users").UsersListCount = 0
