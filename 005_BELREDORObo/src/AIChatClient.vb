@@ -69,16 +69,6 @@ Public NotInheritable Class AIChatClient
         Public Property ErrorMessage As String = String.Empty
     End Class
 
-    Public Class StreamChunkEventArgs
-        Inherits EventArgs
-        Public Property Text As String
-        Public Property Done As Boolean
-        Public Sub New(text As String, done As Boolean)
-            Me.Text = text
-            Me.Done = done
-        End Sub
-    End Class
-
     Public Class StreamCompletedEventArgs
         Inherits EventArgs
         Public Property FullResponse As String
@@ -87,19 +77,11 @@ Public NotInheritable Class AIChatClient
         End Sub
     End Class
 
-    Public Class StreamErrorEventArgs
-        Inherits EventArgs
-        Public Property ErrorMessage As String
-        Public Sub New(errorMessage As String)
-            Me.ErrorMessage = errorMessage
-        End Sub
-    End Class
-
 #End Region
 
-    Public Event StreamChunkReceived(sender As Object, e As StreamChunkEventArgs)
+    Public Event StreamChunkReceived(sender As Object, e As AIChatService.AIResponseChunkEventArgs)
     Public Event StreamCompleted(sender As Object, e As StreamCompletedEventArgs)
-    Public Event StreamError(sender As Object, e As StreamErrorEventArgs)
+    Public Event StreamError(sender As Object, e As AIChatService.AIResponseErrorEventArgs)
 
     Public Property ServerUrl As String = String.Empty
     Public Property ModelName As String = String.Empty
@@ -237,17 +219,17 @@ Public NotInheritable Class AIChatClient
                         Dim delta = o.SelectToken("choices[0].delta.content")
                         Dim text = If(delta Is Nothing OrElse delta.Type = JTokenType.Null, String.Empty, delta.ToString())
                         full.Append(text)
-                        RaiseEvent StreamChunkReceived(Me, New StreamChunkEventArgs(text, False))
+                        RaiseEvent StreamChunkReceived(Me, New AIChatService.AIResponseChunkEventArgs(text, False))
                     Loop
                 End Using
             End Using
         Catch ex As Exception
             If Not token.IsCancellationRequested Then
-                RaiseEvent StreamError(Me, New StreamErrorEventArgs(ErrorText(ex)))
+                RaiseEvent StreamError(Me, New AIChatService.AIResponseErrorEventArgs(ErrorText(ex)))
                 Return
             End If
         End Try
-        RaiseEvent StreamChunkReceived(Me, New StreamChunkEventArgs(String.Empty, True))
+        RaiseEvent StreamChunkReceived(Me, New AIChatService.AIResponseChunkEventArgs(String.Empty, True))
         RaiseEvent StreamCompleted(Me, New StreamCompletedEventArgs(full.ToString()))
     End Sub
 
