@@ -452,10 +452,10 @@ Partial Friend NotInheritable Class Actions
                         gkey = msg.From.Bare
                         fromname = msg.From.Resource
                     Else
-                        ' A resource that yields no user ID is taken as the sender's display name.
-                        ' Otherwise the key comes from "gckey" when present, or the resource
-                        ' itself is read as the user ID.
-                        If msg.From IsNot Nothing AndAlso msg.From.Resource IsNot Nothing AndAlso Modcommon.UserID(msg.From) = 0 Then
+                        ' A From with no numeric user id (the room itself) gives the key, its
+                        ' resource being the sender's display name. Otherwise the key comes from
+                        ' "gckey" when present, or the resource itself is read as the user ID.
+                        If msg.From IsNot Nothing AndAlso msg.From.Resource IsNot Nothing AndAlso Not IsNumeric(Modcommon.UserID(msg.From)) Then
                             gkey = msg.From.Bare
                             fromname = msg.From.Resource
                         ElseIf msg.HasAttribute("gckey") Then

@@ -12,7 +12,7 @@ Partial Friend NotInheritable Class Actions
             If msg Is Nothing Then Exit Sub
             MessageGrabber.OnElement(msg)
             If msg.GetAttribute("mt") = CStr(CInt(OM.Packet.MessageModeType.ManageData)) Then CustomGroupHelper.ProcessManageData(msg) : Exit Sub
-            ' Call signals: 54 TeamTalk screen, 55 video, 56 voice, 154 RD-Pro screen, 156 mobile video, 157 browser voice.
+            ' 89 the server's answer to the activity-log sync, 53 to Check for Updates. Call signals: 54 TeamTalk screen, 55 video, 56 voice, 154 RD-Pro screen, 156 mobile video, 157 browser voice; 193 the server's codec answer to a call request.
             Select Case msg.GetAttribute("cmd")
                 Case "54" : RemoteDesktop(msg) : Exit Sub
                 Case "55" : VideoChat(msg) : Exit Sub
@@ -20,7 +20,17 @@ Partial Friend NotInheritable Class Actions
                 Case "154" : ChatMaster.ReceiveRDProSignal(msg) : Exit Sub
                 Case "156" : ChatMaster.HandleMobileVideoCall(msg) : Exit Sub
                 Case "157" : ChatMaster.HandleVoiceCallRtc(msg) : Exit Sub
+                Case CStr(CInt(OM.Packet.CMD.ADaVA)) : ProcessVoiceCodecSettings(msg) : Exit Sub
+                Case "89" : ActivityLogHelper.ProcessActivityLogs(msg) : Exit Sub
+                Case "53" : UpdateVersion.SetVersion(msg) : Exit Sub
+                Case CStr(CInt(OM.Common.Commands.CAD.ClientSettings)) : frmMain.ApplyClientSettings(Split(msg.Body, ControlChars.NullChar)) : Exit Sub
             End Select
+            ' A group chat invitation (muc#user x with an invite): the group's window opens and joins the room.
+            Dim x = msg.SelectSingleElement("x")
+            If x IsNot Nothing AndAlso x.SelectSingleElement(GetType(OM.Packet.protocol.iq.Invite)) IsNot Nothing Then
+                frmMain.CreatGroupChat(msg.From, Not msg.HasAttribute("noneedpresence"), False, msg.GetAttribute("chatheader"), True, "", msg.HasAttribute("rssinglechat"))
+                Exit Sub
+            End If
             ChatMaster.ReceiveMessage(msg)
         Catch ex As Exception
             LogData("ProcessMessage", ex)

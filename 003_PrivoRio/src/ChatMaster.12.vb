@@ -440,6 +440,10 @@ Partial Public Class ChatMaster
                 Else
                     MessageAcknowledgement.SendDisplayedReport(msg.From, msg.Id, OMLOGDB.CTableName(messageDate), False, xArg.IsChatRoom)
                 End If
+                ' Announced as the chat's notification settings allow (a mention always): a pop-up, or the sound.
+                If (xArg.IsNotification AndAlso Not xArg.IsSnooze AndAlso Not IS_PAUSE_NOTIFY) OrElse Modcommon.Contains(msg.Body, ExClient.Client().Displayname, StringComparison.OrdinalIgnoreCase) Then
+                    ShowNotification(xArg, String.Format("{0}:  {1}", displayName, RegexHelper.RemoveHTMLTag(chatMessage, True)), xArg.Key, msg.Body, isBuzz)
+                End If
                 If SHOW_RECENT_USERS Then
                     Dim rMessage As String = RegexHelper.RemoveHTMLTag(chatMessage, True)
                     If rMessage = String.Empty Then rMessage = xArg.LastMessage.Trim
@@ -456,8 +460,8 @@ Partial Public Class ChatMaster
 
     ''' <summary>
     ''' Chat traffic handed over by frmMain.OnMessage: the log row is written first, then the
-    ''' message goes to its chat's queue; a message for a one-to-one chat with no window opens it
-    ''' (blinking), the message becoming the window's first one.
+    ''' message goes to its chat's queue; a message for a chat with no window opens it (blinking),
+    ''' the message becoming the window's first one.
     ''' </summary>
     Public Shared Sub ReceiveMessage(msg As Message)
         Try
@@ -472,8 +476,19 @@ Partial Public Class ChatMaster
             If String.IsNullOrEmpty(details.Key) Then Exit Sub
             Dim cForm As ChatMaster = If(ICHAT_TABS.IsChatFormExsits(details.Key), ICHAT_TABS.GetChatForm(details.Key), Nothing)
             Actions.SaveLogFirst(ExClient.Client(), cForm, details.Key, msg)
+            ' A new message from someone else is reported delivered (an edit reports in EditMessage).
+            If msg.Type = MessageType.chat AndAlso msg.SelectSingleElement("replace") Is Nothing AndAlso UserID(msg.From) <> ExClient.Client().UserId Then MessageAcknowledgement.SendDeliveryReport(msg)
             If cForm Is Nothing Then
-                If msg.Body Is Nothing OrElse details.IsGroupChat OrElse details.IsChatRoom Then Exit Sub
+                If msg.Body Is Nothing Then Exit Sub
+                ' A room or group with no window opens it (blinking) as the queued replay in ToDoTask does.
+                If details.IsChatRoom Then
+                    ChatRoom.CreateChatRoomForm(ExClient.Client(), msg, False)
+                    Exit Sub
+                ElseIf details.IsGroupChat Then
+                    cForm = frmMain.CreatGroupChat(msg.From, True, False, "", True)
+                    If cForm IsNot Nothing Then cForm.ProcessMessage(msg, details.Key, Nothing)
+                    Exit Sub
+                End If
                 Dim u As LUser = UserCollection.GetUser(CInt(details.UserId))
                 If u IsNot Nothing Then ICHAT_TABS.OpenChatWindow(u, msg)
                 Exit Sub

@@ -1031,7 +1031,7 @@ Partial Public Class ChatMaster
     End Sub
 
     Private Sub picViewDesktopTest_MouseDown(sender As Object, e As MouseEventArgs) Handles picViewDesktopTest.MouseDown
-        RemoteDesktopTestGroup_click(GetExtendsArg())
+        RemoteDesktopTest_click(GetExtendsArg())
     End Sub
 
     Private Sub picViewDesktopTest_MouseHover(sender As Object, e As EventArgs) Handles picViewDesktopTest.MouseHover, picViewDesktopTest.MouseEnter

@@ -829,4 +829,48 @@ Partial Public Class ChatMaster
 
 #End Region
 
+#Region "Chat tool icons"
+
+    Private Sub picVoiceChat_Click(sender As Object, e As EventArgs) Handles picVoiceChat.Click
+        Voicechat_click(GetExtendsArg())
+    End Sub
+
+    Private Sub picVideoChat_Click(sender As Object, e As EventArgs) Handles picVideoChat.Click
+        Video_click(GetExtendsArg())
+    End Sub
+
+    ''' <summary>
+    ''' The RD-Pro icon: groups get their own popup; a one-to-one chat asks to stop a running
+    ''' session, else opens the option popup (share, view, allow control) while the peer is online.
+    ''' </summary>
+    Private Sub RemoteDesktopTest_click(xArg As ExtendsChatArgs)
+        Try
+            If xArg Is Nothing Then Return
+            If xArg.IsGroupChat OrElse xArg.IsChatRoom Then
+                RemoteDesktopTestGroup_click(xArg)
+                Return
+            End If
+            If BELREDOR.RDPro.RdProSessions.IsActive(xArg.Key) Then
+                If AskRDPro(Modcommon.ChangeLanguageForText("Stop the Remote Desktop session?")) = 1 Then
+                    StopRDProSession(xArg, True, "", "", BELREDOR.RDPro.RdProSessions.RoleOf(xArg.Key))
+                    ShowRDProStatus(Modcommon.ChangeLanguageForText("Remote Desktop session stopped."))
+                End If
+                Return
+            End If
+            Dim peer As LUser = If(xArg.ToUser Is Nothing, Nothing, UserCollection.GetUser(CInt(xArg.ToUser.UserId)))
+            Dim online As Boolean = peer IsNot Nothing AndAlso peer.UserStatus <> OM.User.UserStatus.Logoff AndAlso peer.UserStatus <> OM.User.UserStatus.Offline
+            CloseRDProOption()
+            fdesktoptest = New BELREDOR.RDPro.frmRDProOption(online)
+            AddHandler fdesktoptest.OnShareMyScreen, AddressOf OnRDProShareMyScreen
+            AddHandler fdesktoptest.OnViewTheirScreen, AddressOf OnRDProViewTheirScreen
+            AddHandler fdesktoptest.OnClose, AddressOf OnRDProOptionClose
+            fdesktoptest.Location = GetChatToolLocation(fdesktoptest.Width, fdesktoptest.Height)
+            fdesktoptest.Show()
+        Catch ex As Exception
+            LogData("RemoteDesktopTest_click", ex)
+        End Try
+    End Sub
+
+#End Region
+
 End Class

@@ -43,6 +43,9 @@ Partial Public Class UserProperties
             AddHandler cboStatus.CBox.SelectedIndexChanged, AddressOf cboStatus_SelectedIndexChanged
             AddHandler _xmppClient.OnMessage, AddressOf OnThreadMessage
             AddHandler _user.OnDeviceHistory, AddressOf OnDeviceHistory
+            AddHandler _user.OnReadInfo, AddressOf OnReadInfo
+            ' The contact list brings no phone, e-mail or title: the user's vCard does.
+            If Not _user.IsReadInfo Then RequestFilterVCard(_user.Key, mobilephone:=True, email:=True, title:=True)
             ToggleLoadingStatus(True)
             RequestStatusHistory(_xmppClient, _user.JKey, #1/1/1900#, #1/1/1900#, CStr(_user.NetworkID))
             _isDeviceHistoryRequested = True
@@ -59,6 +62,7 @@ Partial Public Class UserProperties
             _scrollFillTimer.Stop()
             RemoveHandler _xmppClient.OnMessage, AddressOf OnThreadMessage
             RemoveHandler _user.OnDeviceHistory, AddressOf OnDeviceHistory
+            RemoveHandler _user.OnReadInfo, AddressOf OnReadInfo
             RemoveHandler cboStatus.CBox.SelectedIndexChanged, AddressOf cboStatus_SelectedIndexChanged
             If Util.PropertyForms(_user.Key) Is Me Then Util.PropertyForms.Remove(_user.Key)
         Catch ex As Exception
@@ -79,6 +83,19 @@ Partial Public Class UserProperties
         picEdit.Visible = _havePermission
         lblPhoto.Cursor = If(HasViewablePhoto(), Cursors.Hand, Cursors.Default)
         lblPhoto.Invalidate()
+    End Sub
+
+    ''' <summary>The vCard answer (Actions.OnIQ): the details again, and the title it carried.</summary>
+    Private Sub OnReadInfo(title As String)
+        Try
+            If IsDisposed OrElse Not IsHandleCreated Then Exit Sub
+            BeginInvoke(New MethodInvoker(Sub()
+                                              FillUserDetails()
+                                              lblUserTitle.Text = title
+                                          End Sub))
+        Catch ex As Exception
+            LogData(ex)
+        End Try
     End Sub
 
     Private Sub OnDeviceHistory(m As Message)

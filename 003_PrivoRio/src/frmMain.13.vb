@@ -95,4 +95,32 @@ Partial Public Class frmMain
         ''' </summary>
         AllowAIAssistants
     End Enum
+
+    ''' <summary>
+    ''' The company's client settings among the sign-in fields (ServerManager's Client Settings); the
+    ''' server sends the same fields again when they are saved (CAD.ClientSettings).
+    ''' </summary>
+    Public Shared Sub ApplyClientSettings(f As String())
+        Try
+            If f Is Nothing OrElse f.Length <= SuccessMessageDetail.AcknowledgementMessage Then Exit Sub
+            Dim b = Function(d As SuccessMessageDetail) f(d) = "1"
+            ' 0 minutes: the server sets no idle time, the user's own applies.
+            IDLE_MIN = If(Val(f(SuccessMessageDetail.IdleMinutes)) > 0, f(SuccessMessageDetail.IdleMinutes), "")
+            CHANGE_PASSWORD = b(SuccessMessageDetail.ChangePassword)
+            CHANGE_EMAIL_AND_PHONE = b(SuccessMessageDetail.ChangePhone)
+            ENABLE_REMOTE_DESKTOP = b(SuccessMessageDetail.RemoteDesktop)
+            ENABLE_VOICE_CHAT = b(SuccessMessageDetail.VoiceChat)
+            ENABLE_VIDEO_CHAT = b(SuccessMessageDetail.VideoChat)
+            ENABLE_CONFIDENTICAL_MESSAGE = b(SuccessMessageDetail.ConfidenticalMessage)
+            DISPLAY_MOBILE_STATUS_ONLINE = b(SuccessMessageDetail.DisplayMobileStatusOnline)
+            CHANGE_PROFILE_PICTURE = b(SuccessMessageDetail.ChangeProfilePicture)
+            DISABLE_SIGNOUT = b(SuccessMessageDetail.DisableSignout)
+            ENABLE_BUZZ = b(SuccessMessageDetail.Buzz)
+            PREVIOUS_GROUP_CHAT_MESSAGE = b(SuccessMessageDetail.PreviousGroupChatMessage)
+            SERVER_LESS_COMMUNICATION = b(SuccessMessageDetail.ServerLessCommunication)
+            ENABLED_ACKNOWLEDGEMENT_MESSAGE = b(SuccessMessageDetail.AcknowledgementMessage)
+        Catch ex As Exception
+            LogData("ApplyClientSettings", ex)
+        End Try
+    End Sub
 End Class

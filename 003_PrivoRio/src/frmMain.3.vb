@@ -504,6 +504,8 @@ Partial Public Class frmMain
         Try
             If APPLICATION_FIRST_LOAD Then
                 BindPlugins()
+                ' BindPlugins leaves Workflow out; it joins here while workflows are enabled.
+                ToggleLocalPlugins()
             Else
                 RemoveAlertIcon("Reminder", False)
             End If

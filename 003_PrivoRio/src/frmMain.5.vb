@@ -149,7 +149,7 @@ Partial Public Class frmMain
         Return _plugins.Where(Function(plugin As PluginInfo) plugin.DetailClassName = detailClassName).FirstOrDefault()
     End Function
     Public Function GetPluginInfoByModuleName(ByVal moduleClassName As String) As PluginInfo
-        Return _plugins.Where(Function(plugin As PluginInfo) plugin.ListingClassName = moduleClassName).FirstOrDefault()
+        Return _plugins.Where(Function(plugin As PluginInfo) plugin.IModuleClassName = moduleClassName).FirstOrDefault()
     End Function
 #Region "Show listing screen"
 

@@ -182,6 +182,7 @@ Partial Public Class frmMain
             ' A new session: the queues for work that waits on the roster, and the recent list.
             ToDoTask.Init()
             RecentCollection.Init()
+            ApplyClientSettings(_xClient.LoginDetails)
             OpenDBConnection()
             Actions.LoadDefaultMainOptions()
             OpenChatForsmileyLoading()
@@ -221,6 +222,8 @@ Partial Public Class frmMain
             _xClient.Displayname = String.Empty
             ShowRetryIcon(False)
             lblUsername.Text = String.Empty
+            ' The next sign-in's roster fills the list again.
+            frmUsers.ClearUsers()
             ResetToDefault()
             LoadForms(FrmType.Login, True, False)
             ChangeServerImage(ConnectionState.SignedOut)
@@ -323,8 +326,13 @@ Partial Public Class frmMain
 
 #Region "Status"
 
+    ''' <summary>Shows the status the client holds now (the own presence came back, the personal message changed).</summary>
+    Public Sub ChangeStatus()
+        ChangeStatus(_xClient.UserStatus)
+    End Sub
+
     ''' <summary>Shows the user's own status under the name.</summary>
-    Public Sub ChangeStatus(Optional status As ShowType = ShowType.NONE)
+    Public Sub ChangeStatus(status As ShowType)
         Try
             Select Case status
                 Case ShowType.away

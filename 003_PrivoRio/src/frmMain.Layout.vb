@@ -214,7 +214,7 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub SetWindowMinimumSize()
-        MinimumSize = GetMinSizeForCollapsed()
+        MinimumSize = If(stcMain.Panel2Collapsed, GetMinSizeForCollapsed(), GetMinSizeForExpand())
     End Sub
 
     ''' <summary>The collapsed minimum size; a window smaller than it grows to it unless resizeWindow is False (minimized).</summary>
@@ -274,14 +274,14 @@ Partial Public Class frmMain
         If Not stcMain.Panel2Collapsed Then RegistryHelper.SetValue(RegistrySection.Screen, RegistryKeyword.DefaultViewWidth, stcMain.SplitterDistance)
     End Sub
 
-    ''' <summary>Shows or hides the chat pane beside the list.</summary>
-    Public Sub HideChatPanel(show As Boolean)
-        stcMain.Panel2Collapsed = Not show
+    ''' <summary>Hides (True) or shows the chat pane beside the list.</summary>
+    Public Sub HideChatPanel(hide As Boolean)
+        stcMain.Panel2Collapsed = hide
         SetWindowMinimumSize()
     End Sub
 
     Public Sub HideChatPanelWithMinSize(hide As Boolean)
-        HideChatPanel(Not hide)
+        HideChatPanel(hide)
         If hide Then Size = GetMinSizeForCollapsed()
     End Sub
 
@@ -400,7 +400,7 @@ Partial Public Class frmMain
     Public Sub ChangeDefaultView()
         Try
             DEFAULTVIEW = WINDOW_VIEW <> WindowViewType.Popup
-            HideChatPanel(DEFAULTVIEW AndAlso ICHAT_TABS IsNot Nothing AndAlso ICHAT_TABS.IsTabExists)
+            HideChatPanel(Not (DEFAULTVIEW AndAlso ICHAT_TABS IsNot Nothing AndAlso ICHAT_TABS.IsTabExists))
             If Not DEFAULTVIEW Then Size = GetMinSizeForCollapsed()
         Catch ex As Exception
             LogData("ChangeDefaultView", ex)

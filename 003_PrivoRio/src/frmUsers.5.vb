@@ -91,7 +91,8 @@ Partial Public Class frmUsers
 
     Public Sub RemoveUserFromHideDataTable(ByVal userkey As String, ByVal celltype As String)
         Try
-            Dim f As EnumerableRowCollection(Of DataRow) = From rw In Hideuserstable Where rw.Item("cellgrid").ToString().Equals(userkey & "|" & celltype)
+            ' The row's type and key are its fields 1 and 3 (JoinValuesOfDataTable).
+            Dim f = From rw In Hideuserstable Let p = Split(rw.Item("cellgrid").ToString(), TXTSEPARATOR) Where p.Length > 3 AndAlso p(1) = celltype AndAlso p(3) = userkey Select rw
 
             If f.Count > 0 Then
                 Hideuserstable.Rows.Remove(f.FirstOrDefault)
@@ -110,7 +111,8 @@ Partial Public Class frmUsers
     Public Sub RemoveUserFromDataTable(ByVal userkey As String, ByVal celltype As String)
         Try
             dgvUsers.SuspendLayout()
-            Dim f As EnumerableRowCollection(Of DataRow) = From rw In userstable Where rw.Item("cellgrid").ToString().Equals(userkey & "|" & celltype)
+            ' The row's type and key are its fields 1 and 3 (JoinValuesOfDataTable).
+            Dim f = From rw In userstable Let p = Split(rw.Item("cellgrid").ToString(), TXTSEPARATOR) Where p.Length > 3 AndAlso p(1) = celltype AndAlso p(3) = userkey Select rw
 
             If f.Count > 0 Then
 

@@ -52,9 +52,9 @@ Partial Public Class frmUsers
             End If
 
             RemoveUserFromDataTable(ruser.Key, "U")
-            ' In group view the "Online Users" count only drops for users it counted, using the
-            ' same rule as GetOnlineUsersCount.
-            If SORT_VIEW = SortType.Groups Then
+            ' In the availability view the "Online Users" count only drops for users it counted,
+            ' using the same rule as GetOnlineUsersCount; in the others the user's department's.
+            If SORT_VIEW = SortType.Availability Then
                 If ruser.UserStatus <> UserStatus.InAnotherLocation OrElse DISPLAY_MOBILE_STATUS_ONLINE Then
                     Dim group = GroupCollection.GetGroup("Online Users")
                     group.UsersListCount = group.UsersListCount - 1

@@ -459,16 +459,18 @@ Partial Public Class frmUsers
     ''' <summary>The AI assistants set up by the user, under the "AI Assistants" header, keyed as the Obo plug-in keys their chats.</summary>
     Public Sub AddAIChats()
         Try
-            If Not ALLOW_AI_ASSISTANTS OrElse RECENT_TAB_SELECTED Then Exit Sub
-            Dim chats As List(Of OM.OMDB.DTO.AIChat) = OMDB.GetActiveAIChats()
+            If RECENT_TAB_SELECTED Then Exit Sub
+            ' the user's assistants (when allowed) and, with the Obo plug-in on, the Obo bot (id -1)
+            Dim chats As List(Of OM.OMDB.DTO.AIChat) = Actions.GetActiveAIChatsWithObo()
             If chats Is Nothing OrElse chats.Count = 0 Then Exit Sub
             If dgvUsers.ColumnCount = 0 Then InitializeUserGrid(True)
             AddUserGroup("AI Assistants")
             AddUserToDataTable("AI Assistants", "AI")
             For Each c In chats
-                Dim key = OM.Plugin.Func.GetPluginGroupChatKey("Obo", CStr(c.AIChatID))
+                ' the bot's chat is the plug-in's own ("obo"), its icon the one the plug-in writes (obo.png)
+                Dim key = If(c.AIChatID < 0, OM.Plugin.Func.GetPluginGroupChatKey("Obo"), OM.Plugin.Func.GetPluginGroupChatKey("Obo", CStr(c.AIChatID)))
                 Dim name As String = String.Empty
-                Dim imgPath = Actions.GetAiChatImagePath(key, name)
+                Dim imgPath = If(c.AIChatID < 0, IO.Path.Combine(TEMP_AI_CHAT_PATH, c.ProviderName & ".png"), Actions.GetAiChatImagePath(key, name))
                 Dim rcitem As New RecentInfo With {.key = key, .ChatRoomID = c.AIChatID, .ChatRoomName = c.AIChatName, .ModelName = c.ModelName}
                 If Not String.IsNullOrEmpty(imgPath) AndAlso IO.File.Exists(imgPath) Then
                     rcitem.cellImg = CropToCircle(ImageHandler.GetProfileImage(imgPath, 36, 36), 21)
@@ -792,7 +794,8 @@ Partial Public Class frmUsers
                 Case "AIU"
                     ' the assistant's chat opens in the Obo plug-in
                     Dim m As New OM.Packet.protocol.client.Message With {.Id = OM.Plugin.Func.GetKeyFromPluginGroupChatKey("Obo", cell.ckey)}
-                    m.SetAttribute("openchat", "1")
+                    ' the Obo bot's own chat opens on openseparatewindow, an assistant's on openchat
+                    m.SetAttribute(If(OM.Plugin.Func.IsOboChat(cell.ckey), "openseparatewindow", "openchat"), "1")
                     PluginServices.SendMessageToPlugin("Obo", m)
                 Case "GC"
                     ICHAT_TABS.OpenGroupChat(New OM.Packet.Jid(cell.ckey), True, True, False, True, "", False, False, "", False)

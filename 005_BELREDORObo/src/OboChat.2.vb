@@ -159,7 +159,7 @@ Partial Public Class OboChat
             Me.KeyPreview = True
             SetMaxSize()
             ' The scroll listener is set up before the first history load.
-            Me.webChat.Document.InvokeScript("setScrollListener")
+            Me.webChat.Document?.InvokeScript("setScrollListener")
             LoadSmoothChatLogs(_historyFromDate, _historyFirstMessageID, True, False, False)
             Me.webChat.Document.InvokeScript("setSuggestionCallbackFunc")
 

@@ -42,7 +42,7 @@ Partial Public Class OboChat
             Else
                 Dim messageID = GetUniqueAlphaNumericID()
 
-                webChat.Document.InvokeScript("hideallmorelink")
+                webChat.Document?.InvokeScript("hideallmorelink")
 
                 ' The file path is used only for providers that are not Obo. With Obo an attached
                 ' file is ignored and the plain message is sent with the agent and file details.
@@ -454,7 +454,7 @@ Partial Public Class OboChat
         Try
             Dim dataMsg = ToClassObject(Of Plugin.OboDataMessageMaster)(response.message)
 
-            webChat.Document.InvokeScript("hideloading")
+            webChat.Document?.InvokeScript("hideloading")
 
             Dim messageID = response.id
             ' A reply without an id gets a generated one, so the "c_" element lookups and the
@@ -555,7 +555,7 @@ Partial Public Class OboChat
         Try
             Dim dataMsg = ToClassObject(Of Plugin.OboMatchLogDetails)(response.message)
 
-            webChat.Document.InvokeScript("hideloading")
+            webChat.Document?.InvokeScript("hideloading")
 
             Dim messageID = response.id
             If String.IsNullOrEmpty(messageID) Then

@@ -325,7 +325,7 @@ Partial Public Class OboChat
             ' The stop request must carry the current stream ID. It must come before
             ' ToggleStopButton, which clears _streamMessageID.
             _chatProvider.SendMessage(10, "", "", "", "", _streamMessageID, Agent)
-            Me.webChat.Document.InvokeScript("hideloading")
+            Me.webChat.Document?.InvokeScript("hideloading")
             ToggleStopButton(False)
             ToggleCanSend(True)
         Catch ex As Exception

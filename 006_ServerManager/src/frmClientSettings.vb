@@ -99,7 +99,8 @@ Public Class frmClientSettings
 
     Private Sub LoadIdle()
         Dim dt As New DataTable
-        dt.Columns.Add("V")
+        ' Long, as IdleMinutes: Mono's ComboBox finds SelectedValue only by a value of the same type.
+        dt.Columns.Add("V", GetType(Long))
         dt.Columns.Add("T")
         Dim r As DataRow
         Dim i As Integer

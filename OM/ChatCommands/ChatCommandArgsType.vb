@@ -4,8 +4,9 @@ Namespace ChatCommands
     Public Enum ChatCommandArgsType
         Text
         User
-        [String]
-        DataGridView
+        ' The chat box names the same two kinds by their pickers: a text tooltip, a user list.
+        [String] = Text
+        DataGridView = User
     End Enum
 
 End Namespace

@@ -83,6 +83,18 @@ Public Class ChatServer
         End SyncLock
     End Function
 
+    ''' <summary>The folder of an owner's (user id or room key) month logs: under the chat-log path set in ServerManager
+    ''' (setting LP, read there as LP\company id\user id), else ChatLogs in the data folder.</summary>
+    Public Function ChatLogDir(owner As String) As String
+        Dim lp = Db(Function(r)
+                        Dim id As Long = 0
+                        Dim c = r.GetDefaultCompany(id)
+                        Return If(c Is Nothing, Nothing, r.GetSettings(c.CompanyID, "LP"))
+                    End Function)
+        If lp Is Nothing OrElse String.IsNullOrEmpty(lp.Value) Then Return Path.Combine(DataDir, "ChatLogs", owner)
+        Return Path.Combine(lp.Value, lp.CompanyID.ToString(), owner)
+    End Function
+
     Public Function KeyOf(u As User) As String
         If Not String.IsNullOrEmpty(u.UserKey) AndAlso Not u.UserKey.EndsWith("@ ") Then Return u.UserKey
         Return u.UserID & "@" & Domain

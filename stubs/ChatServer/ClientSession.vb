@@ -214,7 +214,7 @@ Public Class ClientSession
     End Sub
 
     ''' <summary>The sign-in reply, in the order of the client's frmMain.SuccessMessageDetail.</summary>
-    Private Function SignInDetails() As String()
+    Friend Function SignInDetails() As String()
         Dim u = User
         Dim companyID = u.CompanyID
         Dim company = _server.Db(Function(r) r.GetDefaultCompany(companyID))
@@ -329,6 +329,10 @@ Public Class ClientSession
         If StatusHistoryRequests.Handle(_server, Me, msg) Then Return
         If LogDownloadRequests.Handle(_server, Me, msg) Then Return
         If CustomGroups.Handle(_server, Me, msg) Then Return
+        If ServerPluginRequests.Handle(_server, Me, msg) Then Return
+        If ActivityLogRequests.Handle(_server, Me, msg) Then Return
+        If UpdateRequests.Handle(_server, Me, msg) Then Return
+        If VoiceCodecRequests.Handle(_server, Me, msg) Then Return
         If msg.To Is Nothing Then Return
         Dim ev = msg.XEvent
         If ChatServer.IsRoom(msg.To) Then

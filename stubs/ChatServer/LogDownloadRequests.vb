@@ -21,7 +21,7 @@ Public Class LogDownloadRequests
         Dim other As Boolean = (msg.HasAttribute("viewcentrallog") OrElse msg.HasAttribute("report")) AndAlso msg.To IsNot Nothing
         Dim owner As String = If(Not other, session.User.UserID.ToString(),
                                  If(ChatServer.IsRoom(msg.To), msg.To.Bare, ChatServer.UserIdOf(msg.To).ToString()))
-        Dim files = MonthFiles(Path.Combine(server.DataDir, "ChatLogs", owner), msg)
+        Dim files = MonthFiles(server.ChatLogDir(owner), msg)
         If files.Count = 0 Then
             ' no logs: the answer without a body
             Dim none As New Message With {.Type = msg.Type, .To = New Jid(session.FullJid), .Id = msg.Id}

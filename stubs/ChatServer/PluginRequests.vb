@@ -42,7 +42,7 @@ Public Class PluginRequests
 
 #Region "Chat log"
     Private Shared Function LogFile(server As ChatServer, owner As String, utcTime As Date) As String
-        Return Path.Combine(server.DataDir, "ChatLogs", owner, utcTime.ToString("yyyyMM") & ".csv")
+        Return Path.Combine(server.ChatLogDir(owner), utcTime.ToString("yyyyMM") & ".csv")
     End Function
 
     Private Shared Function Escape(value As String) As String
@@ -92,7 +92,7 @@ Public Class PluginRequests
 
     Private Shared Function ReadLog(server As ChatServer, owner As String, month As String) As List(Of LogRow)
         Dim rows As New List(Of LogRow)
-        Dim file As String = Path.Combine(server.DataDir, "ChatLogs", owner, month.Replace("-", "") & ".csv")
+        Dim file As String = Path.Combine(server.ChatLogDir(owner), month.Replace("-", "") & ".csv")
         If Not IO.File.Exists(file) Then Return rows
         SyncLock _lock
             For Each line In IO.File.ReadAllLines(file)
@@ -167,8 +167,10 @@ Public Class PluginRequests
                 Next
                 If Not firstIn.HasValue Then Continue For
                 Dim stillIn As Boolean = since.HasValue
-                If stillIn Then online += If(day = Date.Today, Date.UtcNow, day.AddDays(1).ToUniversalTime()) - since.Value
-                Dim span As TimeSpan = If(stillIn OrElse Not lastOut.HasValue, online, lastOut.Value - firstIn.Value)
+                Dim until As Date = If(day = Date.Today, Date.UtcNow, day.AddDays(1).ToUniversalTime())
+                If stillIn Then online += until - since.Value
+                ' The break is the gaps between the spans, up to now while still signed in.
+                Dim span As TimeSpan = If(stillIn, until - firstIn.Value, If(lastOut.HasValue, lastOut.Value - firstIn.Value, online))
                 rows.Add(JObject.FromObject(New With {
                     .DT = day.ToUniversalTime().ToString(DATE_FORMAT), .UN = u.DisplayName,
                     .LT = firstIn.Value.ToString(DATE_FORMAT), .OT = If(stillIn OrElse Not lastOut.HasValue, "", lastOut.Value.ToString(DATE_FORMAT)),
@@ -273,7 +275,7 @@ Public Class PluginRequests
                         wf("last_updated_by") = session.User.UserID
                         SaveWorkflows(server, data)
                         Reply(session, msg, New JObject(New JProperty("workflow_id", id)).ToString(Formatting.None), "True")
-                        NotifyOtherSessions(server, session)
+                        NotifyOtherSessions(server, session, msg)
                     Case "WORKFLOW"
                         Dim req = JObject.Parse(msg.Body)
                         Dim since As Date = Utc(CStr(req("sync_date")))
@@ -299,7 +301,7 @@ Public Class PluginRequests
                             SaveWorkflows(server, data)
                         End If
                         Reply(session, msg, New JObject(New JProperty("success", "True"), New JProperty("workflow_id", id)).ToString(Formatting.None), "True")
-                        NotifyOtherSessions(server, session)
+                        NotifyOtherSessions(server, session, msg)
                     Case "ACTIVEWORKFLOW"
                         Dim req = JObject.Parse(msg.Body)
                         Dim wf = all.FirstOrDefault(Function(w) CLng(w("workflow_id")) = CLng(req("workflow_id")))
@@ -309,6 +311,7 @@ Public Class PluginRequests
                             SaveWorkflows(server, data)
                         End If
                         Reply(session, msg, "{}", "True")
+                        NotifyOtherSessions(server, session, msg)
                     Case "ALLWORKFLOWS"
                         Dim req = JObject.Parse(msg.Body)
                         Dim search As String = If(CStr(req("SValue")), "")
@@ -329,12 +332,13 @@ Public Class PluginRequests
         End Try
     End Sub
 
-    ''' <summary>The user's other clients sync their workflows (cmd 116).</summary>
-    Private Shared Sub NotifyOtherSessions(server As ChatServer, session As ClientSession)
+    ''' <summary>The user's other clients sync their workflows (cmd 116, with the plug-in id the client routes it by).</summary>
+    Private Shared Sub NotifyOtherSessions(server As ChatServer, session As ClientSession, request As Message)
         For Each s In server.SessionsOf(session.User.UserID).Where(Function(x) x IsNot session)
             Dim m As New Message With {.To = New Jid(s.FullJid), .Type = CType(4, MessageType)}
             m.SetAttribute("mt", 5)
             m.SetAttribute("cmd", 116)
+            m.SetAttribute("pluginid", request.GetAttribute("pluginid"))
             s.Send(m)
         Next
     End Sub

@@ -191,7 +191,15 @@ Public Class WebApi
                 Next
                 Return "1"
             Case "clientsettings"
-                ' the settings are read from the database at each sign-in
+                ' the settings are read from the database at each sign-in; the signed-in clients of the company get the same fields again
+                Dim companyID As Long
+                Long.TryParse(arg1, companyID)
+                For Each s In _server.Sessions().Where(Function(x) x.User IsNot Nothing AndAlso x.User.CompanyID = companyID)
+                    Dim m As New Message With {.Type = MessageType.headline, .To = New Jid(s.FullJid), .From = New Jid(_server.Domain), .Body = String.Join(ControlChars.NullChar, s.SignInDetails())}
+                    m.SetAttribute("mt", "5")
+                    m.SetAttribute("cmd", CInt(OM.Common.Commands.CAD.ClientSettings))
+                    s.Send(m)
+                Next
                 Return "1"
         End Select
         Throw New ArgumentException("Unknown request type " & type)

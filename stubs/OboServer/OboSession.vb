@@ -150,14 +150,16 @@ Public Class OboSession
             text &= " The attached file is " & parts(0) & "."
             extra("x") = New JArray(New JObject(New JProperty("s", "file"), New JProperty("f", parts(0)), New JProperty("o", If(parts.Length > 1, parts(1), "")), New JProperty("t", parts(0))))
         End If
+        ' The answer is a message of its own (its own id, as the client's stop request names it).
+        Dim answerId = Guid.NewGuid().ToString("N")
         For Each w In text.Split(" "c)
-            If IsStopped(id) Then Exit For
-            Send(3, Payload(w & " "), id, "", True, False)
+            If IsStopped(answerId) OrElse IsStopped(id) Then Exit For
+            Send(3, Payload(w & " "), answerId, "", True, False)
             Thread.Sleep(80)
         Next
-        Send(3, Payload("", extra), id, "", True, True)
+        Send(3, Payload("", extra), answerId, "", True, True)
         SyncLock Program.ChatLog
-            Program.ChatLog.Add(New LogEntry With {.Id = id & "a", .Text = text, .Date = DateTime.Now})
+            Program.ChatLog.Add(New LogEntry With {.Id = answerId, .Text = text, .Date = DateTime.Now})
         End SyncLock
     End Sub
 

@@ -57,9 +57,11 @@ Public Class OboBotTests
             link.Socket.Authenticated = True
 
             link.Send(OboCAD.SEARCHMSG, "where is the budget sheet", "q1")
-            Dim last = link.WaitFor(Function(r) r.type = "3" AndAlso r.id = "q1" AndAlso r.d)
+            ' the answer streams under an id of its own, so it doesn't take the question's place in the log
+            Dim last = link.WaitFor(Function(r) r.type = "3" AndAlso r.d)
             Assert.NotNull(last)
             Assert.True(last.s)
+            Assert.NotEqual("q1", last.id)
 
             link.Send(OboCAD.SEARCHMSG, "budget numbers please", "q2")
             Dim matches = link.WaitFor(Function(r) r.type = CStr(OboCAD.CHATLOG))

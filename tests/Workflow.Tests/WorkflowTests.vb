@@ -91,6 +91,26 @@ Public Class WorkflowTests
         Assert.Equal("2024-03-05 10:00:00", CStr(JObject.Parse(Sent()(0).Body)("sync_date")))
     End Sub
 
+    ''' <summary>Another client of the user switched a workflow off: the server's cmd 116 starts a sync that updates the row here.</summary>
+    <Fact>
+    Public Sub ChangeOnAnotherClientArrivesThroughTheServersNudge()
+        _module.OnReceived(Reply("WORKFLOW", SYNC_REPLY))
+        Dim nudge As New Message()
+        nudge.SetAttribute("cmd", 116)
+        nudge.SetAttribute("pluginid", PLUGIN_ID)
+        _module.OnReceived(nudge)
+        Dim until As Date = Now.AddSeconds(10)
+        While Sent().Count < 2 AndAlso Now < until
+            Threading.Thread.Sleep(50)
+        End While
+        Assert.Equal({"WORKFLOW", "DELETEDWORKFLOW"}, Sent().Select(Function(m) m.GetAttribute("wftype")).ToArray())
+
+        _module.OnReceived(Reply("WORKFLOW", SYNC_REPLY.Replace("""is_active"":true", """is_active"":false").Replace("2024-03-05 10:00:00", "2024-03-06 10:00:00")))
+        Dim db = OpenDb()
+        Assert.False(New OTWorkflow().GetWorkflow(db, 5).IsActive)
+        db.Close()
+    End Sub
+
     <Fact>
     Public Sub ReplyForAnotherPluginIsIgnored()
         _module.OnReceived(Reply("WORKFLOW", SYNC_REPLY, "other-plugin"))

@@ -15,6 +15,11 @@ Namespace My.Resources
             Return prop.GetValue(Nothing, Nothing)
         End Function
 
+        ' GetResourceImage calls this form; the base one would look for a resource set there is none of.
+        Public Overrides Function GetObject(name As String) As Object
+            Return GetObject(name, Nothing)
+        End Function
+
     End Class
 
 End Namespace

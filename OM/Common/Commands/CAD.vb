@@ -18,6 +18,8 @@ Namespace Common.Commands
         RB_DESKTOP_SHARE_SUBSCRIPTION = 179
         ''' <summary>The server's web plug-ins (Output Wall...) of the user and the Wall's token (ServerPluginServices).</summary>
         ServerPlugins = 180
+        ''' <summary>The company's client settings, saved in ServerManager: the sign-in fields again, NUL-separated.</summary>
+        ClientSettings = 198
     End Enum
 
 End Namespace

@@ -313,6 +313,11 @@ Namespace OMLSDB.DAL
             _db.Execute("UPDATE API SET CompanyID=@p0 WHERE CompanyID<>@p0 OR CompanyID IS NULL", companyID)
         End Sub
 
+        ''' <summary>The enabled server plug-ins (the server runs for one company), in the order they were enabled.</summary>
+        Public Function GetPlugins() As Plugins()
+            Return _db.Query(Of Plugins)("SELECT * FROM Plugins ORDER BY PluginID").ToArray()
+        End Function
+
         Public Sub AddPlugin(plugin As Plugins)
             _db.Insert("Plugins", plugin, "PluginID")
         End Sub

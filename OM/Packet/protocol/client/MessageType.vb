@@ -1,8 +1,9 @@
 Namespace Packet.protocol.client
 
-    ''' <summary>The type attribute of a message. normal goes without the attribute; CType(4, MessageType) is plugin.</summary>
+    ''' <summary>The type attribute of a message. normal goes without the attribute; CType(4, MessageType) is normal (= plugin).</summary>
     Public Enum MessageType
-        normal = -1
+        ' The code sends plain requests and call signals as type 4 and reads them with the untyped ones.
+        normal = 4
         [error] = 0
         chat = 1
         groupchat = 2
@@ -15,8 +16,9 @@ Namespace Packet.protocol.client
         Offline
         Request
         IQ
-        message
-        chats
+        ' The client names one-to-one and group messages both ways (Message/chat, GroupMessage/groupchat).
+        message = chat
+        chats = 13
         cHeadline
         privateMsg
         cIQStanza
@@ -41,13 +43,11 @@ Namespace Packet.protocol.client
         survey
         superadmin
         secret
-        groupvoicechat
         get_cetnralmessage
         chatRoom
         broadcast
         announcement
         announce
-        Voice
         USER_CHAT
         Status_History
         Status_Changed
@@ -61,8 +61,11 @@ Namespace Packet.protocol.client
         NetPing
         MultiChat
         MetaMessage
-        GroupMessage
-        Fetch_Chat_Log
+        GroupMessage = groupchat
+        Fetch_Chat_Log = 57
+        ' The one-to-one voice and video handlers read untyped call signals (accepts, cancels) by these names.
+        groupvoicechat = normal
+        Voice = normal
     End Enum
 
 End Namespace

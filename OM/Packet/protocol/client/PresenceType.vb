@@ -6,10 +6,11 @@ Namespace Packet.protocol.client
         unavailable = 0
         none
         PersonalMessage
-        Presence
         subscribe
         subscribed
         [error]
+        ''' <summary>The own presence sent with a new personal message: an ordinary available presence on the wire.</summary>
+        Presence = available
     End Enum
 
 End Namespace

@@ -1,0 +1,185 @@
+Imports System.IO
+Imports System.Threading
+Imports OM.ChatCommands
+Imports OM.Client
+Imports OM.Common
+Imports OM.OMDB
+Imports OM.OMLSDB.DAL
+Imports OM.OMLSDB.DTO
+Imports OM.Packet
+Imports OM.Packet.protocol
+Imports OM.Packet.protocol.client
+Imports Xunit
+
+''' <summary>
+''' The chat jobs between two users signed in on the chat server stand-in, ann being the program's
+''' own user: what the chat code sends and logs when a message, an edit, a reaction... comes or goes.
+''' </summary>
+Public Class ChatJobTests
+    Implements IDisposable
+
+    Private ReadOnly _dir As String = Path.Combine(Path.GetTempPath(), "pr-job-" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly _repo As LSRepository
+    Private ReadOnly _server As ChatServer.ChatServer
+    Private ReadOnly _ann As XMPPClient
+    Private ReadOnly _bob As XMPPClient
+    Private ReadOnly _atBob As New List(Of Element)
+
+    Public Sub New()
+        _repo = New LSRepository("D", Path.Combine(_dir, "OMLS.db3"))
+        Dim companyID = _repo.AddCompany(New Company With {.CompanyName = "Test"})
+        Dim groupID = _repo.AddGroup(New OM.OMLSDB.DTO.Group With {.CompanyID = companyID, .GroupName = "Sales"})
+        For Each name In {"ann", "bob"}
+            _repo.AddUser(New OM.OMLSDB.DTO.User With {.CompanyID = companyID, .DisplayName = name.ToUpper(), .LoginName = name, .Password = _repo.SaltMd5AddSecret(name & "pw"),
+                                                  .GroupId = groupID, .Role = "U", .Active = True, .CreatedDate = Now, .LastLoggedIN = Now})
+        Next
+        _server = New ChatServer.ChatServer(_repo, _dir, "test.local")
+        _server.Start(0)
+        _ann = New XMPPClient With {.ServerIP = "127.0.0.1", .ServerIPs = "127.0.0.1:" & _server.Port, .ServerPort = _server.Port, .Username = "ann", .Password = "annpw"}
+        _bob = New XMPPClient With {.ServerIP = "127.0.0.1", .ServerIPs = "127.0.0.1:" & _server.Port, .ServerPort = _server.Port, .Username = "bob", .Password = "bobpw"}
+        AddHandler _bob.OnMessage, Sub(s, m) Add(m)
+        AddHandler _bob.OnPresence, Sub(s, p) Add(p)
+        _ann.Connect()
+        _bob.Connect()
+        Assert.True(WaitFor(Function() _ann.Authenticated AndAlso _bob.Authenticated))
+        Modcommon.OMLOGDB = New OMLogRepository(Path.Combine(_dir, "OMLog.db3"))
+        Modcommon.CHATLOG_SAVE = True
+        Modcommon.ICHAT_TABS = New PrivoRio.BrowserChatTabs()
+        ExClient.Init(_ann)
+    End Sub
+
+    Private Sub Add(el As Element)
+        SyncLock _atBob
+            _atBob.Add(el)
+        End SyncLock
+    End Sub
+
+    Private Function AtBob(Of T As Element)(cond As Func(Of T, Boolean)) As T
+        Dim found As T = Nothing
+        WaitFor(Function()
+                    SyncLock _atBob
+                        found = _atBob.OfType(Of T)().FirstOrDefault(cond)
+                    End SyncLock
+                    Return found IsNot Nothing
+                End Function)
+        Return found
+    End Function
+
+    Private Shared Function WaitFor(cond As Func(Of Boolean)) As Boolean
+        Dim until = Now.AddSeconds(20)
+        While Now < until
+            If cond() Then Return True
+            Thread.Sleep(50)
+        End While
+        Return cond()
+    End Function
+
+    Private ReadOnly Property BobJid As Jid
+        Get
+            Return New Jid(_bob.UserId & "@test.local")
+        End Get
+    End Property
+
+    Private Function FromBob(id As String, body As String) As Message
+        Return New Message With {.Type = MessageType.chat, .From = New Jid(_bob.UserId & "@test.local/pc"), .To = New Jid(_ann.UserId & "@test.local"), .Body = body, .Id = id}
+    End Function
+
+    <Fact>
+    Public Sub AReceivedMessageIsReportedDeliveredToItsSender()
+        PrivoRio.ChatMaster.ReceiveMessage(FromBob("m1", "hello ann"))
+
+        Dim report = AtBob(Of Message)(Function(m) m.XEvent IsNot Nothing AndAlso m.XEvent.Delivered)
+        Assert.NotNull(report)
+        Assert.Equal("m1", report.XEvent.Id)
+    End Sub
+
+    <Fact>
+    Public Sub AReceivedEditReplacesTheLoggedText()
+        PrivoRio.ChatMaster.ReceiveMessage(FromBob("m1", "see you at 5"))
+        Dim edit = FromBob("m2", "see you at 6")
+        edit.XReplace = New OM.Packet.protocol.advanced.MessageReplace With {.Id = "m1"}
+
+        PrivoRio.ChatMaster.ReceiveMessage(edit)
+
+        Dim row = Modcommon.OMLOGDB.GetLogMessage(Modcommon.OMLOGDB.CTableName(Now), _bob.UserId, "m1")
+        Assert.Equal("see you at 6", row.Message)
+        Assert.True(row.IsEdit.GetValueOrDefault)
+    End Sub
+
+    <Fact>
+    Public Sub AReceivedDeletionEmptiesTheLoggedText()
+        PrivoRio.ChatMaster.ReceiveMessage(FromBob("m1", "wrong chat, sorry"))
+        Dim deletion = FromBob("m2", "")
+        deletion.XReplace = New OM.Packet.protocol.advanced.MessageReplace With {.Id = "m1"}
+
+        PrivoRio.ChatMaster.ReceiveMessage(deletion)
+
+        Dim row = Modcommon.OMLOGDB.GetLogMessage(Modcommon.OMLOGDB.CTableName(Now), _bob.UserId, "m1")
+        Assert.Equal("", row.Message)
+    End Sub
+
+    <Fact>
+    Public Sub AReadReportNamesTheMessagesSeen()
+        PrivoRio.MessageAcknowledgement.SendDisplayedReport(BobJid, "m1,m2", Modcommon.OMLOGDB.CTableName(Now))
+
+        Dim report = AtBob(Of Message)(Function(m) m.XEvent IsNot Nothing AndAlso m.XEvent.Displayed)
+        Assert.NotNull(report)
+        Assert.Equal("m1,m2", report.XEvent.Id)
+    End Sub
+
+    <Fact>
+    Public Sub AReactionGoesToTheOtherSideAsAChatEvent()
+        PrivoRio.ChatMaster.ReceiveMessage(FromBob("m1", "lunch?"))
+
+        PrivoRio.Actions.SendReactMessage(BobJid, "m1", "1F44D", Modcommon.OMLOGDB.CTableName(Now))
+
+        Dim react = AtBob(Of Message)(Function(m) m.XEvent IsNot Nothing AndAlso m.XEvent.Reacted)
+        Assert.NotNull(react)
+        Assert.Equal(MessageType.chat, react.Type)
+        Assert.Equal("m1", react.XEvent.Id)
+        Assert.Equal("1F44D", react.GetAttribute("rm"))
+    End Sub
+
+    <Fact>
+    Public Sub APollVoteGoesToThePollsSender()
+        PrivoRio.ChatMaster.ReceiveMessage(FromBob("p1", "Friday or Monday?"))
+
+        PrivoRio.Actions.SendVoteMessage(BobJid, "p1", "2", Modcommon.OMLOGDB.CTableName(Now))
+
+        Dim vote = AtBob(Of Message)(Function(m) m.XEvent IsNot Nothing AndAlso m.XEvent.Voted)
+        Assert.NotNull(vote)
+        Assert.Equal(MessageType.chat, vote.Type)
+        Assert.Equal("p1", vote.XEvent.Id)
+        Assert.Equal("2", vote.GetAttribute("vm"))
+    End Sub
+
+    <Fact>
+    Public Sub ThePersonalStatusCommandTypedInAChatReachesTheOthers()
+        PrivoRio.SystemCommands.Init()
+
+        Assert.True(CommandService.ProcessChatCommand(BobJid.Bare, "/p busy"))
+
+        Dim status = AtBob(Of Presence)(Function(p) p.Status = "busy")
+        Assert.NotNull(status)
+    End Sub
+
+    <Fact>
+    Public Sub AGroupMessageIsLoggedUnderItsGroup()
+        Dim msg As New Message With {.Type = MessageType.groupchat, .From = New Jid("team@conference.test.local/BOB"), .To = New Jid(_ann.UserId & "@test.local"), .Body = "stand-up now", .Id = "g1"}
+
+        PrivoRio.ChatMaster.ReceiveMessage(msg)
+
+        Dim row = Modcommon.OMLOGDB.GetLogMessage(Modcommon.OMLOGDB.CTableName(Now), 0, "g1", "team@conference.test.local")
+        Assert.NotNull(row)
+        Assert.Equal("R", row.Type)
+        Assert.True(row.IsGroupChat.GetValueOrDefault)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        _ann.Close()
+        _bob.Close()
+        _server.Stop()
+        _repo.Close()
+    End Sub
+
+End Class
