@@ -413,6 +413,8 @@ Public Class DailyReport
                 End If
             ElseIf dgvDailyReport.Rows.Count = 0 Then
                 ShowEmptyState()
+                ' The tiles of the range before are repainted as empty.
+                RefreshHeadStrip()
             End If
 
             ' An export click on a partial result requests every page with IsFullLoad set. The

@@ -411,6 +411,8 @@ Partial Friend NotInheritable Class Actions
             If ExClient.Client.IsRefreshRoster Then Exit Sub
 
             frmMain.UserProcess()
+            ' The sign-in sync: the messages sent and received elsewhere since the last one (RequestViewLog).
+            ToDoIntervalTask.Add("RequestViewLog", AddressOf RequestViewLog, 1)
 
             ' A "D" tag makes the own row get added once; the tag is then cleared.
             If frmMain.lblServer.Tag = "D" Then

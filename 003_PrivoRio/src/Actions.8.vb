@@ -391,7 +391,7 @@ Partial Friend NotInheritable Class Actions
                     ' Direction comes from comparing the sender ID with the signed-in user. For a
                     ' received message, unreadStatus is overwritten by the "unread" attribute
                     ' here, so "sunread" only survives on messages this client sent.
-                    If fromID.Equals(ExClient.Client.UserId) Then
+                    If fromID = ExClient.Client.UserId Then
                         sType = "S"
                         userID = toID
                         fromname = ExClient.Client.Displayname
@@ -416,7 +416,7 @@ Partial Friend NotInheritable Class Actions
                     If userID > 0 Then
                         Dim udetail As LUser = UserCollection.GetUser(userID)
                         If udetail IsNot Nothing Then
-                            If fromID.Equals(ExClient.Client.UserId) Then
+                            If fromID = ExClient.Client.UserId Then
                                 tousername = udetail.Name
                             Else
                                 fromname = udetail.Name

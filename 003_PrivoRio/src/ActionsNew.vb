@@ -189,7 +189,7 @@ Partial Friend NotInheritable Class Actions
                             roomname = iq.From.Bare
                             ' This client's own chatroom upload coming back (not a download) is
                             ' shown as a sent file.
-                            If Modcommon.UserID(iq.From.Resource).Equals(ExClient.Client.UserId) AndAlso Not iq.HasAttribute("downloadfile") Then
+                            If Modcommon.UserID(iq.From.Resource).Equals(CStr(ExClient.Client.UserId)) AndAlso Not iq.HasAttribute("downloadfile") Then
                                 AppendFileHtml(iq, iq.From.Bare, ExClient.Client.Displayname, True, True)
                                 Exit Sub
                             End If
@@ -207,8 +207,8 @@ Partial Friend NotInheritable Class Actions
                             ' A file from this user's own id to someone else is displayed in that
                             ' contact's chat as sent, unless silent. If To is also this user's id,
                             ' it is processed as a received file.
-                            If Modcommon.UserID(iq.From).Equals(ExClient.Client.UserId) Then
-                                If Not Modcommon.UserID(iq.To).Equals(ExClient.Client.UserId) AndAlso Not SilentMode Then
+                            If Modcommon.UserID(iq.From).Equals(CStr(ExClient.Client.UserId)) Then
+                                If Not Modcommon.UserID(iq.To).Equals(CStr(ExClient.Client.UserId)) AndAlso Not SilentMode Then
                                     AppendFileHtml(iq, iq.To.Bare, UserCollection.GetUser(Modcommon.UserID(iq.To)).Name, False, False)
                                     Exit Sub
                                 End If

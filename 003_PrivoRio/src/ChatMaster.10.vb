@@ -114,7 +114,7 @@ Partial Public Class ChatMaster
             ElseIf CType(msg, OM.Packet.protocol.Element).HasAttribute("se") Then 'Chat sealed status
                 ' "1" means sealed. The last argument tells whether this user sent the seal
                 ' change.
-                SetSeal(xArg, CType(msg, OM.Packet.protocol.Element).GetAttribute("se").Equals("1"), (UserID(msg.From).Equals(ExClient.Client().UserId)))
+                SetSeal(xArg, CType(msg, OM.Packet.protocol.Element).GetAttribute("se").Equals("1"), (UserID(msg.From).Equals(CStr(ExClient.Client().UserId))))
             ElseIf CType(msg, OM.Packet.protocol.Element).SelectSingleElement(GetType(OM.Packet.protocol.x.Event)) IsNot Nothing Then
                 Dim xEven As OM.Packet.protocol.x.Event = CType(CType(msg, OM.Packet.protocol.Element).SelectSingleElement(GetType(OM.Packet.protocol.x.Event)), OM.Packet.protocol.x.Event)
                 Dim messageTable As String = CType(msg, OM.Packet.protocol.Element).GetAttribute("mtable")

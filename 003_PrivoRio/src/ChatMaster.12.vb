@@ -490,7 +490,11 @@ Partial Public Class ChatMaster
                     Exit Sub
                 End If
                 Dim u As LUser = UserCollection.GetUser(CInt(details.UserId))
-                If u IsNot Nothing Then ICHAT_TABS.OpenChatWindow(u, msg)
+                If u IsNot Nothing Then
+                    ' Unread until the user looks at the chat (CheckNewMessageExists reports it then).
+                    UnreadMessageCollection.Add(details.Key, msg.Id, Now, msg.HasAttribute("otr"))
+                    ICHAT_TABS.OpenChatWindow(u, msg)
+                End If
                 Exit Sub
             End If
             cForm.ProcessMessage(msg, details.Key, Nothing)

@@ -164,7 +164,7 @@ Partial Public Class ChatMaster
                         Dim ctl As Boolean = allowControl
                         Dim who As String = sendername
                         ' On a nonzero return code the session is stopped with reason "error" and
-                        ' the code is shown, for example "(code=3)".
+                        ' the code is shown, for example "(code=3)"; a started share shows its popup.
                         RunRDProInBackground("host.start (view request)",
                             New Action(Sub()
                                             Dim rc As Integer = StartRDProHost(xArg, allowControl:=ctl, peerLoginName:=who)
@@ -175,10 +175,7 @@ Partial Public Class ChatMaster
                                                                ChangeLanguageForText("The browser side cannot download the p2p code from the Internet - for example no-Internet networks or a blocked port."))
                                             End If
                                         End Sub),
-                            Sub()
-                                StopRDProSession(xArg, True, "error")
-                                ShowRDProError(ChangeLanguageForText("RDPro remote browser start failed."))
-                            End Sub, Nothing)
+                            PresentRDProView(xArg), Nothing)
                     End If
                 End If
                 Return

@@ -424,7 +424,7 @@ Partial Public Class ChatMaster
             Else 'Used from OTRstarter packet
                 Dim xArg = ICHAT_TABS.GetExtendsArg(fJid.Bare)
                 ' The user counts as starter only when the packet's user ID is this client's own.
-                ToggleSeal(xArg, UserID(fJid).Equals(ExClient.Client.UserId))
+                ToggleSeal(xArg, UserID(fJid).Equals(CStr(ExClient.Client.UserId)))
             End If
         Catch ex As Exception
             OM.Common.Func.LogData(ex)

@@ -184,7 +184,7 @@ Partial Public Class ChatMaster
 
                 Else
                     If xArg.DefaultMessage.Type = MessageType.seal Then
-                        SetSeal(xArg, True, UserID(xArg.DefaultMessage.From).Equals(ExClient.Client.UserId))
+                        SetSeal(xArg, True, UserID(xArg.DefaultMessage.From).Equals(CStr(ExClient.Client.UserId)))
                     End If
 
                     IncomingMessage(xArg, xArg.DefaultMessage, False, False)

@@ -137,7 +137,8 @@ Partial Public Class ChatMaster
                     End If
                 End If
 
-                webChat.Document.InvokeScript("closechattabheader",
+                ' Without a page engine (Mono) there is no document: the tab closes all the same.
+                webChat.Document?.InvokeScript("closechattabheader",
                                               New String() {xArg.Key, CBit(IS_SINGLE_WINDOW_VIEW)})
             End If
 
@@ -203,13 +204,13 @@ Partial Public Class ChatMaster
                         ' The next tab comes from the caller first, then the browser's tab order,
                         ' then the collection.
                         If String.IsNullOrEmpty(nextKey) Then
-                            nextKey = webChat.Document.InvokeScript("getnexttab", New String() {cKey})
+                            nextKey = webChat.Document?.InvokeScript("getnexttab", New String() {cKey})
 
                             If String.IsNullOrEmpty(nextKey) Then
                                 nextKey = BrowserChatCollection.GetNextChat().Key
                             End If
                         End If
-                        webChat.Document.InvokeScript("selectchattab", New String() {nextKey})
+                        webChat.Document?.InvokeScript("selectchattab", New String() {nextKey})
 
                         Dim objChat As ExtendsChatArgs = BrowserChatCollection.GetExtendsChatArg(nextKey)
                         If objChat IsNot Nothing Then

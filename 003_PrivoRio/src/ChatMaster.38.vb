@@ -506,6 +506,8 @@ Partial Public Class ChatMaster
                                    Dim target As IRemoteForm = chat
                                    If vc.Caller Then target = Nothing
                                    vc.PopupShell = Modcommon.ShellVideoChat(key, target, vc.PeerName, frozen, AddressOf OnP2PVideoPopupMute)
+                                   ' The popup's end button hangs up this P2P call.
+                                   vc.PopupShell.PrepareP2PVideo(vc.PeerName, Sub() DropP2PVideo(key), Nothing)
                                    chat.MuteOrResumeStream(key, vc)
                                End Sub)
         Catch ex As Exception

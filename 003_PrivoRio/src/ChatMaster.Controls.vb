@@ -924,7 +924,13 @@ Partial Public Class ChatMaster
         Try
             Dim selectDt As SelectMessageArg = GetSelectMessageDetails(False)
             If selectDt Is Nothing OrElse Not selectDt.IsValid Then Exit Sub
-            Actions.SendPinMessage(Me, GetExtendsArg(), selectDt.OrgMessageID, selectDt.MessageDate, sender Is mnuUnpinMessage)
+            Dim xArg As ExtendsChatArgs = GetExtendsArg()
+            ' A room's pin goes through the room; a one-to-one pin is stored, shown and sent here.
+            If xArg IsNot Nothing AndAlso Not xArg.IsChatRoom Then
+                Actions.SetPinMessage(xArg, selectDt.OrgMessageID, selectDt.MessageDate, sender Is mnuUnpinMessage)
+            Else
+                Actions.SendPinMessage(Me, xArg, selectDt.OrgMessageID, selectDt.MessageDate, sender Is mnuUnpinMessage)
+            End If
         Catch ex As Exception
             LogData(ex)
         End Try

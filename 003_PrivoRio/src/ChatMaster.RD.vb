@@ -254,19 +254,11 @@ Partial Public Class ChatMaster
         End Try
     End Sub
 
-    ''' <summary>Tells the viewing peer whether the host's mouse pointer is shown to it ("1") or not ("0").</summary>
+    ''' <summary>The share popup's control box: the running share lets the viewer's mouse and keyboard act ("1") or not ("0").</summary>
     Private Sub ShareRDProCursorToCurrentSession(chatKey As String, allow As String)
         Try
-            Dim xArg As ExtendsChatArgs = ICHAT_TABS.GetExtendsArg(chatKey)
-            If xArg Is Nothing OrElse xArg.SendKey Is Nothing Then Return
-            Dim m As New OM.Packet.protocol.client.Message()
-            m.Type = OM.Packet.protocol.client.MessageType.chat
-            m.To = xArg.SendKey
-            m.SetAttribute("mt", 2)
-            m.SetAttribute("cmd", 154)
-            m.SetAttribute("cur", allow)
-            ExClient.Client().Send(m)
-            LogData("RDPro: cursor sharing " & allow & " sent for " & chatKey)
+            Dim applied As Boolean = BELREDOR.RDPro.RdProSessions.SetHostAllowControl(chatKey, allow = "1")
+            LogData("RDPro: allow control " & allow & " for " & chatKey & " applied=" & applied)
         Catch ex As Exception
             LogData("ShareRDProCursorToCurrentSession", ex)
         End Try

@@ -143,11 +143,11 @@ Partial Public Class ChatMaster : Inherits OM.Plugin.Details
     ''' ReadOnly fixes only the reference, which can be assigned just in a declaration or
     ''' constructor; state is reset by clearing the collection, never by replacing it.
     ''' </summary>
-    Private ReadOnly _rdProPendingViewOffers As Dictionary(Of String, RdProPendingViewOffer)
-    Private ReadOnly _rdProPendingGroupViewOffers As Dictionary(Of String, RdProGroupOffer)
-    Private ReadOnly _rdProHostTag As Dictionary(Of String, String)
-    Private ReadOnly _rdProViewerTag As Dictionary(Of String, String)
-    Private ReadOnly _rdProViewerAccepted As Dictionary(Of String, Date)
+    Private ReadOnly _rdProPendingViewOffers As New Dictionary(Of String, RdProPendingViewOffer)()
+    Private ReadOnly _rdProPendingGroupViewOffers As New Dictionary(Of String, RdProGroupOffer)()
+    Private ReadOnly _rdProHostTag As New Dictionary(Of String, String)()
+    Private ReadOnly _rdProViewerTag As New Dictionary(Of String, String)()
+    Private ReadOnly _rdProViewerAccepted As New Dictionary(Of String, Date)()
     ''' <summary>
     ''' 60000 ms is 60 seconds, 15 seconds longer than RDPRO_FALLBACK_WAIT_MS.
     ''' </summary>
@@ -163,13 +163,13 @@ Partial Public Class ChatMaster : Inherits OM.Plugin.Details
     Private Shared _rdProPopupY As Integer
     Private Shared _rdProPopupCallArg As ExtendsChatArgs
     Private _rdProGroupHadViewer As Boolean
-    Private ReadOnly _rdProGroupHostOffers As Dictionary(Of String, RdProGroupOffer)
-    Private ReadOnly _rdProGroupLastOfferHost As Dictionary(Of String, String)
-    Private ReadOnly _rdProGroupViewHost As Dictionary(Of String, String)
-    Private ReadOnly _rdProGroupRejoinHost As Dictionary(Of String, String)
-    Private ReadOnly _rdProGroupRequestHost As Dictionary(Of String, String)
-    Private ReadOnly _rdProGroupJoining As HashSet(Of String)
-    Private ReadOnly _rdProGroupMembers As Dictionary(Of String, RdProGroupMember)
+    Private ReadOnly _rdProGroupHostOffers As New Dictionary(Of String, RdProGroupOffer)()
+    Private ReadOnly _rdProGroupLastOfferHost As New Dictionary(Of String, String)()
+    Private ReadOnly _rdProGroupViewHost As New Dictionary(Of String, String)()
+    Private ReadOnly _rdProGroupRejoinHost As New Dictionary(Of String, String)()
+    Private ReadOnly _rdProGroupRequestHost As New Dictionary(Of String, String)()
+    Private ReadOnly _rdProGroupJoining As New HashSet(Of String)()
+    Private ReadOnly _rdProGroupMembers As New Dictionary(Of String, RdProGroupMember)()
     Private _rdProGroupHostRoom As String
     Private _rdProGroupHostControl As Boolean
     Private _rdProGroupHostName As String
@@ -179,8 +179,8 @@ Partial Public Class ChatMaster : Inherits OM.Plugin.Details
     ''' Keyed by string, each value is a 64-bit Long, wide enough to hold a window handle on both
     ''' 32-bit and 64-bit processes.
     ''' </summary>
-    Private ReadOnly _rdProGroupShareHwnd As Dictionary(Of String, Long)
-    Private ReadOnly _rdProGroupTTFallbackSent As HashSet(Of String)
+    Private ReadOnly _rdProGroupShareHwnd As New Dictionary(Of String, Long)()
+    Private ReadOnly _rdProGroupTTFallbackSent As New HashSet(Of String)()
     Private Const TipDirectP2P As String = "P2P Connected"
     Private Const TipVoipServer As String = "TeamTalk Connected"
     ''' <summary>

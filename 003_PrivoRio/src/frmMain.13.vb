@@ -119,6 +119,8 @@ Partial Public Class frmMain
             PREVIOUS_GROUP_CHAT_MESSAGE = b(SuccessMessageDetail.PreviousGroupChatMessage)
             SERVER_LESS_COMMUNICATION = b(SuccessMessageDetail.ServerLessCommunication)
             ENABLED_ACKNOWLEDGEMENT_MESSAGE = b(SuccessMessageDetail.AcknowledgementMessage)
+            ' The server's version decides which of its protocols the client speaks (Is_Above_*).
+            Modcommon.SERVER_VERSION = Modcommon.ToVersion(f(SuccessMessageDetail.ServerVersion))
         Catch ex As Exception
             LogData("ApplyClientSettings", ex)
         End Try

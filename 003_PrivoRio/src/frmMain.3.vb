@@ -145,6 +145,8 @@ Partial Public Class frmMain
             InitTheme()
             Icon = My.Resources.om_icon32
             NotifyIcon1.Text = PRODUCT_NAME
+            ' The tray icon (its menu holds Exit) has no icon of its own until one is set.
+            RemoveSystemTrayIcon()
             Text = PRODUCT_NAME
             KeyPreview = True
             ' SetDBPathToPlugins reads this flag to decide between a full BindPlugins and only

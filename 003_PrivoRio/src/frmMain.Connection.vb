@@ -187,6 +187,10 @@ Partial Public Class frmMain
             Actions.LoadDefaultMainOptions()
             OpenChatForsmileyLoading()
             SetDBPathToPlugins()
+            ' The plug-ins' later start-up work (their syncs; then the preferences sync) runs on the UI thread once the sign-in has settled.
+            ToDoIntervalTask.Add("DELAYEXECUTE", Sub() BeginInvoke(New MethodInvoker(AddressOf PluginsDelayExecute)), 5)
+            ToDoIntervalTask.Add("MOREDELAYEXECUTE", Sub() BeginInvoke(New MethodInvoker(AddressOf PluginsMoreDelayExecute)), 10)
+            ToDoIntervalTask.Add("LONGDELAYEXECUTE", Sub() BeginInvoke(New MethodInvoker(AddressOf PluginsLongDelayExecute)), 60)
             APPLICATION_FIRST_LOAD = False
             LoadForms(FrmType.User, True, False)
             CURRENTMAIN_FORM = frmUsers
@@ -222,6 +226,7 @@ Partial Public Class frmMain
             _xClient.Displayname = String.Empty
             ShowRetryIcon(False)
             lblUsername.Text = String.Empty
+            lblPersonalmsg.Text = ChangeLanguageForText(Constants.PERSONAL_MESSAGE)
             ' The next sign-in's roster fills the list again.
             frmUsers.ClearUsers()
             ResetToDefault()
@@ -317,6 +322,7 @@ Partial Public Class frmMain
             stcCenter.Panel2Collapsed = True
             If txtSearch.Visible Then HideSearch(False, True, False, False)
             MinimumSize = GetMinSizeForCollapsed()
+            Size = GetMinSizeForCollapsed()
         Catch ex As Exception
             LogData("ResetToDefault", ex)
         End Try
@@ -429,6 +435,54 @@ Partial Public Class frmMain
             Application.Exit()
         Catch ex As Exception
             LogData("mnuExit_Click", ex)
+        End Try
+    End Sub
+
+    Private Sub mnuSettingsT_Click(sender As Object, e As EventArgs) Handles mnuSettingsT.Click
+        ShowSettingsPlugin(sender, e)
+    End Sub
+
+    Private Sub mnuViewLog_Click(sender As Object, e As EventArgs) Handles mnuViewLog.Click
+        Actions.OpenViewLogForm()
+    End Sub
+
+    ''' <summary>The folder the files received from others are written to (OM.File.FileTransfer).</summary>
+    Private Sub mnuReceivedFiles_Click(sender As Object, e As EventArgs) Handles mnuReceivedFiles.Click
+        Try
+            Dim folder = IO.Path.Combine(FILE_PATH, "Received Files")
+            CreateDir(folder)
+            Process.Start(folder)
+        Catch ex As Exception
+            LogData("mnuReceivedFiles_Click", ex)
+        End Try
+    End Sub
+
+    ''' <summary>Kept with the main options (DefaultMainOptions.HideWhenMinimized); Me.Resize reads it.</summary>
+    Private Sub mnuHideWhenMinimized_Click(sender As Object, e As EventArgs) Handles mnuHideWhenMinimized.Click
+        Try
+            HIDE_WHENMINIMIZED = Not HIDE_WHENMINIMIZED
+            mnuHideWhenMinimized.Checked = HIDE_WHENMINIMIZED
+            OMDB.SaveSettingstoDB("HideWhenMinimized", CStr(HIDE_WHENMINIMIZED))
+        Catch ex As Exception
+            LogData("mnuHideWhenMinimized_Click", ex)
+        End Try
+    End Sub
+
+    Private Sub mnuLoadAtWindowsStartup_Click(sender As Object, e As EventArgs) Handles mnuLoadAtWindowsStartup.Click
+        Try
+            mnuLoadAtWindowsStartup.Checked = Not mnuLoadAtWindowsStartup.Checked
+            Actions.SetWindowsStartupSettings(mnuLoadAtWindowsStartup.Checked)
+        Catch ex As Exception
+            LogData("mnuLoadAtWindowsStartup_Click", ex)
+        End Try
+    End Sub
+
+    ''' <summary>Minimized with "Hide When Minimized" on, the window leaves the task bar for the tray.</summary>
+    Private Sub frmMain_Resize(sender As Object, e As EventArgs) Handles Me.Resize
+        Try
+            If WindowState = FormWindowState.Minimized AndAlso HIDE_WHENMINIMIZED Then Hide()
+        Catch ex As Exception
+            LogData("frmMain_Resize", ex)
         End Try
     End Sub
 

@@ -65,6 +65,15 @@ Partial Public Class frmMain
         HideSearch(True, True, False, False)
     End Sub
 
+    Private Sub lblCloseSearch_MouseHover(sender As Object, e As EventArgs) Handles lblCloseSearch.MouseHover
+        lblCloseSearch.Image = My.Resources.closegc1
+    End Sub
+
+    ''' <summary>Back to the theme's image (SetTemplateColor).</summary>
+    Private Sub lblCloseSearch_MouseLeave(sender As Object, e As EventArgs) Handles lblCloseSearch.MouseLeave
+        lblCloseSearch.Image = If(Template.IS_DARK_THEME, My.Resources.closegc2, My.Resources.closegc)
+    End Sub
+
     Private Sub txtSearch_GotFocus(sender As Object, e As EventArgs) Handles txtSearch.GotFocus
         _isLostSearchBoxFocus = False
     End Sub
@@ -98,13 +107,24 @@ Partial Public Class frmMain
     End Sub
 
     ''' <summary>
-    ''' Typing in the box. Known gap: filtering the contact list by name while typing is not
-    ''' written (no list filter exists in frmUsers yet); Enter searches the log for the text.
-    ''' An empty box shows the whole list again.
+    ''' Typing in the box: the contacts whose names start with the text are listed in the filter
+    ''' grid over the contact list (Enter searches the log for the text). An empty box shows the
+    ''' whole list again.
     ''' </summary>
     Private Sub txtSearch_TextChanged(sender As Object, e As EventArgs) Handles txtSearch.TextChanged
         Try
-            If String.IsNullOrEmpty(txtSearch.Text) AndAlso IsUserForm() Then frmUsers.HideFilterUsers()
+            If Not IsUserForm() Then Exit Sub
+            Dim text = txtSearch.Text.Trim().ToLower()
+            If String.IsNullOrEmpty(text) Then
+                frmUsers.HideFilterUsers()
+                Exit Sub
+            End If
+            frmUsers.dgvFilterUsers.Rows.Clear()
+            For Each u In UserCollection.GetUsers().OfType(Of LUser)().Where(Function(x) x.Name IsNot Nothing AndAlso x.Name.ToLower().StartsWith(text)).OrderBy(Function(x) x.Name)
+                frmUsers.AddFilterUsersToGrid(u)
+            Next
+            frmUsers.dgvUsers.Visible = False
+            frmUsers.dgvFilterUsers.Visible = True
         Catch ex As Exception
             LogData("txtSearch_TextChanged", ex)
         End Try
@@ -144,6 +164,16 @@ Partial Public Class frmMain
             lblPersonalmsg.Text = If(String.IsNullOrEmpty(msg), ChangeLanguageForText(Constants.PERSONAL_MESSAGE), msg)
         Catch ex As Exception
             LogData("txtPersonalmsg_LostFocus", ex)
+        End Try
+    End Sub
+
+    ''' <summary>The arrow beside the personal message drops down the saved personal messages ("Custom..." opens the settings).</summary>
+    Private Sub lblPMArrow_Click(sender As Object, e As EventArgs) Handles lblPMArrow.Click
+        Try
+            frmUsers.LoadCustomStatus()
+            frmUsers.mnuCustomStatus.Show(lblPMArrow, New Point(0, lblPMArrow.Height))
+        Catch ex As Exception
+            LogData("lblPMArrow_Click", ex)
         End Try
     End Sub
 
@@ -289,6 +319,16 @@ Partial Public Class frmMain
     Public Sub ShowToolsBox(show As Boolean)
         pnlTools.Visible = show
         RegistryHelper.SetValue(RegistrySection.Settings, RegistryKeyword.ShowTools, show)
+    End Sub
+
+    ''' <summary>The menu arrow beside the search box shows or hides the tools panel (the plug-in icons).</summary>
+    Private Sub lblArrow_Click(sender As Object, e As EventArgs) Handles lblArrow.Click
+        Try
+            ShowToolsBox(Not pnlTools.Visible)
+            ToggleArrowColor(pnlTools.Visible)
+        Catch ex As Exception
+            LogData("lblArrow_Click", ex)
+        End Try
     End Sub
 
     Private Sub ToggleArrowColor(isLeft As Boolean)

@@ -127,6 +127,11 @@ Partial Public Class frmSettings
 		End Try
 	End Sub
 
+	''' <summary>A theme switched (applied at once) and not saved is still sent when the window closes.</summary>
+	Private Sub frmSettings_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
+		SendDisplayOptionClientSettings()
+	End Sub
+
 	Private Sub dgvPremsg_Paint(sender As Object, e As PaintEventArgs) Handles dgvStatus.Paint
 		Try
 			Dim grid = DirectCast(sender, DataGridView)

@@ -21,7 +21,7 @@ Partial Public Class frmUsers
             If guser Is Nothing Then
                 Return
             End If
-            Dim st As OM.User.UserStatus = guser.Status
+            Dim st As OM.User.UserStatus = guser.UserStatus
             Dim img As Image = Modcommon.GetUserPhoto(guser.UserId, guser.UserStatus, True, False, True, True, 1, False, "", "")
             Dim col() As String
 
@@ -165,7 +165,7 @@ Partial Public Class frmUsers
             If guser Is Nothing Then
                 Return
             End If
-            Dim st As OM.User.UserStatus = guser.Status
+            Dim st As OM.User.UserStatus = guser.UserStatus
             Dim text As String = ""
             text = userLog.Message
             Dim img As Image = Modcommon.GetUserPhoto(guser.UserId, guser.UserStatus, True, False, True, True, 5, False, "", "")
@@ -407,7 +407,7 @@ Partial Public Class frmUsers
             If guser Is Nothing Then
                 Return
             End If
-            Dim st As OM.User.UserStatus = guser.Status
+            Dim st As OM.User.UserStatus = guser.UserStatus
             Dim img As Image = Modcommon.GetUserPhoto(guser.UserId, guser.UserStatus, True, False, True, True, 5, False, "", "")
             Dim textToPaint As String
             Dim col() As String

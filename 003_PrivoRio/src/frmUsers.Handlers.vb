@@ -158,8 +158,10 @@ Partial Public Class frmUsers
         mnuEditGroup.Visible = isCustomGroup
         mnuDeleteGroup.Visible = isCustomGroup
         mnuAddAIChat.Visible = ALLOW_AI_ASSISTANTS AndAlso PluginServices.IsOboPluginEnabled()
-        mnuEditAIChat.Visible = isAssistant
-        mnuDeleteAIChat.Visible = isAssistant
+        ' the Obo bot's row is no assistant of the user's: it can't be edited or deleted
+        Dim isOwnAssistant = isAssistant AndAlso Not OM.Plugin.Func.IsOboChat(cell.ckey)
+        mnuEditAIChat.Visible = isOwnAssistant
+        mnuDeleteAIChat.Visible = isOwnAssistant
         mnuEditChatRoom.Visible = isRoom
         mnuDeleteChatRoom.Visible = isRoom
         mnuFavoriteChatRoom.Visible = False

@@ -393,22 +393,30 @@ Partial Public Class frmUsers
         End Try
     End Sub
 
-    ''' <summary>Shows or hides the photos in the list (menu View ▸ Show Profile Picture).</summary>
+    ''' <summary>
+    ''' Shows or hides the photos in the list as HIDE_PHOTO says (the start and the settings set it
+    ''' first; it toggled here before, so every start flipped the saved choice).
+    ''' </summary>
     Public Sub ShowProfilePicture()
         Try
-            HIDE_PHOTO = Not HIDE_PHOTO
             mnuShowProfilePicture.Checked = Not HIDE_PHOTO
-            Dim opts = UserSettings.GetDisplayOptions()
-            opts.HidePhoto = HIDE_PHOTO
-            UserSettings.SetDisplayOptions(opts)
             dgvUsers.Invalidate()
         Catch ex As Exception
             LogData("ShowProfilePicture", ex)
         End Try
     End Sub
 
+    ''' <summary>Menu View ▸ Show Profile Picture: turns the photos on or off and keeps the choice.</summary>
     Private Sub mnuShowProfilePicture_Click(sender As Object, e As EventArgs) Handles mnuShowProfilePicture.Click
-        ShowProfilePicture()
+        Try
+            HIDE_PHOTO = Not HIDE_PHOTO
+            Dim opts = UserSettings.GetDisplayOptions()
+            opts.HidePhoto = HIDE_PHOTO
+            UserSettings.SetDisplayOptions(opts)
+            ShowProfilePicture()
+        Catch ex As Exception
+            LogData("mnuShowProfilePicture_Click", ex)
+        End Try
     End Sub
 
 #End Region

@@ -2,7 +2,8 @@ Namespace Common
 
     ''' <summary>
     ''' The pop-up of a new chat message, mail, note or call request (Modcommon.ShowMessageNotification and the other
-    ''' Show…notify calls make it). Clicking it brings the chat (its tab in the chat window) to the front.
+    ''' Show…notify calls make it). Clicking it brings the chat (its tab in the chat window) to the front; a call request's Accept
+    ''' and Decline answer the call through the chat form.
     ''' </summary>
     Public Class MessageNotification
         Inherits Notification
@@ -30,6 +31,36 @@ Namespace Common
             lblContent.Padding = New Padding(8, 0, 8, 0)
             ClientSize = pnlContent.Size
             If isUnreadMails Then ChangeUnreadMailcount()
+            ' A call request is answered here as on the chat's call alert: the chat form accepts or declines it.
+            If isCallRequest AndAlso chatForm IsNot Nothing Then
+                _callType = If(isRemoteDesktop, "remotedesktop", If(isVideo, "video", "voice"))
+                _callerName = callerName
+                _channel = channel
+                Dim accept As New LinkLabel With {.Text = ChangeLanguageForText("Accept"), .Dock = DockStyle.Right, .AutoSize = True, .LinkColor = Color.White, .TextAlign = ContentAlignment.MiddleCenter}
+                Dim decline As New LinkLabel With {.Text = ChangeLanguageForText("Decline"), .Dock = DockStyle.Right, .AutoSize = True, .LinkColor = Color.White, .TextAlign = ContentAlignment.MiddleCenter}
+                AddHandler accept.LinkClicked, Sub() AnswerCall(True)
+                AddHandler decline.LinkClicked, Sub() AnswerCall(False)
+                pnlContent.Controls.Add(decline)
+                pnlContent.Controls.Add(accept)
+            End If
+        End Sub
+
+        Private _callType As String
+        Private _callerName As String
+        Private _channel As String
+
+        Private Sub AnswerCall(accept As Boolean)
+            Try
+                Dim xArg As Object = ICHAT_TABS.GetExtendsArg(Key)
+                If accept Then
+                    ChatForm.AcceptVideoVoiceRequest(xArg, _callType, _channel, _callerName)
+                Else
+                    ChatForm.CancelVideoVoiceRequest(xArg, _callType, _callerName)
+                End If
+            Catch ex As Exception
+                LogData("MessageNotification-AnswerCall", ex)
+            End Try
+            Close()
         End Sub
 
         ''' <summary>Shows the unread mail count (UNREAD_MAIL) in a mail pop-up.</summary>

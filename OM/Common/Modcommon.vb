@@ -282,11 +282,11 @@ Namespace Common
         Public SAVE_LOG_ON_SERVER As Boolean = True
         Public SERVER_LESS_COMMUNICATION As Boolean
         Public SERVER_VERSION As Version = New Version(0, 0, 0)
-        Public SHOWCUSTOMSTATUS As Boolean = True
-        Public SHOWLOGIN As Boolean = True
+        Public SHOWCUSTOMSTATUS As Boolean
+        Public SHOWLOGIN As Boolean
         Public SHOWONLY_OPENEDCHATS As Boolean
-        Public SHOWPRESET As Boolean = True
-        Public SHOWVIDEO As Boolean = True
+        Public SHOWPRESET As Boolean
+        Public SHOWVIDEO As Boolean
         Public SHOW_FAVOURITE_USERS As Boolean = True
         Public SHOW_POPUP_MESSAGE As Boolean
         Public SHOW_RECENT_USERS As Boolean = True
@@ -890,8 +890,8 @@ Namespace Common
         End Function
 
         ''' <summary>
-        ''' The second line a user list shows: the status text of the given status (a UserStatus), or of the user's own
-        ''' status (True/False), where True shows the user's personal message instead when there is one.
+        ''' The status text a user list shows: of the given status (a UserStatus), or of the user's own status (True/False).
+        ''' The list draws the personal message beside it itself (and the status alone when there is none).
         ''' </summary>
         Public Function GetUserListStatus(u As User.UserInfo, statusOrDetail As Object) As String
             Dim status As User.UserStatus = User.UserStatus.Offline
@@ -899,7 +899,6 @@ Namespace Common
                 status = CType(statusOrDetail, User.UserStatus)
             ElseIf u IsNot Nothing Then
                 status = u.UserStatus
-                If CBoolean(statusOrDetail) AndAlso Not String.IsNullOrEmpty(u.PersonalMessage) Then Return u.PersonalMessage
             End If
             Select Case status
                 Case User.UserStatus.Offline : Return ChangeLanguageForText("Offline")

@@ -13,7 +13,10 @@ Namespace Common
 
         Public Function IsActiveWindow(hwnd As IntPtr) As Boolean
             Dim active As Form = Form.ActiveForm
-            Return active IsNot Nothing AndAlso active.Handle = hwnd AndAlso active.WindowState <> FormWindowState.Minimized
+            If active Is Nothing OrElse active.WindowState = FormWindowState.Minimized Then Return False
+            ' A form hosted inside another (a chat tab in the main window) is active with its window.
+            Dim c As Control = Control.FromHandle(hwnd)
+            Return active.Handle = hwnd OrElse (c IsNot Nothing AndAlso c.TopLevelControl Is active)
         End Function
 
         Public Function IsActiveWindow(hwnd As Long) As Boolean

@@ -61,6 +61,8 @@ Namespace Plugin
             Try
                 _pluginHost = pluginHost
                 _defaultView = defaultView
+                ' Hosted as a tab of the main window, the form has no title bar of its own.
+                pnlTitlebar.Visible = Not defaultView
                 RaiseEvent Initiate()
             Catch ex As Exception
                 LogData(ex)

@@ -19,7 +19,8 @@ Namespace RD
         Private ReadOnly _btnRD As New Button With {.Text = "Stop sharing", .Dock = DockStyle.Left, .Width = 90}
         Private ReadOnly _chkCursor As New CheckBox With {.Text = "Share cursor", .Dock = DockStyle.Left, .Width = 100}
 
-        Public Sub New(chatKey As String, isMuted As Boolean, x As Integer, y As Integer, isCall As Boolean, isRD As Boolean, allowCursor As Boolean, voiceChatTag As String)
+        ''' <summary>isRD: a TeamTalk share; isRDPro: an RD-Pro share, whose control box shows ALLOW_CONTROL as it stands at build.</summary>
+        Public Sub New(chatKey As String, isMuted As Boolean, x As Integer, y As Integer, isCall As Boolean, isRD As Boolean, isRDPro As Boolean, voiceChatTag As String)
             FormBorderStyle = FormBorderStyle.FixedToolWindow
             TopMost = True
             ShowInTaskbar = False
@@ -27,9 +28,9 @@ Namespace RD
             Location = New Point(x, y)
             Size = New Size(420, 60)
             Controls.AddRange(New Control() {_chkCursor, _btnRD, _btnVideo, _btnVoice, _btnMute})
-            _btnRD.Visible = isRD
-            _chkCursor.Visible = isRD
-            _chkCursor.Checked = allowCursor
+            _btnRD.Visible = isRD OrElse isRDPro
+            _chkCursor.Visible = isRD OrElse isRDPro
+            _chkCursor.Checked = isRDPro AndAlso Common.Modcommon.ALLOW_CONTROL
             _btnVideo.Visible = isCall
             SetVoiceChatButton(isCall, voiceChatTag)
             ChangeMuteMicvideo(isMuted)
@@ -38,6 +39,8 @@ Namespace RD
             AddHandler _btnVideo.Click, Sub() RaiseEvent EndVideoCall()
             AddHandler _btnRD.Click, Sub() RaiseEvent EndRDCall()
             AddHandler _chkCursor.CheckedChanged, Sub() RaiseEvent Sharecursor(_chkCursor.Checked)
+            ' The popup stands as soon as it is built; its callers only place and fill it.
+            Show()
         End Sub
 
         Public Sub SetVoiceChatButton(visible As Boolean, voiceChatTag As String)

@@ -1,21 +1,134 @@
-' Stands in for the chat server's activity-log answer (cmd 89) as far as it keeps anything for it: the enabled server
-' plug-ins (UP entries), upon which the client asks for its plug-in list (cmd 180). Read and delivery marks are not kept.
-Imports OM.Packet.util
+' Stands in for the chat server's sign-in sync: the central-log request (mt 15, type offline_message) answered from the
+' month logs it keeps of the chats it relayed (PluginRequests.LogChat), and the activity-log request (mt 5, cmd 89).
+Imports System.Globalization
+Imports System.IO
 
-''' <summary>Answers mt=5 cmd=89 (the client's sync from its last activity, "mid"): matched, one UP entry per enabled plug-in.</summary>
+''' <summary>Answers a client's sync requests from what the server recorded for its user.</summary>
 Public Class ActivityLogRequests
 
+    Private Class LogRow
+        Public Time As Date
+        Public Other As Long
+        Public Type As String
+        Public ID As String
+        Public Text As String
+        Public IsFile As Boolean
+    End Class
+
     Public Shared Function Handle(server As ChatServer, session As ClientSession, msg As Message) As Boolean
-        If msg.GetAttribute("mt") <> "5" OrElse msg.GetAttribute("cmd") <> "89" Then Return False
-        ' No change times are kept for plug-ins, so each enabled one counts as changed since any time asked from.
-        Dim now As String = Time.ISO_8601Date(Date.UtcNow)
-        Dim entries = server.Db(Function(r) r.GetPlugins()).Select(Function(p) String.Format("UP|{0}|{1}", p.PluginID, now))
-        Dim reply As New Message With {.Type = msg.Type, .To = New Jid(session.FullJid), .Id = msg.Id, .Body = String.Join(",", entries)}
-        reply.SetAttribute("mt", 5)
-        reply.SetAttribute("cmd", 89)
-        reply.SetAttribute("matched", 1)
-        session.Send(reply)
+        If msg.GetAttribute("mt") = "15" AndAlso msg.Type = MessageType.offline_message AndAlso Not msg.HasAttribute("mcnt") Then
+            CentralLog(server, session, msg)
+        ElseIf msg.GetAttribute("mt") = "5" AndAlso msg.GetAttribute("cmd") = "89" AndAlso Not msg.HasAttribute("chatroom") Then
+            ActivityLog(server, session, msg)
+        Else
+            Return False
+        End If
         Return True
+    End Function
+
+    ''' <summary>A plain chat message the server logs: kept for a signed-out user, it reaches him with his next sync.</summary>
+    Public Shared Function ComesWithSync(el As Element) As Boolean
+        Dim m = TryCast(el, Message)
+        Return m IsNot Nothing AndAlso m.Type = MessageType.chat AndAlso Not m.HasAttribute("mt") AndAlso Not String.IsNullOrEmpty(m.Body) AndAlso Not ChatServer.IsRoom(m.To)
+    End Function
+
+    ''' <summary>
+    ''' The one-to-one messages of the user's log after the client's anchor (mid, else after tdt, else the last day; with
+    ''' offline=1 the ones kept while he was signed out), each as a chat message with mt 15, its time (dt) and the count
+    ''' (tcnt). With none, one empty entry tells the client the batch is complete.
+    ''' </summary>
+    Private Shared Sub CentralLog(server As ChatServer, session As ClientSession, msg As Message)
+        Dim owner = session.User
+        Dim entries As New List(Of Message)
+        If msg.HasAttribute("offline") Then
+            For Each f In KeptFiles(server, owner.UserID)
+                Dim m = DirectCast(StreamParser.ParseElement(File.ReadAllText(f)), Message)
+                m.SetAttribute("dt", OM.Packet.util.Time.ISO_8601Date(If(m.XDelay IsNot Nothing, m.XDelay.Stamp, Now)))
+                entries.Add(m)
+            Next
+        Else
+            Dim rows = ReadLog(server, owner.UserID)
+            Dim i = rows.FindIndex(Function(r) r.ID = msg.GetAttribute("mid"))
+            Dim since As Date = Date.UtcNow.AddDays(-1)
+            If msg.HasAttribute("tdt") Then since = OM.Packet.util.Time.ISO_8601Date(msg.GetAttribute("tdt")).ToUniversalTime()
+            Dim newer = If(i >= 0, rows.Skip(i + 1), rows.Where(Function(r) r.Time > since))
+            Dim ownKey = server.KeyOf(owner)
+            For Each r In newer
+                Dim other = server.Db(Function(db) db.GetUser(r.Other))
+                If other Is Nothing Then Continue For
+                Dim otherKey = server.KeyOf(other)
+                Dim m As New Message With {.Type = MessageType.chat, .Id = r.ID, .Body = r.Text,
+                    .From = New Jid(If(r.Type = "S", ownKey, otherKey)), .To = New Jid(If(r.Type = "S", otherKey, ownKey))}
+                m.SetAttribute("dt", OM.Packet.util.Time.ISO_8601Date(Date.SpecifyKind(r.Time, DateTimeKind.Utc)))
+                If r.IsFile Then m.SetAttribute("fi", "1")
+                entries.Add(m)
+            Next
+        End If
+        ' the kept messages are in this answer now
+        For Each f In KeptFiles(server, owner.UserID)
+            File.Delete(f)
+        Next
+        server.Log(String.Format("Sync of {0}: {1} messages", owner.LoginName, entries.Count))
+        If entries.Count = 0 Then entries.Add(New Message With {.Type = MessageType.chat})
+        For n = 0 To entries.Count - 1
+            Dim e = entries(n)
+            e.To = If(e.To, New Jid(session.FullJid))
+            e.SetAttribute("mt", "15")
+            e.SetAttribute("tcnt", If(e.From Is Nothing, 0, entries.Count).ToString())
+            e.SetAttribute("order_id", n.ToString())
+            session.Send(e)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' matched=1 when the client's last activity (mid "type|message id|...") is in the user's log or is an entry this
+    ''' server gave; the body then lists an "UP|plug-in id|time" entry per enabled server plug-in (the client asks for the
+    ''' list), unless the client's last activity was such an entry. lastsyncid names the newest message of the log.
+    ''' </summary>
+    Private Shared Sub ActivityLog(server As ChatServer, session As ClientSession, msg As Message)
+        Dim last = msg.GetAttribute("mid").Split("|"c)
+        Dim rows = ReadLog(server, session.User.UserID)
+        Dim isUp = last(0) = "UP"
+        Dim matched = isUp OrElse (last.Length > 1 AndAlso rows.Any(Function(r) r.ID = last(1)))
+        Dim reply As New Message With {.Type = msg.Type, .To = New Jid(session.FullJid), .Id = msg.Id}
+        reply.SetAttribute("mt", "5")
+        reply.SetAttribute("cmd", "89")
+        reply.SetAttribute("matched", If(matched, "1", "0"))
+        If matched AndAlso Not isUp Then
+            Dim stamp = OM.Packet.util.Time.ISO_8601Date(Now)
+            reply.Body = String.Join(",", server.Db(Function(r) r.GetPlugins()).Select(Function(p) String.Format("UP|{0}|{1}", p.PluginID, stamp)))
+        End If
+        If rows.Count > 0 Then reply.SetAttribute("lastsyncid", rows.Last().Type & "|" & rows.Last().ID)
+        server.Log(String.Format("Activity log of {0} after {1}: matched {2}", session.User.LoginName, msg.GetAttribute("mid"), reply.GetAttribute("matched")))
+        session.Send(reply)
+    End Sub
+
+    ''' <summary>The user's one-to-one log rows (PluginRequests.LogChat's columns), oldest first.</summary>
+    Private Shared Function ReadLog(server As ChatServer, userID As Long) As List(Of LogRow)
+        Dim rows As New List(Of LogRow)
+        Dim dir = server.ChatLogDir(userID.ToString())
+        If Not Directory.Exists(dir) Then Return rows
+        For Each f In Directory.GetFiles(dir, "*.csv").OrderBy(Function(x) x)
+            For Each line In File.ReadAllLines(f)
+                Dim c = line.Split(","c).Select(AddressOf Unescape).ToArray()
+                If c.Length < 10 OrElse c(7) <> "" Then Continue For
+                Dim t As Date
+                Date.TryParseExact(c(0), "yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture, DateTimeStyles.None, t)
+                rows.Add(New LogRow With {.Time = t, .Other = CLng(Val(c(1))), .Type = c(2), .ID = c(4), .Text = c(5), .IsFile = c(9) = "1"})
+            Next
+        Next
+        Return rows
+    End Function
+
+    Private Shared Function Unescape(value As String) As String
+        Return value.Replace(">C>", ",").Replace(">CRLF>", vbCrLf).Replace(">DOQS>", """")
+    End Function
+
+    ''' <summary>The plain chat messages kept for the signed-out user (ChatServer.StoreOffline), oldest first.</summary>
+    Private Shared Function KeptFiles(server As ChatServer, userID As Long) As List(Of String)
+        Dim dir = Path.Combine(server.DataDir, "OfflineMessages", userID.ToString())
+        If Not Directory.Exists(dir) Then Return New List(Of String)
+        Return Directory.GetFiles(dir, "*.xml").OrderBy(Function(x) x).Where(Function(f) ComesWithSync(StreamParser.ParseElement(File.ReadAllText(f)))).ToList()
     End Function
 
 End Class

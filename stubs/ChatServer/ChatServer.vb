@@ -321,13 +321,14 @@ Public Class ChatServer
         End Try
     End Sub
 
-    ''' <summary>Hands the stored messages to the user in the order they came, and forgets them.</summary>
+    ''' <summary>Hands the stored messages to the user in the order they came, and forgets them; plain chat waits for his sync (ActivityLogRequests).</summary>
     Public Sub FlushOffline(s As ClientSession)
         Dim dir = OfflineDir(s.User.UserID)
         If Not Directory.Exists(dir) Then Return
         For Each f In Directory.GetFiles(dir, "*.xml").OrderBy(Function(x) x)
             Try
                 Dim el = StreamParser.ParseElement(File.ReadAllText(f))
+                If ActivityLogRequests.ComesWithSync(el) Then Continue For
                 If el IsNot Nothing Then s.Send(el)
                 File.Delete(f)
             Catch ex As Exception

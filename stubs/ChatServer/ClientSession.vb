@@ -330,9 +330,10 @@ Public Class ClientSession
         If LogDownloadRequests.Handle(_server, Me, msg) Then Return
         If CustomGroups.Handle(_server, Me, msg) Then Return
         If ServerPluginRequests.Handle(_server, Me, msg) Then Return
-        If ActivityLogRequests.Handle(_server, Me, msg) Then Return
         If UpdateRequests.Handle(_server, Me, msg) Then Return
         If VoiceCodecRequests.Handle(_server, Me, msg) Then Return
+        If ActivityLogRequests.Handle(_server, Me, msg) Then Return
+        If ClientSettingsRequests.Handle(_server, Me, msg) Then Return
         If msg.To Is Nothing Then Return
         Dim ev = msg.XEvent
         If ChatServer.IsRoom(msg.To) Then

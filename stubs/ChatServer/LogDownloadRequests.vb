@@ -42,7 +42,8 @@ Public Class LogDownloadRequests
         SyncLock _pending
             _pending(sid) = zip
         End SyncLock
-        Dim offer As New IQ(IqType.set, New Jid(server.Domain), New Jid(session.FullJid)) With {.Id = sid}
+        ' The offer comes from the user or room whose logs these are: the client files them under that JID.
+        Dim offer As New IQ(IqType.set, New Jid(If(other, msg.To, New Jid(session.FullJid)).Bare), New Jid(session.FullJid)) With {.Id = sid}
         offer.AddChild(New SI With {.Id = sid, .File = New SiFile With {.Name = "logs" & Now.ToString("yyyyMMddHHmmss") & ".zip", .Size = New FileInfo(zip).Length}})
         offer.SetAttribute("hash", sid)
         offer.SetAttribute("downloadlogs", "1")

@@ -165,6 +165,10 @@ Public Class OboSession
 
     ''' <summary>A suggested, alternate or improved wording of the text, streamed as OboDataMessageDetails.</summary>
     Private Sub Reply(type As Integer, text As String, key As String, pluginId As String)
+        ' A stop names the chat, so it ends that chat's reply in progress, not the next one.
+        SyncLock _stopped
+            _stopped.Remove(key)
+        End SyncLock
         Dim result As String
         Select Case type
             Case 7 : result = "Thanks for your message about """ & text & """. I will look into it."

@@ -334,7 +334,11 @@ Module Program
         RaiseAgentEvent("vcall.candidates", New JObject(New JProperty("pin", pin), New JProperty("candidates", New JArray(l.Candidate))))
         If mode = "connect" Then
             Dim cands = List(If(_options.ContainsKey("peer-candidates"), New JValue(_options("peer-candidates")), Nothing))
-            ThreadPool.QueueUserWorkItem(Sub() DialCall("", pin, cands, 25))
+            ' The real agent punches toward the caller once its own candidates are out; the client takes the call in meanwhile.
+            ThreadPool.QueueUserWorkItem(Sub()
+                                             Thread.Sleep(1000)
+                                             DialCall("", pin, cands, 25)
+                                         End Sub)
         End If
     End Sub
 

@@ -9,6 +9,9 @@ Imports OM.Packet.protocol.client
 Imports OM.Packet.protocol.iq
 Imports Xunit
 
+' Mono crashed (SIGSEGV) now and then when these test classes ran side by side under load
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>The client's connection code against the chat server stand-in, on a free port of this machine.</summary>
 Public Class XMPPClientTests
     Implements IDisposable
@@ -153,9 +156,15 @@ Public Class XMPPClientTests
         ann.Client.Close()
         Dim bob As New TestClient(_server.Port, "bob", "bobpw")
         Try
+            ' plain chat comes with the client's sign-in sync (its central-log request), stamped with its time
+            Assert.True(WaitFor(Function() bob.RosterDone))
+            Dim sync As New Message With {.Type = MessageType.offline_message}
+            sync.SetAttribute("mt", CInt(MessageType.get_cetnralmessage))
+            sync.SetAttribute("mday", 1)
+            bob.Client.Send(sync)
             Assert.True(WaitFor(Function() bob.Messages.Count > 0))
             Assert.Equal("while you were away", bob.Messages(0).Body)
-            Assert.NotNull(bob.Messages(0).XDelay)
+            Assert.True(bob.Messages(0).HasAttribute("dt"))
         Finally
             bob.Client.Close()
         End Try

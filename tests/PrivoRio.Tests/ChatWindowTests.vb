@@ -66,6 +66,48 @@ Public Class ChatWindowTests
     End Sub
 
     <Fact>
+    Public Sub AnIncomingBubbleShowsTheSenderAndASmileyAsItsPicture()
+        Dim xArg As New PrivoRio.ExtendsChatArgs With {.Key = "2@chat.local"}
+        ' as IncomingMessage prepares the text
+        Dim text As String = Modcommon.ReplaceEmojiSymbolToImage("well done " & Char.ConvertFromUtf32(&H1F44D))
+        Dim html As String = New PrivoRio.BubbleChatView().GetIncomingMessage(xArg, "m8", False, "BOB", Now, "bullet", "height:12pt", "", "", text)
+        Assert.Contains("BOB", html)
+        Assert.Contains("well done", html)
+        Assert.Contains("1f44d.png", html)
+        Assert.Contains("c_m8", html)
+    End Sub
+
+    <Fact>
+    Public Sub APinFromAChatRoomIsKeptWithTheRoom()
+        Dim dir = Path.Combine(Path.GetTempPath(), "pr-chat-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        SignIn(dir)
+        Modcommon.OMDB = New OMRepository(Path.Combine(dir, "OM.db3"))
+        Modcommon.OMDB.AddChatRoom(New OM.OMDB.DTO.ChatRoom With {.ChatRoomName = "Team", .ChatRoomKey = "team@conference.chat.local"})
+        Dim pin As New Message With {.Type = MessageType.groupchat, .From = New Jid("team@conference.chat.local/BOB"), .To = New Jid("1@chat.local"), .Body = "{""MessageID"":""m9""}"}
+        pin.SetAttribute("mt", 5)
+        pin.SetAttribute("cmd", 142)
+        pin.SetAttribute("chatroom", "1")
+
+        PrivoRio.Actions.ProcessMessage(ExClient.Client(), pin)
+
+        Assert.Equal(pin.Body, Modcommon.OMDB.GetChatRoom("team@conference.chat.local").PinMessage)
+    End Sub
+
+    <Fact>
+    Public Sub AMessageStarredWhileDisconnectedIsKeptToBeSentLater()
+        Dim dir = Path.Combine(Path.GetTempPath(), "pr-chat-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        SignIn(dir)
+        PrivoRio.ChatMaster.ReceiveMessage(New Message With {.Type = MessageType.chat, .From = New Jid("2@chat.local/pc"), .To = New Jid("1@chat.local"), .Body = "the door code is 4711", .Id = "st1"})
+
+        PrivoRio.StarredMessagesHelper.AddMessage(Modcommon.OMLOGDB.CTableName(Now), 2, "", "st1", "BOB")
+
+        Assert.True(PrivoRio.StarredMessagesHelper.CheckMessageExists("st1"))
+        Assert.Contains(Modcommon.OMLOGDB.GetOfflineStarredMessages(), Function(s) s.MessageID = "st1")
+    End Sub
+
+    <Fact>
     Public Sub AMessageSentWhileDisconnectedIsQueuedOffline()
         Dim dir = Path.Combine(Path.GetTempPath(), "pr-chat-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(dir)

@@ -5,7 +5,7 @@ Namespace OMDB.DTO
         Public Property PresetMessageID As Long
         Public Property PresetMsg As String
         Public Property ShortcutKey As String
-        Public Property InstantSend As Boolean?
+        Public Property InstantSend As String
     End Class
 
 End Namespace

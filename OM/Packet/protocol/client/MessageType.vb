@@ -43,8 +43,9 @@ Namespace Packet.protocol.client
         survey
         superadmin
         secret
-        get_cetnralmessage
-        chatRoom
+        ' The central-log (sign-in sync) request's mt, the chat-log mode (MessageModeType.old_chat_log).
+        get_cetnralmessage = 15
+        chatRoom = 39
         broadcast
         announcement
         announce
