@@ -90,6 +90,7 @@ Partial Friend NotInheritable Class Actions
             ' runs only after the log request.
             ToDoIntervalTask.RemoveTask("RequestViewLog")
             RequestCentralLog(ExClient.Client)
+            ChatRoom.RequestChatroomMessage()
             ToDoTask.DoTask("RequestChatRoom")
         Catch ex As Exception
             LogData(ex)

@@ -17,6 +17,11 @@ Partial Friend NotInheritable Class Actions
                 If msg.HasAttribute("tcnt") Then ChatLogHelper.SetTotalLogCount(CShort(Val(msg.GetAttribute("tcnt"))))
                 ChatLogHelper.AddQueueAndCheck(msg) : Exit Sub
             End If
+            ' A room entry of that answer (ChatRoom.RequestChatroomMessage); an earlier-messages answer has its request's task.
+            If msg.GetAttribute("mt") = CStr(CInt(MessageType.get_cetnralmessage)) AndAlso msg.Type = MessageType.groupchat AndAlso msg.HasAttribute("chatroom") AndAlso Not ToDoTask.CheckTaskExists(msg.Id) Then
+                If msg.HasAttribute("tcnt") Then NewMessageChatroomHelper.SetTotalLogCount(CShort(Val(msg.GetAttribute("tcnt"))))
+                NewMessageChatroomHelper.AddQueueAndCheck(msg) : Exit Sub
+            End If
             ' 53 the server's answer to Check for Updates, 60 to the preferences sync, 89 its activity log (asked by ChatLogHelper.ProcessQueue). Call signals: 54 TeamTalk screen, 55 video, 56 voice, 154 RD-Pro screen, 156 mobile video, 157 browser voice; 193 the server's codec answer to a call request; 142 a room's pin.
             Select Case msg.GetAttribute("cmd")
                 Case "54" : RemoteDesktop(msg) : Exit Sub

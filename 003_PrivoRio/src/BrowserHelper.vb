@@ -1195,7 +1195,7 @@ text-decoration: none;
                  OM.User.UserStatus.ActiveOnClientBrowser, OM.User.UserStatus.ActiveOnMobileBrowser, OM.User.UserStatus.Mobile, OM.User.UserStatus.MobileOnline,
                  OM.User.UserStatus.Online_Mobile, OM.User.UserStatus.OnlineFromMobile, OM.User.UserStatus.OnMobile
                 kind = "online"
-            Case OM.User.UserStatus.Away, OM.User.UserStatus.Idle, OM.User.UserStatus.AwayFromMobile
+            Case OM.User.UserStatus.Away, OM.User.UserStatus.Idle, OM.User.UserStatus.AwayFromMobile, OM.User.UserStatus.SteppedOut, OM.User.UserStatus.Lunch, OM.User.UserStatus.Meeting
                 Return "useridle-icon"
             Case Else
                 kind = "offline"

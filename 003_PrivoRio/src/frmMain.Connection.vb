@@ -344,7 +344,11 @@ Partial Public Class frmMain
                 Case ShowType.away
                     lblStatus.Text = mnuIdle.Text
                 Case ShowType.xa
-                    If lblStatus.Text <> mnuLunch.Text AndAlso lblStatus.Text <> mnuMeeting.Text Then lblStatus.Text = mnuSteppedOut.Text
+                    lblStatus.Text = mnuSteppedOut.Text
+                Case ShowType.Lunch
+                    lblStatus.Text = mnuLunch.Text
+                Case ShowType.Meeting
+                    lblStatus.Text = mnuMeeting.Text
                 Case ShowType.dnd
                     lblStatus.Text = mnuBusy.Text
                 Case Else
@@ -356,8 +360,8 @@ Partial Public Class frmMain
     End Sub
 
     ''' <summary>
-    ''' A status chosen from the status menu or the tray: sent to everyone as presence. Lunch and
-    ''' Meeting have no presence value of their own and go as "extended away".
+    ''' A status chosen from the status menu or the tray: sent to everyone as presence (Stepped
+    ''' Out goes as "extended away", Lunch and Meeting as their own show values).
     ''' </summary>
     Private Sub SetMyStatus(status As ShowType, text As String)
         Try
@@ -384,11 +388,11 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub mnuLunch_Click(sender As Object, e As EventArgs) Handles mnuLunch.Click, mnuLunchT.Click
-        SetMyStatus(ShowType.xa, mnuLunch.Text)
+        SetMyStatus(ShowType.Lunch, mnuLunch.Text)
     End Sub
 
     Private Sub mnuMeeting_Click(sender As Object, e As EventArgs) Handles mnuMeeting.Click, mnuMeetingT.Click
-        SetMyStatus(ShowType.xa, mnuMeeting.Text)
+        SetMyStatus(ShowType.Meeting, mnuMeeting.Text)
     End Sub
 
     Private Sub mnuBusy_Click(sender As Object, e As EventArgs) Handles mnuBusy.Click, mnuBusyT.Click

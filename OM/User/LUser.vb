@@ -43,7 +43,9 @@ Namespace User
         Public Shared Function StatusOfShow(show As String) As UserStatus
             Select Case If(show, "").Trim().ToLowerInvariant()
                 Case "away" : Return UserStatus.Away
-                Case "xa" : Return UserStatus.Idle
+                Case "xa" : Return UserStatus.SteppedOut
+                Case "lunch" : Return UserStatus.Lunch
+                Case "meeting" : Return UserStatus.Meeting
                 Case "dnd" : Return UserStatus.DoNotDisturb
                 Case "invisible" : Return UserStatus.Invisible
                 Case "offline" : Return UserStatus.Offline

@@ -47,5 +47,8 @@ Namespace User
         M
         ActiveOnClientBrowser
         ActiveOnMobileBrowser
+        SteppedOut
+        Lunch
+        Meeting
     End Enum
 End Namespace

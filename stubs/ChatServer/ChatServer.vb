@@ -13,6 +13,8 @@ Public Class ChatServer
     Public ReadOnly DataDir As String
     ''' <summary>The server part of the users' keys (userId@Domain).</summary>
     Public ReadOnly Domain As String
+    ''' <summary>The Obo bot server's port (0: none), given in the server plug-in list.</summary>
+    Public Property OboPort As Integer
     Public Event VcardReceived(iq As IQ)
 
     Private _listener As TcpListener

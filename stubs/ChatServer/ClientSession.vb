@@ -365,9 +365,11 @@ Public Class ClientSession
                 Send(err)
                 Return
             End If
-            msg.From = New Jid(room.Bare & "/" & _server.KeyOf(User))
+            ' from the room, named by the sender's display name (the client's log reads the resource so), to every member
+            ' signed in, the sender too (his client logs his room message from it); the others get it with their sync
+            msg.From = New Jid(room.Bare & "/" & User.DisplayName)
             For Each id In members
-                If id <> User.UserID Then _server.Deliver(id, StreamParser.ParseElement(msg.ToString()))
+                If _server.SessionsOf(id).Count > 0 Then _server.Deliver(id, StreamParser.ParseElement(msg.ToString()))
             Next
             PluginRequests.LogChat(_server, User, msg)
             Return

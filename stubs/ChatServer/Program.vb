@@ -3,9 +3,10 @@ Imports System.IO
 Imports System.Xml
 
 ''' <summary>
-''' Start: ChatServer.exe [--dir folder] [--port n] [--apiport n] [--csport n] [--udpport n] [--domain name].
+''' Start: ChatServer.exe [--dir folder] [--port n] [--apiport n] [--csport n] [--udpport n] [--domain name] [--oboport n].
 ''' The folder is ServerManager's (its ConfigOpt.xml and OMLS.db3); ports default to ConfigOpt's ApplicationPort (14121)
-''' and WebAPIPort (14125), 14127 for ServerManager's admin channel and 14129 (UDP) for the clients' discovery.
+''' and WebAPIPort (14125), 14127 for ServerManager's admin channel and 14129 (UDP) for the clients' discovery;
+''' --oboport names the Obo bot server's port, which the server plug-in list then gives the clients.
 ''' </summary>
 Module Program
 
@@ -13,6 +14,7 @@ Module Program
         Dim dir As String = AppDomain.CurrentDomain.BaseDirectory
         Dim port As Integer = -1, apiPort As Integer = -1, csPort As Integer = 14127, udpPort As Integer = 14129
         Dim domain As String = ""
+        Dim oboPort As Integer = 0
         For i = 0 To args.Length - 2
             Select Case args(i)
                 Case "--dir" : dir = args(i + 1)
@@ -21,6 +23,7 @@ Module Program
                 Case "--csport" : csPort = CInt(args(i + 1))
                 Case "--udpport" : udpPort = CInt(args(i + 1))
                 Case "--domain" : domain = args(i + 1)
+                Case "--oboport" : oboPort = CInt(args(i + 1))
             End Select
         Next
         Dim opt = ReadConfigOpt(Path.Combine(dir, "ConfigOpt.xml"))
@@ -31,7 +34,7 @@ Module Program
             Return 2
         End If
         Dim repo As New LSRepository("D", Path.Combine(dir, "OMLS.db3"))
-        Dim server As New ChatServer(repo, dir, domain)
+        Dim server As New ChatServer(repo, dir, domain) With {.OboPort = oboPort}
         server.Start(port)
         Dim admin As New AdminChannel(server)
         admin.Start(csPort)

@@ -10,6 +10,8 @@ Public Class ServerPluginRequests
         If msg.GetAttribute("mt") <> "5" OrElse msg.GetAttribute("cmd") <> "180" Then Return False
         Dim plugins = server.Db(Function(r) r.GetPlugins())
         Dim list As New XElement("OUM", plugins.Select(Function(p, i) New XElement("Plugin", New XElement("Name", p.Title), New XElement("SortOrder", i + 1))))
+        ' Obo's entry carries the bot server's port, which the client hands to the plug-in
+        If server.OboPort > 0 Then list.Add(New XElement("Plugin", New XElement("Name", "Obo"), New XElement("MoreDetails", server.OboPort), New XElement("SortOrder", plugins.Length + 1)))
         Dim reply As New Message With {.Type = msg.Type, .To = New Jid(session.FullJid), .Id = msg.Id, .Body = list.ToString(SaveOptions.DisableFormatting)}
         For Each name In {"mt", "cmd", "pluginid"}
             If msg.HasAttribute(name) Then reply.SetAttribute(name, msg.GetAttribute(name))

@@ -14,6 +14,9 @@ Namespace Packet.protocol.client
         message
         Available
         Online
+        ' Statuses of the status menu with no show value of their own (Stepped Out goes as xa).
+        Lunch
+        Meeting
     End Enum
 
 End Namespace
