@@ -1,10 +1,7 @@
 Imports System.IO
-Imports System.Threading
 Imports OM.Client
 Imports OM.Common
 Imports OM.File
-Imports OM.OMLSDB.DAL
-Imports OM.OMLSDB.DTO
 Imports OM.Packet
 Imports OM.Packet.protocol
 Imports OM.Packet.protocol.advanced
@@ -15,80 +12,51 @@ Imports Xunit
 Public Class FileTransferTests
     Implements IDisposable
 
-    Private ReadOnly _dir As String = Path.Combine(Path.GetTempPath(), "omfile-" & Guid.NewGuid().ToString("N"))
-    Private ReadOnly _repo As LSRepository
-    Private ReadOnly _server As ChatServer.ChatServer
-
-    Public Sub New()
-        _repo = New LSRepository("D", Path.Combine(_dir, "OMLS.db3"))
-        Dim companyID = _repo.AddCompany(New Company With {.CompanyName = "Test"})
-        Dim groupID = _repo.AddGroup(New OM.OMLSDB.DTO.Group With {.CompanyID = companyID, .GroupName = "Sales"})
-        For Each name In {"ann", "bob"}
-            _repo.AddUser(New OM.OMLSDB.DTO.User With {.CompanyID = companyID, .DisplayName = name.ToUpper(), .LoginName = name, .Password = _repo.SaltMd5AddSecret(name & "pw"),
-                                                  .GroupId = groupID, .Role = "U", .Active = True, .CreatedDate = Now, .LastLoggedIN = Now})
-        Next
-        _server = New ChatServer.ChatServer(_repo, _dir, "test.local")
-        _server.Start(0)
-    End Sub
+    Private ReadOnly _sv As New StandIn()
 
     Private Function SignIn(user As String) As XMPPClient
-        Dim c As New XMPPClient With {.ServerIP = "127.0.0.1", .ServerIPs = "127.0.0.1:" & _server.Port, .ServerPort = _server.Port,
-                                      .Username = user, .Password = user & "pw"}
+        Dim c = _sv.Client(user)
         c.Connect()
         Assert.True(WaitFor(Function() c.Authenticated))
         Return c
-    End Function
-
-    Private Shared Function WaitFor(cond As Func(Of Boolean)) As Boolean
-        Dim until = Now.AddSeconds(20)
-        While Now < until
-            If cond() Then Return True
-            Thread.Sleep(50)
-        End While
-        Return cond()
     End Function
 
     <Fact>
     Public Sub AFileSentToAnotherUserArrivesWholeInTheReceivedFilesFolder()
         Dim ann = SignIn("ann")
         Dim bob = SignIn("bob")
-        Try
-            Modcommon.FILE_PATH = Path.Combine(_dir, "bob")
-            Dim source = Path.Combine(_dir, "report.bin")
-            Dim bytes(50000) As Byte
-            Call New Random(7).NextBytes(bytes)
-            IO.File.WriteAllBytes(source, bytes)
+        Modcommon.FILE_PATH = Path.Combine(_sv.Dir, "bob")
+        Dim source = Path.Combine(_sv.Dir, "report.bin")
+        Dim bytes(50000) As Byte
+        Call New Random(7).NextBytes(bytes)
+        IO.File.WriteAllBytes(source, bytes)
 
-            Dim received As FileTransfer = Nothing
-            AddHandler bob.OnIq, Sub(s, iq)
-                                     If iq.Type = IqType.set AndAlso iq.HasTag(GetType(SI)) Then
-                                         received = New FileTransfer()
-                                         received.Init(iq)
-                                         received.Acceptfile()
-                                     End If
-                                 End Sub
+        Dim received As FileTransfer = Nothing
+        AddHandler bob.OnIq, Sub(s, iq)
+                                 If iq.Type = IqType.set AndAlso iq.HasTag(GetType(SI)) Then
+                                     received = New FileTransfer()
+                                     received.Init(iq)
+                                     received.Acceptfile()
+                                 End If
+                             End Sub
 
-            ExClient.Init(ann)
-            Dim sent As New FileTransfer()
-            sent.Init(New Jid(bob.MyJid.Bare), source, "", True, "m1", False)
-            ExClient.Init(bob)
-            sent.ThreadSendSiIq()
+        ExClient.Init(ann)
+        Dim sent As New FileTransfer()
+        sent.Init(New Jid(bob.MyJid.Bare), source, "", True, "m1", False)
+        ExClient.Init(bob)
+        sent.ThreadSendSiIq()
 
-            Assert.True(WaitFor(Function() received IsNot Nothing AndAlso received.IsCompleted))
-            Assert.True(sent.IsCompleted)
-            Dim target = received.GetFullPath(received.CreatedTime)
-            Assert.StartsWith(Path.Combine(_dir, "bob", "Received Files"), target)
-            Assert.Equal("report.bin", Path.GetFileName(target))
-            Assert.Equal(bytes, IO.File.ReadAllBytes(target))
-        Finally
-            ann.Close()
-            bob.Close()
-        End Try
+        Assert.True(WaitFor(Function() received IsNot Nothing AndAlso received.IsCompleted))
+        Assert.True(sent.IsCompleted)
+        Dim target = received.GetFullPath(received.CreatedTime)
+        Assert.StartsWith(Path.Combine(_sv.Dir, "bob", "Received Files"), target)
+        Assert.Equal("report.bin", Path.GetFileName(target))
+        Assert.Equal(bytes, IO.File.ReadAllBytes(target))
     End Sub
 
     <Fact>
     Public Sub AFileWhoseBlocksFallShortOfWhatWasSentFailsAndAForwardKeepsItsFirstID()
-        Modcommon.FILE_PATH = Path.Combine(_dir, "me")
+        Modcommon.FILE_PATH = Path.Combine(_sv.Dir, "me")
         ExClient.Init(New XMPPClient With {.UserId = 1, .MyJid = New Jid("1@test.local")})
         Dim offer As New IQ(IqType.set, New Jid("2@test.local/pc"), New Jid("1@test.local"))
         offer.AddChild(New SI With {.Id = "s9", .File = New SiFile With {.Name = "a.txt", .Size = 6}})
@@ -117,12 +85,7 @@ Public Class FileTransferTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        _server.Stop()
-        _repo.Close()
-        Try
-            Directory.Delete(_dir, True)
-        Catch
-        End Try
+        _sv.Dispose()
     End Sub
 
 End Class

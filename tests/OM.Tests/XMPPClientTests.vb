@@ -1,8 +1,5 @@
 Imports System.IO
-Imports System.Threading
 Imports OM.Client
-Imports OM.OMLSDB.DAL
-Imports OM.OMLSDB.DTO
 Imports OM.Packet
 Imports OM.Packet.protocol
 Imports OM.Packet.protocol.client
@@ -16,25 +13,11 @@ Imports Xunit
 Public Class XMPPClientTests
     Implements IDisposable
 
-    Private ReadOnly _dir As String = Path.Combine(Path.GetTempPath(), "omchat-" & Guid.NewGuid().ToString("N"))
-    Private ReadOnly _repo As LSRepository
-    Private ReadOnly _server As ChatServer.ChatServer
-
-    Public Sub New()
-        _repo = New LSRepository("D", Path.Combine(_dir, "OMLS.db3"))
-        Dim companyID = _repo.AddCompany(New Company With {.CompanyName = "Test"})
-        Dim groupID = _repo.AddGroup(New OM.OMLSDB.DTO.Group With {.CompanyID = companyID, .GroupName = "Sales"})
-        For Each name In {"ann", "bob"}
-            _repo.AddUser(New OM.OMLSDB.DTO.User With {.CompanyID = companyID, .DisplayName = name.ToUpper(), .LoginName = name, .Password = _repo.SaltMd5AddSecret(name & "pw"),
-                                                  .GroupId = groupID, .Role = "U", .Active = True, .CreatedDate = Now, .LastLoggedIN = Now})
-        Next
-        _server = New ChatServer.ChatServer(_repo, _dir, "test.local")
-        _server.Start(0)
-    End Sub
+    Private ReadOnly _sv As New StandIn()
 
     ''' <summary>A client as frmMain drives it: asks for the roster after sign-in and sends its presence when the roster has come.</summary>
     Private Class TestClient
-        Public ReadOnly Client As New XMPPClient()
+        Public ReadOnly Client As XMPPClient
         Public ReadOnly Roster As New List(Of RosterItem)
         Public ReadOnly Presences As New List(Of Presence)
         Public ReadOnly Messages As New List(Of Message)
@@ -42,12 +25,8 @@ Public Class XMPPClientTests
         Public RosterDone As Boolean
         Public State As ConnectionState
 
-        Public Sub New(port As Integer, user As String, password As String)
-            Client.ServerIP = "127.0.0.1"
-            Client.ServerIPs = "127.0.0.1:" & port
-            Client.ServerPort = port
-            Client.Username = user
-            Client.Password = password
+        Public Sub New(c As XMPPClient)
+            Client = c
             AddHandler Client.OnLogin, Sub(s) Client.RequestRoster(False)
             AddHandler Client.OnRosterItem, Sub(s, item) SyncAdd(Roster, item)
             AddHandler Client.OnRosterEnd, Sub(s)
@@ -68,57 +47,43 @@ Public Class XMPPClientTests
         End Sub
     End Class
 
-    Private Shared Function WaitFor(cond As Func(Of Boolean)) As Boolean
-        Dim until = Now.AddSeconds(15)
-        While Now < until
-            If cond() Then Return True
-            Thread.Sleep(50)
-        End While
-        Return cond()
-    End Function
-
     <Fact>
     Public Sub TwoUsersSeeEachOtherAndExchangeAMessage()
-        Dim ann As New TestClient(_server.Port, "ann", "annpw")
+        Dim ann As New TestClient(_sv.Client("ann"))
         Assert.True(WaitFor(Function() ann.Client.Authenticated AndAlso ann.RosterDone))
-        Dim bob As New TestClient(_server.Port, "bob", "bobpw")
+        Dim bob As New TestClient(_sv.Client("bob"))
         Assert.True(WaitFor(Function() bob.Client.Authenticated AndAlso bob.RosterDone))
-        Try
-            Assert.Equal("ANN", ann.Client.Displayname)
-            ' each roster holds the user himself and the other
-            Assert.Equal({"ANN", "BOB"}, ann.Roster.Select(Function(i) i.Name).OrderBy(Function(n) n).ToArray())
-            Dim bobItem = ann.Roster.Single(Function(i) i.Name = "BOB")
-            Assert.Equal(bob.Client.MyJid.Bare, bobItem.Jid.Bare)
-            Assert.Equal("Sales", bob.Roster.Single(Function(i) i.Name = "ANN").GetGroups()(0).Name)
+        Assert.Equal("ANN", ann.Client.Displayname)
+        ' each roster holds the user himself and the other
+        Assert.Equal({"ANN", "BOB"}, ann.Roster.Select(Function(i) i.Name).OrderBy(Function(n) n).ToArray())
+        Dim bobItem = ann.Roster.Single(Function(i) i.Name = "BOB")
+        Assert.Equal(bob.Client.MyJid.Bare, bobItem.Jid.Bare)
+        Assert.Equal("Sales", bob.Roster.Single(Function(i) i.Name = "ANN").GetGroups()(0).Name)
 
-            ' each gets the other's presence: Bob when his roster comes, Ann when Bob sends his
-            Assert.True(WaitFor(Function() bob.Presences.Any(Function(p) p.From.Bare = ann.Client.MyJid.Bare AndAlso p.Status = "here")))
-            Assert.True(WaitFor(Function() ann.Presences.Any(Function(p) p.From.Bare = bob.Client.MyJid.Bare)))
+        ' each gets the other's presence: Bob when his roster comes, Ann when Bob sends his
+        Assert.True(WaitFor(Function() bob.Presences.Any(Function(p) p.From.Bare = ann.Client.MyJid.Bare AndAlso p.Status = "here")))
+        Assert.True(WaitFor(Function() ann.Presences.Any(Function(p) p.From.Bare = bob.Client.MyJid.Bare)))
 
-            Dim msg As New Message(bobItem.Jid, MessageType.chat, "hello <Bob> & all")
-            msg.Id = Id.GetNextId()
-            msg.SetAttribute("mt", "1")
-            ann.Client.Send(msg)
-            Assert.True(WaitFor(Function() bob.Messages.Count > 0))
-            Dim got = bob.Messages(0)
-            Assert.Equal("hello <Bob> & all", got.Body)
-            Assert.Equal(MessageType.chat, got.Type)
-            Assert.Equal(msg.Id, got.Id)
-            Assert.Equal("1", got.GetAttribute("mt"))
-            Assert.Equal(ann.Client.MyJid.Bare, got.From.Bare)
+        Dim msg As New Message(bobItem.Jid, MessageType.chat, "hello <Bob> & all")
+        msg.Id = Id.GetNextId()
+        msg.SetAttribute("mt", "1")
+        ann.Client.Send(msg)
+        Assert.True(WaitFor(Function() bob.Messages.Count > 0))
+        Dim got = bob.Messages(0)
+        Assert.Equal("hello <Bob> & all", got.Body)
+        Assert.Equal(MessageType.chat, got.Type)
+        Assert.Equal(msg.Id, got.Id)
+        Assert.Equal("1", got.GetAttribute("mt"))
+        Assert.Equal(ann.Client.MyJid.Bare, got.From.Bare)
 
-            ' signing out tells the other
-            bob.Client.Close()
-            Assert.True(WaitFor(Function() ann.Presences.Any(Function(p) p.From.Bare = bob.Client.MyJid.Bare AndAlso p.Type = PresenceType.unavailable)))
-        Finally
-            ann.Client.Close()
-            bob.Client.Close()
-        End Try
+        ' signing out tells the other
+        bob.Client.Close()
+        Assert.True(WaitFor(Function() ann.Presences.Any(Function(p) p.From.Bare = bob.Client.MyJid.Bare AndAlso p.Type = PresenceType.unavailable)))
     End Sub
 
     <Fact>
     Public Sub WrongPasswordIsRefused()
-        Dim c As New TestClient(_server.Port, "ann", "nope")
+        Dim c As New TestClient(_sv.Client("ann", "nope"))
         Assert.True(WaitFor(Function() c.State = ConnectionState.HandShakeFailed))
         Assert.False(c.Client.Authenticated)
         Assert.Equal("Invalid User Name or Password!", c.AuthError.GetTag("text"))
@@ -126,48 +91,41 @@ Public Class XMPPClientTests
 
     <Fact>
     Public Sub TwoStepSignInAsksForTheCodeAndKeepsTheLinkOnAWrongOne()
-        Dim ann = _repo.GetUserByLoginName("ann")
+        Dim ann = _sv.Repo.GetUserByLoginName("ann")
         ann.Email = "ann@test.local"
-        _repo.UpdateUser(ann, False)
-        Dim c As New XMPPClient With {.ServerIP = "127.0.0.1", .ServerPort = _server.Port, .Username = "ann", .Password = "annpw", .NeedTwoWayAuthentication = True}
+        _sv.Repo.UpdateUser(ann, False)
+        Dim c = _sv.Client("ann")
+        c.NeedTwoWayAuthentication = True
         Dim errors As New List(Of Element)
         AddHandler c.OnAuthError, Sub(s, e) errors.Add(e)
         c.Connect()
-        Try
-            Assert.True(WaitFor(Function() errors.Count = 1))
-            Assert.Equal("challenge", errors(0).TagName)
-            Assert.Equal("ann@test.local", errors(0).Value)
-            c.SuccessAuthenticateCode("000")
-            Assert.True(WaitFor(Function() errors.Count = 2))
-            Assert.Equal("Authentication Code Mismatched!", errors(1).GetTag("text"))
-            Dim code = IO.File.ReadAllLines(Path.Combine(_dir, "AuthCodes.log")).Last().Split(" "c).Last()
-            c.SuccessAuthenticateCode(code)
-            Assert.True(WaitFor(Function() c.Authenticated))
-        Finally
-            c.Close()
-        End Try
+        Assert.True(WaitFor(Function() errors.Count = 1))
+        Assert.Equal("challenge", errors(0).TagName)
+        Assert.Equal("ann@test.local", errors(0).Value)
+        c.SuccessAuthenticateCode("000")
+        Assert.True(WaitFor(Function() errors.Count = 2))
+        Assert.Equal("Authentication Code Mismatched!", errors(1).GetTag("text"))
+        Dim code = IO.File.ReadAllLines(Path.Combine(_sv.Dir, "AuthCodes.log")).Last().Split(" "c).Last()
+        c.SuccessAuthenticateCode(code)
+        Assert.True(WaitFor(Function() c.Authenticated))
     End Sub
 
     <Fact>
     Public Sub MessageToASignedOutUserArrivesAtHisNextSignIn()
-        Dim ann As New TestClient(_server.Port, "ann", "annpw")
+        Dim ann As New TestClient(_sv.Client("ann"))
         Assert.True(WaitFor(Function() ann.RosterDone))
         ann.Client.Send(New Message(ann.Roster.Single(Function(i) i.Name = "BOB").Jid, MessageType.chat, "while you were away"))
         ann.Client.Close()
-        Dim bob As New TestClient(_server.Port, "bob", "bobpw")
-        Try
-            ' plain chat comes with the client's sign-in sync (its central-log request), stamped with its time
-            Assert.True(WaitFor(Function() bob.RosterDone))
-            Dim sync As New Message With {.Type = MessageType.offline_message}
-            sync.SetAttribute("mt", CInt(MessageType.get_cetnralmessage))
-            sync.SetAttribute("mday", 1)
-            bob.Client.Send(sync)
-            Assert.True(WaitFor(Function() bob.Messages.Count > 0))
-            Assert.Equal("while you were away", bob.Messages(0).Body)
-            Assert.True(bob.Messages(0).HasAttribute("dt"))
-        Finally
-            bob.Client.Close()
-        End Try
+        Dim bob As New TestClient(_sv.Client("bob"))
+        ' plain chat comes with the client's sign-in sync (its central-log request), stamped with its time
+        Assert.True(WaitFor(Function() bob.RosterDone))
+        Dim sync As New Message With {.Type = MessageType.offline_message}
+        sync.SetAttribute("mt", CInt(MessageType.get_cetnralmessage))
+        sync.SetAttribute("mday", 1)
+        bob.Client.Send(sync)
+        Assert.True(WaitFor(Function() bob.Messages.Count > 0))
+        Assert.Equal("while you were away", bob.Messages(0).Body)
+        Assert.True(bob.Messages(0).HasAttribute("dt"))
     End Sub
 
     <Fact>
@@ -189,12 +147,7 @@ Public Class XMPPClientTests
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        _server.Stop()
-        _repo.Close()
-        Try
-            Directory.Delete(_dir, True)
-        Catch
-        End Try
+        _sv.Dispose()
     End Sub
 
 End Class

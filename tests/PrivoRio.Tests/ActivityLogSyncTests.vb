@@ -1,10 +1,7 @@
 Imports System.IO
-Imports System.Threading
 Imports OM.Client
 Imports OM.Common
 Imports OM.OMDB
-Imports OM.OMLSDB.DAL
-Imports OM.OMLSDB.DTO
 Imports OM.Packet
 Imports OM.Packet.protocol.client
 Imports Xunit
@@ -12,69 +9,48 @@ Imports Xunit
 ''' <summary>The sign-in sync: what was sent and received while this copy of the client was signed out comes into its log.</summary>
 Public Class ActivityLogSyncTests
 
-    Private Shared Function WaitFor(cond As Func(Of Boolean)) As Boolean
-        Dim until = Now.AddSeconds(20)
-        While Now < until
-            If cond() Then Return True
-            Thread.Sleep(50)
-        End While
-        Return cond()
-    End Function
-
     <Fact>
     Public Sub MessagesOfTheSignedOutTimeComeInWithTheSignInSync()
-        Dim dir = Path.Combine(Path.GetTempPath(), "pr-sync-" & Guid.NewGuid().ToString("N"))
-        Dim repo = New LSRepository("D", Path.Combine(dir, "OMLS.db3"))
-        Dim companyID = repo.AddCompany(New Company With {.CompanyName = "Test"})
-        Dim groupID = repo.AddGroup(New OM.OMLSDB.DTO.Group With {.CompanyID = companyID, .GroupName = "Sales"})
-        For Each name In {"ann", "bob"}
-            repo.AddUser(New OM.OMLSDB.DTO.User With {.CompanyID = companyID, .DisplayName = name.ToUpper(), .LoginName = name, .Password = repo.SaltMd5AddSecret(name & "pw"),
-                                                 .GroupId = groupID, .Role = "U", .Active = True, .CreatedDate = Now, .LastLoggedIN = Now})
-        Next
-        Dim server = New ChatServer.ChatServer(repo, dir, "test.local")
-        server.Start(0)
-        Dim connect = Function(name As String) New XMPPClient With {.ServerIP = "127.0.0.1", .ServerIPs = "127.0.0.1:" & server.Port, .ServerPort = server.Port, .Username = name, .Password = name & "pw"}
-        Dim bob = connect("bob"), laptop = connect("ann"), ann = connect("ann")
-        Try
-            bob.Connect()
-            Assert.True(WaitFor(Function() bob.Authenticated))
-            Dim annID = repo.GetUserByLoginName("ann").UserID
-            ' bob writes while ann is signed out everywhere, then ann answers from her other copy
-            bob.Send(New Message(New Jid(annID & "@test.local"), MessageType.chat, "are you there?") With {.Id = "b1"})
-            laptop.Connect()
-            Assert.True(WaitFor(Function() laptop.Authenticated))
-            laptop.Send(New Message(New Jid(bob.UserId & "@test.local"), MessageType.chat, "yes, on my laptop") With {.Id = "a1"})
-            Assert.True(WaitFor(Function() File.Exists(Path.Combine(dir, "ChatLogs", annID.ToString(), Date.UtcNow.ToString("yyyyMM") & ".csv")) AndAlso
-                                    File.ReadAllText(Path.Combine(dir, "ChatLogs", annID.ToString(), Date.UtcNow.ToString("yyyyMM") & ".csv")).Contains("a1")))
-            laptop.Close()
+        Using sv As New StandIn()
+            Dim dir = sv.Dir
+            Dim bob = sv.Client("bob"), laptop = sv.Client("ann"), ann = sv.Client("ann")
+            Try
+                bob.Connect()
+                Assert.True(WaitFor(Function() bob.Authenticated))
+                Dim annID = sv.Repo.GetUserByLoginName("ann").UserID
+                ' bob writes while ann is signed out everywhere, then ann answers from her other copy
+                bob.Send(New Message(New Jid(annID & "@test.local"), MessageType.chat, "are you there?") With {.Id = "b1"})
+                laptop.Connect()
+                Assert.True(WaitFor(Function() laptop.Authenticated))
+                laptop.Send(New Message(New Jid(bob.UserId & "@test.local"), MessageType.chat, "yes, on my laptop") With {.Id = "a1"})
+                Assert.True(WaitFor(Function() File.Exists(Path.Combine(dir, "ChatLogs", annID.ToString(), Date.UtcNow.ToString("yyyyMM") & ".csv")) AndAlso
+                                        File.ReadAllText(Path.Combine(dir, "ChatLogs", annID.ToString(), Date.UtcNow.ToString("yyyyMM") & ".csv")).Contains("a1")))
+                laptop.Close()
 
-            ann.Connect()
-            Assert.True(WaitFor(Function() ann.Authenticated))
-            ExClient.Init(ann)
-            PrivoRio.frmMain.ApplyClientSettings(ann.LoginDetails)
-            Modcommon.OMDB = New OMRepository(Path.Combine(dir, "OM.db3"))
-            Modcommon.OMLOGDB = New OMLogRepository(Path.Combine(dir, "OMLog.db3"))
-            Modcommon.CHATLOG_SAVE = True
-            AddHandler ann.OnMessage, Sub(s, m) PrivoRio.Actions.ProcessMessage(ann, m)
+                ann.Connect()
+                Assert.True(WaitFor(Function() ann.Authenticated))
+                ExClient.Init(ann)
+                PrivoRio.frmMain.ApplyClientSettings(ann.LoginDetails)
+                Modcommon.OMDB = New OMRepository(Path.Combine(dir, "OM.db3"))
+                Modcommon.OMLOGDB = New OMLogRepository(Path.Combine(dir, "OMLog.db3"))
+                Modcommon.CHATLOG_SAVE = True
+                AddHandler ann.OnMessage, Sub(s, m) PrivoRio.Actions.ProcessMessage(ann, m)
 
-            ' what the sign-in schedules once the roster is in (Actions.RequestViewLog)
-            PrivoRio.Actions.RequestCentralLog(ann)
+                ' what the sign-in schedules once the roster is in (Actions.RequestViewLog)
+                PrivoRio.Actions.RequestCentralLog(ann)
 
-            Dim table = Modcommon.OMLOGDB.CTableName(Now)
-            Assert.True(WaitFor(Function() Modcommon.OMLOGDB.GetLogMessage(table, bob.UserId, "b1") IsNot Nothing AndAlso Modcommon.OMLOGDB.GetLogMessage(table, bob.UserId, "a1") IsNot Nothing))
-            Dim received = Modcommon.OMLOGDB.GetLogMessage(table, bob.UserId, "b1")
-            Assert.Equal("R", received.Type)
-            Assert.True(received.IsUnread.GetValueOrDefault)
-            Assert.Equal("S", Modcommon.OMLOGDB.GetLogMessage(table, bob.UserId, "a1").Type)
-        Finally
-            ' the follow-up work that needs the main window
-            PrivoRio.ToDoIntervalTask.RemoveTask("SENDOFFLINEMSGFROMDB")
-            PrivoRio.ToDoIntervalTask.RemoveTask("CLEAROFFLINEMESSAGEID")
-            ann.Close()
-            bob.Close()
-            server.Stop()
-            repo.Close()
-        End Try
+                Dim table = Modcommon.OMLOGDB.CTableName(Now)
+                Assert.True(WaitFor(Function() Modcommon.OMLOGDB.GetLogMessage(table, bob.UserId, "b1") IsNot Nothing AndAlso Modcommon.OMLOGDB.GetLogMessage(table, bob.UserId, "a1") IsNot Nothing))
+                Dim received = Modcommon.OMLOGDB.GetLogMessage(table, bob.UserId, "b1")
+                Assert.Equal("R", received.Type)
+                Assert.True(received.IsUnread.GetValueOrDefault)
+                Assert.Equal("S", Modcommon.OMLOGDB.GetLogMessage(table, bob.UserId, "a1").Type)
+            Finally
+                ' the follow-up work that needs the main window
+                PrivoRio.ToDoIntervalTask.RemoveTask("SENDOFFLINEMSGFROMDB")
+                PrivoRio.ToDoIntervalTask.RemoveTask("CLEAROFFLINEMESSAGEID")
+            End Try
+        End Using
     End Sub
 
 End Class

@@ -1,11 +1,8 @@
 Imports System.IO
-Imports System.Threading
 Imports OM.ChatCommands
 Imports OM.Client
 Imports OM.Common
 Imports OM.OMDB
-Imports OM.OMLSDB.DAL
-Imports OM.OMLSDB.DTO
 Imports OM.Packet
 Imports OM.Packet.protocol
 Imports OM.Packet.protocol.client
@@ -18,31 +15,18 @@ Imports Xunit
 Public Class ChatJobTests
     Implements IDisposable
 
-    Private ReadOnly _dir As String = Path.Combine(Path.GetTempPath(), "pr-job-" & Guid.NewGuid().ToString("N"))
-    Private ReadOnly _repo As LSRepository
-    Private ReadOnly _server As ChatServer.ChatServer
-    Private ReadOnly _ann As XMPPClient
-    Private ReadOnly _bob As XMPPClient
+    Private ReadOnly _sv As New StandIn()
+    Private ReadOnly _ann As XMPPClient = _sv.Client("ann")
+    Private ReadOnly _bob As XMPPClient = _sv.Client("bob")
     Private ReadOnly _atBob As New List(Of Element)
 
     Public Sub New()
-        _repo = New LSRepository("D", Path.Combine(_dir, "OMLS.db3"))
-        Dim companyID = _repo.AddCompany(New Company With {.CompanyName = "Test"})
-        Dim groupID = _repo.AddGroup(New OM.OMLSDB.DTO.Group With {.CompanyID = companyID, .GroupName = "Sales"})
-        For Each name In {"ann", "bob"}
-            _repo.AddUser(New OM.OMLSDB.DTO.User With {.CompanyID = companyID, .DisplayName = name.ToUpper(), .LoginName = name, .Password = _repo.SaltMd5AddSecret(name & "pw"),
-                                                  .GroupId = groupID, .Role = "U", .Active = True, .CreatedDate = Now, .LastLoggedIN = Now})
-        Next
-        _server = New ChatServer.ChatServer(_repo, _dir, "test.local")
-        _server.Start(0)
-        _ann = New XMPPClient With {.ServerIP = "127.0.0.1", .ServerIPs = "127.0.0.1:" & _server.Port, .ServerPort = _server.Port, .Username = "ann", .Password = "annpw"}
-        _bob = New XMPPClient With {.ServerIP = "127.0.0.1", .ServerIPs = "127.0.0.1:" & _server.Port, .ServerPort = _server.Port, .Username = "bob", .Password = "bobpw"}
         AddHandler _bob.OnMessage, Sub(s, m) Add(m)
         AddHandler _bob.OnPresence, Sub(s, p) Add(p)
         _ann.Connect()
         _bob.Connect()
         Assert.True(WaitFor(Function() _ann.Authenticated AndAlso _bob.Authenticated))
-        Modcommon.OMLOGDB = New OMLogRepository(Path.Combine(_dir, "OMLog.db3"))
+        Modcommon.OMLOGDB = New OMLogRepository(Path.Combine(_sv.Dir, "OMLog.db3"))
         Modcommon.CHATLOG_SAVE = True
         Modcommon.ICHAT_TABS = New PrivoRio.BrowserChatTabs()
         ExClient.Init(_ann)
@@ -63,15 +47,6 @@ Public Class ChatJobTests
                     Return found IsNot Nothing
                 End Function)
         Return found
-    End Function
-
-    Private Shared Function WaitFor(cond As Func(Of Boolean)) As Boolean
-        Dim until = Now.AddSeconds(20)
-        While Now < until
-            If cond() Then Return True
-            Thread.Sleep(50)
-        End While
-        Return cond()
     End Function
 
     Private ReadOnly Property BobJid As Jid
@@ -176,10 +151,7 @@ Public Class ChatJobTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        _ann.Close()
-        _bob.Close()
-        _server.Stop()
-        _repo.Close()
+        _sv.Dispose()
     End Sub
 
 End Class

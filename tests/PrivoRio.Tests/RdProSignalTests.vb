@@ -1,8 +1,4 @@
-Imports System.IO
-Imports System.Threading
 Imports OM.Client
-Imports OM.OMLSDB.DAL
-Imports OM.OMLSDB.DTO
 Imports OM.Packet
 Imports OM.Packet.protocol.client
 Imports Xunit
@@ -10,36 +6,21 @@ Imports Xunit
 ''' <summary>Screen-share signals (cmd 154) between two signed-in users on the chat server stand-in.</summary>
 Public Class RdProSignalTests
 
-    Private Shared Function WaitFor(cond As Func(Of Boolean)) As Boolean
-        Dim until = Now.AddSeconds(20)
-        While Now < until
-            If cond() Then Return True
-            Thread.Sleep(50)
-        End While
-        Return cond()
+    Private Shared Function Received(c As XMPPClient) As List(Of Message)
+        Dim list As New List(Of Message)
+        AddHandler c.OnMessage, Sub(s, m)
+                                    SyncLock list
+                                        list.Add(m)
+                                    End SyncLock
+                                End Sub
+        Return list
     End Function
 
     <Fact>
     Public Sub AnOfferToAClientWithRDProSwitchedOffIsAnsweredSoTheSharerFallsBack()
-        Dim dir = Path.Combine(Path.GetTempPath(), "pr-rd-" & Guid.NewGuid().ToString("N"))
-        Dim repo = New LSRepository("D", Path.Combine(dir, "OMLS.db3"))
-        Dim companyID = repo.AddCompany(New Company With {.CompanyName = "Test"})
-        Dim groupID = repo.AddGroup(New OM.OMLSDB.DTO.Group With {.CompanyID = companyID, .GroupName = "Sales"})
-        For Each name In {"ann", "bob"}
-            repo.AddUser(New OM.OMLSDB.DTO.User With {.CompanyID = companyID, .DisplayName = name.ToUpper(), .LoginName = name, .Password = repo.SaltMd5AddSecret(name & "pw"),
-                                                 .GroupId = groupID, .Role = "U", .Active = True, .CreatedDate = Now, .LastLoggedIN = Now})
-        Next
-        Dim server = New ChatServer.ChatServer(repo, dir, "test.local")
-        server.Start(0)
-        Dim ann As New XMPPClient With {.ServerIP = "127.0.0.1", .ServerIPs = "127.0.0.1:" & server.Port, .ServerPort = server.Port, .Username = "ann", .Password = "annpw"}
-        Dim bob As New XMPPClient With {.ServerIP = "127.0.0.1", .ServerIPs = "127.0.0.1:" & server.Port, .ServerPort = server.Port, .Username = "bob", .Password = "bobpw"}
-        Dim atBob As New List(Of Message)
-        AddHandler bob.OnMessage, Sub(s, m)
-                                      SyncLock atBob
-                                          atBob.Add(m)
-                                      End SyncLock
-                                  End Sub
-        Try
+        Using sv As New StandIn()
+            Dim ann = sv.Client("ann"), bob = sv.Client("bob")
+            Dim atBob = Received(bob)
             ann.Connect()
             bob.Connect()
             Assert.True(WaitFor(Function() ann.Authenticated AndAlso bob.Authenticated))
@@ -64,35 +45,14 @@ Public Class RdProSignalTests
             Assert.Equal("1", atBob(1).GetAttribute("F"))
             Assert.Equal("team@conference.test.local", atBob(1).GetAttribute("g"))
             Assert.False(atBob(1).HasAttribute("C"))
-        Finally
-            ann.Close()
-            bob.Close()
-            server.Stop()
-            repo.Close()
-        End Try
+        End Using
     End Sub
 
     <Fact>
     Public Sub ACallRequestGetsItsCodecAnswerFromThePeerAndAnAcceptSentAsType4ReadsAsACallSignal()
-        Dim dir = Path.Combine(Path.GetTempPath(), "pr-rd-" & Guid.NewGuid().ToString("N"))
-        Dim repo = New LSRepository("D", Path.Combine(dir, "OMLS.db3"))
-        Dim companyID = repo.AddCompany(New Company With {.CompanyName = "Test"})
-        Dim groupID = repo.AddGroup(New OM.OMLSDB.DTO.Group With {.CompanyID = companyID, .GroupName = "Sales"})
-        For Each name In {"ann", "bob"}
-            repo.AddUser(New OM.OMLSDB.DTO.User With {.CompanyID = companyID, .DisplayName = name.ToUpper(), .LoginName = name, .Password = repo.SaltMd5AddSecret(name & "pw"),
-                                                 .GroupId = groupID, .Role = "U", .Active = True, .CreatedDate = Now, .LastLoggedIN = Now})
-        Next
-        Dim server = New ChatServer.ChatServer(repo, dir, "test.local")
-        server.Start(0)
-        Dim ann As New XMPPClient With {.ServerIP = "127.0.0.1", .ServerIPs = "127.0.0.1:" & server.Port, .ServerPort = server.Port, .Username = "ann", .Password = "annpw"}
-        Dim bob As New XMPPClient With {.ServerIP = "127.0.0.1", .ServerIPs = "127.0.0.1:" & server.Port, .ServerPort = server.Port, .Username = "bob", .Password = "bobpw"}
-        Dim atAnn As New List(Of Message)
-        AddHandler ann.OnMessage, Sub(s, m)
-                                      SyncLock atAnn
-                                          atAnn.Add(m)
-                                      End SyncLock
-                                  End Sub
-        Try
+        Using sv As New StandIn()
+            Dim ann = sv.Client("ann"), bob = sv.Client("bob")
+            Dim atAnn = Received(ann)
             ann.Connect()
             bob.Connect()
             Assert.True(WaitFor(Function() ann.Authenticated AndAlso bob.Authenticated))
@@ -117,12 +77,7 @@ Public Class RdProSignalTests
             Assert.Equal("56", atAnn(1).GetAttribute("cmd"))
             Assert.Equal(MessageType.groupvoicechat, atAnn(1).Type)
             Assert.Equal(MessageType.Voice, atAnn(1).Type)
-        Finally
-            ann.Close()
-            bob.Close()
-            server.Stop()
-            repo.Close()
-        End Try
+        End Using
     End Sub
 
 End Class
