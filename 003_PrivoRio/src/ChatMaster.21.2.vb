@@ -395,7 +395,7 @@ Partial Public Class ChatMaster
                 ' Uses the arguments of the chat tab for that bare jid. The caller counts as the
                 ' starter only when the jid belongs to the local user.
                 Dim xArg = ICHAT_TABS.GetExtendsArg(fJid.Bare)
-                ToggleSeal(xArg, Modcommon.UserID(fJid).Equals(ExClient.Client().UserId))
+                ToggleSeal(xArg, Modcommon.UserID(fJid).Equals(CStr(ExClient.Client().UserId)))
             Else
                 ' Without a jid, the current tab is used and the local user is taken as the
                 ' starter.

@@ -283,7 +283,7 @@ Partial Public Class frmMain
             If stcMain.Panel2Collapsed Then Exit Sub
             Dim width As Integer
             Integer.TryParse(CStr(RegistryHelper.GetValue(RegistrySection.Screen, RegistryKeyword.DefaultViewWidth, 0)), width)
-            If width > 0 AndAlso width < stcMain.Width - stcMain.Panel2MinSize Then stcMain.SplitterDistance = width
+            If width >= stcMain.Panel1MinSize AndAlso width < stcMain.Width - stcMain.Panel2MinSize Then stcMain.SplitterDistance = width
         Catch ex As Exception
             LogData("SetMainSplitterDistance", ex)
         End Try

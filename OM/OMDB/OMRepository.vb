@@ -269,6 +269,11 @@ Namespace OMDB
             Return _db.QueryFirst(Of ChatRoom)("SELECT * FROM ChatRoom WHERE ChatRoomKey=@p0", key)
         End Function
 
+        ''' <summary>A room by its local id (the contact list's and the chat window's ChatRoomID).</summary>
+        Public Function GetChatRoom(chatRoomID As Long) As ChatRoom
+            Return _db.QueryFirst(Of ChatRoom)("SELECT * FROM ChatRoom WHERE ChatRoomID=@p0", chatRoomID)
+        End Function
+
         Public Function GetChatRooms() As List(Of ChatRoom)
             Return _db.Query(Of ChatRoom)("SELECT * FROM ChatRoom ORDER BY ChatRoomName")
         End Function

@@ -118,7 +118,7 @@ Public Class ActivityLogRequests
     End Sub
 
     ''' <summary>
-    ''' matched=1 when the client's last activity (mid "type|message id|...") is in the user's log or is an entry this
+    ''' matched=1 when the client's last activity (mid "type|message id|...") is in the user's log (or its room's) or is an entry this
     ''' server gave; the body then lists an "UP|plug-in id|time" entry per enabled server plug-in (the client asks for the
     ''' list), unless the client's last activity was such an entry. lastsyncid names the newest message of the log.
     ''' </summary>
@@ -126,7 +126,9 @@ Public Class ActivityLogRequests
         Dim last = msg.GetAttribute("mid").Split("|"c)
         Dim rows = ReadLog(server, session.User.UserID)
         Dim isUp = last(0) = "UP"
-        Dim matched = isUp OrElse (last.Length > 1 AndAlso rows.Any(Function(r) r.ID = last(1)))
+        ' a room message names its room in the 4th field
+        Dim matched = isUp OrElse (last.Length > 1 AndAlso rows.Any(Function(r) r.ID = last(1))) OrElse
+            (last.Length > 3 AndAlso ChatServer.IsRoom(New Jid(last(3))) AndAlso ReadLog(server, session.User.UserID, last(3)).Any(Function(r) r.ID = last(1)))
         Dim reply As New Message With {.Type = msg.Type, .To = New Jid(session.FullJid), .Id = msg.Id}
         reply.SetAttribute("mt", "5")
         reply.SetAttribute("cmd", "89")
