@@ -570,6 +570,8 @@ Partial Public Class frmMain
     Private Sub stcMain_SizeChanged(sender As Object, e As EventArgs) Handles stcMain.SizeChanged
         Try
             AdjustUsernameSize()
+            ' A chat pane opened before the window grew left the list below its minimum (Panel1 stays fixed).
+            If Not stcMain.Panel2Collapsed AndAlso stcMain.SplitterDistance < stcMain.Panel1MinSize AndAlso stcMain.Width > stcMain.Panel1MinSize + stcMain.Panel2MinSize + stcMain.SplitterWidth Then stcMain.SplitterDistance = stcMain.Panel1MinSize
         Catch ex As Exception
             LogData(ex)
         End Try

@@ -523,7 +523,6 @@ Partial Public Class frmMain
             stcMain.Panel1MinSize = 350 - (Me.Padding.Left + Me.Padding.Right)
             ' The pane was opened at the designer's 240: a raised minimum doesn't move the splitter by itself.
             If stcMain.SplitterDistance < stcMain.Panel1MinSize Then stcMain.SplitterDistance = stcMain.Panel1MinSize
-            LogData("USERS3DBG " & stcMain.SplitterDistance & " " & stcMain.Panel1MinSize & " " & stcMain.Width & " " & stcMain.Panel2Collapsed & " " & Me.Width)
             SetMainSplitterDistance()
         Catch ex As Exception
             Func.LogData(ex)

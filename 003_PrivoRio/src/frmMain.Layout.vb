@@ -308,6 +308,7 @@ Partial Public Class frmMain
     Public Sub HideChatPanel(hide As Boolean)
         stcMain.Panel2Collapsed = hide
         SetWindowMinimumSize()
+        If Not hide Then SetSplitterDistance()
     End Sub
 
     Public Sub HideChatPanelWithMinSize(hide As Boolean)

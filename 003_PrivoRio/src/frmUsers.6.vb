@@ -462,6 +462,8 @@ Partial Public Class frmUsers
             ClearUsers()
             ' Every path below must reach EndBulkLoad; both branches end with it.
             BeginBulkLoad()
+            ' ClearUsers leaves the grid built, so AddUsersToGrid no longer lists the own row first: listed here as at sign-in.
+            If ExClient.Client().Authenticated AndAlso (ALL_USERS_TAB_SELECTED OrElse SHOW_FAVOURITE_USERS = False) Then LoadCurrentUser()
             For Each user As UserInfo In users
                 ' The signed-in user is never listed.
                 If user.UserId <> ExClient.Client().UserId Then

@@ -63,6 +63,7 @@ Partial Public Class frmUsers
             ElseIf GroupCollection.GetGroup(ruser.Groupname) IsNot Nothing Then
                 Dim group = GroupCollection.GetGroup(ruser.Groupname)
                 group.UsersListCount = group.UsersListCount - 1
+                UpdateCellValue(ruser.Groupname)
                 ' With a separate offline group, the department header goes once its online count
                 ' reaches zero. Otherwise its offline count must also be zero.
                 If group.UsersListCount <= 0 AndAlso OFFLINEUSER_SEPARATEGROUP Then
