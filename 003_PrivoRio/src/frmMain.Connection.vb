@@ -185,6 +185,8 @@ Partial Public Class frmMain
             ApplyClientSettings(_xClient.LoginDetails)
             OpenDBConnection()
             Actions.LoadDefaultMainOptions()
+            ' The login screen leaves the designer's chat pane open: it shows only with chat tabs.
+            ChangeDefaultView()
             OpenChatForsmileyLoading()
             SetDBPathToPlugins()
             ' The plug-ins' later start-up work (their syncs; then the preferences sync) runs on the UI thread once the sign-in has settled.
