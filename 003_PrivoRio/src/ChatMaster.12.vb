@@ -494,6 +494,8 @@ Partial Public Class ChatMaster
                     ' Unread until the user looks at the chat (CheckNewMessageExists reports it then).
                     UnreadMessageCollection.Add(details.Key, msg.Id, Now, msg.HasAttribute("otr"))
                     ICHAT_TABS.OpenChatWindow(u, msg)
+                    ' Marked in the list as IncomingMessage marks a message in an open chat.
+                    If SHOW_RECENT_USERS Then frmUsers.ChangeRecentTabUserGrid(details.Key, False, msg.Body, False, False, False, False, u.Name)
                 End If
                 Exit Sub
             End If
