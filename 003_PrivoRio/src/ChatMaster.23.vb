@@ -72,12 +72,7 @@ Partial Public Class ChatMaster
 
             ' Any open option form is closed first, so there is one form and one set of handlers.
             CloseRDProOption()
-            fdesktoptest = New frmRDProOption(hasMembers, GetRDProGroupName(xArg), hasViewableScreen, viewableScreenOwner)
-            AddHandler fdesktoptest.OnShareMyScreen, AddressOf OnRDProShareMyScreen
-            AddHandler fdesktoptest.OnViewTheirScreen, AddressOf OnRDProViewTheirScreen
-            AddHandler fdesktoptest.OnClose, AddressOf OnRDProOptionClose
-            fdesktoptest.Location = GetChatToolLocation(fdesktoptest.Width, fdesktoptest.Height)
-            fdesktoptest.Show()
+            ShowRDProOption(New frmRDProOption(hasMembers, GetRDProGroupName(xArg), hasViewableScreen, viewableScreenOwner))
 
         Catch ex As Exception
             Func.LogData("RemoteDesktopTestGroup_click", ex)

@@ -157,6 +157,16 @@ Partial Public Class ChatMaster
         End Try
     End Sub
 
+    ''' <summary>Shows the option popup beside the chat tools, its choices handled here.</summary>
+    Private Sub ShowRDProOption(f As BELREDOR.RDPro.frmRDProOption)
+        fdesktoptest = f
+        AddHandler f.OnShareMyScreen, AddressOf OnRDProShareMyScreen
+        AddHandler f.OnViewTheirScreen, AddressOf OnRDProViewTheirScreen
+        AddHandler f.OnClose, AddressOf OnRDProOptionClose
+        f.Location = GetChatToolLocation(f.Width, f.Height)
+        f.Show()
+    End Sub
+
     Private Sub OnRDProOptionClose()
         CloseRDProOption()
     End Sub
@@ -852,12 +862,7 @@ Partial Public Class ChatMaster
             Dim peer As LUser = If(xArg.ToUser Is Nothing, Nothing, UserCollection.GetUser(CInt(xArg.ToUser.UserId)))
             Dim online As Boolean = peer IsNot Nothing AndAlso peer.UserStatus <> OM.User.UserStatus.Logoff AndAlso peer.UserStatus <> OM.User.UserStatus.Offline
             CloseRDProOption()
-            fdesktoptest = New BELREDOR.RDPro.frmRDProOption(online)
-            AddHandler fdesktoptest.OnShareMyScreen, AddressOf OnRDProShareMyScreen
-            AddHandler fdesktoptest.OnViewTheirScreen, AddressOf OnRDProViewTheirScreen
-            AddHandler fdesktoptest.OnClose, AddressOf OnRDProOptionClose
-            fdesktoptest.Location = GetChatToolLocation(fdesktoptest.Width, fdesktoptest.Height)
-            fdesktoptest.Show()
+            ShowRDProOption(New BELREDOR.RDPro.frmRDProOption(online))
         Catch ex As Exception
             LogData("RemoteDesktopTest_click", ex)
         End Try

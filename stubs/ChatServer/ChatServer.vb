@@ -146,6 +146,13 @@ Public Class ChatServer
     Public Shared Function IsRoom(jid As Jid) As Boolean
         Return jid IsNot Nothing AndAlso jid.Bare.ToLowerInvariant().Contains("conference.")
     End Function
+
+    ''' <summary>Gives an answer the request's attributes of these names that it has (the client matches answers by them).</summary>
+    Public Shared Sub CopyAttributes(request As OM.Packet.protocol.Element, answer As OM.Packet.protocol.Element, ParamArray names As String())
+        For Each name In names
+            If request.HasAttribute(name) Then answer.SetAttribute(name, request.GetAttribute(name))
+        Next
+    End Sub
 #End Region
 
 #Region "Roster"

@@ -25,9 +25,7 @@ Public Class LogDownloadRequests
         If files.Count = 0 Then
             ' no logs: the answer without a body
             Dim none As New Message With {.Type = msg.Type, .To = New Jid(session.FullJid), .Id = msg.Id}
-            For Each name In {"mt", "cmd", "viewcentrallog", "report", "pluginid"}
-                If msg.HasAttribute(name) Then none.SetAttribute(name, msg.GetAttribute(name))
-            Next
+            ChatServer.CopyAttributes(msg, none, "mt", "cmd", "viewcentrallog", "report", "pluginid")
             session.Send(none)
             Return True
         End If
@@ -48,9 +46,7 @@ Public Class LogDownloadRequests
         offer.SetAttribute("hash", sid)
         offer.SetAttribute("downloadlogs", "1")
         offer.SetAttribute("silent", "1")
-        For Each name In {"viewcentrallog", "report", "pluginid"}
-            If msg.HasAttribute(name) Then offer.SetAttribute(name, msg.GetAttribute(name))
-        Next
+        ChatServer.CopyAttributes(msg, offer, "viewcentrallog", "report", "pluginid")
         session.Send(offer)
         Return True
     End Function

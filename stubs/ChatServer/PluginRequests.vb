@@ -27,9 +27,7 @@ Public Class PluginRequests
 
     Private Shared Sub Reply(session As ClientSession, request As Message, body As String, Optional success As String = Nothing)
         Dim r As New Message With {.Type = request.Type, .To = New Jid(session.FullJid), .Id = request.Id, .Body = body}
-        For Each name In {"mt", "cmd", "pluginid", "mode", "wftype"}
-            If request.HasAttribute(name) Then r.SetAttribute(name, request.GetAttribute(name))
-        Next
+        ChatServer.CopyAttributes(request, r, "mt", "cmd", "pluginid", "mode", "wftype")
         If success IsNot Nothing Then r.SetAttribute("success", success)
         session.Send(r)
     End Sub

@@ -13,9 +13,7 @@ Public Class ServerPluginRequests
         ' Obo's entry carries the bot server's port, which the client hands to the plug-in
         If server.OboPort > 0 Then list.Add(New XElement("Plugin", New XElement("Name", "Obo"), New XElement("MoreDetails", server.OboPort), New XElement("SortOrder", plugins.Length + 1)))
         Dim reply As New Message With {.Type = msg.Type, .To = New Jid(session.FullJid), .Id = msg.Id, .Body = list.ToString(SaveOptions.DisableFormatting)}
-        For Each name In {"mt", "cmd", "pluginid"}
-            If msg.HasAttribute(name) Then reply.SetAttribute(name, msg.GetAttribute(name))
-        Next
+        ChatServer.CopyAttributes(msg, reply, "mt", "cmd", "pluginid")
         ' the whole list stands at this time; the client asks again with it
         reply.SetAttribute("synctime", Date.UtcNow.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture))
         session.Send(reply)

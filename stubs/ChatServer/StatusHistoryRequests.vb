@@ -20,9 +20,7 @@ Public Class StatusHistoryRequests
             Where(Function(h) h.StatusDate >= fromUtc AndAlso h.StatusDate < toUtc).OrderBy(Function(h) h.StatusDate).
             Select(Function(h) New With {.Status = h.Status, .StatusDate = Date.SpecifyKind(h.StatusDate, DateTimeKind.Utc)}).ToList()
         Dim reply As New Message With {.Type = msg.Type, .From = msg.To.BareJid, .To = New Jid(session.FullJid), .Id = msg.Id, .Body = JsonConvert.SerializeObject(history)}
-        For Each name In {"mt", "fd", "td", "nid", "scroll"}
-            If msg.HasAttribute(name) Then reply.SetAttribute(name, msg.GetAttribute(name))
-        Next
+        ChatServer.CopyAttributes(msg, reply, "mt", "fd", "td", "nid", "scroll")
         session.Send(reply)
         Return True
     End Function

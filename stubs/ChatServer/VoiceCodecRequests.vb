@@ -7,9 +7,7 @@ Public Class VoiceCodecRequests
         If msg.GetAttribute("mt") <> "5" OrElse msg.GetAttribute("cmd") <> "193" Then Return False
         ' no VoIP codec is configured here: the body stays empty
         Dim reply As New Message With {.To = New Jid(session.FullJid), .From = msg.To, .Id = msg.Id}
-        For Each name In {"mt", "cmd", "cmd2", "arg1"}
-            If msg.HasAttribute(name) Then reply.SetAttribute(name, msg.GetAttribute(name))
-        Next
+        ChatServer.CopyAttributes(msg, reply, "mt", "cmd", "cmd2", "arg1")
         session.Send(reply)
         Return True
     End Function
