@@ -4,15 +4,15 @@ Imports System.Xml
 
 ''' <summary>
 ''' Start: ChatServer.exe [--dir folder] [--port n] [--apiport n] [--csport n] [--udpport n] [--domain name] [--oboport n].
-''' The folder is ServerManager's (its ConfigOpt.xml and OMLS.db3); ports default to ConfigOpt's ApplicationPort (14121)
-''' and WebAPIPort (14125), 14127 for ServerManager's admin channel and 14129 (UDP) for the clients' discovery;
+''' The folder is ServerManager's (its ConfigOpt.xml and OMLS.db3); ports default to ConfigOpt's ApplicationPort (14121),
+''' WebAPIPort (14125) and ContactServer's port (host:port, 14127) for ServerManager's admin channel, and 14129 (UDP) for the clients' discovery;
 ''' --oboport names the Obo bot server's port, which the server plug-in list then gives the clients.
 ''' </summary>
 Module Program
 
     Function Main(args As String()) As Integer
         Dim dir As String = AppDomain.CurrentDomain.BaseDirectory
-        Dim port As Integer = -1, apiPort As Integer = -1, csPort As Integer = 14127, udpPort As Integer = 14129
+        Dim port As Integer = -1, apiPort As Integer = -1, csPort As Integer = -1, udpPort As Integer = 14129
         Dim domain As String = ""
         Dim oboPort As Integer = 0
         For i = 0 To args.Length - 2
@@ -29,6 +29,7 @@ Module Program
         Dim opt = ReadConfigOpt(Path.Combine(dir, "ConfigOpt.xml"))
         If port < 0 Then port = CInt(GetOpt(opt, "ApplicationPort", "14121"))
         If apiPort < 0 Then apiPort = CInt(GetOpt(opt, "WebAPIPort", "14125"))
+        If csPort < 0 Then csPort = CInt(If(GetOpt(opt, "ContactServer", "").Split(":"c).ElementAtOrDefault(1), "14127"))
         If GetOpt(opt, "DatabaseType", "D") <> "D" Then
             Console.Error.WriteLine("Only the built-in database (DatabaseType D, OMLS.db3) is served by this stand-in.")
             Return 2

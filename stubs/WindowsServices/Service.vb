@@ -1,6 +1,7 @@
 ' Stands in for installing and removing Windows services through the service manager, which
 ' Mono lacks: "installing" a service starts its program as a process (PID kept in
-' <name>.pid beside the calling program), "uninstalling" ends that process.
+' <name>.pid beside the calling program), "uninstalling" ends that process; ServiceController
+' (ServiceController.vb) reads the status from the same process.
 Imports System.IO
 
 Public NotInheritable Class Service
@@ -10,7 +11,7 @@ Public NotInheritable Class Service
     End Function
 
     ''' <summary>The running process of the service, or Nothing.</summary>
-    Private Shared Function GetProcess(serviceName As String) As Process
+    Friend Shared Function GetProcess(serviceName As String) As Process
         Try
             If Not File.Exists(PidFile(serviceName)) Then Return Nothing
             Dim p As Process = Process.GetProcessById(CInt(File.ReadAllText(PidFile(serviceName)).Trim()))

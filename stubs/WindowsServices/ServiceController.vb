@@ -1,0 +1,33 @@
+' Stands in for System.ServiceProcess.ServiceController, whose service manager Mono lacks: a
+' service runs while the process Service.InstallService started for it runs; one not started
+' is not installed, and its status throws as Windows does for a service it does not know.
+Namespace Global.System.ServiceProcess
+
+    Public Enum ServiceControllerStatus
+        Running = 4
+    End Enum
+
+    Public Class ServiceController
+        Implements IDisposable
+
+        Private ReadOnly _serviceName As String
+
+        Public Sub New(name As String)
+            _serviceName = name
+        End Sub
+
+        Public ReadOnly Property Status As ServiceControllerStatus
+            Get
+                If Global.WindowsServices.Service.GetProcess(_serviceName) Is Nothing Then
+                    Throw New InvalidOperationException(String.Format("Service {0} was not found on computer '.'.", _serviceName))
+                End If
+                Return ServiceControllerStatus.Running
+            End Get
+        End Property
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+        End Sub
+
+    End Class
+
+End Namespace
