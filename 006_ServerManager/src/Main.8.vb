@@ -381,6 +381,7 @@ Partial Public Class Main
 
     Private Sub CheckUpdates()
         Try
+            OnlineServerClientVersion.VersionsUrl = ConfigOpt.GetOption("VersionsUrl", OnlineServerClientVersion.VersionsUrl)
             Dim currentVersion = OnlineServerClientVersion.GetVersions(GetCompanyName(), GetLSKey())
             Dim serverVersion = New Version(lblServerVersionValue.Text)
             Dim clientVersion = New Version(lblClientVersionValue.Text)

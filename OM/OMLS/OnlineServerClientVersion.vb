@@ -2,7 +2,7 @@ Imports System.Net
 
 Namespace OMLS
 
-    ''' <summary>Asks the vendor's site for the newest versions and compares versions.</summary>
+    ''' <summary>Asks the site at VersionsUrl (ServerManager's VersionsUrl option) for the newest versions and compares versions.</summary>
     Public Module OnlineServerClientVersion
 
         Public Property VersionsUrl As String = "http://www.chatvendor.example/api/versions"

@@ -1,4 +1,5 @@
-' Stands in for the chat server's local Web API that ServerManager calls (ntapi/auth/signin, mtapi/admin/getmanagerrequesttype).
+' Stands in for the chat server's local Web API that ServerManager calls (ntapi/auth/signin, mtapi/admin/getmanagerrequesttype),
+' and for the site ServerManager's Check for Updates asks (api/versions).
 Imports System.IO
 Imports System.Net
 Imports System.Text
@@ -67,6 +68,8 @@ Public Class WebApi
                         ' Json.NET keeps "<" and ">" as they are; ServerManager splits the status on "<D>".
                         body = Newtonsoft.Json.JsonConvert.SerializeObject(ManagerRequest(q("type"), q("arg1"), q("arg2"), q("arg3")))
                     End If
+                Case "api/versions"
+                    body = Newtonsoft.Json.JsonConvert.SerializeObject(Versions())
                 Case Else
                     status = 404
             End Select
@@ -84,6 +87,21 @@ Public Class WebApi
         Catch
         End Try
     End Sub
+
+    ''' <summary>The newest versions this server offers: its own, and the newest client patch (&lt;name&gt;_wpatch_&lt;version&gt;.zip) in its ClientUpdates folder.</summary>
+    Private Function Versions() As OM.OMLS.ClientServerVersionResponse
+        Dim result As New OM.OMLS.ClientServerVersionResponse With {.ServerVersion = GetType(WebApi).Assembly.GetName().Version.ToString(), .ClientVersion = "0.0"}
+        Dim folder = Path.Combine(_server.DataDir, "ClientUpdates")
+        If Not Directory.Exists(folder) Then Return result
+        For Each file In Directory.GetFiles(folder, "*_wpatch_*.zip")
+            Dim v As System.Version = Nothing
+            If System.Version.TryParse(Path.GetFileNameWithoutExtension(file).Split("_"c).Last(), v) AndAlso v > New System.Version(result.ClientVersion) Then
+                result.ClientVersion = v.ToString()
+                result.ClientPath = New Uri(file).AbsoluteUri
+            End If
+        Next
+        Return result
+    End Function
 
     Private Function SignIn(cred As Dictionary(Of String, Object)) As String
         Dim name = CStr(If(cred.ContainsKey("UserName"), cred("UserName"), ""))
