@@ -33,12 +33,8 @@ Partial Public Class Main
 
             Dim dir As String = My.Application.Info.DirectoryPath
 
-            ' Joined part by part: photos are saved by GDI+, which gets no backslash mapping under Mono.
-            PHOTO_PATH = IO.Path.Combine(dir, "Client", "Profile", "Photos", CStr(COMPANY_ID))
-            PHOTO_SMALL_PATH = IO.Path.Combine(PHOTO_PATH, "Small")
             OFFLINE_PATH = IO.Path.Combine(dir, "OfflineMessages")
             PLUGIN_PATH = IO.Path.Combine(dir, "Plugins")
-            CreateDir(PHOTO_SMALL_PATH)
             CreateDir(PLUGIN_PATH)
             CreateDir(Me._clientUpdatesPath)
 
@@ -51,6 +47,11 @@ Partial Public Class Main
             WebBrowserVersionEmulation()
 
             Dim isValid As Boolean = CheckVersionLicense()
+            ' After the licence check, which reads COMPANY_ID from the database.
+            ' Joined part by part: photos are saved by GDI+, which gets no backslash mapping under Mono.
+            PHOTO_PATH = IO.Path.Combine(dir, "Client", "Profile", "Photos", CStr(COMPANY_ID))
+            PHOTO_SMALL_PATH = IO.Path.Combine(PHOTO_PATH, "Small")
+            CreateDir(PHOTO_SMALL_PATH)
             CheckSSLError()
 
             Dim args = System.Environment.GetCommandLineArgs()

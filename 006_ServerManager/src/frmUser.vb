@@ -85,7 +85,7 @@ Public Class frmUser
          If frm.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
             Dim sFN As String = System.IO.Path.Combine(System.IO.Path.Combine(PHOTO_PATH, "temp"), System.IO.Path.GetFileName(openFile.FileName))
             Dim g As New Bitmap(frm.m_CroppedBm, 120, 120)
-            g.Save(sFN)
+            g.Save(sFN, Imaging.ImageFormat.Jpeg)
             g.Dispose()
             ClearUserPhoto()
             picbUserPhoto.Image = ImageHandler.ImageFromStream(sFN)
