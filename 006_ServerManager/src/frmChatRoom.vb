@@ -150,6 +150,7 @@ Public Class frmChatRoom
                     With DirectCast(dgvGroupusers(0, x), TextAndImageCell)
                         .Image = GetRoleImage(user.Role, userCell.Gender)
                         .UserId = CInt(user.UserID.Value)
+                        .UserKey = userCell.UserKey
                         .Role = user.Role
                     End With
                 End If

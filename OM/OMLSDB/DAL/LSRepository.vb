@@ -216,7 +216,7 @@ Namespace OMLSDB.DAL
 
         Private Const RoomSql As String = "SELECT r.ChatRoomID, r.CompanyID, r.RoomName, r.RoomKey, r.UpdatedDate, " &
             "(SELECT COUNT(*) FROM ChatRoomUser cu WHERE cu.ChatRoomID=r.ChatRoomID) AS UserCount, " &
-            "(SELECT MIN(u.DisplayName) FROM ChatRoomUser cu JOIN Users u ON u.UserID=cu.UserID WHERE cu.ChatRoomID=r.ChatRoomID AND cu.Role='O') AS OwnerName FROM ChatRoom r "
+            "(SELECT MIN(u.DisplayName) FROM ChatRoomUser cu JOIN Users u ON u.UserID=cu.UserID WHERE cu.ChatRoomID=r.ChatRoomID AND cu.Role IN ('O','A')) AS OwnerName FROM ChatRoom r "
 
         Public Function GetChatRoomList(companyID As Long) As ChatRoom()
             Return _db.Query(Of ChatRoom)(RoomSql & "WHERE r.CompanyID=@p0 ORDER BY r.RoomName", companyID).ToArray()
