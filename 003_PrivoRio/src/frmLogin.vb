@@ -106,6 +106,9 @@ Public Class frmLogin
 
                 lnkForgotPassword.Visible = RegistryHelper.GetShowForgotPassword()
                 stxtPassw.Visible = False
+                ' Also after a sign-out: the password box starts empty behind its placeholder.
+                stxtPassw.TBox.Text = String.Empty
+                stxtShadowPassw.Visible = True
 
                 stxtUsername.TBox.Focus()
                 txtUsername_TextChanged(Nothing, Nothing)
@@ -355,6 +358,8 @@ Public Class frmLogin
     Private Sub txtShadowPassw_GotFocus(sender As Object, e As System.EventArgs)
         stxtPassw.Visible = True
         stxtShadowPassw.Visible = False
+        ' The focus goes on to the box that took the placeholder's place (Mono leaves it on the hidden one).
+        stxtPassw.TBox.Focus()
     End Sub
 
     Private Sub txtPassword_LostFocus(sender As Object, e As System.EventArgs)

@@ -121,6 +121,12 @@ Partial Public Class frmMain
             ENABLED_ACKNOWLEDGEMENT_MESSAGE = b(SuccessMessageDetail.AcknowledgementMessage)
             ' The server's version decides which of its protocols the client speaks (Is_Above_*).
             Modcommon.SERVER_VERSION = Modcommon.ToVersion(f(SuccessMessageDetail.ServerVersion))
+            ' The login screen's Forgot Password reads the server's version and web API from here.
+            RegistryHelper.SetValue(RegistrySection.Security, RegistryKeyword.ServerVersion, f(SuccessMessageDetail.ServerVersion))
+            If f.Length > SuccessMessageDetail.WebApiPort AndAlso Val(f(SuccessMessageDetail.WebApiPort)) > 0 Then
+                RegistryHelper.SetValue(RegistrySection.Security, RegistryKeyword.IsSSLWebApi, f(SuccessMessageDetail.IsSSLWebApi))
+                RegistryHelper.SetValue(RegistrySection.Security, RegistryKeyword.WebApiPort, f(SuccessMessageDetail.WebApiPort))
+            End If
         Catch ex As Exception
             LogData("ApplyClientSettings", ex)
         End Try

@@ -40,7 +40,7 @@ Partial Public Class frmMain
                     If IsLoginForm() Then _frmlogin.ChangeStatus(ChangeLanguageForText("Connecting") & "...")
                 Case ConnectionState.Authenticating
                     If IsLoginForm() Then _frmlogin.ChangeStatus(ChangeLanguageForText("Authenticating") & "...")
-                Case ConnectionState.Disconnected, ConnectionState.HandShakeFailed, ConnectionState.NoNetworkAccess, ConnectionState.Closed, ConnectionState.SignedOut
+                Case ConnectionState.Disconnected, ConnectionState.HandShakeFailed, ConnectionState.NoNetworkAccess, ConnectionState.Closed, ConnectionState.SignedOut, ConnectionState.Retry
                     If IsLoginForm() Then
                         _frmlogin.EnableControls(True, details, Not String.IsNullOrEmpty(details))
                     ElseIf Not lblServer.Tag = "S" Then
@@ -229,8 +229,11 @@ Partial Public Class frmMain
             ShowRetryIcon(False)
             lblUsername.Text = String.Empty
             lblPersonalmsg.Text = ChangeLanguageForText(Constants.PERSONAL_MESSAGE)
-            ' The next sign-in's roster fills the list again.
+            ' The next sign-in's roster fills the list again, and its presences tell who is online.
             frmUsers.ClearUsers()
+            For Each u In OM.User.UserCollection.GetAllUsers()
+                u.UserStatus = OM.User.UserStatus.Offline
+            Next
             ResetToDefault()
             LoadForms(FrmType.Login, True, False)
             ChangeServerImage(ConnectionState.SignedOut)

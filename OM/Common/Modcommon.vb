@@ -1266,9 +1266,11 @@ Namespace Common
 #End Region
 
 
-        ''' <summary>The server's Web API address, "http(s)://server:WEB_API_PORT"; ip replaces the signed-in server.</summary>
+        ''' <summary>The server's Web API address, "http(s)://server:WEB_API_PORT"; ip (a server text, its chat port left out) replaces the signed-in server.</summary>
         Public Function GetWebApiUrl(Optional ip As String = "") As String
             Dim host As String = If(String.IsNullOrEmpty(ip), Client.ExClient.Client()?.ServerIP, ip)
+            host = Client.XMPPConnection.SplitHostPort(If(host, "")).Key
+            If host.Contains(":"c) Then host = "[" & host & "]"
             Return String.Format("{0}://{1}:{2}", If(IS_SSL_WEB_API, "https", "http"), host, WEB_API_PORT)
         End Function
 

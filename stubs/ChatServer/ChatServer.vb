@@ -15,6 +15,8 @@ Public Class ChatServer
     Public ReadOnly Domain As String
     ''' <summary>The Obo bot server's port (0: none), given in the server plug-in list.</summary>
     Public Property OboPort As Integer
+    ''' <summary>The web API's port (0: none), given to the clients at sign-in.</summary>
+    Public Property ApiPort As Integer
     Public Event VcardReceived(iq As IQ)
 
     Private _listener As TcpListener
@@ -37,9 +39,9 @@ Public Class ChatServer
         End Get
     End Property
 
-    ''' <summary>Listens on 127.0.0.1 (port 0 takes a free one).</summary>
+    ''' <summary>Listens on every address of this machine, where the discovery answer sends the clients (port 0 takes a free one).</summary>
     Public Sub Start(port As Integer)
-        _listener = New TcpListener(IPAddress.Loopback, port)
+        _listener = New TcpListener(IPAddress.Any, port)
         _listener.Start()
         _acceptThread = New Thread(AddressOf AcceptLoop) With {.IsBackground = True, .Name = "ChatServer.Accept"}
         _acceptThread.Start()

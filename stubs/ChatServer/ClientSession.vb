@@ -231,7 +231,7 @@ Public Class ClientSession
             b(cs?.DisplayMobileStatusOnline, True), b(cs?.ChangeProfilePicture, True), b(cs?.DisableSignout, False),
             Now.ToString("yyyy-MM-dd HH:mm:ss"), GetType(ClientSession).Assembly.GetName().Version.ToString(),
             "1", b(cs?.BuzzMessage, True), b(cs?.PreviousGroupChatMessage, True), b(cs?.ServerLessCommunication, False),
-            "1", b(cs?.AcknowledgementMessage, True), "1", "1", "1", "", "0", "0", "1", "1", "0", "1", "0", "0", "0", "0", "1",
+            "1", b(cs?.AcknowledgementMessage, True), "1", "1", "1", "", "0", "0", "1", "1", "0", "1", "0", "0", _server.ApiPort.ToString(), "0", "1",
             _deviceID, MakeAccessKey(u), "", "0", "0", "0", "", "1", TimeZoneInfo.Local.Id, "1", "0"}
         Return d.ToArray()
     End Function
@@ -243,31 +243,35 @@ Public Class ClientSession
     ''' <summary>Answers a connection that only carries a request (the forgot-password steps): NUL-separated tag, step, success flag, text.</summary>
     Private Function TempMessage(request As String) As String
         Dim p = request.Split(ControlChars.NullChar)
-        Dim nul = ControlChars.NullChar
         If p(0) <> "FORGOTPASSW" OrElse p.Length < 3 Then Return ""
-        Dim email = p(2)
-        Dim u = _server.Db(Function(r) AllUsers(r).FirstOrDefault(Function(x) String.Equals(x.Email, email, StringComparison.OrdinalIgnoreCase)))
-        If u Is Nothing Then Return String.Join(nul, {"FORGOTPASSW", p(1), "0", "No user has this email address."})
-        Dim codeFile = Path.Combine(_server.DataDir, "ResetCodes", u.UserID & ".txt")
-        Select Case p(1)
+        Dim r = ForgotPasswordStep(_server, p(1), p(2), Field(p, 3), Field(p, 4))
+        Return String.Join(ControlChars.NullChar, {"FORGOTPASSW", p(1), If(r.Item1, "1", "0"), r.Item2})
+    End Function
+
+    ''' <summary>A forgot-password step (1 sends a code, 2 checks it, 3 sets the new password) for the user of the email: success and the text to show.</summary>
+    Friend Shared Function ForgotPasswordStep(server As ChatServer, stepNo As String, email As String, code As String, newPassword As String) As Tuple(Of Boolean, String)
+        Dim u = server.Db(Function(r) AllUsers(r).FirstOrDefault(Function(x) String.Equals(x.Email, email, StringComparison.OrdinalIgnoreCase)))
+        If u Is Nothing Then Return Tuple.Create(False, "No user has this email address.")
+        Dim codeFile = Path.Combine(server.DataDir, "ResetCodes", u.UserID & ".txt")
+        Select Case stepNo
             Case "1"
-                Dim code = New Random().Next(100000, 999999).ToString()
+                Dim newCode = New Random().Next(100000, 999999).ToString()
                 Directory.CreateDirectory(Path.GetDirectoryName(codeFile))
-                File.WriteAllText(codeFile, code)
-                File.AppendAllText(Path.Combine(_server.DataDir, "AuthCodes.log"), String.Format("{0:s} {1} {2} {3}{4}", Now, u.LoginName, u.Email, code, Environment.NewLine))
-                Return String.Join(nul, {"FORGOTPASSW", "1", "1", "The code was sent to your email."})
+                File.WriteAllText(codeFile, newCode)
+                File.AppendAllText(Path.Combine(server.DataDir, "AuthCodes.log"), String.Format("{0:s} {1} {2} {3}{4}", Now, u.LoginName, u.Email, newCode, Environment.NewLine))
+                Return Tuple.Create(True, "The code was sent to your email.")
             Case "2", "3"
-                If Not File.Exists(codeFile) OrElse File.ReadAllText(codeFile) <> Field(p, 3) Then Return String.Join(nul, {"FORGOTPASSW", p(1), "0", CODE_MISMATCH})
-                If p(1) = "2" Then Return String.Join(nul, {"FORGOTPASSW", "2", "1", ""})
-                u.Password = _server.Db(Function(r) r.SaltMd5AddSecret(Field(p, 4)))
-                _server.Db(Function(r)
-                               r.UpdateUser(u, False)
-                               Return True
-                           End Function)
+                If Not File.Exists(codeFile) OrElse File.ReadAllText(codeFile) <> code Then Return Tuple.Create(False, CODE_MISMATCH)
+                If stepNo = "2" Then Return Tuple.Create(True, "")
+                u.Password = server.Db(Function(r) r.SaltMd5AddSecret(newPassword))
+                server.Db(Function(r)
+                              r.UpdateUser(u, False)
+                              Return True
+                          End Function)
                 File.Delete(codeFile)
-                Return String.Join(nul, {"FORGOTPASSW", "3", "1", "The password was changed."})
+                Return Tuple.Create(True, "The password was changed.")
         End Select
-        Return ""
+        Return Tuple.Create(False, "")
     End Function
 
     Private Shared Function AllUsers(r As LSRepository) As IEnumerable(Of User)

@@ -42,7 +42,7 @@ Module Program
         api.Start(apiPort)
         Dim discovery As New Discovery(server)
         discovery.Start(udpPort)
-        Console.WriteLine("Chat server on 127.0.0.1:{0}, web API on {1}, admin channel on {2}, data in {3}", server.Port, apiPort, admin.Port, dir)
+        Console.WriteLine("Chat server on port {0}, web API on {1}, admin channel on {2}, data in {3}", server.Port, apiPort, admin.Port, dir)
         ' Runs until stdin closes or "quit" is typed.
         Do
             Dim line = Console.ReadLine()

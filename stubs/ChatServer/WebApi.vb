@@ -19,9 +19,9 @@ Public Class WebApi
     End Sub
 
     Public Sub Start(port As Integer)
-        _listener.Prefixes.Add(String.Format("http://localhost:{0}/", port))
-        _listener.Prefixes.Add(String.Format("http://127.0.0.1:{0}/", port))
+        _listener.Prefixes.Add(String.Format("http://*:{0}/", port))
         _listener.Start()
+        _server.ApiPort = port
         Dim t As New Thread(AddressOf Loop_) With {.IsBackground = True, .Name = "WebApi"}
         t.Start()
     End Sub
@@ -67,6 +67,22 @@ Public Class WebApi
                         ' Json.NET keeps "<" and ">" as they are; ServerManager splits the status on "<D>".
                         body = Newtonsoft.Json.JsonConvert.SerializeObject(ManagerRequest(q("type"), q("arg1"), q("arg2"), q("arg3")))
                     End If
+                Case ""
+                    ' the client's Forgot Password: ?type=sendcode or validatecode (arg1 email, arg2 code), then a POST of email, code and newpassw
+                    Dim q = ctx.Request.QueryString
+                    Dim r As Tuple(Of Boolean, String) = Nothing
+                    If ctx.Request.HttpMethod = "POST" Then
+                        Dim req As Dictionary(Of String, Object)
+                        Using rd As New StreamReader(ctx.Request.InputStream, Encoding.UTF8)
+                            req = _json.Deserialize(Of Dictionary(Of String, Object))(rd.ReadToEnd())
+                        End Using
+                        r = ClientSession.ForgotPasswordStep(_server, "3", CStr(req("email")), CStr(req("code")), CStr(req("newpassw")))
+                    ElseIf q("type") = "sendcode" OrElse q("type") = "validatecode" Then
+                        r = ClientSession.ForgotPasswordStep(_server, If(q("type") = "sendcode", "1", "2"), q("arg1"), q("arg2"), "")
+                    Else
+                        status = 404
+                    End If
+                    If r IsNot Nothing Then body = _json.Serialize(New Dictionary(Of String, Object) From {{"success", r.Item1}, {"message", r.Item2}})
                 Case Else
                     status = 404
             End Select
