@@ -263,6 +263,8 @@ Partial Public Class BrowserChatTabs
                     ' The send box gets focus unless this open is showing a searched message.
                     If sForm IsNot Nothing AndAlso Not ch.ExtendsArgs.IsSearchMessage Then sForm.SetSendFocus(True)
                 End If
+                ' The opened chat is the one the window sends to (besides the page's tab activation).
+                If Not isBlink AndAlso Not sForm.IsActiveChatTab(U.Key) Then sForm.ActiveChatTab(ch.ExtendsArgs)
             End SyncLock
 
             ch.LoadSettings()

@@ -308,6 +308,8 @@ NotInheritable Class PluginServices
                             pID = GetPluginID("OM.Workflow")
                         Case "OutputDesk"
                             pID = GetPluginID("OM.Desk")
+                        Case "Mail", "Announcement"
+                            pID = GetPluginID("OM.Mail")
                         ' Any other name is tagged as a task message, but only when the server
                         ' enables Output Task. Otherwise the loop moves on, and later matching
                         ' modules reach the same branch, so the message is dropped.

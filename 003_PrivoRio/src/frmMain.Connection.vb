@@ -452,14 +452,18 @@ Partial Public Class frmMain
         Actions.OpenViewLogForm()
     End Sub
 
-    ''' <summary>The folder the files received from others are written to (OM.File.FileTransfer).</summary>
     Private Sub mnuReceivedFiles_Click(sender As Object, e As EventArgs) Handles mnuReceivedFiles.Click
+        OpenReceivedFolder()
+    End Sub
+
+    ''' <summary>Opens the folder the files received from others are written to (OM.File.FileTransfer); also the contact list's Open Received Folder.</summary>
+    Public Sub OpenReceivedFolder()
         Try
             Dim folder = IO.Path.Combine(FILE_PATH, "Received Files")
             CreateDir(folder)
             Process.Start(folder)
         Catch ex As Exception
-            LogData("mnuReceivedFiles_Click", ex)
+            LogData("OpenReceivedFolder", ex)
         End Try
     End Sub
 

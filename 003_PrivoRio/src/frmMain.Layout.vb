@@ -74,6 +74,19 @@ Partial Public Class frmMain
         lblCloseSearch.Image = If(Template.IS_DARK_THEME, My.Resources.closegc2, My.Resources.closegc)
     End Sub
 
+    ''' <summary>Enter and Escape are handled on KeyDown (no beep); with a Korean layout the IME composes without TextChanged, so the search runs on a short timer.</summary>
+    Private Sub txtSearch_KeyPress(sender As Object, e As KeyPressEventArgs) Handles txtSearch.KeyPress
+        Try
+            If e.KeyChar = ControlChars.Cr OrElse e.KeyChar = ChrW(Keys.Escape) Then
+                e.Handled = True
+            ElseIf _isKoreanLanguage Then
+                StartKoreanSearchUserTimer()
+            End If
+        Catch ex As Exception
+            LogData("txtSearch_KeyPress", ex)
+        End Try
+    End Sub
+
     Private Sub txtSearch_GotFocus(sender As Object, e As EventArgs) Handles txtSearch.GotFocus
         _isLostSearchBoxFocus = False
     End Sub
@@ -177,6 +190,25 @@ Partial Public Class frmMain
         End Try
     End Sub
 
+    ''' <summary>The line under the personal message shows while the mouse is over it (a click edits it).</summary>
+    Private Sub lblPersonalmsg_MouseMove(sender As Object, e As MouseEventArgs) Handles lblPersonalmsg.MouseMove
+        ShowPersonalMessageBottomBorder(True)
+    End Sub
+
+    Private Sub lblPersonalmsg_MouseLeave(sender As Object, e As EventArgs) Handles lblPersonalmsg.MouseLeave, pnltxtPersonalMsg.MouseLeave
+        ShowPersonalMessageBottomBorder(False)
+    End Sub
+
+    ''' <summary>The line stays while the box is being edited.</summary>
+    Private Sub ShowPersonalMessageBottomBorder(show As Boolean)
+        Try
+            If txtPersonalmsg.Focused AndAlso Not show Then Exit Sub
+            lblPersonalMsgBottom.Visible = show
+        Catch ex As Exception
+            LogData("ShowPersonalMessageBottomBorder", ex)
+        End Try
+    End Sub
+
     Private Sub txtPersonalmsg_KeyDown(sender As Object, e As KeyEventArgs) Handles txtPersonalmsg.KeyDown
         If e.KeyCode = Keys.Enter OrElse e.KeyCode = Keys.Escape Then
             If e.KeyCode = Keys.Escape Then txtPersonalmsg.Text = _xClient.PersonalMessage
@@ -207,6 +239,29 @@ Partial Public Class frmMain
     ''' <summary>The close button hides the window to the tray (FormClosing keeps it running).</summary>
     Private Sub lblClose_Click(sender As Object, e As EventArgs) Handles lblClose.Click
         Close()
+    End Sub
+
+    ''' <summary>The title-bar buttons light up under the mouse (close in red) and go back to the theme's colour (SetTemplateColor).</summary>
+    Private Sub TitleButton_MouseEnter(sender As Object, e As EventArgs) Handles lblClose.MouseEnter, lblMax.MouseEnter, lblMin.MouseEnter
+        Dim lbl = DirectCast(sender, Label)
+        lbl.BackColor = If(lbl Is lblClose, ColorTranslator.FromHtml("#c75050"), Template.ROW_SEL_BG_COLOR)
+        If lbl Is lblClose Then lblClose.Image = My.Resources.close1
+    End Sub
+
+    Private Sub TitleButton_MouseLeave(sender As Object, e As EventArgs) Handles lblClose.MouseLeave, lblMax.MouseLeave, lblMin.MouseLeave
+        Dim lbl = DirectCast(sender, Label)
+        lbl.BackColor = Template.LEFT_HEADER_COLOR
+        If lbl Is lblClose Then lblClose.Image = If(Template.IS_DARK_THEME, My.Resources.close2, My.Resources.close3)
+    End Sub
+
+    ''' <summary>Once the window is on screen: the company name is fitted to its laid-out header and the maximize button follows the window state.</summary>
+    Private Sub frmMain_Shown(sender As Object, e As EventArgs) Handles Me.Shown
+        Try
+            AdjustCompanyNameSize(False)
+            ChangeResizeImage()
+        Catch ex As Exception
+            LogData("frmMain_Shown", ex)
+        End Try
     End Sub
 
     ''' <summary>The maximize button shows "restore" while maximized.</summary>
@@ -300,8 +355,14 @@ Partial Public Class frmMain
         End Try
     End Sub
 
+    ''' <summary>Only a drag by the user (SplitterMoving) saves the list's width; moves made by the code don't.</summary>
     Private Sub stcMain_SplitterMoved(sender As Object, e As SplitterEventArgs) Handles stcMain.SplitterMoved
-        If Not stcMain.Panel2Collapsed Then RegistryHelper.SetValue(RegistrySection.Screen, RegistryKeyword.DefaultViewWidth, stcMain.SplitterDistance)
+        If _isSplitterMoving AndAlso Not stcMain.Panel2Collapsed Then RegistryHelper.SetValue(RegistrySection.Screen, RegistryKeyword.DefaultViewWidth, stcMain.SplitterDistance)
+        _isSplitterMoving = False
+    End Sub
+
+    Private Sub stcMain_SplitterMoving(sender As Object, e As SplitterCancelEventArgs) Handles stcMain.SplitterMoving
+        _isSplitterMoving = True
     End Sub
 
     ''' <summary>Hides (True) or shows the chat pane beside the list.</summary>

@@ -526,7 +526,7 @@ Partial Public Class frmUsers
             ' the list is not ordered by statuses that are not yet known.
             If ExClient.Client().ReceivedPresense = False AndAlso frmMain.lblServer.Tag.Equals("D") = False Then Exit Sub
             Dim dw As DataView = userstable.DefaultView
-            Dim rc As New CDataGridViewComparer(False)
+            Dim rc As Comparer(Of String) = If(SORT_VIEW = SortType.Gender, New GenderComparer(), New CDataGridViewComparer(False))
 
             ' The sorted rows are copied (Mono has no AsDataView for row queries); an empty table throws here and stays.
             dw = userstable.AsEnumerable().OrderBy(Function(x) x.Field(Of String)("cellgrid"), rc).CopyToDataTable().DefaultView

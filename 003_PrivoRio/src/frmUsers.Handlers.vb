@@ -143,10 +143,6 @@ Partial Public Class frmUsers
         mnuSendClipboardImage.Visible = isContact OrElse isRoom
         mnuSend.Visible = isContact
         mnuGroupChat.Visible = isDepartment OrElse isCustomGroup OrElse isMulti
-        mnuGroupAnnouncement.Visible = False
-        mnuGroupMail.Visible = False
-        mnuAnnouncementS.Visible = False
-        mnuMailS.Visible = False
         mnuChatGroups.Visible = False
         mnuAlertOnStatusChange.Visible = isContact
         If isContact Then mnuAlertOnStatusChange.Checked = AlertUserStatusChange.CheckUserExists(cell.UserId)
@@ -172,7 +168,7 @@ Partial Public Class frmUsers
         mnuShowOnlyOpenedChats.Checked = SHOWONLY_OPENEDCHATS
         mnuSortGroups.Checked = SORT_VIEW = SortType.Groups
         mnuSortName.Checked = SORT_VIEW = SortType.Name
-        mnuSortGender.Visible = False
+        mnuSortGender.Checked = SORT_VIEW = SortType.Gender
         mnuShowProfilePicture.Checked = Not HIDE_PHOTO
         ' a separator shows only below items that show
         ToolStripSeparatorU.Visible = mnuChat.Visible
@@ -258,15 +254,14 @@ Partial Public Class frmUsers
         End Try
     End Sub
 
-    ''' <summary>The chat of the selected contact or chat room, opened if needed.</summary>
+    ''' <summary>The chat of the selected contact or chat room, opened if needed and made the current one.</summary>
     Private Function OpenChatOfSelectedRow() As ChatMaster
         Dim cell = GetSelectedCell()
         If cell Is Nothing Then Return Nothing
         If CStr(cell.Tag) = "CU" Then Return ChatRoom.CreateChatRoomForm(ExClient.Client(), CLng(cell.chatroomid))
         Dim u = GetSelectedUser()
         If u Is Nothing Then Return Nothing
-        If ICHAT_TABS.IsChatFormExsits(u.Key) Then Return ICHAT_TABS.GetChatForm(u.Key)
-        Return ICHAT_TABS.OpenChatWindow(u, Nothing, True, False, False, True, False, False, False)
+        Return Actions.OpenChatWindow(u)
     End Function
 
     ''' <summary>
@@ -352,11 +347,7 @@ Partial Public Class frmUsers
     End Sub
 
     Private Sub mnuOpenReceivedFolder_Click(sender As Object, e As EventArgs) Handles mnuOpenReceivedFolder.Click
-        Try
-            Process.Start("explorer.exe", FILE_PATH)
-        Catch ex As Exception
-            LogData("mnuOpenReceivedFolder_Click", ex)
-        End Try
+        frmMain.OpenReceivedFolder()
     End Sub
 
     Private Sub mnuSettings_Click(sender As Object, e As EventArgs) Handles mnuSsettings.Click, mnuSetttings.Click
@@ -379,12 +370,13 @@ Partial Public Class frmUsers
         End Try
     End Sub
 
-    ''' <summary>Sort By ▸ Departments / Name: kept as the sort setting, the list is built again.</summary>
-    Private Sub mnuSort_Click(sender As Object, e As EventArgs) Handles mnuSortGroups.Click, mnuSortName.Click
+    ''' <summary>Sort By ▸ Departments / Name / Gender: kept as the sort setting, the list is built again.</summary>
+    Private Sub mnuSort_Click(sender As Object, e As EventArgs) Handles mnuSortGroups.Click, mnuSortName.Click, mnuSortGender.Click
         Try
-            SORT_VIEW = If(sender Is mnuSortName, SortType.Name, SortType.Groups)
+            SORT_VIEW = If(sender Is mnuSortName, SortType.Name, If(sender Is mnuSortGender, SortType.Gender, SortType.Groups))
             mnuSortGroups.Checked = SORT_VIEW = SortType.Groups
             mnuSortName.Checked = SORT_VIEW = SortType.Name
+            mnuSortGender.Checked = SORT_VIEW = SortType.Gender
             SaveDisplayOptions("", CStr(CInt(SORT_VIEW)))
             If ALL_USERS_TAB_SELECTED Then ShowAllUsers()
         Catch ex As Exception
@@ -400,6 +392,69 @@ Partial Public Class frmUsers
             Actions.ApplyDisplayOptionChanges(False, SHOW_RECENT_USERS, False, False, True, view)
         Catch ex As Exception
             LogData("mnuWindowView_Click", ex)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The Gender view lists the contacts as the Name view does, each kind of row (online, offline)
+    ''' ordered by the users' Gender (from their vCard) before the list's own order.
+    ''' </summary>
+    Public Class GenderComparer
+        Inherits Comparer(Of String)
+
+        Private ReadOnly _rows As New CDataGridViewComparer(False)
+
+        Public Overrides Function Compare(x As String, y As String) As Integer
+            Dim fx = x.Split({"|^|"}, StringSplitOptions.None)
+            Dim fy = y.Split({"|^|"}, StringSplitOptions.None)
+            If fx.Length > 3 AndAlso fy.Length > 3 AndAlso fx(1) = fy(1) AndAlso (fx(1) = "U" OrElse fx(1) = "OU") Then
+                Dim c = String.Compare(GenderOf(fx(3)), GenderOf(fy(3)), StringComparison.OrdinalIgnoreCase)
+                If c <> 0 Then Return c
+            End If
+            Return _rows.Compare(x, y)
+        End Function
+
+        Private Shared Function GenderOf(key As String) As String
+            Dim u = TryCast(UserCollection.GetUser(UserID(key)), LUser)
+            Return If(u?.Gender, String.Empty)
+        End Function
+    End Class
+
+    Private Sub mnuMailS_Click(sender As Object, e As EventArgs) Handles mnuMailS.Click, mnuGroupMail.Click
+        OpenMailPlugin("Mail")
+    End Sub
+
+    Private Sub mnuAnnouncementS_Click(sender As Object, e As EventArgs) Handles mnuAnnouncementS.Click, mnuGroupAnnouncement.Click
+        OpenMailPlugin("Announcement")
+    End Sub
+
+    ''' <summary>
+    ''' Send ▸ Mail / Announcement (and the group items): the Mail plug-in, which also writes the
+    ''' announcements, opens its list and a new item for the selected contact, or for the members of
+    ''' the selected department or custom group, as a chat's Add Task opens a plug-in for its key.
+    ''' </summary>
+    Private Sub OpenMailPlugin(pluginName As String)
+        Try
+            Dim cell = GetSelectedCell()
+            If cell Is Nothing Then Exit Sub
+            Dim keys As IEnumerable(Of String)
+            If cell.User AndAlso cell.UserId > 0 Then
+                keys = {cell.ckey}
+            ElseIf Not String.IsNullOrEmpty(cell.CustomGroupId) Then
+                Dim members = OMDB.GetCustomGroupUsers(CLng(cell.CustomGroupId))
+                keys = UserServices.GetUserList().Where(Function(u) members.Any(Function(g) g.ServerUserID = u.UserId OrElse (Not String.IsNullOrEmpty(g.GroupName) AndAlso g.GroupName = u.Groupname))).Select(Function(u) u.JKey.Bare)
+            Else
+                keys = UserServices.GetUserList().Where(Function(u) u.Groupname = cell.GroupName).Select(Function(u) u.JKey.Bare)
+            End If
+            keys = keys.Where(Function(k) UserID(k) <> ExClient.Client().UserId).ToList()
+            If Not keys.Any() Then Exit Sub
+            frmMain.OpenListForm("OM.Mail.frmMail")
+            Dim m As New OM.Packet.protocol.client.Message With {.Id = String.Join(",", keys)}
+            m.SetAttribute("selectmenu", 1)
+            m.SetAttribute("mail", If(pluginName = "Announcement", "A", "M"))
+            PluginServices.SendMessageToPlugin(pluginName, m)
+        Catch ex As Exception
+            LogData("OpenMailPlugin", ex)
         End Try
     End Sub
 

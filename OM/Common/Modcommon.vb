@@ -63,6 +63,7 @@ Namespace Common
             Recent = 4
             Availability = 5
             Actions = 6
+            Gender = 7
         End Enum
 
         Public Enum ChatHistoryType
