@@ -103,6 +103,8 @@ Partial Public Class ChatMaster
 
 
                 lblChatStatus.Text = String.Empty
+                pnlChatTool.ContextMenuStrip = mnuShowToolbars
+                mnuShowToolbar.Checked = SHOW_TOOLBAR
 
                 ' Failures setting the context menu or Multiline are ignored so the rest of the
                 ' load continues.

@@ -137,7 +137,7 @@ Partial Public Class ChatMaster
     ''' accepted (as Move) only when DragEnter found images in it through isfiledrop. Anything else,
     ''' such as a dragged contact, moves.
     ''' </summary>
-    Private Sub ChatMaster_DragOver(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs)
+    Private Sub ChatMaster_DragOver(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles Me.DragOver
         Try
             ActiveChatHelper.ClearActiveKey()
             If e.Data.GetDataPresent("FileGroupDescriptor") Then
@@ -159,7 +159,7 @@ Partial Public Class ChatMaster
         End Try
     End Sub
 
-    Private Sub ChatMaster_DragLeave(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ChatMaster_DragLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.DragLeave
         Try
             Dim xArg As ExtendsChatArgs = Me.GetExtendsArg
             DisableDragControls(xArg, True)
@@ -209,7 +209,7 @@ Partial Public Class ChatMaster
         End Try
     End Sub
 
-    Private Sub ChatMaster_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs)
+    Private Sub ChatMaster_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles Me.DragDrop
         Try
             ActiveChatHelper.ClearActiveKey()
 
@@ -338,7 +338,7 @@ Partial Public Class ChatMaster
     ''' A group chat with at most one user, meaning nobody else to receive anything, refuses the
     ''' drag outright.
     ''' </summary>
-    Private Sub ChatMaster_DragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs)
+    Private Sub ChatMaster_DragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles Me.DragEnter
         Try
             ActiveChatHelper.ClearActiveKey()
             Dim xArg As ExtendsChatArgs = Me.GetExtendsArg

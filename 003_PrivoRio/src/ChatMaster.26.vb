@@ -731,7 +731,7 @@ Partial Public Class ChatMaster
         End Try
     End Sub
 
-    Private Sub ChatMaster_VisibleChanged(sender As Object, e As EventArgs)
+    Private Sub ChatMaster_VisibleChanged(sender As Object, e As EventArgs) Handles Me.VisibleChanged
         Try
             If IsDesignerWindow() Then Exit Sub
             ' The window location is checked only for a visible, non-minimized window outside

@@ -481,7 +481,7 @@ Partial Public Class ChatMaster
         End Try
     End Sub
 
-    Private Sub ChatMaster_LocationChanged(sender As Object, e As System.EventArgs)
+    Private Sub ChatMaster_LocationChanged(sender As Object, e As System.EventArgs) Handles Me.LocationChanged
         Try
             SetMaxSize()
         Catch ex As Exception

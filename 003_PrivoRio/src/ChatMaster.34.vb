@@ -126,7 +126,7 @@ Partial Public Class ChatMaster
     ''' The size is saved only when the chat has its own window. In the default view the main form
     ''' owns the size.
     ''' </summary>
-    Private Sub ChatMaster_ResizeEnd(sender As Object, e As EventArgs)
+    Private Sub ChatMaster_ResizeEnd(sender As Object, e As EventArgs) Handles Me.ResizeEnd
         Try
             If Not DEFAULTVIEW Then
                 Me.SaveChatSize()

@@ -963,7 +963,9 @@ Partial Public Class ChatMaster
         Try
             SHOW_TOOLBAR = Not SHOW_TOOLBAR
             mnuShowToolbar.Checked = SHOW_TOOLBAR
+            OMDB.SaveSettingstoDB("ShowToolBar", CStr(SHOW_TOOLBAR))
             DisplayChatToolIcons(GetExtendsArg())
+            DisplayChatToolMoreIcons(GetExtendsArg())
         Catch ex As Exception
             LogData(ex)
         End Try
@@ -1023,8 +1025,29 @@ Partial Public Class ChatMaster
         picMicMute.Image = GetmuteImage(False)
     End Sub
 
-    Private Sub picMore_MouseMove(sender As Object, e As MouseEventArgs) Handles picMore.MouseMove
-        If Not pnlMoreIcons.Visible Then DisplayChatToolMoreIcons(GetExtendsArg())
+    ''' <summary>Hovering More fills and shows the more icons in its place; HideMoreIcon puts More back.</summary>
+    Private Sub picMore_MouseMove(sender As Object, e As EventArgs) Handles picMore.MouseMove, picMore.MouseHover
+        If pnlMoreIcons.Visible Then Exit Sub
+        DisplayChatToolMoreIcons(GetExtendsArg())
+        picMore.Visible = False
+        pnlMoreIcons.Visible = True
+    End Sub
+
+    Private Sub picBuzz_Click(sender As Object, e As EventArgs) Handles picBuzz.Click
+        SendBuzzMessage()
+    End Sub
+
+    Private Sub picFileSend_Click(sender As Object, e As EventArgs) Handles picFileSend.Click
+        mnuFiles.Show(picFileSend, New Point(0, picFileSend.Height))
+    End Sub
+
+    Private Sub picScreenClipper_Click(sender As Object, e As EventArgs) Handles picScreenClipper.Click
+        ScreenClipper(_sendKey.Bare, False)
+    End Sub
+
+    Private Sub picPresetMessage_Click(sender As Object, e As EventArgs) Handles picPresetMessage.Click
+        ShowPresetMsgInMenu()
+        mnuPresetMessages.DropDown.Show(picPresetMessage, New Point(0, picPresetMessage.Height))
     End Sub
 
     Private Sub picText_Click(sender As Object, e As EventArgs) Handles picText.Click
@@ -1036,7 +1059,7 @@ Partial Public Class ChatMaster
         End Try
     End Sub
 
-    Private Sub picViewDesktopTest_MouseDown(sender As Object, e As MouseEventArgs) Handles picViewDesktopTest.MouseDown
+    Private Sub picViewDesktopTest_MouseDown(sender As Object, e As MouseEventArgs) Handles picViewDesktopTest.MouseDown, picViewDesktop.MouseDown
         RemoteDesktopTest_click(GetExtendsArg())
     End Sub
 

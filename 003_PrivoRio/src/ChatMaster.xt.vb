@@ -13,7 +13,7 @@ Partial Public Class ChatMaster
 #End Region
 
 #Region "Events"
-    Private Sub ChatMaster_Resize(sender As Object, e As EventArgs)
+    Private Sub ChatMaster_Resize(sender As Object, e As EventArgs) Handles Me.Resize
         Try
             Dim xArg As ExtendsChatArgs = GetExtendsArg()
             ' Me.Height / 3 is a Double rounded into Int16, so a height of 700 gives a limit of
@@ -415,7 +415,7 @@ Partial Public Class ChatMaster
         End Try
     End Sub
 
-    Private Sub ChatMaster_Shown(sender As Object, e As EventArgs)
+    Private Sub ChatMaster_Shown(sender As Object, e As EventArgs) Handles Me.Shown
         Try
             If IsDesignerWindow() Then Exit Sub
             Dim xArg As ExtendsChatArgs = GetExtendsArg()

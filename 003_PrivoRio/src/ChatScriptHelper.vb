@@ -1005,6 +1005,11 @@ Public NotInheritable Class ChatScriptHelper
         _chatMaster.DragEnterNavTab()
     End Sub
 
+    ''' <summary>A drag over the tab strip's chat tabs, as over the strip itself.</summary>
+    Public Sub DragEnterNavChatTab()
+        _chatMaster.DragEnterNavTab()
+    End Sub
+
     Public Sub DragLeaveNavTab()
         _chatMaster.DragLeaveNavTab()
     End Sub

@@ -316,7 +316,7 @@ Namespace Common
 
 #Region "Start-up"
 
-        ''' <summary>Sets the paths the client needs before any form loads: the data, log, photo, temp, theme, emoji and plug-in folders.</summary>
+        ''' <summary>Sets the paths the client needs before any form loads: the data, log, photo, voice-note (Audios), temp, theme, emoji and plug-in folders.</summary>
         Public Sub SetDefaultValues()
             Try
                 Dim exeDir As String = Path.GetDirectoryName(Application.ExecutablePath)
@@ -341,7 +341,8 @@ Namespace Common
                 CHATROOM_PHOTO_SMALL_PATH = Path.Combine(CHATROOM_PHOTO_PATH, "Small")
                 CHATROOM_PHOTO_BIG_PATH = Path.Combine(CHATROOM_PHOTO_PATH, "Big")
                 For Each dir As String In {appData, TEMP_APPDATA_PATH, TEMP_PATH, TEMP_DRIVE_PATH, TEMP_AI_CHAT_PATH, TEMP_LETTER_PROFILE_PATH, LOG_PATH,
-                                           PROFILE_PATH, PROFILE_SMALL_PATH, PROFILE_BIG_PATH, CHATROOM_PHOTO_PATH, CHATROOM_PHOTO_SMALL_PATH, CHATROOM_PHOTO_BIG_PATH}
+                                           PROFILE_PATH, PROFILE_SMALL_PATH, PROFILE_BIG_PATH, CHATROOM_PHOTO_PATH, CHATROOM_PHOTO_SMALL_PATH, CHATROOM_PHOTO_BIG_PATH,
+                                           Path.Combine(FILE_PATH, "Audios")}
                     CreateDir(dir)
                 Next
                 IS_WINDOWS_10 = Environment.OSVersion.Platform = PlatformID.Win32NT AndAlso Environment.OSVersion.Version.Major >= 10
