@@ -5,7 +5,8 @@ Public Class FlatNumericupDown
     Public ReadOnly Property Nbox As NumericUpDown
 
     Public Sub New()
-        Nbox = New NumericUpDown With {.BorderStyle = BorderStyle.None, .Dock = DockStyle.Fill}
+        ' The settings it shows are positive Short counts (the remote-desktop update interval, 700 ms by default).
+        Nbox = New NumericUpDown With {.BorderStyle = BorderStyle.None, .Dock = DockStyle.Fill, .Maximum = Short.MaxValue}
         Padding = New Padding(4, 3, 2, 3)
         Controls.Add(Nbox)
         Size = New Size(60, 26)

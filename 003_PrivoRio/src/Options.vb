@@ -13,7 +13,7 @@ Friend Class VoiceChatOptions
     <Settings(type:="outputdeviceid")> Public Property outputdeviceid As String = String.Empty
     <Settings(type:="duplex")> Public Property duplex As Boolean = False
     <Settings(type:="echocancel")> Public Property echocancel As Boolean = True
-    <Settings(type:="mastervolume")> Public Property mastervolume As String = "6000"
+    <Settings(type:="mastervolume")> Public Property mastervolume As String = "1000"
     <Settings(type:="voiceactivationlevel")> Public Property voiceactivationlevel As String = "1"
     <Settings(type:="noisesuppression")> Public Property noisesuppression As String = "2"
 End Class

@@ -137,8 +137,8 @@ Partial Public Class frmSettings
 
     Private Sub VCardIQCallback(ByVal sender As Object, ByVal iq As OM.Packet.protocol.client.IQ, ByVal data As Object)
         Try
-            Me.BeginInvoke(New MethodInvoker(Sub()
-                                             End Sub))
+            Dim response As New EmailSaveResponse With {.Iq = iq, .Owner = Me}
+            Me.BeginInvoke(New MethodInvoker(AddressOf response.HandleResponse))
         Catch ex As Exception
             LogData(ex)
         End Try
