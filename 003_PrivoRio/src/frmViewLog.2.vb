@@ -321,6 +321,7 @@ Partial Public Class frmViewLog
             AddHandler Template.OnThemeChange, AddressOf OnThemeChange
             AddHandler Template.OnChatBubbleChange, AddressOf OnChatBubbleChange
             AddHandler cboSearchUser.DropDownSelectedValue, AddressOf OnUserSearchDropDownSelectedValue
+            AddHandler txtFilterSearch.TBox.KeyDown, AddressOf txtFilterSearch_KeyDown
         Catch ex As Exception
             Func.LogData(ex)
         End Try
@@ -331,6 +332,7 @@ Partial Public Class frmViewLog
             RemoveHandler Template.OnThemeChange, AddressOf OnThemeChange
             RemoveHandler Template.OnChatBubbleChange, AddressOf OnChatBubbleChange
             RemoveHandler cboSearchUser.DropDownSelectedValue, AddressOf OnUserSearchDropDownSelectedValue
+            RemoveHandler txtFilterSearch.TBox.KeyDown, AddressOf txtFilterSearch_KeyDown
         Catch ex As Exception
             Func.LogData(ex)
         End Try

@@ -270,6 +270,17 @@ Public Class ClientSession
         Return ""
     End Function
 
+    ''' <summary>The status name the history keeps for a presence show value, as the status menu names it (ServerManager's Status History filters by these names).</summary>
+    Private Shared Function StatusName(show As ShowType) As String
+        Select Case show
+            Case ShowType.NONE, ShowType.Available, ShowType.Online : Return "Online"
+            Case ShowType.away : Return "Idle"
+            Case ShowType.xa : Return "Stepped Out"
+            Case ShowType.dnd : Return "Busy"
+            Case Else : Return show.ToString()
+        End Select
+    End Function
+
     Private Shared Function AllUsers(r As LSRepository) As IEnumerable(Of User)
         Dim id As Long = 0
         Dim c = r.GetDefaultCompany(id)
@@ -315,7 +326,7 @@ Public Class ClientSession
             LastPresence = pres
             If pres.Status IsNot Nothing Then _server.SetPersonalMessage(User.UserID, pres.Status)
             _server.Db(Function(r)
-                           r.AddUserStatusHistory(User.UserID, If(pres.Show = ShowType.NONE, "Online", pres.Show.ToString()))
+                           r.AddUserStatusHistory(User.UserID, StatusName(pres.Show))
                            Return True
                        End Function)
             If first Then _server.FlushOffline(Me)
