@@ -272,7 +272,7 @@ Partial Class Actions
                 asTask.SetAttribute("chatroom", 1)
             End If
             asTask.Body = taskName
-            PluginServices.SendMessageToPlugin("Meeting", asTask)
+            OM.Plugin.PluginServices.SendMessageToPlugin("Meeting", asTask)
         Catch ex As Exception
             OM.Common.Func.LogData(ex)
         End Try
@@ -296,7 +296,7 @@ Partial Class Actions
                 End If
             End If
             asTask.Body = taskName
-            PluginServices.SendMessageToPlugin("Task", asTask)
+            OM.Plugin.PluginServices.SendMessageToPlugin("Task", asTask)
         Catch ex As Exception
             OM.Common.Func.LogData(ex)
         End Try

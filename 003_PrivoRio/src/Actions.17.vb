@@ -1,4 +1,3 @@
-Imports PrivoRio.Extensions
 Imports mrousavy ' CustomizableMessageBox
 Imports mshtml
 Imports OM.Client

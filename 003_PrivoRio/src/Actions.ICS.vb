@@ -1,4 +1,3 @@
-Imports PrivoRio.Extensions
 Imports System.Xml.XPath
 Imports OM.Packet
 Imports OM.Snip

@@ -27,7 +27,7 @@ Partial Class WallImagePopup
         Me.mnuCopyImage = New System.Windows.Forms.ToolStripMenuItem()
         Me.mnuSaveImage = New System.Windows.Forms.ToolStripMenuItem()
         Me.saveImageDialog = New System.Windows.Forms.SaveFileDialog()
-        Me.webImage = New OM.Common.WebBrowserEx()
+        Me.webImage = New PrivoRio.WebBrowserEx()
         Me.pnlTitlebar.SuspendLayout()
         Me.mnuImage.SuspendLayout()
         Me.SuspendLayout()

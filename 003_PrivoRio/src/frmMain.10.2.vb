@@ -408,7 +408,7 @@ Partial Public Class frmMain
                         EnablePlugin(_plugins, pluginName, "", "")
                     End If
                 Case "Obo"
-                    pluginInfo = _plugins.Where(Function(p) p.ListingClassName = "BELREDOR.Obo.TempList").FirstOrDefault
+                    pluginInfo = _plugins.Where(Function(p) p.ListingClassName = "OM.Obo.TempList").FirstOrDefault
                     If Not pluginInfo Is Nothing Then
                         ' For Obo, MoreDetails is passed where the others pass the URL. The icon
                         ' is added hidden when the plugin is not visible, and the plugin is

@@ -326,7 +326,7 @@ Partial Public Class frmMain
                     Case "OM.Desk.Main",
                          "OM.Task.TaskList",
                          "OM.Drive.DriveFilesList",
-                         "BELREDOR.Obo.TempList"
+                         "OM.Obo.TempList"
 
                     Case "OM.Mail.frmMail"
                         ' noDisplay is True, so Mail gets no icon, but its module, if it has one,
@@ -337,7 +337,7 @@ Partial Public Class frmMain
                         Select Case plug.IModuleClassName
                             ' Workflow is not bound here; ToggleLocalPlugins adds it when
                             ' IS_WORKFLOW_ENABLED is set.
-                            Case "BELREDOR.Workflow.WorkflowModule"
+                            Case "OM.Workflow.WorkflowModule"
 
                             Case Else
                                 Call AddPluginToLeftPanel(plug)
@@ -389,7 +389,7 @@ Partial Public Class frmMain
 
     Public Sub ToggleLocalPlugins()
         Try
-            Dim plugInfo As PluginInfo = GetPluginInfoByModuleName("BELREDOR.Workflow.WorkflowModule")
+            Dim plugInfo As PluginInfo = GetPluginInfoByModuleName("OM.Workflow.WorkflowModule")
 
             If plugInfo Is Nothing Then Return
 
@@ -417,7 +417,7 @@ Partial Public Class frmMain
 
         Try
             If Not String.IsNullOrEmpty(pInfo.ListingClassName) AndAlso Not noDisplay AndAlso
-                Not pInfo.ListingClassName = "BELREDOR.Obo.TempList" Then
+                Not pInfo.ListingClassName = "OM.Obo.TempList" Then
                 Dim plugList As Plugin.List = TryCast(PluginServices.CreateInstance(pInfo.AssemblyPath, pInfo.ListingClassName), Plugin.List)
 
                 If plugList IsNot Nothing Then
@@ -574,7 +574,7 @@ Partial Public Class frmMain
                             ' "Output Desk" plugin.
                             If ServerPluginServices.GetServerPlugin("Output Desk") Is Nothing Then Continue For
 
-                        Case "BELREDOR.Workflow.WorkflowModule"
+                        Case "OM.Workflow.WorkflowModule"
                             ' The Workflow module is skipped while workflow is disabled, even if
                             ' it is still in the list.
                             If Not IS_WORKFLOW_ENABLED Then Continue For

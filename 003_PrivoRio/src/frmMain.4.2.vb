@@ -61,7 +61,7 @@ Partial Public Class frmMain
                     Try
                         Dim mod_type As String = mod_info.GetType().ToString()
                         ' The workflow module is skipped in this stage while workflow is disabled.
-                        If mod_type = "BELREDOR.Workflow.WorkflowModule" AndAlso Not IS_WORKFLOW_ENABLED Then
+                        If mod_type = "OM.Workflow.WorkflowModule" AndAlso Not IS_WORKFLOW_ENABLED Then
                             Continue For
                         End If
                         mod_info.MoreDelayExecute()
@@ -155,7 +155,7 @@ Partial Public Class frmMain
                     End If
                 ' Report and Obo temp lists always get their own window and never touch panel
                 ' selection or the saved side-panel tool.
-                Case "BELREDOR.Report.TempList", "BELREDOR.Obo.TempList"
+                Case "OM.Report.TempList", "OM.Obo.TempList"
                     LoadPluginAsSeparateWindow(plgInfo.ListingClassName)
                     Exit Try
             End Select

@@ -252,7 +252,7 @@ Partial Public Class frmMain
                         Chatform = DirectCast(Util.MeetingForms(frm.Key), Details)
                     Case frm.GetType().ToString().Equals("OM.Desk.TicketDetail")
                         Chatform = DirectCast(Util.DeskForms(frm.Key), Details)
-                    Case frm.GetType().ToString().Equals("BELREDOR.Obo.OboChat")
+                    Case frm.GetType().ToString().Equals("OM.Obo.OboChat")
                         Chatform = DirectCast(Util.AiChatForms(frm.Key), Details)
 
                 End Select
@@ -464,7 +464,7 @@ Partial Public Class frmMain
     Public Sub ChangeReportListTab()
         Try
             _isShortcutReport = True
-            OpenListForm("BELREDOR.Report.TempList")
+            OpenListForm("OM.Report.TempList")
         Catch ex As Exception
             LogData(ex)
         End Try

@@ -404,7 +404,7 @@ Partial Public Class frmMain
                                 ' This one listing class opens as a separate window instead of a
                                 ' list screen, and it leaves the search and active plugin names
                                 ' unchanged.
-                                If listPluginInfo.ListingClassName = "BELREDOR.Report.TempList" Then      'Temp List is for Filemanager
+                                If listPluginInfo.ListingClassName = "OM.Report.TempList" Then      'Temp List is for Filemanager
                                     LoadPluginAsSeparateWindow(listPluginInfo.ListingClassName)
                                 Else
                                     ShowListScreen(listPluginInfo, focusList)

@@ -166,9 +166,8 @@ Partial Public Class frmUsers
 
     Public Function CheckUserOfflineInTable(key As String, celltype As String) As Boolean
         Try
-            ' A row of this key and kind (fields 3 and 1 of cellgrid), in the visible or the hidden
-            ' table. (The table keeps one "cellgrid" column; the dataType/Key/statuskey columns
-            ' this read before do not exist, so it never found the user.)
+            ' True when the visible or the hidden table has a row of this key and kind
+            ' (fields 3 and 1 of its one "cellgrid" column).
             For Each table In {userstable, Hideuserstable}
                 For Each row As DataRow In table.Rows
                     Dim parts = Split(CStr(row("cellgrid")), TXTSEPARATOR)

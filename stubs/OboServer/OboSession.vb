@@ -125,7 +125,7 @@ Public Class OboSession
         End SyncLock
     End Function
 
-    ''' <summary>Streams an answer word by word; earlier log lines sharing its words come first as matches.</summary>
+    ''' <summary>Streams an answer word by word; then, unless stopped, the earlier log lines sharing its words as matches, which end the client's turn.</summary>
     Private Sub Answer(question As String, id As String, agent As String, search As String, more As Boolean)
         Send(53, If(more, "Looking for more...", "Searching..."), id)
         Dim words = question.ToLowerInvariant().Split(New Char() {" "c, ","c, "."c, "?"c, "!"c}, StringSplitOptions.RemoveEmptyEntries).Where(Function(w) w.Length > 3).ToList()
@@ -138,9 +138,6 @@ Public Class OboSession
             Next
             Program.ChatLog.Add(New LogEntry With {.Id = id, .Text = question, .Date = DateTime.Now})
         End SyncLock
-        If matches.Count > 0 Then
-            Send(5, New JObject(New JProperty("r", matches), New JProperty("m", "False"), New JProperty("error", "False")).ToString(Newtonsoft.Json.Formatting.None), "m" & id)
-        End If
         Dim text = String.Format("You asked{0}: ""{1}"". {2} earlier message(s) in the log share its words.",
                                  If(String.IsNullOrEmpty(agent), "", " " & agent), question, matches.Count)
         Dim extra As New JObject()
@@ -161,6 +158,9 @@ Public Class OboSession
         SyncLock Program.ChatLog
             Program.ChatLog.Add(New LogEntry With {.Id = answerId, .Text = text, .Date = DateTime.Now})
         End SyncLock
+        If matches.Count > 0 AndAlso Not IsStopped(answerId) AndAlso Not IsStopped(id) Then
+            Send(5, New JObject(New JProperty("r", matches), New JProperty("m", "False"), New JProperty("error", "False")).ToString(Newtonsoft.Json.Formatting.None), "m" & id)
+        End If
     End Sub
 
     ''' <summary>A suggested, alternate or improved wording of the text, streamed as OboDataMessageDetails.</summary>

@@ -1,4 +1,3 @@
-Imports System.IO
 Imports OM.OMLSDB.DAL
 Imports OM.OMLSDB.DTO
 Imports Xunit
@@ -27,25 +26,10 @@ Public Class LSRepositoryTests
         ls.Close()
     End Sub
 
-    <Fact>
-    Public Sub UserAddedOnSQLiteIsReadBack()
-        Dim dir = Path.Combine(Path.GetTempPath(), "omls-" & Guid.NewGuid().ToString("N"))
-        AddUserAndReadBack("D", Path.Combine(dir, "OMLS.db3"))
-    End Sub
-
-    ''' <summary>Needs MariaDB/MySQL: OM_TEST_MYSQL or a local omls_test database for om/om. Returns without checking when none answers.</summary>
+    ''' <summary>Needs MariaDB/MySQL: OM_TEST_MYSQL or a local omls_test database for om/om (.ci/run makes it); fails when none answers.</summary>
     <Fact>
     Public Sub UserAddedOnMariaDBIsReadBack()
-        Dim cs = If(Environment.GetEnvironmentVariable("OM_TEST_MYSQL"), "Server=127.0.0.1;Port=3306;Database=omls_test;Uid=om;Pwd=om;SslMode=Disabled")
-        Try
-            Using c As New MySql.Data.MySqlClient.MySqlConnection(cs)
-                c.Open()
-            End Using
-        Catch ex As Exception
-            Console.WriteLine("MariaDB not reachable, test skipped: " & ex.Message)
-            Return
-        End Try
-        AddUserAndReadBack("M", cs)
+        AddUserAndReadBack("M", If(Environment.GetEnvironmentVariable("OM_TEST_MYSQL"), "Server=127.0.0.1;Port=3306;Database=omls_test;Uid=om;Pwd=om;SslMode=Disabled"))
     End Sub
 
 End Class

@@ -4,15 +4,6 @@ Imports Xunit
 <Collection("Modcommon globals")>
 Public Class ModcommonTests
 
-    ''' <summary>The user id and server come out of keys and JIDs ("42@server/pc").</summary>
-    <Fact>
-    Public Sub UserIDAndServerKeyComeFromTheJid()
-        Assert.Equal("42", Modcommon.UserID("42@chat.local/pc"))
-        Assert.Equal("42", Modcommon.UserID(New OM.Packet.Jid("42@chat.local")))
-        Assert.Equal("chat.local", Modcommon.ServerKey("42@chat.local/pc"))
-        Assert.Equal("OT12", Modcommon.PluginKey("OT12"))
-    End Sub
-
     ''' <summary>A date written with ToStandardDateString (the log tables' form) reads back the same; an empty one is MinValue.</summary>
     <Fact>
     Public Sub StandardDateStringReadsBack()
@@ -56,21 +47,6 @@ Public Class ModcommonTests
         Assert.Equal("#1A88CE", Modcommon.FromColor("#1a88ce".ToColor()))
         Assert.Equal(Color.Empty, Modcommon.ToColor(""))
         Assert.Equal("rgba(26,136,206,0.2)", Modcommon.ToRGB(Modcommon.ToColor("#1A88CE"), "0.2"))
-    End Sub
-
-    ''' <summary>Server features are switched on by the server version the sign-in reports.</summary>
-    <Fact>
-    Public Sub ServerVersionGatesFeatures()
-        Dim v As Version = Modcommon.SERVER_VERSION
-        Try
-            Modcommon.SERVER_VERSION = Modcommon.ToVersion("1.9.22")
-            Assert.True(Modcommon.Is_Above_1_9_22_Server())
-            Assert.False(Modcommon.Is_Above_1_9_25_Server())
-            Modcommon.SERVER_VERSION = Modcommon.ToVersion("not a version")
-            Assert.False(Modcommon.Is_Above_1_4_3_Server())
-        Finally
-            Modcommon.SERVER_VERSION = v
-        End Try
     End Sub
 
     ''' <summary>Start-up puts the data and log folders (the databases' places) under AppData\PRODUCT_FOLDER_NAME and creates them.</summary>

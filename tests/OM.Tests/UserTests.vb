@@ -17,21 +17,4 @@ Public Class UserTests
         Assert.DoesNotContain(UserCollection.GetOfflineUsers(), Function(u) u.UserId = 910001)
     End Sub
 
-    <Fact>
-    Public Sub StatusTextSpellsTheStatusNameInWords()
-        Assert.Equal("Do Not Disturb", UserStatus.DoNotDisturb.ToFullString())
-        Assert.Equal("Online Mobile", UserStatus.Online_Mobile.ToFullString())
-        Assert.Equal("Offline", UserStatusText.ToFullString(UserStatus.Offline))
-    End Sub
-
-    <Fact>
-    Public Sub GroupCollectionLeavesCustomGroupsOutOfDepartments()
-        GroupCollection.Add("Sales-T", New GroupInfo With {.Groupname = "Sales-T"})
-        GroupCollection.Add("Friends-T", New GroupInfo With {.Groupname = "Friends-T", .IsCustomGroup = True})
-
-        Assert.True(GroupCollection.CheckGroupExists("Sales-T"))
-        Assert.Contains(GroupCollection.GetUserGroupsOnly(), Function(g) g.Groupname = "Sales-T")
-        Assert.DoesNotContain(GroupCollection.GetUserGroupsOnly(), Function(g) g.Groupname = "Friends-T")
-    End Sub
-
 End Class

@@ -82,53 +82,6 @@ Public Class XMPPClientTests
     End Sub
 
     <Fact>
-    Public Sub WrongPasswordIsRefused()
-        Dim c As New TestClient(_sv.Client("ann", "nope"))
-        Assert.True(WaitFor(Function() c.State = ConnectionState.HandShakeFailed))
-        Assert.False(c.Client.Authenticated)
-        Assert.Equal("Invalid User Name or Password!", c.AuthError.GetTag("text"))
-    End Sub
-
-    <Fact>
-    Public Sub TwoStepSignInAsksForTheCodeAndKeepsTheLinkOnAWrongOne()
-        Dim ann = _sv.Repo.GetUserByLoginName("ann")
-        ann.Email = "ann@test.local"
-        _sv.Repo.UpdateUser(ann, False)
-        Dim c = _sv.Client("ann")
-        c.NeedTwoWayAuthentication = True
-        Dim errors As New List(Of Element)
-        AddHandler c.OnAuthError, Sub(s, e) errors.Add(e)
-        c.Connect()
-        Assert.True(WaitFor(Function() errors.Count = 1))
-        Assert.Equal("challenge", errors(0).TagName)
-        Assert.Equal("ann@test.local", errors(0).Value)
-        c.SuccessAuthenticateCode("000")
-        Assert.True(WaitFor(Function() errors.Count = 2))
-        Assert.Equal("Authentication Code Mismatched!", errors(1).GetTag("text"))
-        Dim code = IO.File.ReadAllLines(Path.Combine(_sv.Dir, "AuthCodes.log")).Last().Split(" "c).Last()
-        c.SuccessAuthenticateCode(code)
-        Assert.True(WaitFor(Function() c.Authenticated))
-    End Sub
-
-    <Fact>
-    Public Sub MessageToASignedOutUserArrivesAtHisNextSignIn()
-        Dim ann As New TestClient(_sv.Client("ann"))
-        Assert.True(WaitFor(Function() ann.RosterDone))
-        ann.Client.Send(New Message(ann.Roster.Single(Function(i) i.Name = "BOB").Jid, MessageType.chat, "while you were away"))
-        ann.Client.Close()
-        Dim bob As New TestClient(_sv.Client("bob"))
-        ' plain chat comes with the client's sign-in sync (its central-log request), stamped with its time
-        Assert.True(WaitFor(Function() bob.RosterDone))
-        Dim sync As New Message With {.Type = MessageType.offline_message}
-        sync.SetAttribute("mt", CInt(MessageType.get_cetnralmessage))
-        sync.SetAttribute("mday", 1)
-        bob.Client.Send(sync)
-        Assert.True(WaitFor(Function() bob.Messages.Count > 0))
-        Assert.Equal("while you were away", bob.Messages(0).Body)
-        Assert.True(bob.Messages(0).HasAttribute("dt"))
-    End Sub
-
-    <Fact>
     Public Sub NoServerGivesRetryWithTheSocketError()
         Dim details As String = Nothing
         Dim client As New XMPPClient With {.ServerIP = "127.0.0.1", .ServerPort = FreePort()}

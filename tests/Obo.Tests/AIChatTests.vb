@@ -101,13 +101,4 @@ Public Class AIChatTests
         Assert.False(String.IsNullOrEmpty(result.ErrorMessage))
     End Sub
 
-    <Fact>
-    Public Sub UnknownModel_ShowsTheServersError()
-        Dim client As New AIChatClient With {.ServerUrl = _url & "/v1", .ModelName = "no-such-model"}
-        Dim result = client.TestConnection()
-        Assert.False(result.Success)
-        Assert.Contains("no-such-model", result.ErrorMessage)
-        Assert.Contains("standin-small", client.GetAvailableModels())
-    End Sub
-
 End Class

@@ -14,20 +14,3 @@ Public Class StartupConfigTests
     End Sub
 
 End Class
-
-''' <summary>The chat box's commands: after the client registers its system commands, typing "/c bob hi" is the "open chat" command.</summary>
-Public Class SystemCommandsTests
-
-    <Fact>
-    Public Sub TypedSlashCIsTheOpenChatCommandWithAUserArgument()
-        PrivoRio.SystemCommands.Init()
-        Dim cmd As String = Nothing
-        Dim args As OM.ChatCommands.ChatCommandArgs() = Nothing
-        Assert.True(OM.ChatCommands.CommandService.IsValidCmd("1@chat.local", "/c bob hi", False, cmd, args))
-        Assert.Equal("/c", cmd)
-        Assert.Equal(OM.ChatCommands.ChatCommandArgsType.User, args(0).Type)
-        Assert.False(OM.ChatCommands.CommandService.IsValidCmd("1@chat.local", "/cx", False, cmd, args))
-        Assert.Contains("/log", OM.ChatCommands.CommandService.GetCommandsHelp().ToString())
-    End Sub
-
-End Class

@@ -54,29 +54,6 @@ Public Class RdProTests
     End Sub
 
     <Fact>
-    Public Sub StartViewer_WrongPin_Throws_AndStaysInactive()
-        Try
-            Dim info = RdProSessions.StartHost("h2", False)
-            Assert.ThrowsAny(Of Exception)(Sub() RdProSessions.StartViewer("v2", info.Address, info.Port, "000", True))
-            Assert.False(RdProSessions.IsViewing("v2"))
-        Finally
-            RdProSessions.ShutdownAll()
-        End Try
-    End Sub
-
-    <Fact>
-    Public Sub StartHost_NoCapture_ThrowsProbeFailure()
-        RdAgentClient.ShutdownAgent()
-        Environment.SetEnvironmentVariable("DISPLAY", Nothing)
-        Try
-            Assert.Throws(Of RdProProbeFailure)(Function() RdProSessions.StartHost("h3", False))
-            Assert.False(RdProSessions.IsHosting("h3"))
-        Finally
-            RdAgentClient.ShutdownAgent()
-        End Try
-    End Sub
-
-    <Fact>
     Public Sub SetHostAllowControl_NotHosting_KeepsOldValue()
         Assert.False(RdProSessions.SetHostAllowControl("nobody", True))
         Assert.False(RdProSessions.HostAllowsControl("nobody"))

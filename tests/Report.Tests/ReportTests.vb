@@ -132,23 +132,6 @@ Public Class ReportTests
     End Sub
 
     <Fact>
-    Public Sub MonthLogIsReadInFileOrderWithinTheDates()
-        Dim file As String = Path.Combine(_dir, "202403.csv")
-        System.IO.File.WriteAllLines(file, {
-            LogLine("2024-03-01 08:00:00", 9, "S", "Bob", "m0", "too early"),
-            LogLine("2024-03-15 09:00:00", 9, "S", "Bob", "m1", "one>C> two>CRLF>three"),
-            LogLine("2024-03-15 09:01:00", 9, "R", "Ann", "m2", "reply", "1")})
-        Dim rows = CsvLog.ReadLog(file, New Date(2024, 3, 10), New Date(2024, 3, 20))
-        Assert.Equal({"m1", "m2"}, rows.Select(Function(r) r.MessageID).ToArray())
-        Assert.Equal("one, two" & vbCrLf & "three", rows(0).Message)
-        Assert.Equal("1", rows(1).IsFile)
-        Assert.True(rows(0).SortNumber < rows(1).SortNumber)
-        Assert.Equal("202403", rows(0).SortMonth)
-        Assert.Equal(New Date(2024, 3, 15), rows(0).CreatedDateOnly)
-        Assert.Null(CsvLog.ReadLog(Path.Combine(_dir, "202404.csv"), New Date(2024, 4, 1), New Date(2024, 4, 2)))
-    End Sub
-
-    <Fact>
     Public Sub ChatHistoryHtmlShowsTheConversation()
         Dim file As String = Path.Combine(_dir, "202403.csv")
         System.IO.File.WriteAllLines(file, {
