@@ -2,7 +2,7 @@ Namespace OMLS
 
     ''' <summary>
     ''' Validates licence keys. No key format or signing key is known here, so every key is
-    ''' refused as invalid and counts as expired; the trial remains the only way to run.
+    ''' refused as invalid and never counts as expired; the trial remains the only way to run.
     ''' </summary>
     Public Class LSProKeyValidation
         Implements ILSKeyValidation
@@ -13,7 +13,7 @@ Namespace OMLS
 
         Public ReadOnly Property IsExpired As Boolean Implements ILSKeyValidation.IsExpired
             Get
-                Return True
+                Return False
             End Get
         End Property
 
@@ -39,7 +39,7 @@ Namespace OMLS
         End Function
 
         Public Function CheckExpired(key As String) As Boolean Implements ILSKeyValidation.CheckExpired
-            Return True
+            Return False
         End Function
 
         Public Function GetExpireDate(key As String) As Date Implements ILSKeyValidation.GetExpireDate
