@@ -446,6 +446,8 @@ Partial Public Class frmUsers
                 ' The own role in the room, and the other members as its count (as the settings list shows them).
                 Dim members = OMDB.GetChatRoomUsers(r.ChatRoomID)
                 Dim me1 = members.FirstOrDefault(Function(m) m.ServerUserID = ExClient.Client().UserId)
+                ' a row already listed (a sign-in lists the rooms twice; an edit rewrites the row) gives way to this one
+                RemoveUserFromDataTable(r.ChatRoomKey, "CU")
                 AddChatRoomsToGrid(r.ChatRoomKey, r.ChatRoomName, r.ChatRoomID, If(me1 Is Nothing, "", me1.Role), CStr(members.Count - If(me1 Is Nothing, 0, 1)), r.ChatRoomNotification.GetValueOrDefault(True), False,
                                    r.LeaveRoom.GetValueOrDefault(), r.AdminOnlyChat.GetValueOrDefault(), r.PhotoKey)
             Next

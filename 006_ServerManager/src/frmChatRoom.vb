@@ -226,7 +226,7 @@ Public Class frmChatRoom
             OWNER_AVAILABLE = False
             For Each k As DataGridViewRow In Me.dgvGroupusers.Rows
                 u = dgvGroupusers(0, k.Index)
-                If u.Role = "O" Then OWNER_AVAILABLE = True
+                If u.Role = "O" OrElse u.Role = "A" Then OWNER_AVAILABLE = True
                 ' Member string format is "id|key|role;" per row, e.g. "7|7@ |O;12|abc|M" once the
                 ' trailing ';' is trimmed.
                 sb.AppendFormat("{0}|{1}|{2};", u.UserId, u.UserKey, u.Role)
