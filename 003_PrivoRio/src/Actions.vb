@@ -161,7 +161,7 @@ Partial Friend NotInheritable Class Actions
             Dim oldGroupname As String
 
             If user Is Nothing Then
-                user = New LUser() With {.UserId = uid}
+                user = New User() With {.UserId = uid}
                 isNew = True
                 user.UserStatus = UserStatus.Offline
             Else

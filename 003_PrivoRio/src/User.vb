@@ -2,7 +2,7 @@
 ''' Local names for the shared user and group info types.
 ''' </summary>
 Public Class User
-    Inherits OM.User.UserInfo
+    Inherits OM.User.LUser
 End Class
 
 Public NotInheritable Class UserGroup

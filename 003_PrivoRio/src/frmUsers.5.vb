@@ -528,7 +528,8 @@ Partial Public Class frmUsers
             Dim dw As DataView = userstable.DefaultView
             Dim rc As New CDataGridViewComparer(False)
 
-            ' The sorted rows are copied (Mono has no AsDataView for row queries); an empty table throws here and stays.
+            ' The sorted rows are copied (Mono has no AsDataView for row queries); an empty table has none to copy.
+            If userstable.Rows.Count = 0 Then Exit Sub
             dw = userstable.AsEnumerable().OrderBy(Function(x) x.Field(Of String)("cellgrid"), rc).CopyToDataTable().DefaultView
             userstable = dw.ToTable()
 

@@ -319,7 +319,7 @@ Partial Public Class frmUsers
         End Try
     End Sub
 
-    ''' <summary>Favorite Department: the department goes to (or leaves) the favourites tab.</summary>
+    ''' <summary>Favorite Department: the department goes to (or leaves) the favourites, which the list sorts first.</summary>
     Private Sub mnuFavoriteGroup_Click(sender As Object, e As EventArgs) Handles mnuFavoriteGroup.Click
         Try
             Dim cell = GetSelectedCell()
@@ -330,7 +330,7 @@ Partial Public Class frmUsers
                 FavouriteHelper.AddFavouriteGroups(cell.GroupName)
             End If
             UserSettings.SetFavouriteGroups(New FavouriteGroups With {.FavouriteGroups = FavouriteHelper.GetFavouriteGroups()})
-            If SHOW_FAVOURITE_USERS AndAlso Not ALL_USERS_TAB_SELECTED AndAlso Not RECENT_TAB_SELECTED Then ShowFavouriteUsers(True)
+            ReloadTab()
         Catch ex As Exception
             LogData("mnuFavoriteGroup_Click", ex)
         End Try

@@ -928,7 +928,12 @@ Partial Public Class frmUsers
     ''' <summary>A custom group in the favourites tab, with its member count.</summary>
     Private Sub AddCustomChatGrouptoFavorites(customGroupID As String, customGroupName As String, count As Integer, expand As Boolean, sortOrder As Integer)
         Try
-            Dim group As New UserGroup With {.Groupname = customGroupName, .UsersListCount = count}
+            ' The header's count is painted from the group collection, where a department keeps its own.
+            Dim group = GroupCollection.GetGroup(customGroupName)
+            If group Is Nothing OrElse group.IsCustomGroup Then
+                group = New UserGroup With {.Groupname = customGroupName, .UsersListCount = count, .IsCustomGroup = True}
+                GroupCollection.Add(customGroupName, group)
+            End If
             AddGroupToFavoriteGrid(group, customGroupID, customGroupName, expand, sortOrder)
         Catch ex As Exception
             LogData("AddCustomChatGrouptoFavorites", ex)

@@ -459,8 +459,9 @@ Namespace OMDB
 
 #Region "Custom groups"
 
+        ''' <summary>The custom groups, the default one (Favorites) among them: the My tab shows them all.</summary>
         Public Function GetCustomGroups() As List(Of CustomGroup)
-            Return _db.Query(Of CustomGroup)("SELECT * FROM CustomGroup WHERE IsDefault=0 OR IsDefault IS NULL ORDER BY SortOrder, CustomGroupName")
+            Return GetAllCustomGroups()
         End Function
 
         Public Function GetAllCustomGroups() As List(Of CustomGroup)
