@@ -232,11 +232,24 @@ Public Class BrowserTabbedWindowView
     End Sub
 
     ''' <summary>The auto-close time ran out: the chat's tab closes.</summary>
+    ''' <summary>
+    ''' Each minute (TmrChatclose) the chats left for another tab (AutoCloseChatHelper) count a
+    ''' minute; one left for CLOSE_INACTIVE_CHAT_MIN minutes is closed. The current chat (xArg) stays.
+    ''' </summary>
     Public Overridable Sub AutoCloseTimerElapsed(cForm As ChatMaster, xArg As ExtendsChatArgs) Implements IBrowserWindowView.AutoCloseTimerElapsed
         Try
-            If xArg Is Nothing Then Exit Sub
-            cForm.StopAutoCloseTimer(xArg)
-            CloseChat(cForm, xArg, False, True)
+            For Each key In AutoCloseChatHelper.GetChats()
+                Dim idle As ExtendsChatArgs = ICHAT_TABS.GetExtendsArg(key)
+                If idle Is Nothing OrElse idle Is xArg Then
+                    AutoCloseChatHelper.RemoveChat(key)
+                Else
+                    idle.ChatCloseInterval += 1
+                    If idle.ChatCloseInterval < CLOSE_INACTIVE_CHAT_MIN Then Continue For
+                    AutoCloseChatHelper.RemoveChat(key)
+                    CloseChat(cForm, idle, False, True)
+                End If
+            Next
+            If AutoCloseChatHelper.ChatCount() = 0 Then cForm.StopAutoCloseTimer(xArg)
         Catch ex As Exception
             LogData(ex)
         End Try
