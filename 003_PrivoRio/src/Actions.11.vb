@@ -544,7 +544,7 @@ Partial Friend NotInheritable Class Actions
         Try
             If Modcommon.CHAT_PRESET_MESSAGES IsNot Nothing Then
                 ' Returns Nothing when the list is not loaded or no key matches.
-                Return Modcommon.CHAT_PRESET_MESSAGES.Where(Function(em) em.PresetKey = sKey).FirstOrDefault
+                Return Modcommon.CHAT_PRESET_MESSAGES.Where(Function(em) em.ShortcutKey = sKey).FirstOrDefault
             End If
         Catch ex As Exception
         End Try

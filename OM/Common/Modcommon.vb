@@ -141,7 +141,7 @@ Namespace Common
         Public CHAT_MAX As String = "N"
         Public CHAT_MESSAGE_SOUND As String = ""
         Public CHAT_POPUP As String = "In Minimized State"
-        Public CHAT_PRESET_MESSAGES As Object
+        Public CHAT_PRESET_MESSAGES As List(Of OMDB.DTO.PresetMessage)
         Public CHAT_TOOL_RECENT As String = ""
         Public CHAT_TOP As String = "200"
         Public CHAT_WIDTH As String = "550"
