@@ -633,10 +633,28 @@ Partial Public Class ChatMaster
         If CALLREQUEST Then Playring()
     End Sub
 
-    ''' <summary>The other side's call request was cancelled (by type "voice" or "video") before it was answered.</summary>
+    ''' <summary>
+    ''' The user declines the other side's call request (type "voice", "video" or "remotedesktop"): the caller is told
+    ''' (A=0, through the call signalling the offer came by, as the accept would go) and this screen stops ringing.
+    ''' </summary>
     Public Sub CancelVideoVoiceRequest(xArg As ExtendsChatArgs, type As String, name As String)
         Try
             If xArg Is Nothing Then Exit Sub
+            If Not (type = "voice" AndAlso DeclineVoiceCallRtc(xArg.Key)) Then
+                Dim iq As New Message With {.Type = 4}
+                If xArg.IsGroupChat OrElse xArg.IsChatRoom Then
+                    iq.To = UserCollection.GetUserByName(name).JKey
+                    iq.SetAttribute("gkey", xArg.SendKey.Bare)
+                    If xArg.IsChatRoom Then iq.SetAttribute("chatroom", "1")
+                Else
+                    iq.To = xArg.SendKey
+                    iq.SetAttribute("mt", 2)
+                End If
+                iq.SetAttribute("A", "0")
+                iq.SetAttribute("cmd", If(type = "voice", 56, If(type = "remotedesktop", 54, 55)))
+                ExClient.Client().Send(iq)
+            End If
+            CALLREQUEST = False
             StopRinging()
             StopVoiceRequestTimer()
             xArg.reqPanel = False

@@ -288,10 +288,11 @@ End Sub
 'Keeps every UI touch on the main form's message loop.
 Private Shared Sub RunP2PVoiceOnUi(work As MethodInvoker)
     Try
-        ' Without a created handle there is no message loop to post to, so the work runs
-        ' synchronously on the calling thread.
-        If frmMain IsNot Nothing AndAlso frmMain.IsHandleCreated AndAlso frmMain.InvokeRequired Then
-            frmMain.BeginInvoke(work)
+        ' The main window that runs (the default instance is a new form on any other thread). Without a
+        ' created handle there is no message loop to post to, so the work runs synchronously on the calling thread.
+        Dim main = Application.OpenForms.OfType(Of frmMain)().FirstOrDefault()
+        If main IsNot Nothing AndAlso main.IsHandleCreated AndAlso main.InvokeRequired Then
+            main.BeginInvoke(work)
         Else
             work.Invoke()
         End If

@@ -83,17 +83,18 @@ Partial Public Class ChatMaster
 
     ''' <summary>
     ''' Declines the pending P2P voice-call offer of the key by answering its RTC-signalling
-    ''' offer with "A=0" under the offer's id. No-op without a pending offer for the key.
+    ''' offer with "A=0" under the offer's id. False (nothing sent) without a pending offer for the key.
     ''' </summary>
-    Private Shared Sub DeclineVoiceCallRtc(ByVal key As String)
+    Private Shared Function DeclineVoiceCallRtc(ByVal key As String) As Boolean
         Dim o As P2PVoiceOffer = Nothing
         SyncLock _p2pVoiceLock
-            If Not _p2pVoiceOffers.TryGetValue(key, o) OrElse String.IsNullOrEmpty(o.RtcId) Then Return
+            If Not _p2pVoiceOffers.TryGetValue(key, o) OrElse String.IsNullOrEmpty(o.RtcId) Then Return False
             _p2pVoiceOffers.Remove(key)
         End SyncLock
         SendVoiceCallRtc(o.RtcPeer, "A", "0", o.RtcId, New String(-1) {})
         P2PVoiceLog("cmd 157 call declined id=" & o.RtcId & " key=" & key)
-    End Sub
+        Return True
+    End Function
 
     Private Shared Function RtcAsVoiceChat(ByVal src As OM.Packet.protocol.client.Message, ByVal ParamArray attrs() As String) As OM.Packet.protocol.client.Message
         Dim reply As New OM.Packet.protocol.client.Message()
@@ -460,7 +461,7 @@ Partial Public Class ChatMaster
                     If params IsNot Nothing AndAlso params("muted") IsNot Nothing Then muted = params("muted").ToObject(Of Boolean)()
                 Catch ex As Exception
                 End Try
-                RunP2PVoiceOnUi(Sub() OnP2PVideoPopupMute(c.Key, muted))
+                RunP2PVoiceOnUi(Sub() UpdateP2PVideoPopupMute(c.Key, muted))
         End Select
     End Sub
 

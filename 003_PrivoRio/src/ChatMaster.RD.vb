@@ -710,7 +710,7 @@ Partial Public Class ChatMaster
         If codecMsg IsNot Nothing AndAlso Not String.IsNullOrEmpty(codecMsg.Body) Then msg.SetAttribute("codecsettings", codecMsg.Body)
         CALLREQUEST = True
         CALLREQUEST_KEY = xArg.Key
-        xArg.Iscallmsg = True
+        xArg.Iscallmsg = False
         Return msg
     End Function
 
@@ -734,11 +734,12 @@ Partial Public Class ChatMaster
         End Try
     End Sub
 
-    ''' <summary>The incoming call request of the chat is answered elsewhere or withdrawn: its panel, alert and ring go.</summary>
+    ''' <summary>A call request of the chat is over (declined, answered elsewhere or withdrawn): its panel, alert and ring go, and no request waits.</summary>
     Public Sub HideVoiceVideoRequestPanel(xArg As ExtendsChatArgs)
         Try
             If xArg Is Nothing Then Exit Sub
             StopRinging()
+            CALLREQUEST = False
             xArg.reqPanel = False
             reqPanel.Controls.Clear()
             reqPanel.Visible = False

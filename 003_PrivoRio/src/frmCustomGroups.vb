@@ -1561,8 +1561,9 @@ LabelOutOf404:
 
                 dRow = dgvGUsers.Item(0, i).OwningRow
                 If dRow.Visible = False Then Continue For
-                dgvGUsers.Rows.Remove(dRow)
+                ' deselected while still in its grid (Mono refuses it on a removed row)
                 dRow.Selected = False
+                dgvGUsers.Rows.Remove(dRow)
                 dgvGroupusers.Rows.Add(dRow)
 
                 If _cgroups = False AndAlso _chattroom = False Then

@@ -9,7 +9,8 @@ Namespace File
     ''' <summary>
     ''' One file sent or received in a chat. Sending: Init with the receiver and the local file, then
     ''' ThreadSendSiIq offers it (a stream-initiation IQ with the file's name and size). Receiving:
-    ''' Init with the offer IQ, then Acceptfile or CancelReceivingFile answers it. The chat window
+    ''' Init with the offer IQ, then Acceptfile or CancelReceivingFile answers it (Init itself accepts a file the
+    ''' server kept while the user was signed out). The chat window
     ''' follows FileStatus, FileProgress, FileSize and FileCompleted.
     ''' </summary>
     Public Class FileTransfer
@@ -174,6 +175,12 @@ Namespace File
             IsServerDownFile = iq.HasAttribute("serverfirst")
             FileDescription = iq.GetAttribute("description")
             RaiseEvent FileSize(_fileLength)
+            ' A file the server kept while the user was signed out is taken without asking, once the caller
+            ' (on the UI thread, when there is one) has hooked this transfer's events.
+            If UserOfflineFile Then
+                Dim ui = Threading.SynchronizationContext.Current
+                If ui Is Nothing Then Acceptfile() Else ui.Post(Sub(s) Acceptfile(), Nothing)
+            End If
         End Sub
 
         ''' <summary>A file to send: to the receiver (user, group or room), the local path and how it is shown and logged.</summary>

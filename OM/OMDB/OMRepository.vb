@@ -202,11 +202,11 @@ Namespace OMDB
         End Function
 
         ''' <summary>Keeps the unsent text of a chat with a user, or with a room when isChatRoom.</summary>
-        Public Sub UpdateDraftMessage(serverUserID As Long, message As String, key As String, isChatRoom As Boolean)
+        Public Sub UpdateDraftMessage(serverUserID As String, message As String, key As String, isChatRoom As Boolean)
             If isChatRoom Then
                 _db.Execute("UPDATE ChatRoom SET DraftMessage=@p1 WHERE ChatRoomKey=@p0", key, message)
             Else
-                _db.Execute("UPDATE Users SET DraftMessage=@p1 WHERE ServerUserID=@p0", serverUserID, message)
+                _db.Execute("UPDATE Users SET DraftMessage=@p1 WHERE ServerUserID=@p0", CLng(serverUserID), message)
             End If
         End Sub
 
@@ -312,8 +312,11 @@ Namespace OMDB
         Public Function AddChatRoom(room As ChatRoom) As Long
             Dim id = GetChatRoomIdBykey(room.ChatRoomKey)
             If id = 0 AndAlso room.ChatRoomID > 0 Then id = room.ChatRoomID
-            If id = 0 Then Return _db.Insert("ChatRoom", room, "ChatRoomID")
-            Dim old = _db.QueryFirst(Of ChatRoom)("SELECT * FROM ChatRoom WHERE ChatRoomID=@p0", id)
+            Dim old = If(id = 0, Nothing, _db.QueryFirst(Of ChatRoom)("SELECT * FROM ChatRoom WHERE ChatRoomID=@p0", id))
+            ' what the record leaves empty stays as it was; a new room is an active room of this server
+            If room.IsRemoteServer Is Nothing Then room.IsRemoteServer = If(old?.IsRemoteServer, False)
+            If room.RemoteServerID Is Nothing Then room.RemoteServerID = If(old?.RemoteServerID, 0)
+            If room.IsActive Is Nothing Then room.IsActive = If(old?.IsActive, True)
             If old Is Nothing Then Return _db.Insert("ChatRoom", room, "ChatRoomID")
             room.ChatRoomID = id
             If room.DraftMessage Is Nothing Then room.DraftMessage = old.DraftMessage

@@ -1,6 +1,6 @@
 ' Stands in for the chat server's persistent chat rooms: the creating presence (attribute chatroom=1),
 ' the room form (iq set, muc#owner) that makes or changes a room in OMLS.db3 and is passed on to every
-' member, and a member leaving (presence unavailable, chatroom=1).
+' member, and a member leaving (presence unavailable, chatroom=1), which the other members are told.
 Imports OM.OMLSDB.DTO
 
 ''' <summary>Answers the client's chat-room requests; True when the packet was one and has been answered.</summary>
@@ -19,6 +19,14 @@ Public Class ChatRoomRequests
                               r.AddChatRoomUser(room.ChatRoomID, String.Join(";", rest.Select(Function(m) m.UserID & "|" & m.UserKey & "|" & m.Role)))
                               Return True
                           End Function)
+                ' the others drop him from their member lists (the resource names who left)
+                For Each m In rest
+                    For Each s In server.SessionsOf(m.UserID.Value)
+                        Dim left As New Presence With {.Type = PresenceType.unavailable, .From = New Jid(roomKey & "/" & server.KeyOf(session.User)), .To = New Jid(s.FullJid)}
+                        left.SetAttribute("chatroom", "1")
+                        s.Send(left)
+                    Next
+                Next
             End If
             Return True
         End If

@@ -318,7 +318,10 @@ Public Class ClientSession
                            r.AddUserStatusHistory(User.UserID, If(pres.Show = ShowType.NONE, "Online", pres.Show.ToString()))
                            Return True
                        End Function)
-            If first Then _server.FlushOffline(Me)
+            If first Then
+                _server.FlushOffline(Me)
+                OfflineFiles.Offer(_server, Me)
+            End If
         End If
         _server.BroadcastPresence(Me, pres)
     End Sub
@@ -398,6 +401,7 @@ Public Class ClientSession
     Private Sub OnIq(iq As IQ)
         If LogDownloadRequests.HandleIq(Me, iq) Then Return
         If ChatRoomRequests.HandleIq(_server, Me, iq) Then Return
+        If OfflineFiles.HandleIq(_server, Me, iq) Then Return
         iq.From = New Jid(FullJid)
         Dim q = iq.Query
         If TypeOf q Is Roster AndAlso iq.Type = IqType.get Then

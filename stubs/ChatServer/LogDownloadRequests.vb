@@ -82,33 +82,37 @@ Public Class LogDownloadRequests
             _pending.Remove(iq.Id)
         End SyncLock
         Try
-            If iq.Type <> IqType.result Then Return True
-            Dim sent As Long, seq As Integer
-            Using fs = File.OpenRead(zip)
-                Dim buffer(BLOCK_SIZE - 1) As Byte
-                Do
-                    Dim n = fs.Read(buffer, 0, buffer.Length)
-                    If n <= 0 Then Exit Do
-                    Dim block As New IQ(IqType.set, iq.To, New Jid(session.FullJid)) With {.Id = iq.Id & "_" & seq}
-                    Dim data As New Element("data", Convert.ToBase64String(buffer, 0, n), IBB_NS)
-                    data.SetAttribute("sid", iq.Id)
-                    data.SetAttribute("seq", seq)
-                    block.AddChild(data)
-                    session.Send(block)
-                    seq += 1
-                    sent += n
-                Loop
-            End Using
-            Dim close As New IQ(IqType.set, iq.To, New Jid(session.FullJid)) With {.Id = iq.Id & "_close"}
-            Dim el As New Element("close", IBB_NS)
-            el.SetAttribute("sid", iq.Id)
-            el.SetAttribute("size", sent)
-            close.AddChild(el)
-            session.Send(close)
+            If iq.Type = IqType.result Then SendBlocks(session, iq.To, iq.Id, zip)
         Finally
             File.Delete(zip)
         End Try
         Return True
     End Function
+
+    ''' <summary>An accepted offer's file, from the offer's sender to the session: its blocks, then the close with the size sent.</summary>
+    Friend Shared Sub SendBlocks(session As ClientSession, from As Jid, sid As String, file As String)
+        Dim sent As Long, seq As Integer
+        Using fs = IO.File.OpenRead(file)
+            Dim buffer(BLOCK_SIZE - 1) As Byte
+            Do
+                Dim n = fs.Read(buffer, 0, buffer.Length)
+                If n <= 0 Then Exit Do
+                Dim block As New IQ(IqType.set, from, New Jid(session.FullJid)) With {.Id = sid & "_" & seq}
+                Dim data As New Element("data", Convert.ToBase64String(buffer, 0, n), IBB_NS)
+                data.SetAttribute("sid", sid)
+                data.SetAttribute("seq", seq)
+                block.AddChild(data)
+                session.Send(block)
+                seq += 1
+                sent += n
+            Loop
+        End Using
+        Dim close As New IQ(IqType.set, from, New Jid(session.FullJid)) With {.Id = sid & "_close"}
+        Dim el As New Element("close", IBB_NS)
+        el.SetAttribute("sid", sid)
+        el.SetAttribute("size", sent)
+        close.AddChild(el)
+        session.Send(close)
+    End Sub
 
 End Class
