@@ -1,0 +1,135 @@
+Imports System.Diagnostics
+Imports System.IO
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports OM.Client
+Imports OM.Common
+Imports OM.OMDB
+Imports OM.Packet
+Imports OM.Packet.protocol.client
+Imports Xunit
+
+<Assembly: TestFramework("PrivoRio.Tests.DisplayTestFramework", "PrivoRio.Tests")>
+
+''' <summary>Set up before any test: the windows need an X display; without one, an Xvfb of its own that ends with the tests.</summary>
+Public Class DisplayTestFramework
+    Inherits Xunit.Sdk.XunitTestFramework
+
+    Public Sub New(sink As Xunit.Abstractions.IMessageSink)
+        MyBase.New(sink)
+        If Not String.IsNullOrEmpty(Environment.GetEnvironmentVariable("DISPLAY")) Then Return
+        Dim tests = Process.GetCurrentProcess().Id
+        Dim x = Process.Start(New ProcessStartInfo("sh", $"-c ""Xvfb -displayfd 1 -screen 0 1400x900x24 2>/dev/null & while kill -0 {tests} 2>/dev/null; do sleep 1; done; kill $!""") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        Environment.SetEnvironmentVariable("DISPLAY", ":" & x.StandardOutput.ReadLine())
+    End Sub
+End Class
+
+''' <summary>Preferences (e-mail, Save), the view log's search box and the profile's status history, as the user drives them.</summary>
+Public Class PreferencesTests
+
+    ''' <summary>A mouse click on a control, as the user makes it.</summary>
+    Private Shared Sub Click(c As Control)
+        GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(c, {EventArgs.Empty})
+    End Sub
+
+    ''' <summary>Runs the window messages until cond holds (20 s at most).</summary>
+    Private Shared Function PumpUntil(cond As Func(Of Boolean)) As Boolean
+        Return WaitFor(Function()
+                           Application.DoEvents()
+                           Return cond()
+                       End Function)
+    End Function
+
+    ''' <summary>The Settings table: every key the program's option classes keep, with its stored value.</summary>
+    Private Shared Function StoredSettings() As Dictionary(Of String, String)
+        Dim names = GetType(PrivoRio.frmSettings).Assembly.GetTypes().SelectMany(Function(t) t.GetProperties()).
+            Select(Function(p) p.GetCustomAttribute(Of SettingsAttribute)()).Where(Function(a) a IsNot Nothing).Select(Function(a) a.Type).Distinct().ToArray()
+        Return Modcommon.OMDB.GetSettingsValue(names, True).ToDictionary(Function(s) s.Type, Function(s) s.Value)
+    End Function
+
+    ''' <summary>Signs in name on the stand-in as the client does, with its own local database.</summary>
+    Private Shared Function SignIn(sv As StandIn, name As String) As XMPPClient
+        Dim c = sv.Client(name)
+        c.Connect()
+        Assert.True(WaitFor(Function() c.Authenticated))
+        ExClient.Init(c)
+        Modcommon.OMDB = New OMRepository(Path.Combine(sv.Dir, name & ".db3"))
+        ' as the main window does after the roster came
+        Dim host As New PrivoRio.UserHost()
+        OM.User.UserCollection.Add(c.UserId, New OM.User.LUser With {.UserId = c.UserId, .Name = name.ToUpper()})
+        Return c
+    End Function
+
+    <Fact>
+    Public Sub TheEmailSetInPreferencesIsKeptAndSaveClosesTheWindow()
+        Using sv As New StandIn()
+            SignIn(sv, "ann")
+            Dim f As New PrivoRio.frmSettings()
+            f.Show()
+            f.txtEmail.TBox.Text = "ann@example.com"
+            Click(f.lblSaveSettings)
+            Assert.True(PumpUntil(Function() f.IsDisposed))
+            Assert.Equal("ann@example.com", Modcommon.OMDB.GetSettingsValue("email", "", True))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SaveAfterOneChangeLeavesTheOtherSettingsAsTheyWere()
+        Using sv As New StandIn()
+            SignIn(sv, "ann")
+            ' the settings as the program keeps them from its first start
+            PrivoRio.UserSettings.SetDefaultAttributes(PrivoRio.UserSettings.GetDefaultAttributes())
+            PrivoRio.UserSettings.SetVoiceChatOptions(PrivoRio.UserSettings.GetVoiceChatOptions())
+            Dim before = StoredSettings()
+            Dim f As New PrivoRio.frmSettings()
+            f.Show()
+            Click(f.Controls.Find("chksharecursor", True)(0))
+            Click(f.lblSaveSettings)
+            Assert.True(PumpUntil(Function() f.IsDisposed))
+
+            Dim after = StoredSettings()
+            Assert.Equal("False", after("sharecursor"))
+            For Each kv In before.Where(Function(b) b.Key <> "sharecursor")
+                Assert.Equal(kv.Key & "=" & kv.Value, kv.Key & "=" & after(kv.Key))
+            Next
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub EnterInTheLogsSearchBoxRunsTheSearch()
+        Using sv As New StandIn()
+            SignIn(sv, "ann")
+            Modcommon.OMLOGDB = New OMLogRepository(Path.Combine(sv.Dir, "OMLog.db3"))
+            Dim f As New PrivoRio.frmViewLog()
+            f.Show()
+            f.txtFilterSearch.TBox.Text = "budget"
+            GetType(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f.txtFilterSearch.TBox, {New KeyEventArgs(Keys.Enter)})
+            Assert.Equal("budget", f.SearchMsg)
+            f.Close()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TheStatusHistoryNamesSteppedOut()
+        Using sv As New StandIn()
+            Dim bob = sv.Client("bob")
+            bob.Connect()
+            Dim ann = SignIn(sv, "ann")
+            Assert.True(WaitFor(Function() bob.Authenticated))
+            Dim annSeen As Boolean, history As OM.Packet.protocol.client.Message = Nothing
+            AddHandler bob.OnPresence, Sub(s, p) annSeen = annSeen OrElse p.Show = ShowType.xa
+            AddHandler bob.OnMessage, Sub(s, m) If m.GetAttribute("mt") = CStr(CInt(MessageSubTypeType.statushistory)) Then history = m
+            ' ann picks Stepped Out on the status menu (frmMain.SetMyStatus)
+            ann.UserStatus = ShowType.xa
+            PrivoRio.Actions.SendPresence()
+            Assert.True(WaitFor(Function() annSeen))
+
+            ' bob opens ann's profile
+            PrivoRio.Actions.RequestStatusHistory(bob, ann.MyJid)
+            Assert.True(WaitFor(Function() history IsNot Nothing))
+            Assert.Contains("""Stepped Out""", history.Body)
+            Assert.DoesNotContain("""xa""", history.Body)
+        End Using
+    End Sub
+
+End Class
