@@ -5,7 +5,7 @@ Public Class FlatNumericupDown
     Public ReadOnly Property Nbox As NumericUpDown
 
     Public Sub New()
-        ' The settings it shows are positive Short counts (the remote-desktop update interval, 700 ms by default).
+        ' The values it shows are positive Shorts (the remote-desktop update interval, 700 by default).
         Nbox = New NumericUpDown With {.BorderStyle = BorderStyle.None, .Dock = DockStyle.Fill, .Maximum = Short.MaxValue}
         Padding = New Padding(4, 3, 2, 3)
         Controls.Add(Nbox)
