@@ -1,4 +1,5 @@
 Imports System.Reflection
+Imports System.Runtime.CompilerServices
 Imports System.Runtime.InteropServices
 
 <Assembly: AssemblyTitle("PrivoRio - Server Manager")>
@@ -7,3 +8,5 @@ Imports System.Runtime.InteropServices
 <Assembly: ComVisible(False)>
 <Assembly: AssemblyVersion("1.0.0.0")>
 <Assembly: AssemblyFileVersion("1.0.0.0")>
+' The tests (tests/ServerManager.Tests) fill in the dialogs' Friend controls.
+<Assembly: InternalsVisibleTo("ServerManager.Tests")>

@@ -1,0 +1,111 @@
+Imports System.IO
+Imports System.Windows.Forms
+Imports OM.OMLSDB.DAL
+Imports OM.OMLSDB.DTO
+Imports ServerManager
+Imports Xunit
+
+''' <summary>Groups, users, chat rooms and API keys as Main's New menus make them: the dialog filled in, OK pressed, the entry in the server database (gLS).</summary>
+Public Class AdminJobsTests
+    Implements IDisposable
+
+    Private ReadOnly _dir As String = Path.Combine(Path.GetTempPath(), "smjobs-" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly _salesID As Long
+
+    Public Sub New()
+        TestDisplay.Ensure()
+        gLS = New LSRepository("D", Path.Combine(_dir, "OMLS.db3"))
+        PHOTO_PATH = Path.Combine(_dir, "Photos")
+        COMPANY_ID = gLS.AddCompany(New Company With {.CompanyName = "Acme"})
+        _salesID = gLS.AddGroup(New Group With {.CompanyID = COMPANY_ID, .GroupName = "Sales"})
+        ' The chat server's web API, told of each change, is not there.
+        ConfigOpt.SetOption("WebAPIPort", "1")
+    End Sub
+
+    ''' <summary>Shows the dialog as ShowDialog would and presses its OK button.</summary>
+    Private Shared Sub PressOK(frm As Form, ok As Button)
+        frm.Show()
+        ok.PerformClick()
+        Assert.Equal(DialogResult.OK, frm.DialogResult)
+    End Sub
+
+    ''' <summary>Runs a label's click handler, as a click on the label does.</summary>
+    Private Shared Sub ClickLabel(frm As Form, handler As String)
+        frm.GetType().GetMethod(handler, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(frm, {Nothing, EventArgs.Empty})
+    End Sub
+
+    <Fact>
+    Public Sub ANewGroupIsSavedWithItsRestriction()
+        Dim frm As New frmGroup With {.Tag = 0}
+        frm.LoadData()
+        frm.txtGroupName.Text = "Support, EU"
+        frm.optGrandGroup.Checked = True
+        frm.lstUsers.Items.Cast(Of ListViewItem)().Single(Function(i) i.Text = "Sales").Checked = True
+        PressOK(frm, frm.btnOK)
+
+        Dim g = gLS.GetGroup(CLng(frm.Tag))
+        Assert.Equal("Support  EU", g.GroupName)
+        Assert.Equal("GG", g.FilterType)
+        Assert.Equal({_salesID}, g.RestrictionGroups.Select(Function(r) r.RestrictionGroupID).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub ANewUserSignsInWithTheTypedPassword()
+        Dim frm As New frmUser With {.Tag = 0}
+        frm.LoadData()
+        frm.txtDisplayName.Text = "Ann Lee"
+        frm.cboGroup.SelectedValue = _salesID
+        frm.txtLoginname.Text = "ann"
+        frm.txtPassword.Text = "annpw"
+        frm.txtCPassword.Text = "annpw"
+        PressOK(frm, frm.btnOK)
+
+        Dim u = gLS.GetUserByLoginName("ann")
+        Assert.Equal(gLS.SaltMd5AddSecret("annpw"), u.Password)
+        Assert.Equal("Sales", gLS.GetUser(u.UserID).GroupName)
+        Assert.Equal("U", u.Role)
+    End Sub
+
+    <Fact>
+    Public Sub ANewChatRoomHoldsTheAddedMember()
+        Dim bobID = gLS.AddUser(New User With {.CompanyID = COMPANY_ID, .DisplayName = "Bob", .LoginName = "bob", .GroupId = _salesID, .Role = "U", .Active = True})
+        gLS.AddUser(New User With {.CompanyID = COMPANY_ID, .DisplayName = "Cy", .LoginName = "cy", .GroupId = _salesID, .Role = "U", .Active = True})
+        Dim frm As New frmChatRoom With {.Tag = 0}
+        frm.Show()
+        frm.txtCusGroup.Text = "Team"
+        frm.dgvGUsers.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CStr(r.Cells(0).Value) = "Bob").Selected = True
+        ClickLabel(frm, "lblAdd_Click")
+        PressOK(frm, frm.btnOk)
+
+        Dim room = gLS.GetChatRoomList(COMPANY_ID).Single()
+        Assert.Equal("Team", room.RoomName)
+        Assert.Equal({bobID}, gLS.GetChatRoomUser(room.RoomKey).Select(Function(m) m.UserID.Value).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub ANewAPIKeyIsSavedWithItsPermissions()
+        Dim frm As New frmAPI With {.Tag = 0}
+        frm.Show()
+        frm.txtName.Text = "Billing"
+        ClickLabel(frm, "btnGenerateKey_Click")
+        frm.chkCreateUser.Checked = True
+        frm.chkGetUser.Checked = True
+        PressOK(frm, frm.btnOk)
+
+        Dim api = gLS.GetAPIList(COMPANY_ID).Single()
+        Assert.Equal("Billing", api.Name)
+        Assert.Equal(frm.txtAPIkey.Text, api.Apikey)
+        Assert.Equal(32, api.Apikey.Length)
+        Assert.Equal("UC,UG,", api.Permissions)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        gLS.Close()
+        gLS = Nothing
+        Try
+            Directory.Delete(_dir, True)
+        Catch
+        End Try
+    End Sub
+
+End Class
