@@ -169,6 +169,8 @@ Partial Public Class frmMain
     Private Sub LoginSucceeded()
         Try
             ExClient.Signout = False
+            ' The authentication code is asked once a sign-in: a reconnect signs in again without it.
+            _xClient.NeedTwoWayAuthentication = False
             lblServer.Tag = String.Empty
             ShowRetryIcon(False)
             RegistryHelper.SetValue(RegistrySection.Security, RegistryKeyword.LinkserverUsername, _xClient.Username)
