@@ -1,4 +1,4 @@
-' Stands in for the chat server's local Web API that ServerManager calls (ntapi/auth/signin, mtapi/admin/getmanagerrequesttype).
+' Stands in for the chat server's Web API that ServerManager calls (ntapi/auth/signin, mtapi/admin/getmanagerrequesttype) and the client's Forgot Password calls (its root address).
 Imports System.IO
 Imports System.Net
 Imports System.Text
