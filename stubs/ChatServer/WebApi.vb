@@ -1,5 +1,5 @@
-' Stands in for the chat server's local Web API that ServerManager calls (ntapi/auth/signin, mtapi/admin/getmanagerrequesttype),
-' and for the site ServerManager's Check for Updates asks (api/versions).
+' Stands in for the chat server's Web API that ServerManager calls (ntapi/auth/signin, mtapi/admin/getmanagerrequesttype)
+' and the client's Forgot Password calls (its root address), and for the site ServerManager's Check for Updates asks (api/versions).
 Imports System.IO
 Imports System.Net
 Imports System.Text
