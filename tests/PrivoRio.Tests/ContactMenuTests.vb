@@ -1,0 +1,101 @@
+Imports System.IO
+Imports OM.Client
+Imports OM.Common
+Imports OM.OMDB
+Imports OM.Packet
+Imports OM.Packet.protocol.client
+Imports Xunit
+
+<Assembly: TestFramework("PrivoRio.Tests.DisplayTestFramework", "PrivoRio.Tests")>
+
+''' <summary>
+''' The contact list's menu jobs: the chat a contact's row opens is the one the chat window sends
+''' to, Sort by Gender, Open Received Folder.
+''' </summary>
+Public Class ContactMenuTests
+
+    Private Shared Function Contact(c As XMPPClient, name As String) As OM.User.LUser
+        Dim u As New OM.User.LUser With {.UserId = c.UserId, .Name = name, .Key = c.UserId & "@test.local", .JKey = New Jid(c.UserId & "@test.local"), .UserStatus = OM.User.UserStatus.Online}
+        OM.User.UserCollection.Add(u.UserId, u)
+        Return u
+    End Function
+
+    <Fact>
+    Public Sub ALineSentAfterOpeningASecondChatReachesTheSecondContact()
+        Using sv As New StandIn()
+            Dim first = sv.Repo.GetUser(1)
+            sv.Repo.AddUser(New OM.OMLSDB.DTO.User With {.CompanyID = first.CompanyID, .DisplayName = "CARL", .LoginName = "carl", .Password = sv.Repo.SaltMd5AddSecret("carlpw"),
+                                                         .GroupId = first.GroupId, .Role = "U", .Active = True, .CreatedDate = Now, .LastLoggedIN = Now})
+            Dim ann = sv.Client("ann"), bob = sv.Client("bob"), carl = sv.Client("carl")
+            Dim atCarl As New List(Of String), atBob As New List(Of String)
+            AddHandler carl.OnMessage, Sub(s, m) If m.Body IsNot Nothing Then SyncLock atCarl : atCarl.Add(m.Body) : End SyncLock
+            AddHandler bob.OnMessage, Sub(s, m) If m.Body IsNot Nothing Then SyncLock atBob : atBob.Add(m.Body) : End SyncLock
+            ann.Connect() : bob.Connect() : carl.Connect()
+            Assert.True(WaitFor(Function() ann.Authenticated AndAlso bob.Authenticated AndAlso carl.Authenticated))
+            ExClient.Init(ann)
+            Modcommon.OMDB = New OMRepository(Path.Combine(sv.Dir, "OM.db3"))
+            Modcommon.OMLOGDB = New OMLogRepository(Path.Combine(sv.Dir, "OMLog.db3"))
+            Modcommon.WINDOW_VIEW = Modcommon.WindowViewType.Tabbed
+            Modcommon.DEFAULTVIEW = True
+            Modcommon.ICHAT_TABS = New PrivoRio.BrowserChatTabs()
+
+            ' a double click on a row, and Send ▸ File / Clipboard Text, open the chat through Actions.OpenChatWindow
+            PrivoRio.Actions.OpenChatWindow(Contact(bob, "BOB"))
+            ' the main window, loaded by the first chat, starts a client of its own: ann is the signed-in one
+            ExClient.Init(ann)
+            Dim chat = PrivoRio.Actions.OpenChatWindow(Contact(carl, "CARL"))
+            chat.Send("for carl")
+
+            Assert.True(WaitFor(Function() atCarl.Contains("for carl")))
+            Assert.DoesNotContain("for carl", atBob)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SortByGenderListsEachGenderTogetherByName()
+        Modcommon.SORT_VIEW = Modcommon.SortType.Gender
+        Modcommon.ALL_USERS_TAB_SELECTED = True
+        Modcommon.RECENT_TAB_SELECTED = False
+        Dim rows As New List(Of String)
+        For Each g In {Tuple.Create(21L, "Zoe", "F"), Tuple.Create(22L, "Bob", "M"), Tuple.Create(23L, "Ann", "F"), Tuple.Create(24L, "Adam", "M")}
+            ' the Gender comes with the contact's vCard (Actions.ProcessIQ)
+            OM.User.UserCollection.Add(g.Item1, New OM.User.LUser With {.UserId = g.Item1, .Name = g.Item2, .Gender = g.Item3, .Key = g.Item1 & "@srv"})
+            ' a row as frmUsers keeps it: name, kind, status, key, department...
+            rows.Add(String.Join("|^|", {g.Item2, "U", "Online", g.Item1 & "@srv", "Sales", "", "", "False", "False", "0"}))
+        Next
+
+        rows.Sort(New PrivoRio.frmUsers.GenderComparer())
+
+        Assert.Equal({"Ann", "Zoe", "Adam", "Bob"}, rows.Select(Function(r) r.Split({"|^|"}, StringSplitOptions.None)(0)).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub OpenReceivedFolderOpensTheFolderReceivedFilesAreWrittenTo()
+        Modcommon.FILE_PATH = Path.Combine(Path.GetTempPath(), "pr-received-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(Modcommon.FILE_PATH)
+
+        Dim list As New PrivoRio.frmUsers()
+        list.mnuOpenReceivedFolder.PerformClick()
+
+        ' OM.File.FileTransfer writes received files there; the system is asked to open it (no file manager here)
+        Assert.True(Directory.Exists(Path.Combine(Modcommon.FILE_PATH, "Received Files")))
+    End Sub
+
+End Class
+
+''' <summary>
+''' The windows the tests open need an X display: without one an Xvfb is started before the first
+''' test (once Windows Forms has failed to find a display it keeps failing) and ends with the run.
+''' </summary>
+Public Class DisplayTestFramework
+    Inherits Xunit.Sdk.XunitTestFramework
+
+    Public Sub New(sink As Xunit.Abstractions.IMessageSink)
+        MyBase.New(sink)
+        If Not String.IsNullOrEmpty(Environment.GetEnvironmentVariable("DISPLAY")) Then Exit Sub
+        Dim display = ":" & (200 + Process.GetCurrentProcess().Id Mod 500)
+        Process.Start(New ProcessStartInfo("sh", String.Format("-c ""Xvfb {0} -screen 0 1024x768x24 & x=$!; while kill -0 {1} 2>/dev/null; do sleep 1; done; kill $x""", display, Process.GetCurrentProcess().Id)) With {.UseShellExecute = False})
+        Environment.SetEnvironmentVariable("DISPLAY", display)
+        Threading.Thread.Sleep(1500)
+    End Sub
+End Class
