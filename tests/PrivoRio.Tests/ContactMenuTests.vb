@@ -6,7 +6,6 @@ Imports OM.Packet
 Imports OM.Packet.protocol.client
 Imports Xunit
 
-<Assembly: TestFramework("PrivoRio.Tests.DisplayTestFramework", "PrivoRio.Tests")>
 
 ''' <summary>
 ''' The contact list's menu jobs: the chat a contact's row opens is the one the chat window sends
@@ -81,21 +80,4 @@ Public Class ContactMenuTests
         Assert.True(Directory.Exists(Path.Combine(Modcommon.FILE_PATH, "Received Files")))
     End Sub
 
-End Class
-
-''' <summary>
-''' The windows the tests open need an X display: without one an Xvfb is started before the first
-''' test (once Windows Forms has failed to find a display it keeps failing) and ends with the run.
-''' </summary>
-Public Class DisplayTestFramework
-    Inherits Xunit.Sdk.XunitTestFramework
-
-    Public Sub New(sink As Xunit.Abstractions.IMessageSink)
-        MyBase.New(sink)
-        If Not String.IsNullOrEmpty(Environment.GetEnvironmentVariable("DISPLAY")) Then Exit Sub
-        Dim display = ":" & (200 + Process.GetCurrentProcess().Id Mod 500)
-        Process.Start(New ProcessStartInfo("sh", String.Format("-c ""Xvfb {0} -screen 0 1024x768x24 & x=$!; while kill -0 {1} 2>/dev/null; do sleep 1; done; kill $x""", display, Process.GetCurrentProcess().Id)) With {.UseShellExecute = False})
-        Environment.SetEnvironmentVariable("DISPLAY", display)
-        Threading.Thread.Sleep(1500)
-    End Sub
 End Class

@@ -17,10 +17,7 @@ Public Class DisplayTestFramework
 
     Public Sub New(sink As Xunit.Abstractions.IMessageSink)
         MyBase.New(sink)
-        If Not String.IsNullOrEmpty(Environment.GetEnvironmentVariable("DISPLAY")) Then Return
-        Dim tests = Process.GetCurrentProcess().Id
-        Dim x = Process.Start(New ProcessStartInfo("sh", $"-c ""Xvfb -displayfd 1 -screen 0 1400x900x24 2>/dev/null & while kill -0 {tests} 2>/dev/null; do sleep 1; done; kill $!""") With {.UseShellExecute = False, .RedirectStandardOutput = True})
-        Environment.SetEnvironmentVariable("DISPLAY", ":" & x.StandardOutput.ReadLine())
+        TestDisplay.Ensure()
     End Sub
 End Class
 

@@ -2,15 +2,10 @@
 Friend NotInheritable Class ScreensData
     Implements IDisposable
 
-    Private Shared _xvfb As Process
     Public ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "smscreens-" & Guid.NewGuid().ToString("N"))
 
     Public Sub New()
-        If _xvfb Is Nothing AndAlso String.IsNullOrEmpty(Environment.GetEnvironmentVariable("DISPLAY")) Then
-            ' Xvfb picks a free display and writes its number once it takes clients; it ends 10 s after the tests' connection closes
-            _xvfb = Process.Start(New ProcessStartInfo("Xvfb", "-displayfd 1 -screen 0 1024x768x24 -nolisten tcp -terminate 10") With {.UseShellExecute = False, .RedirectStandardOutput = True})
-            Environment.SetEnvironmentVariable("DISPLAY", ":" & _xvfb.StandardOutput.ReadLine().Trim())
-        End If
+        TestDisplay.Ensure()
         Directory.CreateDirectory(Dir)
         ' the forms' calls to the chat server's web API go nowhere
         ConfigOpt.SetOption("WebAPIPort", "9")
