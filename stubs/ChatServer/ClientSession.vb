@@ -477,8 +477,8 @@ Public Class ClientSession
             For Each kv In fields
                 If filter Is Nothing OrElse filter.ChildNodes.Count = 0 OrElse filter.HasTag(kv.Key) Then reply.Vcard.SetTag(kv.Key, If(kv.Value, ""))
             Next
-            ' the photo as ServerManager stores it: Client\Profile\Photos\<company>\<key>.jpg
-            If u.UserPhoto IsNot Nothing AndAlso (filter Is Nothing OrElse filter.ChildNodes.Count = 0 OrElse filter.HasTag("PHOTO")) Then
+            ' the photo as ServerManager stores it: Client\Profile\Photos\<company>\<key>.jpg; asked for by itself or with its key (the client's photo request names PHOTOKEY)
+            If u.UserPhoto IsNot Nothing AndAlso (filter Is Nothing OrElse filter.ChildNodes.Count = 0 OrElse filter.HasTag("PHOTO") OrElse filter.HasTag("PHOTOKEY")) Then
                 Dim file = Path.Combine(_server.DataDir, "Client", "Profile", "Photos", u.CompanyID.ToString(), u.UserPhoto.PhotoKey & ".jpg")
                 If IO.File.Exists(file) Then
                     Dim photo As New OM.Packet.protocol.iq.Photo()
