@@ -388,6 +388,8 @@ Public Class ForgotPassword
     Private Sub txtShadowNewPassw_GotFocus(ByVal sender As Object, ByVal e As EventArgs)
         stxtNewPassw.Visible = True
         stxtShadowNewPassw.Visible = False
+        ' The focus goes on to the box that took the placeholder's place (Mono leaves it on the hidden one).
+        stxtNewPassw.TBox.Focus()
     End Sub
 
     Private Sub txtNewPassword_LostFocus(ByVal sender As Object, ByVal e As EventArgs)
@@ -400,6 +402,7 @@ Public Class ForgotPassword
     Private Sub txtShadowConfirmPassw_GotFocus(ByVal sender As Object, ByVal e As EventArgs)
         stxtConfirmPassw.Visible = True
         stxtShadowConfirmPassw.Visible = False
+        stxtConfirmPassw.TBox.Focus()
     End Sub
 
     Private Sub txtConfirmPassword_LostFocus(ByVal sender As Object, ByVal e As EventArgs)

@@ -62,6 +62,8 @@ Public Class frmLogin
 
             ChangeLanguage()
 
+            ' Load runs again after each sign-out: the handlers are attached once.
+            RemoveHandlers()
             AddHandlers()
             SetTemplateColor()
             ToggleServerIP2(False)
