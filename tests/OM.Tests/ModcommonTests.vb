@@ -86,6 +86,7 @@ Public Class ModcommonTests
             Assert.True(IO.Directory.Exists(Modcommon.LOG_PATH))
             Assert.True(IO.Directory.Exists(Modcommon.PROFILE_PATH))
             Assert.True(IO.Directory.Exists(Modcommon.TEMP_PATH))
+            Assert.True(IO.Directory.Exists(IO.Path.Combine(Modcommon.FILE_PATH, "Audios")))
             IO.Directory.Delete(appData, True)
             IO.Directory.Delete(Modcommon.TEMP_APPDATA_PATH, True)
         Finally

@@ -1,0 +1,216 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports OM.Client
+Imports OM.Common
+Imports OM.OMDB
+Imports OM.Packet
+Imports OM.Packet.protocol
+Imports OM.Packet.protocol.client
+Imports Xunit
+
+' Windows Forms needs its display before the first test touches it (a failed start is kept for the run).
+<Assembly: TestFramework("PrivoRio.Tests.DisplayTestFramework", "PrivoRio.Tests")>
+
+''' <summary>xunit's framework, first starting an X server when no display is set; it ends with the test process.</summary>
+Public Class DisplayTestFramework
+    Inherits Xunit.Sdk.XunitTestFramework
+
+    Public Sub New(sink As Abstractions.IMessageSink)
+        MyBase.New(sink)
+        If Not String.IsNullOrEmpty(Environment.GetEnvironmentVariable("DISPLAY")) Then Return
+        Dim sh = String.Format("Xvfb -displayfd 1 -screen 0 1400x900x24 2>/dev/null & while kill -0 {0} 2>/dev/null; do sleep 1; done; kill $!", Process.GetCurrentProcess().Id)
+        Dim x = Process.Start(New ProcessStartInfo("sh", "-c '" & sh & "'") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        Environment.SetEnvironmentVariable("DISPLAY", ":" & x.StandardOutput.ReadLine())
+    End Sub
+
+End Class
+
+''' <summary>
+''' The popup chat window's tools with ann signed in on the chat server stand-in and bob on the other
+''' end: the window is opened as the contact list opens it (ICHAT_TABS.OpenChatWindow) and driven
+''' through its controls' events.
+''' </summary>
+Public Class ChatToolsTests
+    Implements IDisposable
+
+    Private ReadOnly _sv As New StandIn()
+    Private ReadOnly _ann As XMPPClient = _sv.Client("ann")
+    Private ReadOnly _bob As XMPPClient = _sv.Client("bob")
+    Private ReadOnly _atBob As New List(Of Element)
+    Private _chat As PrivoRio.ChatMaster
+    Private ReadOnly _bobUser As OM.User.LUser
+
+    Public Sub New()
+        AddHandler _bob.OnMessage, Sub(s, m) Add(m)
+        AddHandler _bob.OnIq, Sub(s, iq) Add(iq)
+        _ann.Connect()
+        _bob.Connect()
+        Assert.True(WaitFor(Function() _ann.Authenticated AndAlso _bob.Authenticated))
+        Modcommon.OMLOGDB = New OMLogRepository(Path.Combine(_sv.Dir, "OMLog.db3"))
+        Modcommon.OMDB = New OMRepository(Path.Combine(_sv.Dir, "OM.db3"))
+        Modcommon.TEMP_PATH = _sv.Dir
+        Modcommon.CHATLOG_SAVE = True
+        Modcommon.ENABLE_BUZZ = True
+        Modcommon.DEFAULTVIEW = False
+        Modcommon.WINDOW_VIEW = WindowViewType.Popup
+        Modcommon.ICHAT_TABS = New PrivoRio.BrowserChatTabs()
+        Modcommon.ICHAT_DESIGN = New PrivoRio.BubbleChatView()
+        ExClient.Init(_ann)
+        _bobUser = New OM.User.LUser With {.UserId = _bob.UserId, .Name = "BOB", .Key = BobJid.Bare, .JKey = BobJid, .UserStatus = OM.User.UserStatus.Online}
+        OM.User.UserCollection.Add(_bobUser.UserId, _bobUser)
+        OM.User.UserCollection.Add(_ann.UserId, New OM.User.LUser With {.UserId = _ann.UserId, .Name = "ANN", .Key = _ann.UserId & "@test.local", .JKey = New Jid(_ann.UserId & "@test.local"), .UserStatus = OM.User.UserStatus.Online})
+        Dim users As New PrivoRio.UserHost()
+    End Sub
+
+    ''' <summary>ann opens the chat with bob as the contact list does, on the test's own thread, whose queue BobGot pumps.</summary>
+    Private Sub OpenChat()
+        _chat = Modcommon.ICHAT_TABS.OpenChatWindow(_bobUser)
+        Application.DoEvents()
+    End Sub
+
+    Private ReadOnly Property BobJid As Jid
+        Get
+            Return New Jid(_bob.UserId & "@test.local")
+        End Get
+    End Property
+
+    Private Sub Add(el As Element)
+        SyncLock _atBob
+            _atBob.Add(el)
+        End SyncLock
+    End Sub
+
+    ''' <summary>True once bob has received an element whose text holds s (the window's queue is pumped meanwhile).</summary>
+    Private Function BobGot(s As String) As Boolean
+        Return WaitFor(Function()
+                           Application.DoEvents()
+                           SyncLock _atBob
+                               Return _atBob.Any(Function(el) el.ToString().Contains(s))
+                           End SyncLock
+                       End Function)
+    End Function
+
+    ''' <summary>Raises a control's event as the user's input does (its protected On… method).</summary>
+    Private Shared Sub Raise(c As Control, onMethod As String, e As EventArgs)
+        c.GetType().GetMethod(onMethod, BindingFlags.Instance Or BindingFlags.NonPublic, Nothing, {e.GetType()}, Nothing).Invoke(c, {e})
+    End Sub
+
+    <Fact>
+    Public Sub TheBuzzIconSendsABuzzToTheOtherUser()
+        OpenChat()
+        Raise(_chat.picBuzz, "OnClick", EventArgs.Empty)
+
+        Assert.True(BobGot("buzz=""1"""))
+    End Sub
+
+    <Fact>
+    Public Sub TheFileIconsMenuReachesTheDrivePicker()
+        OpenChat()
+        Raise(_chat.picFileSend, "OnClick", EventArgs.Empty)
+        Assert.True(_chat.mnuFiles.Visible)
+
+        _chat.mnuOutputDrive.PerformClick()
+
+        Assert.Contains(Application.OpenForms.Cast(Of Form)(), Function(f) TypeOf f Is PrivoRio.DriveFilesChooser)
+    End Sub
+
+    <Fact>
+    Public Sub APresetPickedFromThePresetIconsMenuReachesTheOtherUser()
+        OpenChat()
+        Modcommon.OMDB.AddPresetMessages({New OM.OMDB.DTO.PresetMessage With {.PresetMsg = "On my way", .ShortcutKey = "Ctrl+1", .InstantSend = "Yes"}})
+        Modcommon.CHAT_PRESET_MESSAGES = Nothing
+
+        Raise(_chat.picPresetMessage, "OnClick", EventArgs.Empty)
+        _chat.mnuPresetMessages.DropDownItems(0).PerformClick()
+
+        Assert.True(BobGot("On my way"))
+    End Sub
+
+    <Fact>
+    Public Sub AClipSentFromTheClipperReachesTheOtherUserAsAFile()
+        OpenChat()
+        Raise(_chat.picScreenClipper, "OnClick", EventArgs.Empty)
+        Dim editor = Application.OpenForms.OfType(Of OM.Snip.ImageEditor)().Single()
+        Assert.Equal(BobJid.Bare, editor.ChatKey)
+
+        editor.Controls.OfType(Of Button)().Single(Function(b) b.Text = "Send").PerformClick()
+
+        Assert.True(BobGot("Screenshot_"))
+        Assert.True(editor.IsDisposed)
+    End Sub
+
+    <Fact>
+    Public Sub HoveringMoreShowsTheMoreIcons()
+        OpenChat()
+        Raise(_chat.picMore, "OnMouseHover", EventArgs.Empty)
+
+        Assert.True(_chat.pnlMoreIcons.Visible)
+        Assert.Contains(_chat.picPoll, _chat.pnlMoreIcons.Controls.Cast(Of Control)())
+    End Sub
+
+    <Fact>
+    Public Sub ShowToolbarOnTheToolBarsMenuTogglesAndKeepsTheSetting()
+        OpenChat()
+        Modcommon.SHOW_TOOLBAR = False
+        Assert.Same(_chat.mnuShowToolbars, _chat.pnlChatTool.ContextMenuStrip)
+
+        _chat.mnuShowToolbar.PerformClick()
+
+        Assert.True(_chat.pnlMoreIcons.Visible)
+        Assert.True(PrivoRio.UserSettings.GetDefaultMainOptions().ShowToolBar)
+    End Sub
+
+    <Fact>
+    Public Sub AFileDroppedOnTheWindowGoesToTheOtherUser()
+        OpenChat()
+        Dim file = Path.Combine(_sv.Dir, "notes.txt")
+        IO.File.WriteAllText(file, "agenda")
+
+        Raise(_chat, "OnDragDrop", New DragEventArgs(New DataObject(DataFormats.FileDrop, {file}), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy))
+
+        Assert.True(BobGot("notes.txt"))
+    End Sub
+
+    <Fact>
+    Public Sub AWindowMovedOffTheScreenKeepsItsPlaceAndIsBroughtBackWhenShown()
+        OpenChat()
+        _chat.Left = SystemInformation.VirtualScreen.Width + 100
+        Raise(_chat, "OnResizeEnd", EventArgs.Empty)
+        Assert.Equal(CStr(_chat.Left), Modcommon.OMDB.GetSettingsValue("ChatLeft", "", True))
+
+        _chat.Hide()
+        _chat.Show()
+
+        Assert.True(_chat.Right <= SystemInformation.VirtualScreen.Width)
+    End Sub
+
+    <Fact>
+    Public Sub TheDesktopIconOpensTheScreenShareChoice()
+        OpenChat()
+        Raise(_chat.picViewDesktop, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0))
+
+        Assert.Contains(Application.OpenForms.Cast(Of Form)(), Function(f) TypeOf f Is BELREDOR.RDPro.frmRDProOption)
+    End Sub
+
+    <Fact>
+    Public Sub ADragOverTheChatTabsHoldsTheChatArea()
+        OpenChat()
+        Dim page As New PrivoRio.ChatScriptHelper(_chat)
+
+        page.DragEnterNavChatTab()
+
+        Assert.False(_chat.pnlReceive.Enabled)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Try
+            _chat?.Close()
+        Catch
+        End Try
+        _sv.Dispose()
+        Modcommon.DEFAULTVIEW = True
+        Modcommon.WINDOW_VIEW = WindowViewType.Tabbed
+    End Sub
+
+End Class
