@@ -508,7 +508,7 @@ Partial Public Class ChatMaster
                                    If vc.Caller Then target = Nothing
                                    vc.PopupShell = Modcommon.ShellVideoChat(key, target, vc.PeerName, frozen, AddressOf OnP2PVideoPopupMute)
                                    ' The popup's end button hangs up this P2P call.
-                                   vc.PopupShell.PrepareP2PVideo(vc.PeerName, Sub() DropP2PVideo(key), Nothing)
+                                   vc.PopupShell.PrepareP2PVideo(vc.PeerName, Sub() OnP2PVideoPopupEnd(key), Nothing)
                                    chat.MuteOrResumeStream(key, vc)
                                End Sub)
         Catch ex As Exception
