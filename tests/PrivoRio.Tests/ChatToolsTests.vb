@@ -9,23 +9,6 @@ Imports OM.Packet.protocol
 Imports OM.Packet.protocol.client
 Imports Xunit
 
-' Windows Forms needs its display before the first test touches it (a failed start is kept for the run).
-<Assembly: TestFramework("PrivoRio.Tests.DisplayTestFramework", "PrivoRio.Tests")>
-
-''' <summary>xunit's framework, first starting an X server when no display is set; it ends with the test process.</summary>
-Public Class DisplayTestFramework
-    Inherits Xunit.Sdk.XunitTestFramework
-
-    Public Sub New(sink As Abstractions.IMessageSink)
-        MyBase.New(sink)
-        If Not String.IsNullOrEmpty(Environment.GetEnvironmentVariable("DISPLAY")) Then Return
-        Dim sh = String.Format("Xvfb -displayfd 1 -screen 0 1400x900x24 2>/dev/null & while kill -0 {0} 2>/dev/null; do sleep 1; done; kill $!", Process.GetCurrentProcess().Id)
-        Dim x = Process.Start(New ProcessStartInfo("sh", "-c '" & sh & "'") With {.UseShellExecute = False, .RedirectStandardOutput = True})
-        Environment.SetEnvironmentVariable("DISPLAY", ":" & x.StandardOutput.ReadLine())
-    End Sub
-
-End Class
-
 ''' <summary>
 ''' The popup chat window's tools with ann signed in on the chat server stand-in and bob on the other
 ''' end: the window is opened as the contact list opens it (ICHAT_TABS.OpenChatWindow) and driven
