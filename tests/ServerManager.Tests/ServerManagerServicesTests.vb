@@ -1,0 +1,91 @@
+Imports System.IO
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.ServiceProcess
+Imports OM.OMLS
+Imports OM.OMLSDB.DAL
+Imports OM.OMLSDB.DTO
+Imports WindowsServices
+Imports Xunit
+
+''' <summary>The services list, the room list and Check for Updates, as ServerManager reads them.</summary>
+Public Class ServerManagerServicesTests
+
+    Private Shared Function FreePort() As Integer
+        Dim l As New TcpListener(IPAddress.Loopback, 0)
+        l.Start()
+        Dim port As Integer = CType(l.LocalEndpoint, IPEndPoint).Port
+        l.Stop()
+        Return port
+    End Function
+
+    Private Shared Function TempDir() As String
+        Dim d = Path.Combine(Path.GetTempPath(), "sm-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(d)
+        Return d
+    End Function
+
+    <Fact>
+    Public Sub AStartedServiceReadsRunningUntilItIsStopped()
+        ' the server program as ServerManager starts it: OMServerService.exe beside its ConfigOpt.xml
+        Dim d = TempDir()
+        For Each f In Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*.dll")
+            File.Copy(f, Path.Combine(d, Path.GetFileName(f)))
+        Next
+        Dim exe = Path.Combine(d, "OMServerService.exe")
+        File.Copy(GetType(ChatServer.WebApi).Assembly.Location, exe)
+        File.WriteAllText(Path.Combine(d, "ConfigOpt.xml"), String.Format("<ConfigOpt><ApplicationPort>{0}</ApplicationPort><WebAPIPort>{1}</WebAPIPort><ContactServer>127.0.0.1:{2}</ContactServer></ConfigOpt>", FreePort(), FreePort(), FreePort()))
+        Dim name = "PrivoRioServer" & Guid.NewGuid().ToString("N")
+        Try
+            ' Start (Main.4 mnuServiceStart_Click), then Refresh's LoadServices reads the status text
+            Assert.True(Service.InstallService(name, "PrivoRio Server", "Server for PrivoRio", String.Format("""{0}""", exe)))
+            Assert.Equal("Running", New ServiceController(name).Status.ToString())
+            ' Stop: the service is gone, and LoadServices shows an empty status (Start enabled)
+            Service.UninstallService(name)
+            Assert.ThrowsAny(Of InvalidOperationException)(Function() New ServiceController(name).Status)
+        Finally
+            Service.UninstallService(name)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TheRoomListNamesTheAdminAsOwner()
+        Dim repo As New LSRepository("D", Path.Combine(TempDir(), "OMLS.db3"))
+        Try
+            Dim cid = repo.AddCompany(New Company With {.CompanyName = "Acme"})
+            Dim ids = {"Ann", "Bob"}.Select(Function(n) repo.AddUser(New User With {.CompanyID = cid, .DisplayName = n, .LoginName = n.ToLower(), .Role = "U", .Active = True, .CreatedDate = Now, .LastLoggedIN = Now})).ToArray()
+            Dim room = repo.AddChatRoom(New ChatRoom With {.RoomName = "Plans", .RoomKey = "1@conference.com", .CompanyID = cid, .UpdatedDate = Now})
+            ' frmChatRoom's member string ("Set Admin Role" gives A)
+            repo.AddChatRoomUser(room.ChatRoomID, String.Format("{0}|{0}@vm|A;{1}|{1}@vm|M", ids(0), ids(1)))
+            Assert.Equal("Ann", repo.GetChatRoomListWithUserCount(cid).Single().OwnerName)
+        Finally
+            repo.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub CheckForUpdatesAnswersFromTheClientPatchesTheServerHolds()
+        Dim d = TempDir()
+        Directory.CreateDirectory(Path.Combine(d, "ClientUpdates"))
+        For Each v In {"1.9.0", "2.1.0"}
+            File.WriteAllText(Path.Combine(d, "ClientUpdates", "om_wpatch_" & v & ".zip"), "")
+        Next
+        Dim repo As New LSRepository("D", Path.Combine(d, "OMLS.db3"))
+        Dim api As New ChatServer.WebApi(New ChatServer.ChatServer(repo, d, "test.local"))
+        Dim port = FreePort()
+        api.Start(port)
+        Try
+            ' ServerManager's VersionsUrl option
+            OnlineServerClientVersion.VersionsUrl = String.Format("http://127.0.0.1:{0}/api/versions", port)
+            Dim versions = OnlineServerClientVersion.GetVersions("Acme", "")
+            ' CheckUpdates: "Client Version 2.1.0 available"; a server of the same version is up to date
+            Assert.Equal("2.1.0", versions.ClientVersion)
+            Assert.True(OnlineServerClientVersion.IsLatestVersion(New Version(versions.ClientVersion), New Version("1.0.0.0")))
+            Assert.False(OnlineServerClientVersion.IsLatestVersion(New Version(versions.ServerVersion), GetType(ChatServer.WebApi).Assembly.GetName().Version))
+        Finally
+            api.Stop()
+            repo.Close()
+        End Try
+    End Sub
+
+End Class
