@@ -517,7 +517,9 @@ Namespace OMDB
             _db.Execute("UPDATE CustomGroup SET SortOrder=@p1 WHERE CustomGroupID=@p0", customGroupID, sortOrder)
         End Sub
 
-        Private Const GroupUserSql As String = "SELECT cu.*, g.ServerCustomGroupID AS ServerCustomGroupId FROM CustomGroupUser cu JOIN CustomGroup g ON g.CustomGroupID=cu.CustomGroupID "
+        ''' <summary>A member's ChatroomKey reads empty unless it is a chat room (the group menus compare it with "").</summary>
+        Private Const GroupUserSql As String = "SELECT cu.IsActive, cu.CustomGroupUserID, cu.CustomGroupID, cu.GroupName, cu.ServerUserID, cu.ParentServerCustomGroupId, COALESCE(cu.ChatroomKey, '') AS ChatroomKey, " &
+            "g.ServerCustomGroupID AS ServerCustomGroupId FROM CustomGroupUser cu JOIN CustomGroup g ON g.CustomGroupID=cu.CustomGroupID "
 
         Public Function GetCustomGroupUsers() As List(Of CustomGroupUser)
             Return _db.Query(Of CustomGroupUser)(GroupUserSql)

@@ -103,10 +103,10 @@ Public Class SignInTests
         PrivoRio.CustomGroupHelper.ProcessCustomGroups(m)
 
         Modcommon.OMDB = New OMRepository(db)
-        ' frmUsers.ShowCustomGroupsInfavorites builds the My tab from these
+        ' frmUsers.ShowCustomGroupsInfavorites builds the My tab from these, LoadMyGroupMenus the Add to menu (a contact's ChatroomKey is "")
         Dim fav = Modcommon.OMDB.GetCustomGroups().Single()
         Assert.Equal("Favorites", fav.CustomGroupName)
-        Assert.Contains(Modcommon.OMDB.GetCustomGroupUsers(), Function(x) x.CustomGroupID = fav.CustomGroupID AndAlso x.ServerUserID = 12)
+        Assert.Contains(Modcommon.OMDB.GetCustomGroupUsers(), Function(x) x.CustomGroupID = fav.CustomGroupID AndAlso x.ServerUserID = 12 AndAlso x.ChatroomKey.Equals(""))
     End Sub
 
 End Class
