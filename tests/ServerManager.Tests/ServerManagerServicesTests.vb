@@ -1,11 +1,9 @@
 Imports System.IO
 Imports System.Net
 Imports System.Net.Sockets
-Imports System.ServiceProcess
 Imports OM.OMLS
 Imports OM.OMLSDB.DAL
 Imports OM.OMLSDB.DTO
-Imports WindowsServices
 Imports Xunit
 
 ''' <summary>The services list, the room list and Check for Updates, as ServerManager reads them.</summary>
@@ -27,24 +25,44 @@ Public Class ServerManagerServicesTests
 
     <Fact>
     Public Sub AStartedServiceReadsRunningUntilItIsStopped()
-        ' the server program as ServerManager starts it: OMServerService.exe beside its ConfigOpt.xml
+        ' ServerManager's folder as installed: the chat server stand-in as OMServerService.exe beside it, sharing
+        ' ConfigOpt.xml and OMLS.db3; Main runs in a process of its own (Main below), its exe there and HOME and registry its own
+        TestDisplay.Ensure()
         Dim d = TempDir()
-        For Each f In Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*.dll")
+        For Each f In Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory).Where(Function(x) x.EndsWith(".dll") OrElse x.EndsWith(".exe"))
             File.Copy(f, Path.Combine(d, Path.GetFileName(f)))
         Next
-        Dim exe = Path.Combine(d, "OMServerService.exe")
-        File.Copy(GetType(ChatServer.WebApi).Assembly.Location, exe)
+        File.Copy(GetType(ChatServer.WebApi).Assembly.Location, Path.Combine(d, "OMServerService.exe"))
         File.WriteAllText(Path.Combine(d, "ConfigOpt.xml"), String.Format("<ConfigOpt><ApplicationPort>{0}</ApplicationPort><WebAPIPort>{1}</WebAPIPort><ContactServer>127.0.0.1:{2}</ContactServer></ConfigOpt>", FreePort(), FreePort(), FreePort()))
-        Dim name = "PrivoRioServer" & Guid.NewGuid().ToString("N")
+        Dim psi As New ProcessStartInfo("mono", """" & Path.Combine(d, Path.GetFileName(GetType(ServerManagerServicesTests).Assembly.Location)) & """") With {.UseShellExecute = False}
+        psi.EnvironmentVariables("HOME") = d
+        psi.EnvironmentVariables("MONO_REGISTRY_PATH") = Path.Combine(d, "registry")
+        Dim p = Process.Start(psi)
+        If Not p.WaitForExit(60000) Then p.Kill()
+        ' the trial's status; after Start and Refresh: Running, Stop enabled; after Stop and Refresh: empty, Start enabled
+        Assert.Equal({"Trial Plan, 30 Days Remaining.", "Running", "True", "", "True"}, File.ReadAllLines(Path.Combine(d, "status.txt")))
+        Directory.Delete(d, True)
+    End Sub
+
+    ''' <summary>Main as a user drives it: Tools, Services, Start, Refresh, Stop, Refresh; what the list shows goes to status.txt.</summary>
+    Public Shared Sub Main()
+        Dim m As New Main()
+        Dim lines As New List(Of String)
         Try
-            ' Start (Main.4 mnuServiceStart_Click), then Refresh's LoadServices reads the status text
-            Assert.True(Service.InstallService(name, "PrivoRio Server", "Server for PrivoRio", String.Format("""{0}""", exe)))
-            Assert.Equal("Running", New ServiceController(name).Status.ToString())
-            ' Stop: the service is gone, and LoadServices shows an empty status (Start enabled)
-            Service.UninstallService(name)
-            Assert.ThrowsAny(Of InvalidOperationException)(Function() New ServiceController(name).Status)
+            m.Show()
+            m.ServicesToolStripMenuItem.PerformClick()
+            lines.Add(m.ToolStripLSProStatus.Text)
+            For Each b In {m.tsbRun, m.tsbStop}
+                b.PerformClick()
+                m.tsbRefresh.PerformClick()
+                lines.Add(m.lstView.Items(0).SubItems(1).Text)
+                lines.Add(If(b Is m.tsbRun, m.tsbStop, m.tsbRun).Enabled.ToString())
+            Next
         Finally
-            Service.UninstallService(name)
+            File.WriteAllLines(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "status.txt"), lines)
+            ' ends the server should a step have failed before Stop
+            WindowsServices.Service.UninstallService("PrivoRioServer")
+            Environment.Exit(0)
         End Try
     End Sub
 
