@@ -2,8 +2,8 @@ Imports OM.Common
 
 ''' <summary>
 ''' The pop-up view (DEFAULTVIEW off): every chat has its own window, registered under its key in
-''' Util.ChatForms (one-to-one) or Util.GroupChatForms (groups and rooms); the page of each window
-''' holds that one chat.
+''' Util.ChatForms (as the chat windows register themselves; Util.GroupChatForms is read too for groups
+''' and rooms); the page of each window holds that one chat.
 ''' </summary>
 Public Class BrowserPopupWindowView
     Inherits BrowserTabbedWindowView
@@ -42,7 +42,7 @@ Public Class BrowserPopupWindowView
     Public Overrides Function GetGroupChatForm(cKey As String) As ChatMaster
         Try
             If String.IsNullOrEmpty(cKey) Then Return Nothing
-            Dim f As ChatMaster = TryCast(OM.File.Util.GroupChatForms(cKey), ChatMaster)
+            Dim f As ChatMaster = TryCast(If(OM.File.Util.GroupChatForms(cKey), OM.File.Util.ChatForms(cKey)), ChatMaster)
             If f Is Nothing OrElse f.IsDisposed Then Return Nothing
             Return f
         Catch ex As Exception

@@ -23,10 +23,10 @@ Public Class OfflineFiles
             Return True
         End If
         Dim target = ChatServer.UserIdOf(iq.To)
-        If iq.Type <> IqType.set OrElse target = 0 OrElse server.SessionsOf(target).Count > 0 Then Return False
+        If iq.Type <> IqType.set OrElse target = 0 Then Return False
         Dim si = iq.SelectSingleElement(Of SI)()
         Dim block = If(iq.SelectSingleElement("data", IBB_NS), iq.SelectSingleElement("close", IBB_NS))
-        If si IsNot Nothing AndAlso si.File IsNot Nothing Then
+        If si IsNot Nothing AndAlso si.File IsNot Nothing AndAlso server.SessionsOf(target).Count = 0 Then
             ' taken in the receiver's place
             kept = KeptFile(server, target, si.Id)
             Directory.CreateDirectory(Path.GetDirectoryName(kept))
@@ -46,6 +46,10 @@ Public Class OfflineFiles
             End Using
         ElseIf Not block.HasAttribute("cancel") AndAlso New FileInfo(kept & ".part").Length.ToString() = block.GetAttribute("size") Then
             File.Move(kept & ".part", kept & ".bin")
+            ' signed in (his first presence sent) while the bytes came: offered now
+            For Each s In server.SessionsOf(target).Where(Function(x) x.LastPresence IsNot Nothing)
+                OfferFile(s, kept & ".bin")
+            Next
         Else
             File.Delete(kept & ".part")
             File.Delete(kept & ".xml")
@@ -58,11 +62,15 @@ Public Class OfflineFiles
         Dim dir = Path.GetDirectoryName(KeptFile(server, session.User.UserID, "x"))
         If Not Directory.Exists(dir) Then Return
         For Each f In Directory.GetFiles(dir, "*.bin")
-            Dim offer = StreamParser.ParseElement(File.ReadAllText(Path.ChangeExtension(f, ".xml")))
-            offer.SetAttribute("to", session.FullJid)
-            offer.SetAttribute("userofflinefile", "1")
-            session.Send(offer)
+            OfferFile(session, f)
         Next
+    End Sub
+
+    Private Shared Sub OfferFile(session As ClientSession, bin As String)
+        Dim offer = StreamParser.ParseElement(File.ReadAllText(Path.ChangeExtension(bin, ".xml")))
+        offer.SetAttribute("to", session.FullJid)
+        offer.SetAttribute("userofflinefile", "1")
+        session.Send(offer)
     End Sub
 
 End Class
