@@ -1,0 +1,125 @@
+Imports System.IO
+Imports OM.Client
+Imports OM.Common
+Imports OM.File
+Imports OM.OMDB
+Imports OM.Packet
+Imports OM.Packet.protocol.advanced
+Imports OM.Packet.protocol.client
+Imports Xunit
+
+''' <summary>A file to a signed-out user, a new room and a member leaving it, and a declined call, between clients of the chat server stand-in.</summary>
+Public Class RoomsAndCallsTests
+    Implements IDisposable
+
+    Private ReadOnly _sv As New StandIn()
+
+    Private Function SignIn(name As String) As XMPPClient
+        Dim c = _sv.Client(name)
+        c.Connect()
+        Assert.True(WaitFor(Function() c.Authenticated))
+        Return c
+    End Function
+
+    Private Sub UseLocalDatabases(owner As XMPPClient)
+        ExClient.Init(owner)
+        Modcommon.OMDB = New OMRepository(Path.Combine(_sv.Dir, owner.Username & ".db3"))
+        Modcommon.OMLOGDB = New OMLogRepository(Path.Combine(_sv.Dir, owner.Username & "Log.db3"))
+        Modcommon.ICHAT_TABS = New PrivoRio.BrowserChatTabs()
+    End Sub
+
+    <Fact>
+    Public Sub AFileSentToASignedOutUserArrivesWhenHeSignsIn()
+        Dim ann = SignIn("ann")
+        Dim source = Path.Combine(_sv.Dir, "plan.bin")
+        Dim bytes(30000) As Byte
+        Call New Random(3).NextBytes(bytes)
+        IO.File.WriteAllBytes(source, bytes)
+        Dim bobID = _sv.Repo.GetUserByLoginName("bob").UserID
+        ExClient.Init(ann)
+        Dim sent As New FileTransfer()
+        sent.Init(New Jid(bobID & "@test.local"), source, "", True, "m1", False)
+        sent.ThreadSendSiIq()
+        Assert.True(WaitFor(Function() sent.IsCompleted))
+
+        ' bob signs in: his client takes the offer as ActionsNew does (Init only)
+        Dim bob = _sv.Client("bob")
+        Dim received As FileTransfer = Nothing
+        AddHandler bob.OnIq, Sub(s, iq)
+                                 If iq.Type = IqType.set AndAlso iq.HasTag(GetType(SI)) Then
+                                     received = New FileTransfer()
+                                     received.Init(iq)
+                                 End If
+                             End Sub
+        Modcommon.FILE_PATH = Path.Combine(_sv.Dir, "bob")
+        bob.Connect()
+        Assert.True(WaitFor(Function() bob.Authenticated))
+        ExClient.Init(bob)
+        bob.Send(New Presence(ShowType.NONE, ""))
+
+        Assert.True(WaitFor(Function() received IsNot Nothing AndAlso received.IsCompleted))
+        Assert.True(received.UserOfflineFile)
+        Assert.Equal(bytes, IO.File.ReadAllBytes(received.GetFullPath(received.CreatedTime)))
+    End Sub
+
+    <Fact>
+    Public Sub ANewRoomOpensForItsCreator()
+        UseLocalDatabases(New XMPPClient With {.UserId = 1, .Displayname = "ANN", .MyJid = New Jid("1@test.local")})
+        Dim key = "r9@conference.test.local"
+        ' the record as the room form writes it
+        Modcommon.OMDB.AddChatRoom(New OM.OMDB.DTO.ChatRoom With {.ChatRoomName = "Plans", .ChatRoomKey = key, .NewChatRoomName = "Plans", .NewChatRoomKey = key, .UpdatedDate = Now,
+                                                                  .ChatRoomNotification = True, .LeaveRoom = True, .AdminOnlyChat = False, .PhotoKey = ""})
+
+        Modcommon.ICHAT_TABS.OpenChatRoom(Modcommon.OMDB.GetChatRoom(key))
+
+        Dim xArg = PrivoRio.BrowserChatCollection.GetExtendsChatArg(key)
+        Assert.NotNull(xArg)
+        Assert.True(xArg.IsChatRoom)
+        Assert.False(xArg.IsRemoteServer)
+    End Sub
+
+    <Fact>
+    Public Sub AMemberWhoLeavesARoomDropsFromTheOthersMemberList()
+        Dim key = "r1@conference.test.local"
+        Dim annID = _sv.Repo.GetUserByLoginName("ann").UserID, bobID = _sv.Repo.GetUserByLoginName("bob").UserID
+        Dim room = _sv.Repo.AddChatRoom(New OM.OMLSDB.DTO.ChatRoom With {.CompanyID = 1, .RoomKey = key, .RoomName = "Room1", .UpdatedDate = Now})
+        _sv.Repo.AddChatRoomUser(room.ChatRoomID, annID & "|" & annID & "@test.local|O;" & bobID & "|" & bobID & "@test.local|M")
+        Dim ann = SignIn("ann"), bob = SignIn("bob")
+        UseLocalDatabases(ann)
+        ann.IsRosterEnd = True
+        Dim localID = Modcommon.OMDB.AddChatRoom(New OM.OMDB.DTO.ChatRoom With {.ChatRoomName = "Room1", .ChatRoomKey = key, .NewChatRoomName = "Room1", .NewChatRoomKey = key, .UpdatedDate = Now})
+        Modcommon.OMDB.AddChatRoomUsers(localID, annID & "|O;" & bobID & "|M", False)
+        AddHandler ann.OnPresence, Sub(s, p) PrivoRio.Actions.ProcessPresence(ann, p)
+
+        ' bob leaves as ChatRoom.RequestDeleteChatRoom sends it
+        Dim leave As New Presence With {.To = New Jid(key), .Type = PresenceType.unavailable}
+        leave.SetAttribute("chatroom", "1")
+        bob.Send(leave)
+
+        Assert.True(WaitFor(Function() Not Modcommon.OMDB.GetChatRoomUsers(localID).Any(Function(u) u.ServerUserID = bobID)))
+        Assert.Contains(Modcommon.OMDB.GetChatRoomUsers(localID), Function(u) u.ServerUserID = annID)
+    End Sub
+
+    <Fact>
+    Public Sub ADeclinedCallIsAnsweredToTheCaller()
+        Dim ann = SignIn("ann"), bob = SignIn("bob")
+        Dim answer As Message = Nothing
+        AddHandler bob.OnMessage, Sub(s, m) If m.GetAttribute("cmd") = "56" Then answer = m
+        ExClient.Init(ann)
+        Dim bobJid As New Jid(bob.UserId & "@test.local")
+        ' ann's chat window (no display in the test run: the form is not built) declines bob's voice call
+        Dim chat = CType(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(PrivoRio.frmChat)), PrivoRio.ChatMaster)
+        GC.SuppressFinalize(chat)
+
+        chat.CancelVideoVoiceRequest(New PrivoRio.ExtendsChatArgs With {.Key = bobJid.Bare, .SendKey = bobJid}, "voice", "BOB")
+
+        Assert.True(WaitFor(Function() answer IsNot Nothing))
+        Assert.Equal("0", answer.GetAttribute("A"))
+        Assert.Equal(ann.UserId.ToString(), answer.From.User)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        _sv.Dispose()
+    End Sub
+
+End Class
