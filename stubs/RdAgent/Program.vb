@@ -306,6 +306,8 @@ Module Program
             End SyncLock
             ev("reason") = "the peer hung up"
             RaiseAgentEvent(_prefix & ".ended", ev)
+            ' a vcall process carries one call: it ends with it
+            If _prefix = "vcall" Then Environment.Exit(0)
         ElseIf line.StartsWith("MUTE ") Then
             ev("muted") = line.EndsWith("1")
             RaiseAgentEvent(_prefix & ".muted", ev)
