@@ -640,7 +640,8 @@ Partial Public Class ChatMaster
     Public Sub CancelVideoVoiceRequest(xArg As ExtendsChatArgs, type As String, name As String)
         Try
             If xArg Is Nothing Then Exit Sub
-            If Not (type = "voice" AndAlso DeclineVoiceCallRtc(xArg.Key)) Then
+            Dim kind As String = LCase(type)
+            If Not (kind = "voice" AndAlso DeclineVoiceCallRtc(xArg.Key)) Then
                 Dim iq As New Message With {.Type = 4}
                 If xArg.IsGroupChat OrElse xArg.IsChatRoom Then
                     iq.To = UserCollection.GetUserByName(name).JKey
@@ -651,7 +652,7 @@ Partial Public Class ChatMaster
                     iq.SetAttribute("mt", 2)
                 End If
                 iq.SetAttribute("A", "0")
-                iq.SetAttribute("cmd", If(type = "voice", 56, If(type = "remotedesktop", 54, 55)))
+                iq.SetAttribute("cmd", If(kind = "voice", 56, If(kind = "remotedesktop", 54, 55)))
                 ExClient.Client().Send(iq)
             End If
             CALLREQUEST = False
