@@ -5,7 +5,7 @@ Public Class FlatNumericupDown
     Public ReadOnly Property Nbox As NumericUpDown
 
     Public Sub New()
-        ' The values it shows are positive Shorts (the remote-desktop update interval, 700 by default).
+        ' Up to Short.MaxValue: the remote-desktop update interval it shows is a Short.
         Nbox = New NumericUpDown With {.BorderStyle = BorderStyle.None, .Dock = DockStyle.Fill, .Maximum = Short.MaxValue}
         Padding = New Padding(4, 3, 2, 3)
         Controls.Add(Nbox)
