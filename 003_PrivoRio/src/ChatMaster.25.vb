@@ -655,7 +655,7 @@ Partial Public Class ChatMaster
                 iq.SetAttribute("cmd", If(kind = "voice", 56, If(kind = "remotedesktop", 54, 55)))
                 ExClient.Client().Send(iq)
             End If
-            CALLREQUEST = False
+            HideVoiceVideoRequestPanel(xArg)
             StopRinging()
             StopVoiceRequestTimer()
             xArg.reqPanel = False

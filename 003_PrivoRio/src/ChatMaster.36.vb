@@ -295,10 +295,11 @@ Partial Public Class ChatMaster : Inherits OM.Plugin.Details
   '(run the work on the main form's thread when it is there)
   Private Shared Sub PostP2PVoiceUi(ByVal work As MethodInvoker)
     Try
-      ' BeginInvoke queues the work on the main form's thread without waiting. With no form handle
-      ' yet, the work runs at once on the caller's thread.
-      If My.Forms.frmMain IsNot Nothing AndAlso My.Forms.frmMain.IsHandleCreated Then
-        My.Forms.frmMain.BeginInvoke(work)
+      ' BeginInvoke queues the work on the running main window's thread without waiting (the default
+      ' instance is a new form on any other thread). With no form handle yet, the work runs at once on the caller's thread.
+      Dim main = Application.OpenForms.OfType(Of frmMain)().FirstOrDefault()
+      If main IsNot Nothing AndAlso main.IsHandleCreated Then
+        main.BeginInvoke(work)
       Else
         work.Invoke()
       End If
