@@ -519,6 +519,8 @@ Partial Public Class BrowserChatTabs
                         sForm.SetSendFocus(True)
                     End If
                 End If
+                ' The opened room is the chat the window sends to (besides the page's tab activation).
+                If Not isBlinkWindow AndAlso Not sForm.IsActiveChatTab(chatRoomKey) Then sForm.ActiveChatTab(ch.ExtendsArgs)
             End SyncLock
             ch.LoadSettings()
             If Not String.IsNullOrEmpty(cRoom.PinMessage) Then sForm.DisplayPinMessage(ch.ExtendsArgs, cRoom.PinMessage, False)
