@@ -592,11 +592,13 @@ continueProcess:
                                 Dim PhotoKey As String
                                 Dim photo As OM.OMDB.DTO.Photo = Modcommon.OMDB.GetPhoto(uId)
                                 If photo Is Nothing Then
-                                    ' A new key is "U", then the user id, then MMddhhmmss. For
+                                    ' The user's current key names the photo, as below; without
+                                    ' one, a new key is "U", then the user id, then MMddhhmmss. For
                                     ' example, user 42 on 14 March at 09:05:07 gives
                                     ' "U420314090507". hh is the 12-hour clock, so 21:05:07 gives
                                     ' the same digits.
-                                    PhotoKey = String.Format("U{0}{1}", uId, Now.ToString("MMddhhmmss", Globalization.CultureInfo.InvariantCulture))
+                                    PhotoKey = If(vUser IsNot Nothing AndAlso Not String.IsNullOrEmpty(vUser.PhotoKey), vUser.PhotoKey,
+                                                  String.Format("U{0}{1}", uId, Now.ToString("MMddhhmmss", Globalization.CultureInfo.InvariantCulture)))
                                 Else
                                     PhotoKey = photo.PhotoKey
 

@@ -43,8 +43,8 @@ Public Class UserLog
                 BeginInvoke(New Action(Of VCardInfo)(AddressOf Client_VCardEvent), info)
                 Return
             End If
-            Dim item As New ListViewItem({info.Displayname, info.Username, info.Role, info.UserDomainname, info.HostIP, info.OS, info.OSBit, info.RAM, info.Processor, info.SystemDrive, info.NoOfRunningProcess, info.Version}) With {.Name = info.Username}
-            lvwUsers.Items.RemoveByKey(info.Username)
+            Dim item As New ListViewItem({info.Displayname, info.Username, info.Role, info.UserDomainname, info.HostIP, info.OS, info.OSBit, info.RAM, info.Processor, info.SystemDrive, info.NoOfRunningProcess, info.Version}) With {.Name = info.Displayname}
+            lvwUsers.Items.RemoveByKey(info.Displayname)
             lvwUsers.Items.Add(item)
         Catch ex As Exception
             AppendFile("Client_VCardEvent", ex)
