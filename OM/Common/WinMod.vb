@@ -13,6 +13,8 @@ Namespace Common
 
         Public Function IsActiveWindow(hwnd As IntPtr) As Boolean
             Dim active As Form = Form.ActiveForm
+            ' Without a window manager (X) no form is named active: the one holding the keyboard focus is.
+            If active Is Nothing Then active = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.TopLevel AndAlso f.ContainsFocus)
             If active Is Nothing OrElse active.WindowState = FormWindowState.Minimized Then Return False
             ' A form hosted inside another (a chat tab in the main window) is active with its window.
             Dim c As Control = Control.FromHandle(hwnd)
