@@ -624,6 +624,8 @@ Public Class frmLogin
     Private Sub OnForgotPasswordClosed()
         pnlForgotPassword.Controls.Clear()
         ToggleForgotPasswrodPanel(False)
+        ' The keyboard goes back to the user name (it stayed with the closed form's controls).
+        stxtUsername.TBox.Focus()
     End Sub
 
     Private Sub DisposeForgotPassword()
