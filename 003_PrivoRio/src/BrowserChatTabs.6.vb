@@ -413,6 +413,8 @@ Partial Public Class BrowserChatTabs
                     sForm.ExtendsArgs.IsLoaded = True
                     sForm.ProcessMessageFromQueue(ch.ExtendsArgs)
                 End If
+                ' The opened chat is the one the window sends to (besides the page's tab activation).
+                If Not isBlink AndAlso Not sForm.IsActiveChatTab(U.Key) Then sForm.ActiveChatTab(ch.ExtendsArgs)
             End SyncLock
 
             ch.LoadSettings()
