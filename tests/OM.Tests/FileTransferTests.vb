@@ -14,17 +14,10 @@ Public Class FileTransferTests
 
     Private ReadOnly _sv As New StandIn()
 
-    Private Function SignIn(user As String) As XMPPClient
-        Dim c = _sv.Client(user)
-        c.Connect()
-        Assert.True(WaitFor(Function() c.Authenticated))
-        Return c
-    End Function
-
     <Fact>
     Public Sub AFileSentToAnotherUserArrivesWholeInTheReceivedFilesFolder()
-        Dim ann = SignIn("ann")
-        Dim bob = SignIn("bob")
+        Dim ann = _sv.SignIn("ann")
+        Dim bob = _sv.SignIn("bob")
         Modcommon.FILE_PATH = Path.Combine(_sv.Dir, "bob")
         Dim source = Path.Combine(_sv.Dir, "report.bin")
         Dim bytes(50000) As Byte

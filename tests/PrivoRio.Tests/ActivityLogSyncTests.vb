@@ -13,26 +13,20 @@ Public Class ActivityLogSyncTests
     Public Sub MessagesOfTheSignedOutTimeComeInWithTheSignInSync()
         Using sv As New StandIn()
             Dim dir = sv.Dir
-            Dim bob = sv.Client("bob"), laptop = sv.Client("ann"), ann = sv.Client("ann")
             Try
-                bob.Connect()
-                Assert.True(WaitFor(Function() bob.Authenticated))
+                Dim bob = sv.SignIn("bob")
                 Dim annID = sv.Repo.GetUserByLoginName("ann").UserID
                 ' bob writes while ann is signed out everywhere, then ann answers from her other copy
                 bob.Send(New Message(New Jid(annID & "@test.local"), MessageType.chat, "are you there?") With {.Id = "b1"})
-                laptop.Connect()
-                Assert.True(WaitFor(Function() laptop.Authenticated))
+                Dim laptop = sv.SignIn("ann")
                 laptop.Send(New Message(New Jid(bob.UserId & "@test.local"), MessageType.chat, "yes, on my laptop") With {.Id = "a1"})
                 Assert.True(WaitFor(Function() File.Exists(Path.Combine(dir, "ChatLogs", annID.ToString(), Date.UtcNow.ToString("yyyyMM") & ".csv")) AndAlso
                                         File.ReadAllText(Path.Combine(dir, "ChatLogs", annID.ToString(), Date.UtcNow.ToString("yyyyMM") & ".csv")).Contains("a1")))
                 laptop.Close()
 
-                ann.Connect()
-                Assert.True(WaitFor(Function() ann.Authenticated))
-                ExClient.Init(ann)
+                Dim ann = sv.SignIn("ann")
+                sv.UseAsProgramUser(ann)
                 PrivoRio.frmMain.ApplyClientSettings(ann.LoginDetails)
-                Modcommon.OMDB = New OMRepository(Path.Combine(dir, "OM.db3"))
-                Modcommon.OMLOGDB = New OMLogRepository(Path.Combine(dir, "OMLog.db3"))
                 Modcommon.CHATLOG_SAVE = True
                 AddHandler ann.OnMessage, Sub(s, m) PrivoRio.Actions.ProcessMessage(ann, m)
 

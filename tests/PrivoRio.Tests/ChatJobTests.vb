@@ -13,40 +13,15 @@ Imports Xunit
 ''' own user: what the chat code sends and logs when a message, an edit, a reaction... comes or goes.
 ''' </summary>
 Public Class ChatJobTests
-    Implements IDisposable
-
-    Private ReadOnly _sv As New StandIn()
-    Private ReadOnly _ann As XMPPClient = _sv.Client("ann")
-    Private ReadOnly _bob As XMPPClient = _sv.Client("bob")
-    Private ReadOnly _atBob As New List(Of Element)
+    Inherits AnnAndBob
 
     Public Sub New()
-        AddHandler _bob.OnMessage, Sub(s, m) Add(m)
-        AddHandler _bob.OnPresence, Sub(s, p) Add(p)
-        _ann.Connect()
-        _bob.Connect()
-        Assert.True(WaitFor(Function() _ann.Authenticated AndAlso _bob.Authenticated))
-        Modcommon.OMLOGDB = New OMLogRepository(Path.Combine(_sv.Dir, "OMLog.db3"))
         Modcommon.CHATLOG_SAVE = True
         Modcommon.ICHAT_TABS = New PrivoRio.BrowserChatTabs()
-        ExClient.Init(_ann)
-    End Sub
-
-    Private Sub Add(el As Element)
-        SyncLock _atBob
-            _atBob.Add(el)
-        End SyncLock
     End Sub
 
     Private Function AtBob(Of T As Element)(cond As Func(Of T, Boolean)) As T
-        Dim found As T = Nothing
-        WaitFor(Function()
-                    SyncLock _atBob
-                        found = _atBob.OfType(Of T)().FirstOrDefault(cond)
-                    End SyncLock
-                    Return found IsNot Nothing
-                End Function)
-        Return found
+        Return FirstReceived(_atBob, cond)
     End Function
 
     Private ReadOnly Property BobJid As Jid
@@ -148,10 +123,6 @@ Public Class ChatJobTests
         Assert.NotNull(row)
         Assert.Equal("R", row.Type)
         Assert.True(row.IsGroupChat.GetValueOrDefault)
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        _sv.Dispose()
     End Sub
 
 End Class

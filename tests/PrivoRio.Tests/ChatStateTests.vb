@@ -16,26 +16,10 @@ Imports Xunit
 ''' user with bob's chat open: buzz, typing state, the alert on a status change, change password.
 ''' </summary>
 Public Class ChatStateTests
-    Implements IDisposable
-
-    Private ReadOnly _sv As New StandIn()
-    Private ReadOnly _ann As XMPPClient = _sv.Client("ann")
-    Private ReadOnly _bob As XMPPClient = _sv.Client("bob")
-    Private ReadOnly _atBob As New List(Of Message)
+    Inherits AnnAndBob
 
     Public Sub New()
-        TestDisplay.Ensure()
-        AddHandler _bob.OnMessage, Sub(s, m)
-                                       SyncLock _atBob
-                                           _atBob.Add(m)
-                                       End SyncLock
-                                   End Sub
-        _ann.Connect()
-        _bob.Connect()
-        Assert.True(WaitFor(Function() _ann.Authenticated AndAlso _bob.Authenticated))
-        Modcommon.OMLOGDB = New OMLogRepository(Path.Combine(_sv.Dir, "OMLog.db3"))
         Modcommon.ICHAT_TABS = New PrivoRio.BrowserChatTabs()
-        ExClient.Init(_ann)
         ' Ann's roster fills the users list, as the main window hands it on after sign-in.
         Dim roster As IQ = Nothing
         AddHandler _ann.OnRoster, Sub(s, iq) roster = iq
@@ -61,14 +45,7 @@ Public Class ChatStateTests
     End Function
 
     Private Function AtBob(cond As Func(Of Message, Boolean)) As Message
-        Dim found As Message = Nothing
-        WaitFor(Function()
-                    SyncLock _atBob
-                        found = _atBob.FirstOrDefault(cond)
-                    End SyncLock
-                    Return found IsNot Nothing
-                End Function)
-        Return found
+        Return FirstReceived(_atBob, cond)
     End Function
 
     <Fact>
@@ -134,10 +111,6 @@ Public Class ChatStateTests
                                 Application.DoEvents()
                                 Return frm.IsDisposed AndAlso ExClient.Signout
                             End Function))
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        _sv.Dispose()
     End Sub
 
 End Class

@@ -15,23 +15,11 @@ Imports Xunit
 ''' through its controls' events.
 ''' </summary>
 Public Class ChatToolsTests
-    Implements IDisposable
-
-    Private ReadOnly _sv As New StandIn()
-    Private ReadOnly _ann As XMPPClient = _sv.Client("ann")
-    Private ReadOnly _bob As XMPPClient = _sv.Client("bob")
-    Private ReadOnly _atBob As New List(Of Element)
+    Inherits AnnAndBob
     Private _chat As PrivoRio.ChatMaster
     Private ReadOnly _bobUser As OM.User.LUser
 
     Public Sub New()
-        AddHandler _bob.OnMessage, Sub(s, m) Add(m)
-        AddHandler _bob.OnIq, Sub(s, iq) Add(iq)
-        _ann.Connect()
-        _bob.Connect()
-        Assert.True(WaitFor(Function() _ann.Authenticated AndAlso _bob.Authenticated))
-        Modcommon.OMLOGDB = New OMLogRepository(Path.Combine(_sv.Dir, "OMLog.db3"))
-        Modcommon.OMDB = New OMRepository(Path.Combine(_sv.Dir, "OM.db3"))
         Modcommon.TEMP_PATH = _sv.Dir
         Modcommon.CHATLOG_SAVE = True
         Modcommon.ENABLE_BUZZ = True
@@ -39,7 +27,6 @@ Public Class ChatToolsTests
         Modcommon.WINDOW_VIEW = WindowViewType.Popup
         Modcommon.ICHAT_TABS = New PrivoRio.BrowserChatTabs()
         Modcommon.ICHAT_DESIGN = New PrivoRio.BubbleChatView()
-        ExClient.Init(_ann)
         _bobUser = New OM.User.LUser With {.UserId = _bob.UserId, .Name = "BOB", .Key = BobJid.Bare, .JKey = BobJid, .UserStatus = OM.User.UserStatus.Online}
         OM.User.UserCollection.Add(_bobUser.UserId, _bobUser)
         OM.User.UserCollection.Add(_ann.UserId, New OM.User.LUser With {.UserId = _ann.UserId, .Name = "ANN", .Key = _ann.UserId & "@test.local", .JKey = New Jid(_ann.UserId & "@test.local"), .UserStatus = OM.User.UserStatus.Online})
@@ -58,20 +45,9 @@ Public Class ChatToolsTests
         End Get
     End Property
 
-    Private Sub Add(el As Element)
-        SyncLock _atBob
-            _atBob.Add(el)
-        End SyncLock
-    End Sub
-
     ''' <summary>True once bob has received an element whose text holds s (the window's queue is pumped meanwhile).</summary>
     Private Function BobGot(s As String) As Boolean
-        Return WaitFor(Function()
-                           Application.DoEvents()
-                           SyncLock _atBob
-                               Return _atBob.Any(Function(el) el.ToString().Contains(s))
-                           End SyncLock
-                       End Function)
+        Return FirstReceived(Of Element)(_atBob, Function(el) el.ToString().Contains(s), AddressOf Application.DoEvents) IsNot Nothing
     End Function
 
     ''' <summary>Raises a control's event as the user's input does (its protected On… method).</summary>
@@ -186,12 +162,12 @@ Public Class ChatToolsTests
         Assert.False(_chat.pnlReceive.Enabled)
     End Sub
 
-    Public Sub Dispose() Implements IDisposable.Dispose
+    Public Overrides Sub Dispose()
         Try
             _chat?.Close()
         Catch
         End Try
-        _sv.Dispose()
+        MyBase.Dispose()
         Modcommon.DEFAULTVIEW = True
         Modcommon.WINDOW_VIEW = WindowViewType.Tabbed
     End Sub

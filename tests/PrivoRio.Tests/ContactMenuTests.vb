@@ -25,15 +25,9 @@ Public Class ContactMenuTests
             Dim first = sv.Repo.GetUser(1)
             sv.Repo.AddUser(New OM.OMLSDB.DTO.User With {.CompanyID = first.CompanyID, .DisplayName = "CARL", .LoginName = "carl", .Password = sv.Repo.SaltMd5AddSecret("carlpw"),
                                                          .GroupId = first.GroupId, .Role = "U", .Active = True, .CreatedDate = Now, .LastLoggedIN = Now})
-            Dim ann = sv.Client("ann"), bob = sv.Client("bob"), carl = sv.Client("carl")
-            Dim atCarl As New List(Of String), atBob As New List(Of String)
-            AddHandler carl.OnMessage, Sub(s, m) If m.Body IsNot Nothing Then SyncLock atCarl : atCarl.Add(m.Body) : End SyncLock
-            AddHandler bob.OnMessage, Sub(s, m) If m.Body IsNot Nothing Then SyncLock atBob : atBob.Add(m.Body) : End SyncLock
-            ann.Connect() : bob.Connect() : carl.Connect()
-            Assert.True(WaitFor(Function() ann.Authenticated AndAlso bob.Authenticated AndAlso carl.Authenticated))
-            ExClient.Init(ann)
-            Modcommon.OMDB = New OMRepository(Path.Combine(sv.Dir, "OM.db3"))
-            Modcommon.OMLOGDB = New OMLogRepository(Path.Combine(sv.Dir, "OMLog.db3"))
+            Dim ann = sv.SignIn("ann"), bob = sv.SignIn("bob"), carl = sv.SignIn("carl")
+            Dim atCarl = sv.Received(carl), atBob = sv.Received(bob)
+            sv.UseAsProgramUser(ann)
             Modcommon.WINDOW_VIEW = Modcommon.WindowViewType.Tabbed
             Modcommon.DEFAULTVIEW = True
             Modcommon.ICHAT_TABS = New PrivoRio.BrowserChatTabs()
@@ -45,8 +39,8 @@ Public Class ContactMenuTests
             Dim chat = PrivoRio.Actions.OpenChatWindow(Contact(carl, "CARL"))
             chat.Send("for carl")
 
-            Assert.True(WaitFor(Function() atCarl.Contains("for carl")))
-            Assert.DoesNotContain("for carl", atBob)
+            Assert.NotNull(FirstReceived(Of Message)(atCarl, Function(m) m.Body = "for carl"))
+            Assert.DoesNotContain(atBob.OfType(Of Message)(), Function(m) m.Body = "for carl")
         End Using
     End Sub
 

@@ -15,15 +15,12 @@ Public Class DownloadLogsTests
     Public Sub TheServersLogOfTheAskedMonthsIsTakenIntoTheLocalLog()
         Using sv As New StandIn()
             Dim dir = sv.Dir
-            Dim ann = sv.Client("ann")
-            ann.Connect()
-            Assert.True(WaitFor(Function() ann.Authenticated))
+            Dim ann = sv.SignIn("ann")
             Dim bobID = sv.Repo.GetUserByLoginName("bob").UserID
             ann.Send(New Message(New Jid(bobID & "@test.local"), MessageType.chat, "quarterly numbers, final") With {.Id = "q1"})
             Assert.True(WaitFor(Function() Directory.Exists(Path.Combine(dir, "ChatLogs", ann.UserId.ToString()))))
 
-            ExClient.Init(ann)
-            Modcommon.OMLOGDB = New OMLogRepository(Path.Combine(dir, "OMLog.db3"))
+            sv.UseAsProgramUser(ann)
             Modcommon.FILE_PATH = Path.Combine(dir, "ann")
             Modcommon.TEMP_PATH = Path.Combine(dir, "temp")
             ' the file offer as the client takes it (Actions.ProcessIQ)

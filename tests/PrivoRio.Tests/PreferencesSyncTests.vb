@@ -12,15 +12,13 @@ Public Class PreferencesSyncTests
     Public Sub APresetMessageSavedOnOneDeviceComesBackToAFreshOneThroughTheGetSync()
         Using sv As New StandIn()
             Dim dir = sv.Dir
-            Dim first = sv.Client("ann"), second = sv.Client("ann")
             ' what Actions.ProcessMessage does with a cmd 60 message
-            AddHandler first.OnMessage, Sub(s, m) If m.GetAttribute("cmd") = "60" Then PrivoRio.SyncClientSettings.Process(m)
-            AddHandler second.OnMessage, Sub(s, m) If m.GetAttribute("cmd") = "60" Then PrivoRio.SyncClientSettings.Process(m)
+            Dim sync As XMPPClient.OnMessageEventHandler = Sub(s, m) If m.GetAttribute("cmd") = "60" Then PrivoRio.SyncClientSettings.Process(m)
             Dim firstDB = New OMRepository(Path.Combine(dir, "OM1.db3"))
             Dim secondDB = New OMRepository(Path.Combine(dir, "OM2.db3"))
             Try
-                first.Connect()
-                Assert.True(WaitFor(Function() first.Authenticated))
+                Dim first = sv.SignIn("ann")
+                AddHandler first.OnMessage, sync
                 ExClient.Init(first)
                 Modcommon.OMDB = firstDB
                 ' frmSettings' Save with an edited preset list: the local DB, then the server
@@ -28,8 +26,8 @@ Public Class PreferencesSyncTests
                 PrivoRio.SyncClientSettings.SendClientSettings(False, True, isPresetMessage:=True)
                 Assert.True(WaitFor(Function() firstDB.GetSettingsValue("ClientSettingsSyncDate", "", True) <> ""))
 
-                second.Connect()
-                Assert.True(WaitFor(Function() second.Authenticated))
+                Dim second = sv.SignIn("ann")
+                AddHandler second.OnMessage, sync
                 ExClient.Init(second)
                 Modcommon.OMDB = secondDB
                 PrivoRio.SyncClientSettings.RequestClientSettings()

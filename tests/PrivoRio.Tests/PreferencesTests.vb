@@ -46,11 +46,8 @@ Public Class PreferencesTests
 
     ''' <summary>Signs in name on the stand-in as the client does, with its own local database.</summary>
     Private Shared Function SignIn(sv As StandIn, name As String) As XMPPClient
-        Dim c = sv.Client(name)
-        c.Connect()
-        Assert.True(WaitFor(Function() c.Authenticated))
-        ExClient.Init(c)
-        Modcommon.OMDB = New OMRepository(Path.Combine(sv.Dir, name & ".db3"))
+        Dim c = sv.SignIn(name)
+        sv.UseAsProgramUser(c)
         ' as the main window does after the roster came
         Dim host As New PrivoRio.UserHost()
         OM.User.UserCollection.Add(c.UserId, New OM.User.LUser With {.UserId = c.UserId, .Name = name.ToUpper()})

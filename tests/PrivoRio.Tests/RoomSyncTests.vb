@@ -17,11 +17,9 @@ Public Class RoomSyncTests
             Dim annID = sv.Repo.GetUserByLoginName("ann").UserID, bobID = sv.Repo.GetUserByLoginName("bob").UserID
             Dim room = sv.Repo.AddChatRoom(New OM.OMLSDB.DTO.ChatRoom With {.CompanyID = 1, .RoomKey = roomKey, .RoomName = "Room1", .UpdatedDate = Now})
             sv.Repo.AddChatRoomUser(room.ChatRoomID, annID & "|" & annID & "@test.local|O;" & bobID & "|" & bobID & "@test.local|M")
-            Dim bob = sv.Client("bob"), ann = sv.Client("ann")
+            Dim bob = sv.SignIn("bob")
             Dim echo As Message = Nothing
             AddHandler bob.OnMessage, Sub(s, m) If m.Type = MessageType.groupchat Then echo = m
-            bob.Connect()
-            Assert.True(WaitFor(Function() bob.Authenticated))
             ' bob writes in the room while ann is signed out (a room message as ChatMaster sends it)
             Dim sent As New Message(New Jid(roomKey), MessageType.groupchat, "while you were away") With {.Id = "rm1"}
             sent.SetAttribute("chatroom", "1")
@@ -29,12 +27,9 @@ Public Class RoomSyncTests
             Assert.True(WaitFor(Function() echo IsNot Nothing))
             Assert.Equal("BOB", echo.From.Resource)
 
-            ann.Connect()
-            Assert.True(WaitFor(Function() ann.Authenticated))
-            ExClient.Init(ann)
+            Dim ann = sv.SignIn("ann")
+            sv.UseAsProgramUser(ann)
             PrivoRio.frmMain.ApplyClientSettings(ann.LoginDetails)
-            Modcommon.OMDB = New OMRepository(Path.Combine(dir, "OM.db3"))
-            Modcommon.OMLOGDB = New OMLogRepository(Path.Combine(dir, "OMLog.db3"))
             Modcommon.CHATLOG_SAVE = True
             Modcommon.OMDB.AddChatRoom(New OM.OMDB.DTO.ChatRoom With {.ChatRoomKey = roomKey, .ChatRoomName = "Room1", .NewChatRoomKey = roomKey, .NewChatRoomName = "Room1", .UpdatedDate = Now})
             AddHandler ann.OnMessage, Sub(s, m) PrivoRio.Actions.ProcessMessage(ann, m)

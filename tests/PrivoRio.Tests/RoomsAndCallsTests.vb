@@ -14,23 +14,14 @@ Public Class RoomsAndCallsTests
 
     Private ReadOnly _sv As New StandIn()
 
-    Private Function SignIn(name As String) As XMPPClient
-        Dim c = _sv.Client(name)
-        c.Connect()
-        Assert.True(WaitFor(Function() c.Authenticated))
-        Return c
-    End Function
-
     Private Sub UseLocalDatabases(owner As XMPPClient)
-        ExClient.Init(owner)
-        Modcommon.OMDB = New OMRepository(Path.Combine(_sv.Dir, owner.Username & ".db3"))
-        Modcommon.OMLOGDB = New OMLogRepository(Path.Combine(_sv.Dir, owner.Username & "Log.db3"))
+        _sv.UseAsProgramUser(owner)
         Modcommon.ICHAT_TABS = New PrivoRio.BrowserChatTabs()
     End Sub
 
     <Fact>
     Public Sub AFileSentToASignedOutUserArrivesWhenHeSignsIn()
-        Dim ann = SignIn("ann")
+        Dim ann = _sv.SignIn("ann")
         Dim source = Path.Combine(_sv.Dir, "plan.bin")
         Dim bytes(30000) As Byte
         Call New Random(3).NextBytes(bytes)
@@ -84,7 +75,7 @@ Public Class RoomsAndCallsTests
         Dim annID = _sv.Repo.GetUserByLoginName("ann").UserID, bobID = _sv.Repo.GetUserByLoginName("bob").UserID
         Dim room = _sv.Repo.AddChatRoom(New OM.OMLSDB.DTO.ChatRoom With {.CompanyID = 1, .RoomKey = key, .RoomName = "Room1", .UpdatedDate = Now})
         _sv.Repo.AddChatRoomUser(room.ChatRoomID, annID & "|" & annID & "@test.local|O;" & bobID & "|" & bobID & "@test.local|M")
-        Dim ann = SignIn("ann"), bob = SignIn("bob")
+        Dim ann = _sv.SignIn("ann"), bob = _sv.SignIn("bob")
         UseLocalDatabases(ann)
         ann.IsRosterEnd = True
         Dim localID = Modcommon.OMDB.AddChatRoom(New OM.OMDB.DTO.ChatRoom With {.ChatRoomName = "Room1", .ChatRoomKey = key, .NewChatRoomName = "Room1", .NewChatRoomKey = key, .UpdatedDate = Now})
@@ -102,7 +93,7 @@ Public Class RoomsAndCallsTests
 
     <Fact>
     Public Sub ADeclinedCallIsAnsweredToTheCaller()
-        Dim ann = SignIn("ann"), bob = SignIn("bob")
+        Dim ann = _sv.SignIn("ann"), bob = _sv.SignIn("bob")
         Dim answer As Message = Nothing
         AddHandler bob.OnMessage, Sub(s, m) If m.GetAttribute("cmd") = "56" Then answer = m
         ExClient.Init(ann)

@@ -19,15 +19,13 @@ Public Class ServerManagerPhotoTests
             Using bmp As New Drawing.Bitmap(120, 120)
                 bmp.Save(Path.Combine(folder, key & ".jpg"), Drawing.Imaging.ImageFormat.Jpeg)
             End Using
-            Dim bob = sv.Client("bob")
+            Dim bob = sv.SignIn("bob")
             Dim answer As VcardIq = Nothing
             AddHandler bob.OnIq, Sub(s, iq)
                                      If iq.Type = IqType.result AndAlso iq.SelectSingleElement(Of Vcard)() IsNot Nothing Then answer = New VcardIq(iq)
                                  End Sub
             Dim before = ExClient.Client()
             Try
-                bob.Connect()
-                Assert.True(WaitFor(Function() bob.Authenticated))
                 ExClient.Init(bob)
                 PrivoRio.Actions.RequestVCardPhotoOnly(sv.Server.KeyOf(ann))
                 Assert.True(WaitFor(Function() answer IsNot Nothing))

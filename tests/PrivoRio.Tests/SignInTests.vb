@@ -23,9 +23,7 @@ Public Class SignInTests
             sv.Repo.UpdateUser(u, False)
             Try
                 ' A sign-in keeps the server's web API where ForgotPassword_Load reads it.
-                Dim ann = sv.Client("ann")
-                ann.Connect()
-                Assert.True(WaitFor(Function() ann.Authenticated))
+                Dim ann = sv.SignIn("ann")
                 PrivoRio.frmMain.ApplyClientSettings(ann.LoginDetails)
                 ann.Close()
                 Modcommon.WEB_API_PORT = CInt(RegistryHelper.GetValue("Security", RegistryKeyword.WebApiPort, 14125))
@@ -42,9 +40,7 @@ Public Class SignInTests
                     Assert.True(http.PostAsync(url, New StringContent(req, Text.Encoding.UTF8, "application/json")).Result.IsSuccessStatusCode)
                 End Using
 
-                Dim withNew = sv.Client("ann", "fresh1")
-                withNew.Connect()
-                Assert.True(WaitFor(Function() withNew.Authenticated))
+                sv.SignIn("ann", "fresh1")
                 Dim refused = False
                 Dim withOld = sv.Client("ann")
                 AddHandler withOld.OnAuthError, Sub(s, e) refused = True
@@ -59,9 +55,7 @@ Public Class SignInTests
     <Fact>
     Public Sub AfterASignOutTheSameClientSignsInAsAnotherUser()
         Using sv As New StandIn()
-            Dim c = sv.Client("ann")
-            c.Connect()
-            Assert.True(WaitFor(Function() c.Authenticated))
+            Dim c = sv.SignIn("ann")
             ' frmMain.Signoff closes the link; frmLogin.ServerConnect puts the next user on the same client.
             c.Close()
             c.Username = "bob"

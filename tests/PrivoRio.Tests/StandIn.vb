@@ -1,7 +1,11 @@
 Imports System.IO
 Imports System.Threading
 Imports OM.Client
+Imports OM.Common
+Imports OM.OMDB
 Imports OM.OMLSDB.DAL
+Imports OM.Packet.protocol
+Imports Xunit
 
 ''' <summary>The tests' shared setup (also linked into OM.Tests).</summary>
 Public Module TestSetup
@@ -14,6 +18,19 @@ Public Module TestSetup
             Thread.Sleep(50)
         End While
         Return cond()
+    End Function
+
+    ''' <summary>The first T in list that meets cond, waited for (Nothing after 20 s); pump runs before each look.</summary>
+    Public Function FirstReceived(Of T As Element)(list As List(Of Element), cond As Func(Of T, Boolean), Optional pump As Action = Nothing) As T
+        Dim found As T = Nothing
+        WaitFor(Function()
+                    pump?.Invoke()
+                    SyncLock list
+                        found = list.OfType(Of T)().FirstOrDefault(cond)
+                    End SyncLock
+                    Return found IsNot Nothing
+                End Function)
+        Return found
     End Function
 
     ''' <summary>The chat server stand-in on a free port, in a temp folder, with company Test, group Sales and users ann and bob (password name &amp; "pw").</summary>
@@ -44,6 +61,35 @@ Public Module TestSetup
             Return c
         End Function
 
+        ''' <summary>A client for this server, signed in.</summary>
+        Public Function SignIn(name As String, Optional password As String = Nothing) As XMPPClient
+            Dim c = Client(name, password)
+            c.Connect()
+            Assert.True(WaitFor(Function() c.Authenticated), name & " signs in")
+            Return c
+        End Function
+
+        ''' <summary>c is the program's signed-in user, with its local databases in this folder.</summary>
+        Public Sub UseAsProgramUser(c As XMPPClient)
+            ExClient.Init(c)
+            Modcommon.OMDB = New OMRepository(Path.Combine(Dir, c.Username & ".db3"))
+            Modcommon.OMLOGDB = New OMLogRepository(Path.Combine(Dir, c.Username & "Log.db3"))
+        End Sub
+
+        ''' <summary>What c receives from now on: messages, presences and IQs.</summary>
+        Public Function Received(c As XMPPClient) As List(Of Element)
+            Dim list As New List(Of Element)
+            Dim add = Sub(el As Element)
+                          SyncLock list
+                              list.Add(el)
+                          End SyncLock
+                      End Sub
+            AddHandler c.OnMessage, Sub(s, m) add(m)
+            AddHandler c.OnPresence, Sub(s, p) add(p)
+            AddHandler c.OnIq, Sub(s, iq) add(iq)
+            Return list
+        End Function
+
         Public Sub Dispose() Implements IDisposable.Dispose
             _clients.ForEach(Sub(c) c.Close())
             Server.Stop()
@@ -52,6 +98,24 @@ Public Module TestSetup
                 Directory.Delete(Dir, True)
             Catch
             End Try
+        End Sub
+    End Class
+
+    ''' <summary>ann, the program's user, and bob, signed in on a stand-in of their own; what bob receives is gathered.</summary>
+    Public MustInherit Class AnnAndBob
+        Implements IDisposable
+
+        Protected ReadOnly _sv As New StandIn()
+        Protected ReadOnly _ann As XMPPClient = _sv.SignIn("ann")
+        Protected ReadOnly _bob As XMPPClient = _sv.SignIn("bob")
+        Protected ReadOnly _atBob As List(Of Element) = _sv.Received(_bob)
+
+        Protected Sub New()
+            _sv.UseAsProgramUser(_ann)
+        End Sub
+
+        Public Overridable Sub Dispose() Implements IDisposable.Dispose
+            _sv.Dispose()
         End Sub
     End Class
 
