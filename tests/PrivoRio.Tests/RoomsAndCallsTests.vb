@@ -96,13 +96,14 @@ Public Class RoomsAndCallsTests
         Dim ann = _sv.SignIn("ann"), bob = _sv.SignIn("bob")
         Dim answer As Message = Nothing
         AddHandler bob.OnMessage, Sub(s, m) If m.GetAttribute("cmd") = "56" Then answer = m
-        ExClient.Init(ann)
+        UseLocalDatabases(ann)
         Dim bobJid As New Jid(bob.UserId & "@test.local")
-        ' ann's chat window (no display in the test run: the form is not built) declines bob's voice call
-        Dim chat = CType(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(PrivoRio.frmChat)), PrivoRio.ChatMaster)
-        GC.SuppressFinalize(chat)
+        ' ann's chat with bob as the contact list opens it (the main window it loads starts a client of its own)
+        Dim chat = PrivoRio.Actions.OpenChatWindow(New OM.User.LUser With {.UserId = bob.UserId, .Name = "BOB", .Key = bobJid.Bare, .JKey = bobJid, .UserStatus = OM.User.UserStatus.Online})
+        ExClient.Init(ann)
 
-        chat.CancelVideoVoiceRequest(New PrivoRio.ExtendsChatArgs With {.Key = bobJid.Bare, .SendKey = bobJid}, "voice", "BOB")
+        ' the call pop-up's Decline (MessageNotification.AnswerCall)
+        chat.CancelVideoVoiceRequest(Modcommon.ICHAT_TABS.GetExtendsArg(bobJid.Bare), "voice", "BOB")
 
         Assert.True(WaitFor(Function() answer IsNot Nothing))
         Assert.Equal("0", answer.GetAttribute("A"))

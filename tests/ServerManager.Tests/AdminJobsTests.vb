@@ -83,6 +83,21 @@ Public Class AdminJobsTests
     End Sub
 
     <Fact>
+    Public Sub AnEditedChatRoomKeepsItsMembersUserKeys()
+        Dim bobID = gLS.AddUser(New User With {.CompanyID = COMPANY_ID, .DisplayName = "Bob", .LoginName = "bob", .GroupId = _salesID, .Role = "U", .Active = True})
+        Dim room = gLS.AddChatRoom(New ChatRoom With {.CompanyID = COMPANY_ID, .RoomKey = "r1@conference.x", .RoomName = "Team", .UpdatedDate = Now})
+        gLS.AddChatRoomUser(room.ChatRoomID, bobID & "|" & bobID & "@ |M;")
+
+        ' Chat Rooms ▸ Edit (the member key as the room form writes it): renamed, OK
+        Dim frm As New frmChatRoom With {.Tag = room.ChatRoomID}
+        frm.Show()
+        frm.txtCusGroup.Text = "Team 2"
+        PressOK(frm, frm.btnOk)
+
+        Assert.Equal(bobID & "@ ", gLS.GetChatRoomUser("r1@conference.x").Single().UserKey)
+    End Sub
+
+    <Fact>
     Public Sub ANewAPIKeyIsSavedWithItsPermissions()
         Dim frm As New frmAPI With {.Tag = 0}
         frm.Show()
