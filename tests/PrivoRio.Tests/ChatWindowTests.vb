@@ -6,8 +6,8 @@ Imports OM.Packet
 Imports OM.Packet.protocol.client
 Imports Xunit
 
-' The program keeps its state in shared globals (Modcommon, ExClient), so the tests of this project run one at a time.
-<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+' The program keeps its state in shared globals (Modcommon, ExClient) and its windows on one thread, so the tests of this project run one at a time on one thread.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True, MaxParallelThreads:=1)>
 
 ''' <summary>The chat window's jobs that run without a page engine: receiving a message, the bubble HTML of a sent one.</summary>
 Public Class ChatWindowTests

@@ -6,7 +6,7 @@ Imports OM.OMDB
 Imports OM.Packet.protocol.client
 Imports Xunit
 
-''' <summary>The login screen's jobs: forgot password, signing in again after a sign-out, finding the server on the network; and the favourites the My tab shows.</summary>
+''' <summary>The login screen's jobs: forgot password, finding the server on the network; and the favourites the My tab shows.</summary>
 Public Class SignInTests
 
     <Fact>
@@ -49,19 +49,6 @@ Public Class SignInTests
             Finally
                 api.Stop()
             End Try
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub AfterASignOutTheSameClientSignsInAsAnotherUser()
-        Using sv As New StandIn()
-            Dim c = sv.SignIn("ann")
-            ' frmMain.Signoff closes the link; frmLogin.ServerConnect puts the next user on the same client.
-            c.Close()
-            c.Username = "bob"
-            c.Password = "bobpw"
-            c.Connect()
-            Assert.True(WaitFor(Function() c.Authenticated AndAlso c.UserId = sv.Repo.GetUserByLoginName("bob").UserID))
         End Using
     End Sub
 

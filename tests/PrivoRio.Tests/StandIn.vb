@@ -69,8 +69,9 @@ Public Module TestSetup
             Return c
         End Function
 
-        ''' <summary>c is the program's signed-in user, with its local databases in this folder.</summary>
+        ''' <summary>c is the program's signed-in user, with its local databases in this folder and no chats of an earlier one open.</summary>
         Public Sub UseAsProgramUser(c As XMPPClient)
+            Modcommon.ICHAT_TABS?.ClearWebChat()
             ExClient.Init(c)
             Modcommon.OMDB = New OMRepository(Path.Combine(Dir, c.Username & ".db3"))
             Modcommon.OMLOGDB = New OMLogRepository(Path.Combine(Dir, c.Username & "Log.db3"))
