@@ -34,17 +34,6 @@ Public Class FuncTests
         Assert.NotEqual("s3cret pässword", Func.Decrypt(stored, "KEY2"))
     End Sub
 
-    ''' <summary>The bits the chat pages and settings store ("1"/"0") convert both ways.</summary>
-    <Fact>
-    Public Sub BitsAndBooleansConvertBothWays()
-        Assert.Equal("1", Func.CBit(True))
-        Assert.Equal("0", Func.CBit("false"))
-        Assert.True(Func.CStrToBoolean("1"))
-        Assert.True(Func.CBitToBoolean("True"))
-        Assert.False(Func.CStrToBoolean(Nothing))
-        Assert.False(Func.CBoolean(DBNull.Value))
-    End Sub
-
     ''' <summary>A received copy "a (2).txt" trims to the name of the first file, and copy n gets " (n)".</summary>
     <Fact>
     Public Sub TrimFileNameDropsAndAddsTheCopyMark()

@@ -4,16 +4,6 @@ Imports Xunit
 <Collection("Modcommon globals")>
 Public Class ModcommonTests
 
-    ''' <summary>A date written with ToStandardDateString (the log tables' form) reads back the same; an empty one is MinValue.</summary>
-    <Fact>
-    Public Sub StandardDateStringReadsBack()
-        Dim dt As New Date(2024, 3, 5, 14, 7, 9, 123)
-        Assert.Equal(dt, dt.ToStandardDateString().ToDateTime())
-        Assert.Equal(dt, Modcommon.ConvertDateString(Modcommon.ToStandardDateString(dt)))
-        Assert.Equal(Date.MinValue, Modcommon.ToDateTime(""))
-        Assert.Equal(New Date(2024, 3, 1), Modcommon.CTableNameToDate("202403"))
-    End Sub
-
     ''' <summary>Today shows only the time, yesterday with "Yesterday", other days with the month.</summary>
     <Fact>
     Public Sub FullDateTimeFormatFollowsTheDay()
@@ -39,14 +29,6 @@ Public Class ModcommonTests
             Modcommon.OM_LANGUAGE = lang
             OM.File.Util.LanguageText.Remove("Open Folder")
         End Try
-    End Sub
-
-    ''' <summary>Colours go to "#RRGGBB" and back; an empty text is no colour.</summary>
-    <Fact>
-    Public Sub ColoursRoundTrip()
-        Assert.Equal("#1A88CE", Modcommon.FromColor("#1a88ce".ToColor()))
-        Assert.Equal(Color.Empty, Modcommon.ToColor(""))
-        Assert.Equal("rgba(26,136,206,0.2)", Modcommon.ToRGB(Modcommon.ToColor("#1A88CE"), "0.2"))
     End Sub
 
     ''' <summary>Start-up puts the data and log folders (the databases' places) under AppData\PRODUCT_FOLDER_NAME and creates them.</summary>

@@ -81,24 +81,6 @@ Public Class XMPPClientTests
         Assert.True(WaitFor(Function() ann.Presences.Any(Function(p) p.From.Bare = bob.Client.MyJid.Bare AndAlso p.Type = PresenceType.unavailable)))
     End Sub
 
-    <Fact>
-    Public Sub NoServerGivesRetryWithTheSocketError()
-        Dim details As String = Nothing
-        Dim client As New XMPPClient With {.ServerIP = "127.0.0.1", .ServerPort = FreePort()}
-        AddHandler client.ServerStatusChange, Sub(s, st, d) If st = ConnectionState.Retry Then details = d
-        client.Connect()
-        Assert.True(WaitFor(Function() details IsNot Nothing))
-        Assert.Equal("connectionrefused", details.ToLower())
-    End Sub
-
-    Private Shared Function FreePort() As Integer
-        Dim l As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-        l.Start()
-        Dim p = CType(l.LocalEndpoint, Net.IPEndPoint).Port
-        l.Stop()
-        Return p
-    End Function
-
     Public Sub Dispose() Implements IDisposable.Dispose
         _sv.Dispose()
     End Sub

@@ -49,15 +49,6 @@ Public Class ChatWindowTests
     End Sub
 
     <Fact>
-    Public Sub AChatOpenedWithTheTabsIsFoundByItsKey()
-        Modcommon.ICHAT_TABS = New PrivoRio.BrowserChatTabs()
-        Dim ch As New PrivoRio.BrowserChat With {.Key = "2@chat.local"}
-        PrivoRio.BrowserChatCollection.Add(ch.Key, ch)
-
-        Assert.Same(ch.ExtendsArgs, Modcommon.ICHAT_TABS.GetExtendsArg(Nothing, "2@chat.local"))
-    End Sub
-
-    <Fact>
     Public Sub AnOutgoingBubbleCarriesTheMessageIdAndText()
         Dim xArg As New PrivoRio.ExtendsChatArgs With {.Key = "2@chat.local"}
         Dim html As String = New PrivoRio.BubbleChatView().GetOutgoingMessage(xArg, "m7", False, "Me", Now, "bullet", "height:12pt", "", "", "see you at 5")

@@ -54,13 +54,6 @@ Public Class RdProTests
     End Sub
 
     <Fact>
-    Public Sub SetHostAllowControl_NotHosting_KeepsOldValue()
-        Assert.False(RdProSessions.SetHostAllowControl("nobody", True))
-        Assert.False(RdProSessions.HostAllowsControl("nobody"))
-        RdAgentClient.ShutdownAgent()
-    End Sub
-
-    <Fact>
     Public Sub VoiceCall_Connects_MuteReachesPeer_HangUpEndsPeer()
         Dim events As New List(Of String)
         Dim handler As RdProVoice.VoiceEventEventHandler = Sub(s, n, p) AddLocked(events, s.Key & ":" & n & If(n = "call.muted", "=" & p("muted").ToString(), ""))

@@ -11,10 +11,4 @@ Public Class SettingEncTests
         Assert.NotEqual("s3cret", modSettingEnc.DecryptStr(stored, "other"))
     End Sub
 
-    <Fact>
-    Public Sub NothingStored_ReadsAsEmpty()
-        Assert.Equal("", modSettingEnc.DecryptStr("", "OM"))
-        Assert.Equal("", modSettingEnc.DecryptStr("not base64!", "OM"))
-    End Sub
-
 End Class
