@@ -5,18 +5,9 @@ Imports OM.Packet
 Imports OM.Packet.protocol.client
 Imports Xunit
 Imports Application = System.Windows.Forms.Application
-Imports Control = System.Windows.Forms.Control
 
 ''' <summary>Jobs mended for issues 19 and 20 that had no test: a peer's video mute, signing in again after a sign-out, a refused connection.</summary>
 Public Class MissingJobTests
-
-    ''' <summary>True once cond holds, the window messages run meanwhile.</summary>
-    Private Shared Function PumpUntil(cond As Func(Of Boolean)) As Boolean
-        Return WaitFor(Function()
-                           Application.DoEvents()
-                           Return cond()
-                       End Function)
-    End Function
 
     <Fact>
     Public Sub APeersVideoMuteIsShownAndNotSentBack()
@@ -102,10 +93,6 @@ Public Class MissingJobTests
             login.stxtCode.TBox.Text = code()
             Click(login.lblValidateCode)
         End If
-    End Sub
-
-    Private Shared Sub Click(c As Control)
-        GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, {EventArgs.Empty})
     End Sub
 
     <Fact>

@@ -24,19 +24,6 @@ End Class
 ''' <summary>Preferences (e-mail, Save), the view log's search box and the profile's status history, as the user drives them.</summary>
 Public Class PreferencesTests
 
-    ''' <summary>A mouse click on a control, as the user makes it.</summary>
-    Private Shared Sub Click(c As Control)
-        GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(c, {EventArgs.Empty})
-    End Sub
-
-    ''' <summary>Runs the window messages until cond holds (20 s at most).</summary>
-    Private Shared Function PumpUntil(cond As Func(Of Boolean)) As Boolean
-        Return WaitFor(Function()
-                           Application.DoEvents()
-                           Return cond()
-                       End Function)
-    End Function
-
     ''' <summary>The Settings table: every key the program's option classes keep, with its stored value.</summary>
     Private Shared Function StoredSettings() As Dictionary(Of String, String)
         Dim names = GetType(PrivoRio.frmSettings).Assembly.GetTypes().SelectMany(Function(t) t.GetProperties()).

@@ -20,6 +20,19 @@ Public Module TestSetup
         Return cond()
     End Function
 
+    ''' <summary>True once cond holds, the window messages run meanwhile (False after 20 s).</summary>
+    Public Function PumpUntil(cond As Func(Of Boolean)) As Boolean
+        Return WaitFor(Function()
+                           Windows.Forms.Application.DoEvents()
+                           Return cond()
+                       End Function)
+    End Function
+
+    ''' <summary>A mouse click on a control, as the user makes it.</summary>
+    Public Sub Click(c As Windows.Forms.Control)
+        GetType(Windows.Forms.Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, {EventArgs.Empty})
+    End Sub
+
     ''' <summary>The first T in list that meets cond, waited for (Nothing after 20 s); pump runs before each look.</summary>
     Public Function FirstReceived(Of T As Element)(list As List(Of Element), cond As Func(Of T, Boolean), Optional pump As Action = Nothing) As T
         Dim found As T = Nothing
