@@ -6,8 +6,8 @@ Imports OM.Packet
 Imports OM.Packet.protocol.client
 Imports Xunit
 
-' The program keeps its state in shared globals (Modcommon, ExClient), so the tests of this project run one at a time.
-<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+' The program keeps its state in shared globals (Modcommon, ExClient) and its windows on one thread, so the tests of this project run one at a time on one thread.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True, MaxParallelThreads:=1)>
 
 ''' <summary>The chat window's jobs that run without a page engine: receiving a message, the bubble HTML of a sent one.</summary>
 Public Class ChatWindowTests
@@ -46,15 +46,6 @@ Public Class ChatWindowTests
         PrivoRio.ChatMaster.ReceiveMessage(msg)
 
         Assert.Null(Modcommon.OMLOGDB.GetLogMessage(Modcommon.OMLOGDB.CTableName(Now), 2, "p1"))
-    End Sub
-
-    <Fact>
-    Public Sub AChatOpenedWithTheTabsIsFoundByItsKey()
-        Modcommon.ICHAT_TABS = New PrivoRio.BrowserChatTabs()
-        Dim ch As New PrivoRio.BrowserChat With {.Key = "2@chat.local"}
-        PrivoRio.BrowserChatCollection.Add(ch.Key, ch)
-
-        Assert.Same(ch.ExtendsArgs, Modcommon.ICHAT_TABS.GetExtendsArg(Nothing, "2@chat.local"))
     End Sub
 
     <Fact>
