@@ -1,6 +1,5 @@
 Imports System.IO
 Imports System.Net
-Imports System.Net.Sockets
 Imports OM.OMLS
 Imports OM.OMLSDB.DAL
 Imports OM.OMLSDB.DTO
@@ -8,14 +7,6 @@ Imports Xunit
 
 ''' <summary>The services list, the room list and Check for Updates, as ServerManager reads them.</summary>
 Public Class ServerManagerServicesTests
-
-    Private Shared Function FreePort() As Integer
-        Dim l As New TcpListener(IPAddress.Loopback, 0)
-        l.Start()
-        Dim port As Integer = CType(l.LocalEndpoint, IPEndPoint).Port
-        l.Stop()
-        Return port
-    End Function
 
     Private Shared Function TempDir() As String
         Dim d = Path.Combine(Path.GetTempPath(), "sm-" & Guid.NewGuid().ToString("N"))
@@ -33,7 +24,7 @@ Public Class ServerManagerServicesTests
             File.Copy(f, Path.Combine(d, Path.GetFileName(f)))
         Next
         File.Copy(GetType(ChatServer.WebApi).Assembly.Location, Path.Combine(d, "OMServerService.exe"))
-        File.WriteAllText(Path.Combine(d, "ConfigOpt.xml"), String.Format("<ConfigOpt><ApplicationPort>{0}</ApplicationPort><WebAPIPort>{1}</WebAPIPort><ContactServer>127.0.0.1:{2}</ContactServer></ConfigOpt>", FreePort(), FreePort(), FreePort()))
+        File.WriteAllText(Path.Combine(d, "ConfigOpt.xml"), String.Format("<ConfigOpt><ApplicationPort>{0}</ApplicationPort><WebAPIPort>{1}</WebAPIPort><ContactServer>127.0.0.1:{2}</ContactServer></ConfigOpt>", ServerStatusTests.FreePort(), ServerStatusTests.FreePort(), ServerStatusTests.FreePort()))
         Dim psi As New ProcessStartInfo("mono", """" & Path.Combine(d, Path.GetFileName(GetType(ServerManagerServicesTests).Assembly.Location)) & """") With {.UseShellExecute = False}
         psi.EnvironmentVariables("HOME") = d
         psi.EnvironmentVariables("MONO_REGISTRY_PATH") = Path.Combine(d, "registry")
@@ -90,7 +81,7 @@ Public Class ServerManagerServicesTests
         Next
         Dim repo As New LSRepository("D", Path.Combine(d, "OMLS.db3"))
         Dim api As New ChatServer.WebApi(New ChatServer.ChatServer(repo, d, "test.local"))
-        Dim port = FreePort()
+        Dim port = ServerStatusTests.FreePort()
         api.Start(port)
         Try
             ' ServerManager's VersionsUrl option

@@ -8,7 +8,7 @@ Imports Xunit
 ''' <summary>The server status the manager asks the chat server's web API for (sign-in, then the request with its token).</summary>
 Public Class ServerStatusTests
 
-    Private Shared Function FreePort() As Integer
+    Friend Shared Function FreePort() As Integer
         Dim l As New TcpListener(IPAddress.Loopback, 0)
         l.Start()
         Dim port As Integer = CType(l.LocalEndpoint, IPEndPoint).Port
