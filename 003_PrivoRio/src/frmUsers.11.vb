@@ -200,12 +200,13 @@ Partial Public Class frmUsers
 
     ''' <summary>
     ''' This returns a run of spaces whose measured width in fp is the first to go past sz.Width. It
-    ''' starts at the status length and grows by two each time.
+    ''' starts at the status length and grows by two each time. The spaces are measured before a dot,
+    ''' as Mono's TextRenderer leaves trailing spaces out of a width.
     ''' </summary>
     Private Function GetRect2(ByVal [status] As String, ByVal p As System.Drawing.Point, ByVal dgv As DataGridView, ByVal sz As SizeF, ByVal fp As Font) As String
         Dim r As New Rectangle(p.X, p.Y, dgv.Width - 40, 40)
         Dim s As String = StrDup([status].Length, " ")
-        Do While TextRenderer.MeasureText(s, fp).Width <= sz.Width
+        Do While TextRenderer.MeasureText(s & ".", fp).Width - TextRenderer.MeasureText(".", fp).Width <= sz.Width
             s += StrDup(2, " ")
         Loop
 

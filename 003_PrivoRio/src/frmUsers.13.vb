@@ -994,7 +994,8 @@ drawImage:
                                     End If
                                 End If
                             End If
-                        Else
+                        End If
+                    Else
                             If String.IsNullOrEmpty(str2) AndAlso Not tac.Tag.Equals("CU") AndAlso Not tac.Tag.Equals("AIU") AndAlso
                               Not tac.Tag.Equals("CG") AndAlso Not tac.Tag.Equals("GC") Then
 
@@ -1374,7 +1375,6 @@ drawImage:
                                     End If
                                 End If
                             End If
-                        End If
                     End If
                 End If
 
