@@ -1,5 +1,4 @@
 Imports System.Reflection
-Imports System.Runtime.CompilerServices
 Imports System.Runtime.InteropServices
 
 <Assembly: AssemblyTitle("PrivoRio - Server Manager")>
@@ -9,4 +8,4 @@ Imports System.Runtime.InteropServices
 <Assembly: AssemblyVersion("1.0.0.0")>
 <Assembly: AssemblyFileVersion("1.0.0.0")>
 ' The tests (tests/ServerManager.Tests) fill in the dialogs' Friend controls.
-<Assembly: InternalsVisibleTo("ServerManager.Tests")>
+<Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("ServerManager.Tests")>
