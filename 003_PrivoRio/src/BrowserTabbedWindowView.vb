@@ -231,7 +231,6 @@ Public Class BrowserTabbedWindowView
         End Try
     End Sub
 
-    ''' <summary>The auto-close time ran out: the chat's tab closes.</summary>
     ''' <summary>
     ''' Each minute (TmrChatclose) the chats left for another tab (AutoCloseChatHelper) count a
     ''' minute; one left for CLOSE_INACTIVE_CHAT_MIN minutes is closed. The current chat (xArg) stays.
