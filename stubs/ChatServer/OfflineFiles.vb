@@ -1,7 +1,5 @@
 ' Stands in for the chat server's keeping of a file sent to a signed-out user: it takes the offer and the blocks in his
 ' place, and at his next sign-in offers the file again (attribute userofflinefile) and sends it once he accepts.
-Imports System.IO
-Imports OM.Packet.protocol.advanced
 
 ''' <summary>Files kept for signed-out users, in OfflineFiles/user id/ of the data folder: the sid's offer (.xml) and bytes (.part while they come, then .bin).</summary>
 Public Class OfflineFiles
