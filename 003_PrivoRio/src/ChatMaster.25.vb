@@ -656,10 +656,7 @@ Partial Public Class ChatMaster
                 ExClient.Client().Send(iq)
             End If
             HideVoiceVideoRequestPanel(xArg)
-            StopRinging()
             StopVoiceRequestTimer()
-            xArg.reqPanel = False
-            reqPanel.Visible = False
             If String.Equals(type, "video", StringComparison.OrdinalIgnoreCase) Then
                 ChangeVideochatImage(xArg, String.Empty, False, False)
             Else
