@@ -346,7 +346,7 @@ Partial Public Class ChatMaster
             Dim command As String
             Dim strHtml As String
 
-            command = String.Format("window.external.ShowEarlierLog('{0}');updateselectedmessagecount('{0}')", xArg.Key)
+            command = String.Format("window.external.ShowEarlierlog('{0}');updateselectedmessagecount('{0}')", xArg.Key)
             strHtml = String.Format("<div class='load-latest-message view-latest-message'><div id='e_{0}' class='log-label'><span class='info' onclick=""{1}"">{2}</span></div><div class='sep'></div></div>", xArg.Key, command, ChangeLanguageForText("View Latest Messages"))
 
             HideEarlierMessageLoader(xArg)
