@@ -11,10 +11,13 @@ Namespace Common
             Return If(c Is Nothing, Nothing, c.FindForm())
         End Function
 
+        ''' <summary>The active form; without a window manager (X) no form is named active, and the one holding the keyboard focus is.</summary>
+        Private Function ActiveForm() As Form
+            Return If(Form.ActiveForm, Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.TopLevel AndAlso f.ContainsFocus))
+        End Function
+
         Public Function IsActiveWindow(hwnd As IntPtr) As Boolean
-            Dim active As Form = Form.ActiveForm
-            ' Without a window manager (X) no form is named active: the one holding the keyboard focus is.
-            If active Is Nothing Then active = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.TopLevel AndAlso f.ContainsFocus)
+            Dim active As Form = ActiveForm()
             If active Is Nothing OrElse active.WindowState = FormWindowState.Minimized Then Return False
             ' A form hosted inside another (a chat tab in the main window) is active with its window.
             Dim c As Control = Control.FromHandle(hwnd)
@@ -37,7 +40,7 @@ Namespace Common
         End Function
 
         Public Function GetActiveWindowHandle() As IntPtr
-            Dim active As Form = Form.ActiveForm
+            Dim active As Form = ActiveForm()
             Return If(active Is Nothing, IntPtr.Zero, active.Handle)
         End Function
 
