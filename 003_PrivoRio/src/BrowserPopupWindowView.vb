@@ -2,8 +2,8 @@ Imports OM.Common
 
 ''' <summary>
 ''' The pop-up view (DEFAULTVIEW off): every chat has its own window, registered under its key in
-''' Util.ChatForms (as the chat windows register themselves; Util.GroupChatForms is read too for groups
-''' and rooms); the page of each window holds that one chat.
+''' Util.ChatForms, where the windows of one-to-one chats, groups and rooms register themselves
+''' (GetGroupChatForm is the base view's GetChatForm); the page of each window holds that one chat.
 ''' </summary>
 Public Class BrowserPopupWindowView
     Inherits BrowserTabbedWindowView
@@ -31,18 +31,6 @@ Public Class BrowserPopupWindowView
             If String.IsNullOrEmpty(cKey) Then Return Nothing
             Dim f As ChatMaster = TryCast(OM.File.Util.ChatForms(cKey), ChatMaster)
             If f Is Nothing Then f = TryCast(OM.File.Util.GroupChatForms(cKey), ChatMaster)
-            If f Is Nothing OrElse f.IsDisposed Then Return Nothing
-            Return f
-        Catch ex As Exception
-            LogData(ex)
-        End Try
-        Return Nothing
-    End Function
-
-    Public Overrides Function GetGroupChatForm(cKey As String) As ChatMaster
-        Try
-            If String.IsNullOrEmpty(cKey) Then Return Nothing
-            Dim f As ChatMaster = TryCast(If(OM.File.Util.GroupChatForms(cKey), OM.File.Util.ChatForms(cKey)), ChatMaster)
             If f Is Nothing OrElse f.IsDisposed Then Return Nothing
             Return f
         Catch ex As Exception
