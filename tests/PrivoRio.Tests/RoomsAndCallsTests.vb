@@ -70,6 +70,26 @@ Public Class RoomsAndCallsTests
     End Sub
 
     <Fact>
+    Public Sub TheRoomFormsAddAllMovesEveryContactIntoTheRoom()
+        UseLocalDatabases(New XMPPClient With {.UserId = 9100, .Displayname = "ANN", .MyJid = New Jid("9100@test.local")})
+        For Each u In {(9100L, "ANN"), (9101L, "BOB"), (9102L, "CARL")}
+            OM.User.UserCollection.Add(u.Item1, New OM.User.LUser With {.UserId = u.Item1, .Name = u.Item2, .Groupname = "Sales", .Key = u.Item1 & "@test.local", .UserStatus = OM.User.UserStatus.Online})
+        Next
+        Using f As New PrivoRio.frmCustomGroups(False, True)
+            f.Show()
+            Dim names = Function(g As DataGridView) g.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells(0).Value)).ToList()
+            ' the contacts the form lists (other tests' contacts are in the program's list too)
+            Dim listed = names(f.dgvGUsers)
+            Assert.NotEmpty(listed)
+
+            Click(f.lblAddAllUsers)
+
+            Assert.Empty(f.dgvGUsers.Rows)
+            Assert.Subset(names(f.dgvGroupusers).ToHashSet(), listed.ToHashSet())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub AMemberWhoLeavesARoomDropsFromTheOthersMemberList()
         Dim key = "r1@conference.test.local"
         Dim annID = _sv.Repo.GetUserByLoginName("ann").UserID, bobID = _sv.Repo.GetUserByLoginName("bob").UserID

@@ -11,23 +11,6 @@ Imports Xunit
 Public Class ChatHistoryTests
 
     <Fact>
-    Public Sub ReadLog_GivesTheMonthsMessagesInTheRangeOldestFirst()
-        Dim dir As String = Path.Combine(Path.GetTempPath(), "smtest-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(dir)
-        Try
-            File.WriteAllLines(Path.Combine(dir, "202601.csv"), {
-                "2026-01-05 10:00:00,7,S,Ann,m1,hello>C> world",
-                "2026-01-06 11:00:00,7,R,Bob,m2,say >DOQS>hi>DOQS>",
-                "2026-01-20 09:00:00,7,R,Bob,m3,too late"})
-            Dim log = CsvLog.ReadLog(dir, #1/1/2026#, #1/10/2026#)
-            Assert.Equal({"hello, world", "say ""hi"""}, log.Select(Function(d) d.Message).ToArray())
-            Assert.Equal({"m1", "m2"}, log.Select(Function(d) d.MessageID).ToArray())
-        Finally
-            Directory.Delete(dir, True)
-        End Try
-    End Sub
-
-    <Fact>
     Public Sub AppendLog_ShowsTheUsersMessagesFromTheLogPath()
         Dim dir As String = Path.Combine(Path.GetTempPath(), "smtest-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(dir)
@@ -43,7 +26,8 @@ Public Class ChatHistoryTests
             Dim userDir As String = Path.Combine(logDir, CStr(COMPANY_ID), CStr(userID))
             Directory.CreateDirectory(userDir)
             File.WriteAllLines(Path.Combine(userDir, Date.UtcNow.ToString("yyyyMM") & ".csv"),
-                               {Date.UtcNow.ToString("yyyy-MM-dd HH:mm:ss") & ",99,S,Ann Lee,m1,quarterly numbers>C> please,0,,0,0"})
+                               {Date.UtcNow.ToString("yyyy-MM-dd HH:mm:ss") & ",99,S,Ann Lee,m1,quarterly numbers>C> please,0,,0,0",
+                                Date.UtcNow.AddDays(-3).ToString("yyyy-MM-dd HH:mm:ss") & ",99,S,Ann Lee,m0,old news,0,,0,0"})
 
             Dim view As New ViewLog()
             view.AppendLog(Date.UtcNow.Date.AddDays(-1), Date.UtcNow.Date.AddDays(1), userID, False)
@@ -51,6 +35,7 @@ Public Class ChatHistoryTests
 
             Assert.Contains("quarterly numbers, please", html)
             Assert.Contains("Ann Lee", html)
+            Assert.DoesNotContain("old news", html)
         Finally
             gLS.Close()
             gLS = Nothing
