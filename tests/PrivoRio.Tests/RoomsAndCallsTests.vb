@@ -8,7 +8,7 @@ Imports OM.Packet.protocol.advanced
 Imports OM.Packet.protocol.client
 Imports Xunit
 
-''' <summary>A file to a signed-out user, a new room and a member leaving it, and a declined call, between clients of the chat server stand-in.</summary>
+''' <summary>A file to a signed-out user, a new room, the room form's add-all, a renamed room in the contact list, a member leaving a room, and a declined call, between clients of the chat server stand-in.</summary>
 Public Class RoomsAndCallsTests
     Implements IDisposable
 
@@ -87,6 +87,23 @@ Public Class RoomsAndCallsTests
             Assert.Empty(f.dgvGUsers.Rows)
             Assert.Subset(names(f.dgvGroupusers).ToHashSet(), listed.ToHashSet())
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub ARoomRenamedAndListedAgainShowsOnceInTheContactList()
+        UseLocalDatabases(New XMPPClient With {.UserId = 9100, .Displayname = "ANN", .MyJid = New Jid("9100@test.local")})
+        Dim key = "r7@conference.test.local"
+        Dim room = Function(name As String) New OM.OMDB.DTO.ChatRoom With {.ChatRoomName = name, .ChatRoomKey = key, .NewChatRoomName = name, .NewChatRoomKey = key, .UpdatedDate = Now}
+        Modcommon.OMDB.AddChatRoom(room("Plans"))
+        Dim list = PrivoRio.My.MyProject.Forms.frmUsers
+        list.Show()
+        list.AddChatRooms()
+
+        ' renamed (the room sync writes the new name), then the roster's refresh lists the rooms again
+        Modcommon.OMDB.AddChatRoom(room("Plans 2"))
+        list.AddChatRooms()
+
+        Assert.Single(list.userstable.Rows.Cast(Of DataRow)(), Function(r) CStr(r(0)).Contains(key))
     End Sub
 
     <Fact>
