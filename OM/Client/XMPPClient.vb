@@ -106,6 +106,7 @@ Namespace Client
         Public Overrides Sub Connect()
             Authenticated = False
             IsRosterEnd = False
+            ReceivedPresense = False
             MyBase.Connect()
         End Sub
 
