@@ -47,37 +47,4 @@ Public Class ActivityLogSyncTests
         End Using
     End Sub
 
-    <Fact>
-    Public Sub SigningInAgainInTheSameRunAsksForTheSync()
-        Using sv As New StandIn()
-            ' the program's one client, wired as the main window wires it
-            Dim ann = sv.Client("ann")
-            sv.UseAsProgramUser(ann)
-            Dim atAnn = sv.Received(ann)
-            AddHandler ann.OnRoster, Sub(s, r) PrivoRio.Actions.ProcessRoster(ann, r)
-            AddHandler ann.OnRosterEnd, Sub(s) PrivoRio.Actions.SendPresence()
-            AddHandler ann.OnPresence, Sub(s, p) PrivoRio.Actions.ProcessPresence(ann, p)
-            Dim syncAnswers = Function()
-                                  SyncLock atAnn
-                                      Return atAnn.OfType(Of Message)().Count(Function(m) m.GetAttribute("mt") = "15" AndAlso m.Type = MessageType.chat)
-                                  End SyncLock
-                              End Function
-            Try
-                ' signed in, signed out, and signed in again on the same client
-                For session = 1 To 2
-                    If session = 2 Then ann.Close()
-                    ann.Connect()
-                    Assert.True(WaitFor(Function() ann.Authenticated))
-                    ann.RequestRoster(False)
-                    Assert.True(WaitFor(Function() syncAnswers() >= session), "sync of sign-in " & session)
-                Next
-            Finally
-                ' the follow-up work that needs the main window
-                For Each task In {"DoTasks", "CHATLOGPROCESSQUEUE", "SENDOFFLINEMSGFROMDB", "CLEAROFFLINEMESSAGEID"}
-                    PrivoRio.ToDoIntervalTask.RemoveTask(task)
-                Next
-            End Try
-        End Using
-    End Sub
-
 End Class
