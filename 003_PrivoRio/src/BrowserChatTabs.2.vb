@@ -32,6 +32,43 @@ function deselectalltabs() {
     tabs[i].className = tabs[i].className.replace('active', '');
   }
 }
+function addgroupusers(key, h_html, v_html, count) {
+  clearaddgroupuser(key, v_html, h_html);
+  var user_count = getElementsByClassName(document.getElementById('chat_' + key), 'group-user-count')[0];
+  if (user_count) user_count.innerHTML = count + ' ' + memberkey;
+}
+function changetaskassignee(key, html) {
+  var par = document.getElementById('chat_' + key);
+  if (!par) return;
+  var assignee = getElementsByClassName(par, 'task-assignee')[0];
+  if (assignee) assignee.innerHTML = html;
+  resizegchatuserlist(key);
+}
+function changetaskstatus(key, status, color) {
+  var task_status = document.getElementById('gc_st_' + key);
+  if (!task_status) return;
+  task_status.innerText = status;
+  task_status.style.color = color;
+  resizegchatuserlist(key);
+}
+function setadminonlychat(key, val) {
+  var par = document.getElementById('chat_' + key);
+  if (!par) return;
+  par.className = par.className.replace(' admin-only', '');
+  if (val == '1') par.className += ' admin-only';
+}
+function setroomphotosrc(key, src) {
+  var profile = document.getElementById('profile_' + key);
+  var img = profile ? profile.getElementsByTagName('img')[0] : null;
+  if (img) img.src = src;
+}
+function setuserphotosrc(key, src) {
+  var name = src.split('?')[0].split(/[\\\/]/).pop();
+  var imgs = document.getElementsByTagName('img');
+  for (var i = 0; i < imgs.length; i++) {
+    if (decodeURIComponent(imgs[i].src.split('?')[0].split('/').pop()) == name) imgs[i].src = src;
+  }
+}
 function deselectallchatpane() {
   var tabs = getElementsByClassName(document, 'chat-pane');
   for (var i = 0; i < tabs.length; i++) {

@@ -546,7 +546,6 @@ function veetsplitterMouseMove(e) {
     
     //  w =w.replace('px','');
       //setdefaultvisitorwidth(w);
-      //window.external.SaveVisitorInfoWidth(splitter.options.panel2.className,w);
     }
   }
 }

@@ -63,6 +63,39 @@ function emChar(code) {
   if (/-20e3$/.test(code)) s = s.charAt(0) + String.fromCharCode(0xFE0F, 0x20E3);
   return s;
 }
+function editreactemoji(html, id) {
+  var item = document.getElementById(id);
+  if (item) item.innerHTML = html;
+}
+var EM_RE = null, EM_CHARS = null, EM_NAMES = null;
+function emReplace(htm, fn) {
+  var list = emList(), s = [], i, c;
+  if (!EM_RE) {
+    EM_CHARS = {};
+    for (i = 0; i < list.length; i++) { c = emChar(list[i].code); EM_CHARS[c] = list[i]; s.push(c); }
+    s.sort(function (a, b) { return b.length - a.length; });
+    for (i = 0; i < s.length; i++) s[i] = s[i].replace(/[.*+?^${}()|[\]\\]/g, '\\$&');
+    EM_RE = new RegExp('(?:' + s.join('|') + ')\uFE0F?', 'g');
+  }
+  return String(htm).replace(EM_RE, function (m) { return fn(EM_CHARS[m] || EM_CHARS[m.replace(/\uFE0F$/, '')], m); });
+}
+function getemojicode(htm) {
+  return emReplace(htm, function (e) { return ':' + e.name + ':'; });
+}
+function emoconvertt2(htm) {
+  return emReplace(htm, function (e, m) { return '<img class="emojione" alt="' + m + '" src="' + EM_PATH + e.code + '.png" />'; });
+}
+function getemojiunicode(htm) {
+  var i, j, k, n, l = EM_SRC.split('|');
+  if (!EM_NAMES) {
+    EM_NAMES = {};
+    for (i = 0; i < l.length; i++) {
+      k = l[i].lastIndexOf(':'); n = l[i].substring(0, k).split(',');
+      for (j = 0; j < n.length; j++) EM_NAMES[n[j]] = l[i].substring(k + 1);
+    }
+  }
+  return String(htm).replace(/:([\w+\-]+):/g, function (m, name) { return EM_NAMES.hasOwnProperty(name) ? emChar(EM_NAMES[name]) : m; });
+}
 function emList() {
   if (EM_LIST) return EM_LIST;
   EM_LIST = [];

@@ -529,7 +529,33 @@ Namespace Common
 
         Public Function GetChatBackgroundJS() As String
             Return GetCommonJs() &
-                   "function selectbackground(e,file){var l=document.getElementsByClassName('bg-item');for(var i=0;i<l.length;i++){removeClass(l[i],'selected');}addClass(e,'selected');window.external.SelectBackground(file);}"
+                   "function selectbackground(e,file){var l=document.getElementsByClassName('bg-item');for(var i=0;i<l.length;i++){removeClass(l[i],'selected');}addClass(e,'selected');window.external.SelectBackground(file);}" &
+                   GetThemeImageJS() &
+                   "function setbodyclassname(c){document.body.className=c;}" &
+                   "function selectmenu(e,id){var l=$id('theme-menu').getElementsByTagName('li'),c=['bubble-style','bubble-color','bg-chat','bubble-font'];activecard(l,e);for(var i=0;i<c.length;i++){$id(c[i]).style.display=c[i]==id?'':'none';}}" &
+                   "function activecard(l,e){for(var i=0;i<l.length;i++){removeClass(l[i],'active');}addClass(e,'active');}" &
+                   "function swapbodyclass(o,n){if(o){removeClass(document.body,o);}if(n){addClass(document.body,n);}}" &
+                   "function selectbubblestyle(c){var e=$id('bubble-style').getElementsByClassName(c)[0];if(e){activecard($id('bubble-style').getElementsByClassName('chat-style'),e);}}" &
+                   "function choosebubblestyle(c){var o=$id('bubble-style').getElementsByClassName('chat-style active')[0].className.match(/chat-style\d+/)[0];selectbubblestyle(c);swapbodyclass(o,c);window.external.ChangeBubbleStyle(o,c);}" &
+                   "function shadowclass(e){return 'box-shadow-'+e.className.split(' ')[1];}" &
+                   "function selectbubbleshadow(c){var l=$id('bubble-shadow').getElementsByClassName('box-shadow');for(var i=0;i<l.length;i++){if(shadowclass(l[i])==c){activecard(l,l[i]);}}}" &
+                   "function choosebubbleshadow(e){var o=shadowclass($id('bubble-shadow').getElementsByClassName('box-shadow active')[0]),n=shadowclass(e);activecard($id('bubble-shadow').getElementsByClassName('box-shadow'),e);swapbodyclass(o,n);window.external.ChangeBubbleShadow(o,n);}" &
+                   "function bodycolor(l){var t=document.body.className.split(' ');for(var i=0;i<t.length;i++){if(t[i].indexOf('bcolor-'+l)==0){return t[i];}}return '';}" &
+                   "function applybubblecolor(l){var e=$id(l+'-bubble-color').getElementsByClassName('active')[0],o=bodycolor(l),n='bcolor-'+e.className.split(' ')[1];if($id('chk'+l+'gradient').checked){n+='-g'+$id(l+'g-direction').innerHTML.toLowerCase();}swapbodyclass(o,n);window.external.ChangeBubbleColor(o,n);}" &
+                   "function choosebubblecolor(e){activecard(e.parentNode.getElementsByTagName('li'),e);applybubblecolor(e.parentNode.id.charAt(0));}" &
+                   "function findandchoosebubblecolor(c){var p=c.replace('bcolor-','').split('-g'),l=p[0].charAt(0),e=$id(l+'-bubble-color').getElementsByClassName(p[0])[0],d=$id(l+'popover-list').getElementsByTagName('li');if(!e){return;}activecard(e.parentNode.getElementsByTagName('li'),e);" &
+                   "if(p.length>1){$id('chk'+l+'gradient').checked=true;removeClass($id('bubble'+l+'gcolor'),'disabled');for(var i=0;i<d.length;i++){if(d[i].innerHTML.toLowerCase()==p[1]){activecard(d,d[i]);$id(l+'g-direction').innerHTML=d[i].innerHTML;}}}}" &
+                   "function togglegdirection(e){var l=e.id.charAt(3);if(e.checked){removeClass($id('bubble'+l+'gcolor'),'disabled');}else{addClass($id('bubble'+l+'gcolor'),'disabled');$id('au_bubble'+l+'gcolor').style.display='none';}applybubblecolor(l);}" &
+                   "function validateandshowackusers(id,x){var p=$id('au_'+id);if(hasClass($id(id),'disabled')){return;}p.style.left=x+'px';p.style.display=p.style.display=='none'?'block':'none';}" &
+                   "function selectgradientdirection(e){var l=e.parentNode.id.charAt(0);activecard(e.parentNode.getElementsByTagName('li'),e);$id(l+'g-direction').innerHTML=e.innerHTML;applybubblecolor(l);}" &
+                   "function loadfontfamilyselectbox(id,list){var s=$id(id),v=list.split(';');s.options.length=0;for(var i=0;i<v.length;i++){s.options.add(new Option(v[i],v[i]));}}" &
+                   "function selectbubblefontfamily(f,z){$id('cbofont-family').value=f;$id('cbofont-size').value=z;}"
+        End Function
+
+        ''' <summary>The picked background image on the theme pages: addimage shows a file URI, removeimage clears it.</summary>
+        Private Function GetThemeImageJS() As String
+            Return "function addimage(src){var b=document.getElementsByClassName('radius_box')[0],i=b.getElementsByTagName('img')[0];if(!i){i=document.createElement('img');i.style.maxWidth='100%';b.appendChild(i);}i.src=src;document.getElementsByClassName('add-image')[0].style.display='none';$id('clearimage').style.display='';}" &
+                   "function removeimage(){var i=document.getElementsByClassName('radius_box')[0].getElementsByTagName('img')[0];if(i){i.parentNode.removeChild(i);}document.getElementsByClassName('add-image')[0].style.display='';$id('clearimage').style.display='none';window.external.RemoveThemeImage();}"
         End Function
 
         Public Function GetFileAlreadyExistsCSS() As String
@@ -566,7 +592,8 @@ Namespace Common
         End Function
 
         Public Function GetDeviceHistoryJS() As String
-            Return GetCommonJs() & "function cleartoken(id){window.external.ClearDeviceToken(id);}"
+            Return GetCommonJs() & "function cleartoken(id){window.external.ClearPassword(id);}" &
+                   "function clearimgkey(id){var k=$id(id)?$id(id).getElementsByClassName('key-img')[0]:null;if(k){k.parentNode.removeChild(k);}}"
         End Function
 
         Public Function GetViewlogStyles() As String
@@ -610,7 +637,8 @@ Namespace Common
 
         Public Function GetThemeJS() As String
             Return GetCommonJs() &
-                   "function selecttheme(e,i){var l=document.getElementsByClassName('theme-item');for(var j=0;j<l.length;j++){removeClass(l[j],'selected');}addClass(e,'selected');window.external.SelectTheme(i);}"
+                   "function selecttheme(e,i){var l=document.getElementsByClassName('theme-item');for(var j=0;j<l.length;j++){removeClass(l[j],'selected');}addClass(e,'selected');window.external.SelectTheme(i);}" &
+                   GetThemeImageJS()
         End Function
 
         Public Function GetSharedFilesCSS() As String
@@ -624,7 +652,23 @@ Namespace Common
 
         Public Function GetSharedFilesJS() As String
             Return GetCommonJs() &
-                   "function selectfile(e,key){if(hasClass(e,'selected')){removeClass(e,'selected');}else{addClass(e,'selected');}window.external.SelectFile(key,hasClass(e,'selected'));}"
+                   "function selectfile(e,key){if(hasClass(e,'selected')){removeClass(e,'selected');}else{addClass(e,'selected');}window.external.SelectFile(key,hasClass(e,'selected'));}" &
+                   "var loadmore=false;function setbodyclassname(c){document.body.className=c;}" &
+                   "function clearfiles(){var b=$id('tblfilelist').tBodies[0];while(b.rows.length>0){b.deleteRow(0);}$id('btnsharelink').disabled=true;addClass($id('btnsharelink'),'disabled');}" &
+                   "function addrowfile(td1,td2,td3,td4,td5,path,folder,date,shared,creator){var r=$id('tblfilelist').tBodies[0].insertRow(-1),c=['imgtype','fname','modifed-date','file-size','modifed-by'],h=[td1,td2,td3,td4,td5];for(var i=0;i<5;i++){var d=r.insertCell(-1);d.className=c[i];d.innerHTML=h[i];}" &
+                   "if(folder){r.onclick=function(){clearfiles();window.external.OpenSubFolder(folder.replace(/\\\\/g,'\\'));};}else{r.file=[path.split(/[\\\/]/).pop(),path,date,shared,creator];r.onclick=function(){selectrowfile(r);};}}" &
+                   "function selectrowfile(r){var l=$id('tblfilelist').tBodies[0].rows;for(var i=0;i<l.length;i++){removeClass(l[i],'selected');}addClass(r,'selected');$id('btnsharelink').disabled=false;removeClass($id('btnsharelink'),'disabled');}" &
+                   "function assignfile(){var l=$id('tblfilelist').getElementsByClassName('selected');if(l.length>0){var f=l[0].file;window.external.AssignFile(f[0],f[1],f[2],f[3],f[4]);}}" &
+                   "function showloadmore(v){loadmore=v=='1';}" &
+                   "function onscrolltoloadmorefiles(e){if(loadmore&&e.scrollTop+e.clientHeight>=e.scrollHeight-2){loadmore=false;window.external.LoadMoreDriveFiles();}}" &
+                   "function setbreadcrumbhtml(h){$id('breadcrumb').innerHTML=h;}" &
+                   "function togglesearchfile(m,p){var b=$id('file-search-box');if(m=='f'){clearfiles();window.external.OpenSubFolder(p);}else if(m=='t'){$id('file-search').style.display='inline-block';b.focus();}else{$id('file-search').style.display='none';if(b.value!=''){b.value='';clearfiles();window.external.SearchFile('');}}}" &
+                   "function onsearchkeypress(e,ev){if(ev.keyCode==13){clearfiles();window.external.SearchFile(e.value);}}" &
+                   "function onsearchkeyup(e,ev){if(ev.keyCode==27){togglesearchfile('c');}}" &
+                   "function onsearchfocus(){addClass($id('file-search'),'focus');}function onsearchblur(){removeClass($id('file-search'),'focus');}" &
+                   "function togglecontextfilemenu(id,x){var p=$id('au_'+id);p.style.display=p.style.display=='none'?'block':'none';}" &
+                   "function selectmenu(e,mode,key){var l=e.parentNode.getElementsByTagName('li');for(var i=0;i<l.length;i++){removeClass(l[i],'selected');}addClass(e,'selected');$id('lismenu').getElementsByTagName('span')[0].innerHTML=e.innerHTML;clearfiles();window.external.ChangeRoom(mode,key);}" &
+                   "function mouseoveroutdotimage(e,src){e.src=src;}"
         End Function
 
         Public Function GetVoipNotificationCSS() As String
