@@ -2778,6 +2778,121 @@ window.onclick = function(e){
   hideseenusers();
 };
 //window.onresize = resizechattabs;
+function checkearlymessageexists(key) {
+  return document.getElementById('e_' + key) ? '1' : '0';
+}
+function checkgallerynotfoundmessage(key) {
+  return document.getElementById('gallerynot-' + key) ? true : false;
+}
+function showgallerynotfoundmessage(key, html) {
+  var gallerybody = document.getElementById('gallery_' + key);
+  if (gallerybody) {
+    gallerybody.insertAdjacentHTML('beforeend', html);
+  }
+}
+function hidegallerynotfoundmessage(key) {
+  var ele = document.getElementById('gallerynot-' + key);
+  if (ele) {
+    var br = ele.nextElementSibling;
+    if (br && br.tagName == 'BR') {
+      br.parentNode.removeChild(br);
+    }
+    ele.parentNode.removeChild(ele);
+  }
+}
+function checkscrollwindowatbottom(key) {
+  var chatbody = document.getElementById('cb_' + key);
+  if (chatbody && chatbody.scrollHeight - chatbody.scrollTop - chatbody.clientHeight > 1) {
+    return 'n';
+  }
+  return 'y';
+}
+function manualscrollwindow(key) {
+  var chatbody = document.getElementById('cb_' + key);
+  if (chatbody && chatbody.onscroll) {
+    chatbody.onscroll();
+  }
+}
+function adjustpanelbodyheight(key) {
+  var pane = document.getElementById('chat_' + key);
+  var chatbody = document.getElementById('cb_' + key);
+  if (pane && chatbody) {
+    chatbody.style.height = (pane.clientHeight - chatbody.offsetTop) + 'px';
+  }
+}
+function autodownloadfile(filehashes) {
+  var hashes = filehashes.split(',');
+  for (var i = 0; i < hashes.length; i++) {
+    var file = document.getElementById(hashes[i]);
+    var link = file ? file.getElementsByClassName('autodownloadfile')[0] : null;
+    if (link) {
+      link.click();
+    }
+  }
+}
+function updatefiledescription(id, content, bullethtml, classname) {
+  var ele = document.getElementById(id);
+  var desc = ele ? ele.getElementsByClassName('file-description')[0] : null;
+  if (!desc) return;
+  var pre = desc.getElementsByTagName('pre')[0];
+  (pre ? pre : desc).innerHTML = content;
+  if (bullethtml != '') {
+    var bullet = ele.getElementsByClassName(classname)[0];
+    if (bullet) {
+      bullet.outerHTML = bullethtml;
+    } else {
+      desc.insertAdjacentHTML('afterend', bullethtml);
+    }
+  }
+}
+var VIEWER_IMAGES = [];
+var VIEWER_INDEX = 0;
+function ensureGlobalImageModal() {
+  if (document.getElementById('global-img-modal')) return;
+  document.body.insertAdjacentHTML('beforeend', "<div id='global-img-modal' class='img-modal' style='display:none'>" +
+    "<div class='modal-bg' onclick='closeimageviewer()'></div>" +
+    "<div class='img-center'><div class='img-cell'><img id='global-img-view' /></div></div>" +
+    "<span class='close-btn' onclick='closeimageviewer()'>&times;</span>" +
+    "<span class='nav left' onclick='moveimageviewer(-1)'>&#10094;</span>" +
+    "<span class='nav right' onclick='moveimageviewer(1)'>&#10095;</span>" +
+    "<div class='thumb-strip' id='global-img-thumbs'></div></div>");
+}
+function openViewer(el) {
+  ensureGlobalImageModal();
+  var group = el.getAttribute('data-group');
+  var imgs = document.getElementsByTagName('img');
+  var thumbs = document.getElementById('global-img-thumbs');
+  VIEWER_IMAGES = [];
+  for (var i = 0; i < imgs.length; i++) {
+    if (imgs[i].getAttribute('data-group') == group) {
+      VIEWER_IMAGES[parseInt(imgs[i].getAttribute('data-index'), 10)] = imgs[i].getAttribute('data-src');
+    }
+  }
+  thumbs.innerHTML = '';
+  for (var j = 0; j < VIEWER_IMAGES.length; j++) {
+    var thumb = document.createElement('img');
+    thumb.src = VIEWER_IMAGES[j];
+    thumb.onclick = (function (n) { return function () { showviewerimage(n); }; })(j);
+    thumbs.appendChild(thumb);
+  }
+  document.getElementById('global-img-modal').style.display = 'flex';
+  showviewerimage(parseInt(el.getAttribute('data-index'), 10));
+}
+function showviewerimage(index) {
+  if (index < 0 || index >= VIEWER_IMAGES.length) return;
+  VIEWER_INDEX = index;
+  document.getElementById('global-img-view').src = VIEWER_IMAGES[index];
+  var thumbs = document.getElementById('global-img-thumbs').getElementsByTagName('img');
+  for (var i = 0; i < thumbs.length; i++) {
+    thumbs[i].className = (i == index) ? 'active' : '';
+  }
+}
+function moveimageviewer(step) {
+  showviewerimage(VIEWER_INDEX + step);
+}
+function closeimageviewer() {
+  document.getElementById('global-img-modal').style.display = 'none';
+}
                ]]>           
              </string>
 

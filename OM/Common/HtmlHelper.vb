@@ -465,7 +465,30 @@ Namespace Common
             Return GetCommonJs() &
                    "function scrolltoelement(id){var e=document.getElementById(id);if(e){e.scrollIntoView();}}" &
                    "function openinnewtab(url){window.open(url);}" &
-                   "function scrollbottom(){window.scrollTo(0,document.body.scrollHeight);}"
+                   "function scrollbottom(){window.scrollTo(0,document.body.scrollHeight);}" &
+                   "function filepart(hash,c){var f=$id(hash);return f?f.getElementsByClassName(c)[0]:null;}" &
+                   "function showfilepart(hash,c,d){var e=filepart(hash,c);if(e){e.style.display=d;}}" &
+                   "function setfilestatus(hash,text,cls){var e=filepart(hash,'status');if(e){e.innerHTML=window.external.ChangeLanguage(text);if(cls!==undefined){e.className='status'+cls;}}}" &
+                   "function fileprogress(hash,p){var m=$id('meter-ex_'+hash);if(!m){return;}var v=m.getElementsByClassName('meter-value')[0],t=m.getElementsByClassName('meter-text')[0];if(v){v.style.width=p+'%';}if(t){t.innerHTML=p+'%';}}" &
+                   "function filestatus(hash,status){setfilestatus(hash,status);}" &
+                   "function updatefilesize(hash,size){var e=filepart(hash,'filesize');if(e){e.innerHTML=size;e.style.display='inline';}}" &
+                   "function acceptfile(hash){showfilepart(hash,'accept','none');}" &
+                   "function sentfile(hash,savehash){showfilepart(hash,'sending','none');showfilepart(hash,'retryfile','none');var e=filepart(hash,'status');if(e){e.innerHTML='';}}" &
+                   "function cancelsendingfile(hash){showfilepart(hash,'sending','none');setfilestatus(hash,'Cancelled');showfilepart(hash,'retryfile','inline');}" &
+                   "function timeoutsendingfile(hash,msg,retry,cls){showfilepart(hash,'sending','none');setfilestatus(hash,msg,(retry==2?' status-alert':'')+cls);if(retry==1){showfilepart(hash,'retryfile','inline');}}" &
+                   "function clickretry(el,key,dt,hash,url){el.parentNode.style.display='none';window.external.RetryFile(key,dt,hash,url);}" &
+                   "function showdownloadfile(hash){var d=filepart(hash,'downloadfile');if(!d){return;}var p=d.previousElementSibling;if(!p||p.className!='fsep'){d.insertAdjacentHTML('beforebegin','<span class=""fsep"">.</span>');}d.style.display='inline';}" &
+                   "function cancelreceivingfile(hash){showfilepart(hash,'receiving','none');showfilepart(hash,'cancelled','inline');showdownloadfile(hash);}" &
+                   "function timeoutreceivingfile(hash,msg,download){showfilepart(hash,'receiving','none');setfilestatus(hash,msg);if(download==1){showdownloadfile(hash);}}" &
+                   "function filereceived(hash,savehash){showfilepart(hash,'receiving','none');showfilepart(hash,'cancelled','none');showfilepart(hash,'downloadfile','none');if(filepart(hash,'openfile')){showfilepart(hash,'openfile','inline');}else{showfilepart(hash,'received','inline');}}" &
+                   "function showsmallimage(hash,path,w,h,mine,x,y,savehash,css){var i=$id('s_'+hash);if(!i){return;}i.src=path;i.width=w;i.height=h;i.parentNode.className+=css;showfilepart(hash,'file_format','none');var o=filepart(hash,'openfile');if(o&&mine==0){o.style.position='absolute';o.style.left=x+'px';o.style.top=y+'px';}}" &
+                   "function showaudiofile(hash,html){var a=filepart(hash,'audio_file');if(a){a.innerHTML=html;}showfilepart(hash,'file_format','none');}" &
+                   "function receivershowaudiofile(hash,html){showaudiofile(hash,html);}" &
+                   "function openordownloadfile(hash,url,key,dt,savehash,name,from,session,mid,fid,parent){window.external.OpenOrDownloadFile(url,key,dt,savehash,name,from,session,mid,fid,parent,'');}" &
+                   "function openreceivedfile(hash,path){window.external.OpenReceivedFile(path);}" &
+                   "function updatedownloadfilestatus(hash,msg){var f=$id(hash);if(!f){return;}var l=f.getElementsByClassName('status');if(l.length>0){l[l.length-1].innerHTML=msg;}}" &
+                   "function appenddrivefileprogress(id,html){var e=$id(id);if(e){e.insertAdjacentHTML('beforeend',html);}}" &
+                   "function hidedrivefile(mid,hash,evt){if(evt){evt.stopPropagation();}var c=$id('c_'+mid);var d=c?c.getElementsByClassName('drive_file')[0]:null;if(d){d.parentNode.removeChild(d);}}"
         End Function
 
         Public Function GetCommonJs() As String
@@ -590,7 +613,9 @@ Namespace Common
 
         Public Function GetViewLogUserListjs() As String
             Return GetCommonJs() &
-                   "function selectuser(e,key){var l=document.getElementsByClassName('user-item');for(var i=0;i<l.length;i++){removeClass(l[i],'selected');}addClass(e,'selected');window.external.SelectUser(key);}"
+                   "function selectuser(e,key){var l=document.getElementsByClassName('user-item');for(var i=0;i<l.length;i++){removeClass(l[i],'selected');}addClass(e,'selected');window.external.SelectUser(key);}" &
+                   "function showloadmoreloader(id){var e=$id(id);if(!e){return;}var l=e.getElementsByClassName('load')[0],s=e.getElementsByClassName('info')[0];if(l){l.style.display='inline';}if(s){s.style.display='none';}}" &
+                   "function hideloadmoreloader(id){var e=$id(id);if(e){e.style.display='none';}}"
         End Function
 
         Public Function GetEmptyStateCSS() As String
