@@ -26,6 +26,135 @@ Partial Public Class BrowserChatTabs
                var closegccolor = ' <%= OM.Common.Modcommon.FromColor(OM.Common.Template.CHAT_TAB_FORE_COLOR) %>';
                 var memberkey = '<%= Modcommon.ChangeLanguageForText("Members") %>';
              <![CDATA[
+function addackuser(mid, name, dt) {
+  var pop = document.getElementById('au_' + mid);
+  if (!pop) return;
+  var list = pop.getElementsByClassName('ack-list')[0];
+  var users = list.getElementsByClassName('ack-user');
+  for (var i = 0; i < users.length; i++) {
+    if (users[i].textContent == name) return;
+  }
+  var li = document.createElement('li');
+  li.className = 'ack-item';
+  li.innerHTML = "<span class='ack-user'></span><span class='ack-Date'></span>";
+  li.childNodes[0].textContent = name;
+  li.childNodes[1].textContent = dt;
+  list.appendChild(li);
+  var cnt = pop.parentNode.getElementsByClassName('ack-user-cnt')[0];
+  if (cnt) cnt.innerHTML = list.getElementsByTagName('li').length;
+  var ack = document.getElementById('a_' + mid);
+  if (ack) ack.style.display = '';
+}
+function hideacknowledgementbutton(mid) {
+  var btn = document.getElementById('ab_' + mid);
+  if (btn) btn.parentNode.removeChild(btn);
+}
+function updateacknowledgement(mid, oldclass, newclass) {
+  var ack = document.getElementById('a_' + mid);
+  if (!ack) return;
+  var imgs = ack.getElementsByTagName('img');
+  for (var i = 0; i < imgs.length; i++) {
+    imgs[i].className = imgs[i].className.replace(oldclass, newclass);
+  }
+}
+function sendacknowledgement(key, mid, tablename) {
+  window.external.SendAcknowledgement(key, mid, tablename);
+}
+function inerthtmlafterelement(id, html) {
+  var ele = document.getElementById(id);
+  if (ele) ele.insertAdjacentHTML('afterend', html);
+}
+function showpinmessage(key, html) {
+  var pane = document.getElementById('chat_' + key);
+  var body = document.getElementById('cb_' + key);
+  if (!pane || !body) return;
+  var pin = pane.getElementsByClassName('pin-message')[0];
+  if (!html) {
+    if (pin) pin.parentNode.removeChild(pin);
+    body.className = body.className.replace(/\s*panel-pin/g, '');
+    return;
+  }
+  if (!pin) {
+    pin = document.createElement('div');
+    pin.className = 'pin-message';
+    body.parentNode.insertBefore(pin, body);
+  }
+  pin.innerHTML = html;
+  if (body.className.indexOf('panel-pin') == -1) body.className += ' panel-pin';
+}
+function showpinmessageinchat(key, html) {
+  showpinmessage(key, html);
+}
+function getpinmessage(key) {
+  var pane = document.getElementById('chat_' + key);
+  var pin = pane ? pane.getElementsByClassName('pin-message')[0] : null;
+  var desc = pin ? pin.getElementsByClassName('pin-desc')[0] : null;
+  return desc ? desc.textContent : '';
+}
+function showreactnotify(key, html) {
+  var pane = document.getElementById('chat_' + key);
+  var notify = pane ? pane.getElementsByClassName('react-notify')[0] : null;
+  if (!notify) return;
+  notify.innerHTML = html;
+  notify.style.display = 'block';
+}
+function hidereactnotify(key) {
+  var pane = document.getElementById('chat_' + key);
+  var notify = pane ? pane.getElementsByClassName('react-notify')[0] : null;
+  if (notify) notify.style.display = 'none';
+}
+function autohidereactnotify(key) {
+  setTimeout(function () { hidereactnotify(key); }, 5000);
+}
+function deletereactelement() {
+  var chooser = document.getElementById('au_react-emoji');
+  if (chooser) chooser.parentNode.removeChild(chooser);
+  document.body.insertAdjacentHTML('beforeend', window.external.GetReactEmojiChooserHtml());
+}
+function ismessagevisible(key, mid) {
+  var ele = document.getElementById('c_' + mid);
+  var body = document.getElementById('cb_' + key);
+  if (!ele || !body) return '0';
+  var er = ele.getBoundingClientRect();
+  var br = body.getBoundingClientRect();
+  return (er.bottom > br.top && er.top < br.bottom) ? '1' : '0';
+}
+function setmultimsgselectionchat(key, val) {
+  var pane = document.getElementById('chat_' + key);
+  if (!pane) return;
+  pane.className = pane.className.replace(/\s*mselect-msg/g, '');
+  if (val == 1) pane.className += ' mselect-msg';
+}
+function setthemeimage(path) {
+  document.body.style.backgroundImage = path ? "url('file:///" + path.replace(/\\/g, '/') + "')" : '';
+}
+function getreactedusers(mid) {
+  var re = document.getElementById('re_' + mid);
+  if (!re) return '';
+  var items = re.getElementsByTagName('li');
+  var users = [];
+  for (var i = 0; i < items.length; i++) {
+    var emoji = items[i].getAttribute('data-uc');
+    if (emoji) users.push(items[i].textContent.replace(/^\s+|\s+$/g, '') + '||' + emoji);
+  }
+  return users.join(';');
+}
+function getreplyhtml(id) {
+  var ele = document.getElementById(id);
+  var reply = ele ? ele.getElementsByClassName('reply')[0] : null;
+  return reply ? reply.outerHTML : '';
+}
+function createseenusers(html) {
+  var pop = document.getElementById('au_seen-users-list');
+  if (!pop) {
+    pop = document.createElement('div');
+    pop.id = 'au_seen-users-list';
+    pop.className = 'popover left';
+    document.body.appendChild(pop);
+  }
+  pop.innerHTML = html;
+  pop.style.display = 'none';
+}
 function deselectalltabs() {
   var tabs = getElementsByClassName(document, 'tab');
   for (var i = 0; i < tabs.length; i++) {

@@ -55,6 +55,16 @@ Partial Public Class ChatMaster
             LogData(ex)
         End Try
     End Sub
+
+    ''' <summary>The star link under a received file: the message is starred as the menu would.</summary>
+    Public Sub StarMessage(messageID As String)
+        Try
+            Dim selectMessageDetails As SelectMessageArg = GetSelectMessageDetailsByMessageID(messageID)
+            ToggleStarredMessage(messageID, OMLOGDB.CTableName(Modcommon.ToDateTime(selectMessageDetails.MessageDate)), selectMessageDetails.DisplayName)
+        Catch ex As Exception
+            LogData(ex)
+        End Try
+    End Sub
     Private Function ToFileUrl(path As String) As String
         Try
             If String.IsNullOrEmpty(path) Then

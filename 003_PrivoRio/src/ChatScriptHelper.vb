@@ -104,6 +104,10 @@ Public NotInheritable Class ChatScriptHelper
         End If
     End Sub
 
+    Public Sub StarMessage(ByVal messageID As String)
+        If _chatMaster IsNot Nothing Then _chatMaster.StarMessage(messageID)
+    End Sub
+
     Public Sub MoveReceivedFile(ByVal filename As String)
         HtmlHelper.MoveFile(filename)
     End Sub

@@ -288,7 +288,7 @@ Namespace Common
         Public Function GetQuickForwardHtml(fileHash As String, isStarred As Boolean, showOpenFile As Boolean, messageID As String) As String
             Dim sb As New StringBuilder()
             sb.AppendFormat("<div class='quick_forward' id='qf_{0}'>", fileHash)
-            sb.AppendFormat("<span class='qf_item' title='{1}' onclick=""window.external.QuickForward('{0}')"">{1}</span>", messageID, ChangeLanguageForText("Forward"))
+            sb.AppendFormat("<span class='qf_item' title='{1}' onclick=""window.external.QuickForward('{2}','{0}')"">{1}</span>", messageID, ChangeLanguageForText("Forward"), fileHash)
             If Not isStarred Then
                 sb.AppendFormat("<span class='qf_item' title='{1}' onclick=""window.external.StarMessage('{0}')"">{1}</span>", messageID, ChangeLanguageForText("Star"))
             End If
@@ -462,7 +462,150 @@ Namespace Common
         End Function
 
         Public Function GetJavascript() As String
-            Return GetCommonJs() &
+            Return "
+var highlights = [], highlightindex = -1, highlighttext = '', prevhighlightslength = 0;
+function unhighlight() {
+  var spans = document.getElementsByClassName('search-highlight');
+  while (spans.length > 0) {
+    var par = spans[0].parentNode;
+    par.replaceChild(document.createTextNode(spans[0].textContent), spans[0]);
+    par.normalize();
+  }
+  highlights = [];
+  highlightindex = -1;
+  highlighttext = '';
+}
+function highlighttextnodes(node, text) {
+  if (node.nodeType == 3) {
+    var pos = node.nodeValue.toLowerCase().indexOf(text);
+    if (pos == -1 || !text) return;
+    var match = node.splitText(pos);
+    match.splitText(text.length);
+    var span = document.createElement('span');
+    span.className = 'search-highlight';
+    span.style.backgroundColor = '#FFFF00';
+    span.appendChild(match.cloneNode(true));
+    match.parentNode.replaceChild(span, match);
+    highlights.push(span);
+    highlighttextnodes(span.nextSibling, text);
+  } else if (node.nodeType == 1 && !/^(script|style)$/i.test(node.tagName)) {
+    for (var i = 0; i < node.childNodes.length; i++) {
+      if (node.childNodes[i].className != 'search-highlight') highlighttextnodes(node.childNodes[i], text);
+    }
+  }
+}
+function findit(text, forward, key, gallery, id) {
+  var root = document.getElementById(id ? id : (gallery == 'True' ? 'gallery_' : 'cb_') + key) || document.body;
+  var index = (text == highlighttext) ? highlightindex : -1;
+  unhighlight();
+  highlighttextnodes(root, String(text).toLowerCase());
+  if (prevhighlightslength > 0 && index > -1) index += highlights.length - prevhighlightslength;
+  prevhighlightslength = 0;
+  highlighttext = text;
+  if (highlights.length == 0) return -1;
+  if (forward == 1) {
+    index = (index + 1) % highlights.length;
+  } else {
+    index = (index < 1 ? highlights.length : index) - 1;
+  }
+  highlights[index].style.backgroundColor = '#FF9632';
+  highlights[index].scrollIntoView();
+  highlightindex = index;
+  return index;
+}
+function setprevhighlightslength() {
+  prevhighlightslength = highlights.length;
+}
+function resetprevhighlightslength() {
+  prevhighlightslength = 0;
+}
+function setelementclassname(id, classname) {
+  var ele = document.getElementById(id);
+  classname = classname.replace(/^\s+|\s+$/g, '');
+  if (ele && (' ' + ele.className + ' ').indexOf(' ' + classname + ' ') == -1) ele.className += ' ' + classname;
+}
+function appendbodyclassname(oldclass, newclass) {
+  var names = (' ' + document.body.className + ' ');
+  var olds = oldclass.split(/\s+/);
+  for (var i = 0; i < olds.length; i++) {
+    if (olds[i]) names = names.replace(' ' + olds[i] + ' ', ' ');
+  }
+  document.body.className = (names + ' ' + newclass).replace(/\s+/g, ' ').replace(/^\s+|\s+$/g, '');
+}
+function selectelement(id) {
+  var ele = document.getElementById(id) || document.getElementById('c_' + id);
+  if (ele && ele.className.indexOf('select-message') == -1) ele.className += ' select-message';
+}
+function unselectelement(id) {
+  var ele = document.getElementById(id) || document.getElementById('c_' + id);
+  if (ele) ele.className = ele.className.replace(/\s*select-message/g, '');
+}
+function showstarredmessage(mid, html) {
+  var ele = document.getElementById('c_' + mid);
+  if (ele && !document.getElementById('sr_' + mid)) ele.insertAdjacentHTML('afterend', html);
+}
+function hidestarredmessage(mid) {
+  var star = document.getElementById('sr_' + mid);
+  if (star) star.parentNode.removeChild(star);
+}
+function getlastseenusers(key, mid, dt) {
+  window.external.GetLastseenUsers(mid, key, dt);
+}
+function showlastseenusers(key, mid, html) {
+  var pop = document.getElementById('au_seen-users-list');
+  var bullet = document.getElementById('b_' + mid) || document.getElementById('c_' + mid);
+  if (!pop || !bullet) return;
+  pop.getElementsByClassName('ack-list')[0].innerHTML = html;
+  bullet.parentNode.appendChild(pop);
+  pop.style.display = 'block';
+}
+function hideseenusers() {
+  var pop = document.getElementById('au_seen-users-list');
+  if (pop) pop.style.display = 'none';
+}
+function messageidof(ele) {
+  while (ele && !(ele.id && ele.id.indexOf('c_') == 0)) ele = ele.parentNode;
+  return ele ? ele.id.substring(2) : '';
+}
+function chatkeyof(ele) {
+  while (ele && !(ele.id && ele.id.indexOf('cb_') == 0)) ele = ele.parentNode;
+  return ele ? ele.id.substring(3) : '';
+}
+function togglereactbar(that) {
+  var bar = that.parentNode.parentNode.getElementsByClassName('react-bar-wrap')[0];
+  if (bar) bar.style.display = (bar.style.display == 'none') ? 'block' : 'none';
+}
+function autoshowreactemoji(key, mid) {
+  var ele = document.getElementById('c_' + mid);
+  if (!ele) return;
+  var bar = ele.getElementsByClassName('react-bar-wrap')[0];
+  if (!bar) {
+    bar = document.getElementById('au_react-emoji');
+    if (bar) ele.appendChild(bar);
+  }
+  if (bar) bar.style.display = 'block';
+}
+function qfwdclick(that) {
+  window.external.QuickForward('', messageidof(that));
+}
+function deletereactmessage(that) {
+  var re = that;
+  while (re && !(re.id && re.id.indexOf('re_') == 0)) re = re.parentNode;
+  if (!re) return;
+  var mid = re.id.substring(3);
+  var ele = document.getElementById('c_' + mid);
+  window.external.SendReactMessage(chatkeyof(re), mid, '', ele ? ele.getAttribute('tm') : '', ele ? ele.getAttribute('otr') : '');
+}
+function selecttooltoptab(that, emoji) {
+  var tabs = that.parentNode.getElementsByTagName('li');
+  for (var i = 0; i < tabs.length; i++) tabs[i].className = '';
+  that.className = 'selected';
+  var lists = that.parentNode.parentNode.getElementsByTagName('ul');
+  for (var j = 0; j < lists.length; j++) {
+    if (lists[j].className.indexOf('tooltip-list') == 0) lists[j].style.display = (lists[j].className == 'tooltip-list tab' + emoji) ? 'block' : 'none';
+  }
+}
+" & GetCommonJs() &
                    "function scrolltoelement(id){var e=document.getElementById(id);if(e){e.scrollIntoView();}}" &
                    "function openinnewtab(url){window.open(url);}" &
                    "function scrollbottom(){window.scrollTo(0,document.body.scrollHeight);}"
@@ -575,7 +718,8 @@ Namespace Common
         End Function
 
         Public Function GetViewlogJavascript() As String
-            Return GetJavascript() & "function highlight(t){if(window.find){window.find(t);}}"
+            Return "function selectsearchtext(id){var e=document.getElementById('c_'+id);if(!e){return;}var h=e.getElementsByClassName('search-highlight')[0]||e;var r=document.createRange();r.selectNodeContents(h);var s=window.getSelection();s.removeAllRanges();s.addRange(r);}" &
+                   GetJavascript() & "function highlight(t){if(window.find){window.find(t);}}"
         End Function
 
         Public Function GetViewLogUserListCSS() As String
@@ -589,7 +733,8 @@ Namespace Common
         End Function
 
         Public Function GetViewLogUserListjs() As String
-            Return GetCommonJs() &
+            Return "function openfirstmessage(){var r=document.getElementsByClassName('message-row')[0];if(r){window.external.OpenMessage(r.id);}}" &
+                   GetCommonJs() &
                    "function selectuser(e,key){var l=document.getElementsByClassName('user-item');for(var i=0;i<l.length;i++){removeClass(l[i],'selected');}addClass(e,'selected');window.external.SelectUser(key);}"
         End Function
 
