@@ -126,7 +126,7 @@ function setmultimsgselectionchat(key, val) {
   if (val == 1) pane.className += ' mselect-msg';
 }
 function setthemeimage(path) {
-  document.body.style.backgroundImage = path ? "url('file:///" + path.replace(/\\/g, '/') + "')" : '';
+  document.body.style.backgroundImage = path ? "url('" + encodeURI('file:///' + path.replace(/\\/g, '/')) + "')" : '';
 }
 function getreactedusers(mid) {
   var re = document.getElementById('re_' + mid);
