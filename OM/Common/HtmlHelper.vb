@@ -636,6 +636,7 @@ function selecttooltoptab(that, emoji) {
 
         Public Function GetCommonJs() As String
             Return "function $id(id){return document.getElementById(id);}" &
+                   "function getElementsByClassName(n,c){return n.getElementsByClassName(c);}" &
                    "function hasClass(e,c){return (' '+e.className+' ').indexOf(' '+c+' ')>-1;}" &
                    "function addClass(e,c){if(!hasClass(e,c)){e.className=(e.className+' '+c).replace(/^\s+/,'');}}" &
                    "function removeClass(e,c){e.className=(' '+e.className+' ').replace(' '+c+' ',' ').replace(/^\s+|\s+$/g,'');}"
