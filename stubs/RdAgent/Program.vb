@@ -197,6 +197,8 @@ Module Program
         If line IsNot Nothing Then Return
         SyncLock _lock
             _hostLinks.Remove(link)
+            ' A one-to-one share ends with its viewer (the client sends no host.stop then); a group share stays.
+            If Not _groupShare AndAlso _host IsNot Nothing Then _host.Close() : _host = Nothing
         End SyncLock
         RaiseAgentEvent("session.state", New JObject(New JProperty("session", link.SessionId), New JProperty("state", "closed")))
         If Not _groupShare Then RaiseAgentEvent("session.ended", New JObject(New JProperty("role", "host"), New JProperty("reason", "the viewer disconnected")))

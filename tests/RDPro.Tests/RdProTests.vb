@@ -28,7 +28,7 @@ Public Class RdProTests
     End Function
 
     <Fact>
-    Public Sub ShareScreen_ViewerConnects_ControlToggles_ViewerEnds()
+    Public Sub ShareScreen_ViewerConnects_ControlToggles_ViewerEnds_SharesAgain()
         Dim ended As New List(Of String)
         Dim handler As RdProSessions.SessionEndedEventHandler = Sub(k, r, why) AddLocked(ended, k & "/" & r.ToString())
         AddHandler RdProSessions.SessionEnded, handler
@@ -47,6 +47,8 @@ Public Class RdProTests
             RdProSessions.StopDirection("viewer@chat", RdProRole.Viewer)
             Assert.True(WaitFor(Function() ended.Contains("host@chat/Host")))
             Assert.False(RdProSessions.IsActive("host@chat"))
+            ' the agent ended the share with its viewer, so the host shares again
+            Assert.NotNull(RdProSessions.StartHost("host@chat", True))
         Finally
             RemoveHandler RdProSessions.SessionEnded, handler
             RdProSessions.ShutdownAll()
