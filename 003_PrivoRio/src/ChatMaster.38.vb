@@ -448,6 +448,10 @@ Partial Public Class ChatMaster
         Dim c As P2PVideoCall = TryCast(sender.Tag, P2PVideoCall)
         If c Is Nothing Then Return
         Select Case name
+            Case "vcall.candidates"
+                ' The callee's own candidates: its accept (cmd 55, A=1) goes to the caller with them.
+                Dim cand As String = RdProVoice.JoinList(TryCast(params("candidates"), JArray))
+                RunP2PVoiceOnUi(Sub() SendP2PVideoAnswer(c, cand))
             Case "vcall.connected"
                 P2PVideoLog("connected key=" & c.Key)
                 RunP2PVoiceOnUi(Sub() MarkP2PVideoConnected(c.Key))

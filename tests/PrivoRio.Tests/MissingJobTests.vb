@@ -6,11 +6,11 @@ Imports OM.Packet.protocol.client
 Imports Xunit
 Imports Application = System.Windows.Forms.Application
 
-''' <summary>Jobs mended for issues 19 and 20 that had no test: a peer's video mute, signing in again after a sign-out, a refused connection.</summary>
+''' <summary>Jobs mended for issues 19, 20 and 26 that had no test: a video call's answer and a peer's video mute, signing in again after a sign-out, a refused connection.</summary>
 Public Class MissingJobTests
 
     <Fact>
-    Public Sub APeersVideoMuteIsShownAndNotSentBack()
+    Public Sub AnAcceptedVideoCallIsAnsweredAndAPeersMuteIsShownAndNotSentBack()
         Environment.SetEnvironmentVariable("OM_RDAGENT_PATH", AppDomain.CurrentDomain.BaseDirectory)
         Dim bobVideo As RdProVideo = Nothing
         Dim heardByBob As New List(Of Boolean)
@@ -37,9 +37,14 @@ Public Class MissingJobTests
                 offer.SetAttribute("K", "chan1")
                 PrivoRio.ChatMaster.RememberP2PVideoOffer(bobJid.Bare, offer)
                 ' ann accepts on the call alert
+                Dim atBob = sv.Received(bob)
                 Dim xArg = Modcommon.ICHAT_TABS.GetExtendsArg(bobJid.Bare)
                 chat.AcceptVideoVoiceRequest(xArg, "video", "chan1", "BOB")
                 Assert.True(PumpUntil(Function() bobVideo.Connected AndAlso Modcommon.VOICECALL_KEY = bobJid.Bare), "connected " & bobVideo.Connected & " " & Modcommon.VOICECALL_KEY & " " & Application.OpenForms.OfType(Of PrivoRio.frmMain)().Count())
+                ' her answer (cmd 55, A=1) with her agent's candidates reaches bob, so his ring timer keeps the call
+                Dim answer = FirstReceived(Of Message)(atBob, Function(m) m.GetAttribute("cmd") = "55" AndAlso m.GetAttribute("A") = "1", AddressOf Application.DoEvents)
+                Assert.Equal("chan1", answer.GetAttribute("K"))
+                Assert.NotEmpty(answer.GetAttribute("pcand"))
 
                 bobVideo.SetMuted(True)
                 Dim mutedAt = Now
