@@ -2376,6 +2376,12 @@ function hideusernotification() {
 		notifylabel.style.display = 'none';
 	}
 }
+function voicevideoaccept(type) {
+	window.external.AcceptVideoVoiceRequest(getactivechattabkey(), '', '', type);
+}
+function voicevideodecline() {
+	window.external.CancelVideoVoiceRequest(getactivechattabkey(), '', '');
+}
 function movesubjecttotop(key) {
   var par = document.getElementById('overlay_' + key);
   if (!par) return;

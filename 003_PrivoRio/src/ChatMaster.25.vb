@@ -641,6 +641,12 @@ Partial Public Class ChatMaster
         Try
             If xArg Is Nothing Then Exit Sub
             Dim kind As String = LCase(type)
+            ' A share the sharer offered (RDPro) is declined on cmd 154, which stops his share.
+            If kind = "remotedesktop" AndAlso (_rdProPendingViewOffers.ContainsKey(xArg.Key) OrElse _rdProPendingGroupViewOffers.ContainsKey(xArg.Key)) Then
+                HideVoiceVideoRequestPanel(xArg)
+                OnRDProShareCancel(xArg, kind, name)
+                Exit Sub
+            End If
             If Not (kind = "voice" AndAlso DeclineVoiceCallRtc(xArg.Key)) Then
                 Dim iq As New Message With {.Type = 4}
                 If xArg.IsGroupChat OrElse xArg.IsChatRoom Then

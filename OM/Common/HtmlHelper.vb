@@ -633,7 +633,19 @@ Namespace Common
         End Function
 
         Public Function GetVoipNotificationJS() As String
-            Return GetCommonJs() & "function accept(){window.external.Accept();}function decline(){window.external.Decline();}"
+            Return GetCommonJs() & "var voipcall={};" &
+                   "function voipelement(c){var l=$id('voip-notification').getElementsByTagName('*');for(var i=0;i<l.length;i++){if(hasClass(l[i],c)){return l[i];}}}" &
+                   "function voiptext(c,t){var e=voipelement(c);e.innerHTML='';e.appendChild(document.createTextNode(t||''));}" &
+                   "function showvoipnotification(name,imagepath,status,isvoice,key,channel,isphoto,roomtitle,photopath,isremotedesktop){" &
+                   "voipcall={key:key,name:name,channel:channel,type:isremotedesktop=='1'?'remotedesktop':(isvoice=='1'?'voice':'video')};" &
+                   "if(isphoto=='1'){voipelement('photo').src=imagepath;}voiptext('name',name);voiptext('call-status',status);" &
+                   "voipelement('group-name').style.display=roomtitle?'block':'none';voipelement('gphoto').src=photopath;voiptext('gname',roomtitle);" &
+                   "var t=voipcall.type;$id('voice-accept').style.display=t=='voice'?'':'none';$id('video-accept').style.display=t=='video'?'':'none';" &
+                   "$id('remotedesktop-accept').style.display=t=='remotedesktop'?'':'none';$id('voice-decline').style.display=t=='remotedesktop'?'none':'';" &
+                   "$id('remotedesktop-decline').style.display=t=='remotedesktop'?'':'none';$id('voip-notification').style.display='block';}" &
+                   "function hidevoipnotification(){$id('voip-notification').style.display='none';}" &
+                   "function voicevideoaccept(type){window.external.AcceptVideoVoiceRequest(voipcall.key,voipcall.name,voipcall.channel,type);}" &
+                   "function voicevideodecline(){window.external.CancelVideoVoiceRequest(voipcall.key,voipcall.name,voipcall.type);}"
         End Function
 
 #End Region

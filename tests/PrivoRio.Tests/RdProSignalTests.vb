@@ -62,4 +62,32 @@ Public Class RdProSignalTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub AShareOfferDeclinedOnTheOfferPageReachesTheSharerAsADecline()
+        Using sv As New StandIn()
+            Dim ann = sv.SignIn("ann"), bob = sv.SignIn("bob")
+            Dim atBob = sv.Received(bob)
+            sv.UseAsProgramUser(ann)
+            OM.Common.Modcommon.ICHAT_TABS = New PrivoRio.BrowserChatTabs()
+            Dim bobJid As New Jid(bob.UserId & "@test.local")
+            Dim bobUser As New OM.User.LUser With {.UserId = bob.UserId, .Name = "BOB", .Key = bobJid.Bare, .JKey = bobJid, .UserStatus = OM.User.UserStatus.Online}
+            OM.User.UserCollection.Add(bob.UserId, bobUser)
+            PrivoRio.Actions.OpenChatWindow(bobUser)
+            ExClient.Init(ann)
+
+            ' bob offers his screen (cmd 154, P=1): ann's client shows the offer page
+            Dim offer As New Message With {.Type = MessageType.chat, .From = New Jid(bobJid.Bare & "/pc"), .To = New Jid(ann.UserId & "@test.local")}
+            For Each a In {("mt", "2"), ("cmd", "154"), ("P", "1"), ("ip", "127.0.0.1"), ("port", "47820"), ("pin", "123456")}
+                offer.SetAttribute(a.Item1, a.Item2)
+            Next
+            PrivoRio.ChatMaster.ReceiveRDProSignal(offer)
+            ' the page's voicevideodecline() calls its scripting object so
+            Call New PrivoRio.ChatScriptHelper(New PrivoRio.VoipNotification()).CancelVideoVoiceRequest(bobJid.Bare, "BOB", "remotedesktop")
+
+            Dim decline = FirstReceived(Of Message)(atBob, Function(m) m.GetAttribute("cmd") = "154" AndAlso m.HasAttribute("C"), AddressOf Windows.Forms.Application.DoEvents)
+            Assert.Equal("declined", decline.GetAttribute("F"))
+            Assert.Equal("v", decline.GetAttribute("sr"))
+        End Using
+    End Sub
+
 End Class
