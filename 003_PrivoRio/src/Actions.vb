@@ -302,9 +302,10 @@ Partial Friend NotInheritable Class Actions
                 frmUsers.AddUsersToGrid(user, needSortGrid, True)
             End If
 
-            ' needSortGrid also gates the photo DB update and the detail refresh.
+            ' The photo of the key is asked for when it is not here yet (also from the sign-in roster);
+            ' needSortGrid gates the detail refresh.
+            UpdatePhotoToDB(user.UserId, user.PhotoKey)
             If needSortGrid Then
-                UpdatePhotoToDB(user.UserId, user.PhotoKey)
                 frmUsers.ChangeUserDetailfromServer(user)
             End If
 

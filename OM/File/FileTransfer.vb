@@ -494,11 +494,23 @@ Namespace File
             Return If(userID, String.Empty)
         End Function
 
-        ''' <summary>The transfer ended: completed (all bytes here) or not.</summary>
+        ''' <summary>
+        ''' The transfer ended: completed (all bytes here) or not. A completed file's log row becomes "file sent" or
+        ''' "file received"; a file the server kept while the user was signed out gets its row here, unread.
+        ''' </summary>
         Public Sub CloseFile(isCompleted As Boolean)
             StopTimer()
             Me.IsCompleted = isCompleted
             If isCompleted Then
+                Try
+                    If UserOfflineFile Then
+                        SaveLog("file received", 0, CreatedTime, True)
+                    Else
+                        Common.Modcommon.OMLOGDB?.UpdateFileMode(SaveHash, If(FType = TYPE_SEND, "file sent", "file received"))
+                    End If
+                Catch ex As Exception
+                    Common.Func.LogData("FileTransfer-CloseFile", ex)
+                End Try
                 PProgress = 100
                 RaiseEvent FileProgress(100)
                 RaiseEvent FileCompleted(Me)

@@ -228,6 +228,11 @@ Namespace OMDB
             SetFields(table, "Type=@p1, CreatedTime=@p2, IsUnread=@p3", "MessageID=@p0", messageID, type, DateText(createdTime), isUnread)
         End Sub
 
+        ''' <summary>Sets the state of a file message: "file sent", "file received"...</summary>
+        Public Sub UpdateFileMode(messageID As String, fileMode As String)
+            SetFieldsAll("FileMode=@p1", "MessageID=@p0", messageID, fileMode)
+        End Sub
+
         Public Sub UpdateGroupFileLogMessage(table As String, createdTime As Date, groupChatKey As String, messageID As String, isUnread As Boolean)
             SetFields(table, "CreatedTime=@p2, IsUnread=@p3", "MessageID=@p0 AND GroupChatKey=@p1", messageID, groupChatKey, DateText(createdTime), isUnread)
         End Sub
