@@ -8,7 +8,7 @@ Imports OM.Packet.protocol.advanced
 Imports OM.Packet.protocol.client
 Imports Xunit
 
-''' <summary>A file to a signed-out user, a new room, the room form's add-all, a renamed room in the contact list, a member leaving a room, and a declined call, between clients of the chat server stand-in.</summary>
+''' <summary>A file to a signed-out user (with both sides' log rows), a new room, the room form's add-all, a renamed room in the contact list, a member leaving a room, and a declined call, between clients of the chat server stand-in.</summary>
 Public Class RoomsAndCallsTests
     Implements IDisposable
 
@@ -28,10 +28,15 @@ Public Class RoomsAndCallsTests
         IO.File.WriteAllBytes(source, bytes)
         Dim bobID = _sv.Repo.GetUserByLoginName("bob").UserID
         ExClient.Init(ann)
+        Modcommon.OMLOGDB = New OMLogRepository(Path.Combine(_sv.Dir, "annLog.db3"))
         Dim sent As New FileTransfer()
         sent.Init(New Jid(bobID & "@test.local"), source, "", True, "m1", False)
+        ' the sender's row as FileWorker writes it, then the offer
+        sent.SaveLog("Pending", 0, sent.CreatedTime, False)
         sent.ThreadSendSiIq()
         Assert.True(WaitFor(Function() sent.IsCompleted))
+        Assert.True(WaitFor(Function() Modcommon.OMLOGDB.GetLogMessage("", messageID:=sent.SaveHash, searchAllTables:=True).FileMode = "file sent"))
+        Modcommon.OMLOGDB = New OMLogRepository(Path.Combine(_sv.Dir, "bobLog.db3"))
 
         ' bob signs in: his client takes the offer as ActionsNew does (Init only)
         Dim bob = _sv.Client("bob")
@@ -51,6 +56,10 @@ Public Class RoomsAndCallsTests
         Assert.True(WaitFor(Function() received IsNot Nothing AndAlso received.IsCompleted))
         Assert.True(received.UserOfflineFile)
         Assert.Equal(bytes, IO.File.ReadAllBytes(received.GetFullPath(received.CreatedTime)))
+        Dim row = Modcommon.OMLOGDB.GetLogMessage("", messageID:=sent.SaveHash, searchAllTables:=True)
+        Assert.Equal("R", row.Type)
+        Assert.Equal("file received", row.FileMode)
+        Assert.True(row.IsUnread.Value)
     End Sub
 
     <Fact>

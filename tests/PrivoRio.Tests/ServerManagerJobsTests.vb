@@ -4,11 +4,11 @@ Imports OM.Packet.protocol.client
 Imports OM.Packet.protocol.iq
 Imports Xunit
 
-''' <summary>A user's photo set in ServerManager, as a client asks for it after the roster push (Actions.RequestVCardPhotoOnly).</summary>
+''' <summary>A user's photo set in ServerManager, as a client fetches it after the sign-in roster.</summary>
 Public Class ServerManagerPhotoTests
 
     <Fact>
-    Public Sub ThePhotoRequestGetsThePhotoServerManagerSaved()
+    Public Sub APhotoSetInServerManagerIsFetchedAndSavedAfterTheSignInRoster()
         Using sv As New StandIn()
             Dim ann = sv.Repo.GetUserByLoginName("ann")
             ' frmUser's OK: <PHOTO_PATH>\<key>.jpg, PHOTO_PATH being Client\Profile\Photos\<company id>
@@ -20,17 +20,33 @@ Public Class ServerManagerPhotoTests
                 bmp.Save(Path.Combine(folder, key & ".jpg"), Drawing.Imaging.ImageFormat.Jpeg)
             End Using
             Dim bob = sv.SignIn("bob")
-            Dim answer As VcardIq = Nothing
-            AddHandler bob.OnIq, Sub(s, iq)
-                                     If iq.Type = IqType.result AndAlso iq.SelectSingleElement(Of Vcard)() IsNot Nothing Then answer = New VcardIq(iq)
-                                 End Sub
             Dim before = ExClient.Client()
             Try
-                ExClient.Init(bob)
-                PrivoRio.Actions.RequestVCardPhotoOnly(sv.Server.KeyOf(ann))
-                Assert.True(WaitFor(Function() answer IsNot Nothing))
-                Assert.Equal(key, answer.Vcard.GetTag("PHOTOKEY"))
-                Assert.Equal(120, answer.Vcard.Photo.Image.Width)
+                sv.UseAsProgramUser(bob)
+                OM.Common.Modcommon.PROFILE_PATH = Path.Combine(sv.Dir, "bob", "Profile")
+                OM.Common.Modcommon.PROFILE_BIG_PATH = Path.Combine(OM.Common.Modcommon.PROFILE_PATH, "Big")
+                Directory.CreateDirectory(OM.Common.Modcommon.PROFILE_BIG_PATH)
+                Dim iqs As New List(Of IQ)
+                AddHandler bob.OnIq, Sub(s, iq)
+                                         SyncLock iqs
+                                             iqs.Add(iq)
+                                         End SyncLock
+                                     End Sub
+                ' the sign-in roster as the main window hands it on; the answers as frmMain.OnIq hands them on
+                Dim roster As IQ = Nothing
+                AddHandler bob.OnRoster, Sub(s, iq) roster = iq
+                bob.RequestRoster(False)
+                Assert.True(WaitFor(Function() roster IsNot Nothing))
+                PrivoRio.Actions.ProcessRoster(bob, roster)
+                Assert.True(PumpUntil(Function()
+                                          SyncLock iqs
+                                              iqs.ForEach(Sub(iq) PrivoRio.Actions.ProcessIQ(bob, iq))
+                                              iqs.Clear()
+                                          End SyncLock
+                                          Return File.Exists(OM.Common.Modcommon.GetProfileBigPath(key))
+                                      End Function))
+                Assert.True(File.Exists(Path.Combine(OM.Common.Modcommon.PROFILE_PATH, key)))
+                Assert.Equal(key, OM.Common.Modcommon.OMDB.GetPhoto(ann.UserID).PhotoKey)
             Finally
                 ExClient.Init(before)
             End Try
