@@ -92,7 +92,7 @@ Partial Friend NotInheritable Class Actions
                 Dim count = 0
                 For Each item As RosterItem In roster.Items
                     ' needSortGrid is true only for roster pushes (IqType.set). A full result
-                    ' skips per-item sorting and photo DB updates and sorts once below.
+                    ' skips per-item sorting and detail refreshes and sorts once below.
                     ProcessRoster(xClient, item, True, False, refreshRost)
                     count += 1
                     ' Pumps UI messages every 100 items. For example, 250 items gives two pumps.
