@@ -582,10 +582,10 @@ Partial Public Class Main
                 If .ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
                     Dim li As ListViewItem
                     li = lstView.Items.Add(.txtCusGroup.Text, "CHATROOM")
-                    ' After OK, the dialog's Tag becomes the new row's ID. The owner column is
-                    ' left blank.
+                    ' After OK, the dialog's Tag becomes the new row's ID; the owner is the saved
+                    ' room's.
                     li.Tag = .Tag
-                    li.SubItems.Add("")
+                    li.SubItems.Add(gLS.GetChatRoomByRoomID(.Tag).OwnerName)
                     li.SubItems.Add(.CHAT_ROOM_USER_COUNT)
                     DispCount()
                 End If

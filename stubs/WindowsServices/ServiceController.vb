@@ -1,9 +1,10 @@
 ' Stands in for System.ServiceProcess.ServiceController, whose service manager Mono lacks: a
-' service runs while the process Service.InstallService started for it runs; one not started
-' is not installed, and its status throws as Windows does for a service it does not know.
+' service runs while the process Service.InstallService started for it runs, and is stopped
+' otherwise.
 Namespace Global.System.ServiceProcess
 
     Public Enum ServiceControllerStatus
+        Stopped = 1
         Running = 4
     End Enum
 
@@ -18,9 +19,7 @@ Namespace Global.System.ServiceProcess
 
         Public ReadOnly Property Status As ServiceControllerStatus
             Get
-                If Global.WindowsServices.Service.GetProcess(_serviceName) Is Nothing Then
-                    Throw New InvalidOperationException(String.Format("Service {0} was not found on computer '.'.", _serviceName))
-                End If
+                If Global.WindowsServices.Service.GetProcess(_serviceName) Is Nothing Then Return ServiceControllerStatus.Stopped
                 Return ServiceControllerStatus.Running
             End Get
         End Property

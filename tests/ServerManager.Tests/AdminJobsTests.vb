@@ -83,6 +83,30 @@ Public Class AdminJobsTests
     End Sub
 
     <Fact>
+    Public Sub ANewChatRoomShowsItsOwnerInTheList()
+        gLS.AddUser(New User With {.CompanyID = COMPANY_ID, .DisplayName = "Ann", .LoginName = "ann", .GroupId = _salesID, .Role = "U", .Active = True})
+        Dim m As New Main()
+        m.ChatRoomToolStripMenuItem.PerformClick()
+        ' the New dialog as a user fills it: a name, Ann added and made admin, OK
+        Dim t As New Timer With {.Interval = 50}
+        AddHandler t.Tick, Sub()
+                               Dim frm = Application.OpenForms.OfType(Of frmChatRoom)().FirstOrDefault()
+                               If frm Is Nothing Then Return
+                               t.Stop()
+                               frm.txtCusGroup.Text = "Team"
+                               frm.dgvGUsers.Rows(0).Selected = True
+                               ClickLabel(frm, "lblAdd_Click")
+                               frm.dgvGroupusers.Rows(0).Selected = True
+                               ClickLabel(frm, "mnuAdmin_Click")
+                               frm.btnOk.PerformClick()
+                           End Sub
+        t.Start()
+        m.mnuChaRoomNew.PerformClick()
+
+        Assert.Equal({"Team", "Ann", "1"}, m.lstView.Items(0).SubItems.Cast(Of ListViewItem.ListViewSubItem)().Select(Function(i) i.Text).ToArray())
+    End Sub
+
+    <Fact>
     Public Sub AnEditedChatRoomKeepsItsMembersUserKeys()
         Dim bobID = gLS.AddUser(New User With {.CompanyID = COMPANY_ID, .DisplayName = "Bob", .LoginName = "bob", .GroupId = _salesID, .Role = "U", .Active = True})
         Dim room = gLS.AddChatRoom(New ChatRoom With {.CompanyID = COMPANY_ID, .RoomKey = "r1@conference.x", .RoomName = "Team", .UpdatedDate = Now})

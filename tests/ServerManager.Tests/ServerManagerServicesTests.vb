@@ -30,8 +30,8 @@ Public Class ServerManagerServicesTests
         psi.EnvironmentVariables("MONO_REGISTRY_PATH") = Path.Combine(d, "registry")
         Dim p = Process.Start(psi)
         If Not p.WaitForExit(60000) Then p.Kill()
-        ' the trial's status; after Start and Refresh: Running, Stop enabled; after Stop and Refresh: empty, Start enabled
-        Assert.Equal({"Trial Plan, 30 Days Remaining.", "Running", "True", "", "True"}, File.ReadAllLines(Path.Combine(d, "status.txt")))
+        ' the trial's status; not started: Stopped; after Start and Refresh: Running, Stop enabled; after Stop and Refresh: Stopped, Start enabled
+        Assert.Equal({"Trial Plan, 30 Days Remaining.", "Stopped", "Running", "True", "Stopped", "True"}, File.ReadAllLines(Path.Combine(d, "status.txt")))
         Directory.Delete(d, True)
     End Sub
 
@@ -43,6 +43,7 @@ Public Class ServerManagerServicesTests
             m.Show()
             m.ServicesToolStripMenuItem.PerformClick()
             lines.Add(m.ToolStripLSProStatus.Text)
+            lines.Add(m.lstView.Items(0).SubItems(1).Text)
             For Each b In {m.tsbRun, m.tsbStop}
                 b.PerformClick()
                 m.tsbRefresh.PerformClick()
