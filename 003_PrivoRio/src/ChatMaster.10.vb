@@ -269,7 +269,7 @@ Partial Public Class ChatMaster
 
                     ' Reading on another of this user's devices clears the unread entry and resets
                     ' the taskbar title.
-                    If msg.From IsNot Nothing AndAlso UserID(msg.From) = ExClient.Client().UserId Then
+                    If msg.From IsNot Nothing AndAlso UserID(msg.From) = CStr(ExClient.Client().UserId) Then
                         If UnreadMessageCollection.CheckUserExists(xArg.Key) Then
                             UnreadMessageCollection.Remove(xArg.Key)
                             If DEFAULTVIEW AndAlso TitlebarChatCount.CheckUserExists(xArg.Key) Then

@@ -427,7 +427,8 @@ Partial Public Class frmUsers
     Public Sub AddChatRoomGroup()
         Try
             AddUserGroup("Chat Rooms")
-            AddUserToDataTable("Chat Rooms", "C")
+            ' the header stays when its last room goes, so a room added again finds it
+            If GetRowIndex("Chat Rooms") < 0 Then AddUserToDataTable("Chat Rooms", "C")
         Catch ex As Exception
             LogData("AddChatRoomGroup", ex)
         End Try
@@ -443,12 +444,12 @@ Partial Public Class frmUsers
             ' the header counts the rooms added below (AddChatRoomsToGrid adds one each)
             GroupCollection.GetGroup("Chat Rooms").UsersListCount = 0
             For Each r In rooms
-                ' The own role in the room, and the other members as its count (as the settings list shows them).
+                ' The own role in the room, and all its members as its count (as the room sync counts them).
                 Dim members = OMDB.GetChatRoomUsers(r.ChatRoomID)
                 Dim me1 = members.FirstOrDefault(Function(m) m.ServerUserID = ExClient.Client().UserId)
                 ' a row already listed (a sign-in lists the rooms twice; an edit rewrites the row) gives way to this one
                 RemoveUserFromDataTable(r.ChatRoomKey, "CU")
-                AddChatRoomsToGrid(r.ChatRoomKey, r.ChatRoomName, r.ChatRoomID, If(me1 Is Nothing, "", me1.Role), CStr(members.Count - If(me1 Is Nothing, 0, 1)), r.ChatRoomNotification.GetValueOrDefault(True), False,
+                AddChatRoomsToGrid(r.ChatRoomKey, r.ChatRoomName, r.ChatRoomID, If(me1 Is Nothing, "", me1.Role), CStr(members.Count), r.ChatRoomNotification.GetValueOrDefault(True), False,
                                    r.LeaveRoom.GetValueOrDefault(), r.AdminOnlyChat.GetValueOrDefault(), r.PhotoKey)
             Next
             SortGrid()

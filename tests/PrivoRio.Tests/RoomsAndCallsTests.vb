@@ -97,6 +97,7 @@ Public Class RoomsAndCallsTests
         Modcommon.OMDB.AddChatRoom(room("Plans"))
         Dim list = PrivoRio.My.MyProject.Forms.frmUsers
         list.Show()
+        Dim logged = LogText().Length
         list.AddChatRooms()
 
         ' renamed (the room sync writes the new name), then the roster's refresh lists the rooms again
@@ -104,6 +105,48 @@ Public Class RoomsAndCallsTests
         list.AddChatRooms()
 
         Assert.Single(list.userstable.Rows.Cast(Of DataRow)(), Function(r) CStr(r(0)).Contains(key))
+        ' the "Chat Rooms" header, listed already, is not added again
+        Assert.DoesNotContain("ConstraintException", LogText().Substring(logged))
+    End Sub
+
+    Private Shared Function LogText() As String
+        Return If(File.Exists(Func.GetLogFilePath()), File.ReadAllText(Func.GetLogFilePath()), "")
+    End Function
+
+    <Fact>
+    Public Sub ARoomListedAtSignInCountsAllItsMembers()
+        UseLocalDatabases(New XMPPClient With {.UserId = 9100, .Displayname = "ANN", .MyJid = New Jid("9100@test.local")})
+        Dim key = "r6@conference.test.local"
+        Dim id = Modcommon.OMDB.AddChatRoom(New OM.OMDB.DTO.ChatRoom With {.ChatRoomName = "Plans", .ChatRoomKey = key, .NewChatRoomName = "Plans", .NewChatRoomKey = key, .UpdatedDate = Now})
+        ' Ann (admin), Bob and Carl, as the room sync keeps them
+        Modcommon.OMDB.AddChatRoomUsers(id, "9100|A;9101|M;9102|M", False)
+        Dim list = PrivoRio.My.MyProject.Forms.frmUsers
+        list.Show()
+        ' as the sign-in starts it
+        PrivoRio.RecentCollection.Init()
+
+        list.AddChatRooms()
+
+        Assert.Equal("3", PrivoRio.RecentCollection.GetRecent(key).chatroomUserscount)
+    End Sub
+
+    <Fact>
+    Public Sub AReadReceiptInAnOpenRoomIsTakenWithoutError()
+        UseLocalDatabases(_sv.SignIn("ann"))
+        ' a room made in the client (its key is not a number)
+        Dim key = Modcommon.CreateRoomKey().Bare
+        Modcommon.OMDB.AddChatRoom(New OM.OMDB.DTO.ChatRoom With {.ChatRoomName = "Plans", .ChatRoomKey = key, .NewChatRoomName = "Plans", .NewChatRoomKey = key, .UpdatedDate = Now,
+                                                              .ChatRoomNotification = True, .LeaveRoom = True, .AdminOnlyChat = False, .PhotoKey = ""})
+        Modcommon.ICHAT_TABS.OpenChatRoom(Modcommon.OMDB.GetChatRoom(key))
+        Dim logged = LogText().Length
+        ' bob has read a message of the room, as the server relays his receipt
+        Dim seen As New Message With {.Type = MessageType.groupchat, .From = New Jid(key & "/BOB"), .To = ExClient.Client().MyJid}
+        seen.XEvent = New OM.Packet.protocol.x.Event With {.Id = "m1", .Displayed = True}
+        seen.SetAttribute("chatroom", "1")
+
+        PrivoRio.Actions.ProcessMessage(ExClient.Client(), seen)
+
+        Assert.DoesNotContain("InvalidCastException", LogText().Substring(logged))
     End Sub
 
     <Fact>
