@@ -253,7 +253,7 @@ Public Class ChatRoom
 
             ' When the current user is removed, the whole room is dropped locally and its window
             ' closed. Otherwise only that member is removed and the grid and window are refreshed.
-            If userID.Equals(ExClient.Client.UserId) Then
+            If userID = ExClient.Client.UserId Then
                 Modcommon.OMDB.DeleteChatRoom(cRoom.ChatRoomID)
                 Actions.DeleteRoomPhoto(cRoom.PhotoKey)
                 frmUsers.InvodeDeleteChatRoomInGrid(cRoom.GetRoomName, roomKey)

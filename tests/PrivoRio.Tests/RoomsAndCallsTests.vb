@@ -172,6 +172,23 @@ Public Class RoomsAndCallsTests
     End Sub
 
     <Fact>
+    Public Sub AMemberRemovedFromARoomLosesIt()
+        Dim key = "r2@conference.test.local"
+        Dim ann = _sv.SignIn("ann")
+        UseLocalDatabases(ann)
+        ann.IsRosterEnd = True
+        Modcommon.OMDB.AddChatRoom(New OM.OMDB.DTO.ChatRoom With {.ChatRoomName = "Room2", .ChatRoomKey = key, .NewChatRoomName = "Room2", .NewChatRoomKey = key, .UpdatedDate = Now,
+                                                              .ChatRoomNotification = True, .LeaveRoom = True, .AdminOnlyChat = False, .PhotoKey = ""})
+        ' the server's word that ann was taken out of the room in ServerManager
+        Dim removed As New Presence With {.From = New Jid(key), .Type = PresenceType.unavailable}
+        removed.SetAttribute("chatroom", "1")
+
+        PrivoRio.Actions.ProcessPresence(ann, removed)
+
+        Assert.Null(Modcommon.OMDB.GetChatRoom(key))
+    End Sub
+
+    <Fact>
     Public Sub ADeclinedCallIsAnsweredToTheCaller()
         Dim ann = _sv.SignIn("ann"), bob = _sv.SignIn("bob")
         Dim answer As Message = Nothing
