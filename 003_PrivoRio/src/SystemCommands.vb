@@ -179,7 +179,7 @@ Friend NotInheritable Class SystemCommands
                         ' Reuses an open window for the target; otherwise opens a new one before
                         ' sending.
                         If Not ICHAT_TABS.IsChatFormExsits(toUser.Key) Then
-                            CHAT_FORM = ICHAT_TABS.OpenChatWindow(toUser, Nothing, True)
+                            CHAT_FORM = DirectCast(ICHAT_TABS, IChatTabs).OpenChatWindow(toUser, CType(Nothing, Message), True)
                         Else
                             CHAT_FORM = ICHAT_TABS.GetChatForm(toUser.Key)
                         End If

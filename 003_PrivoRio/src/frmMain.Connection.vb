@@ -173,6 +173,7 @@ Partial Public Class frmMain
             _xClient.NeedTwoWayAuthentication = False
             lblServer.Tag = String.Empty
             ShowRetryIcon(False)
+            Dim lastUser = CStr(RegistryHelper.GetValue(RegistrySection.Security, RegistryKeyword.LinkserverUsername))
             RegistryHelper.SetValue(RegistrySection.Security, RegistryKeyword.LinkserverUsername, _xClient.Username)
             RegistryHelper.SaveKeepMeSignedIn(_xClient.IsKeepMeSignedIn)
             If _xClient.IsKeepMeSignedIn AndAlso Not String.IsNullOrEmpty(_xClient.Password) Then
@@ -186,6 +187,11 @@ Partial Public Class frmMain
             RecentCollection.Init()
             ApplyClientSettings(_xClient.LoginDetails)
             OpenDBConnection()
+            ' The local custom groups are the last user's: another user gets his own from the server.
+            If Not String.Equals(lastUser, _xClient.Username, StringComparison.OrdinalIgnoreCase) Then
+                OMDB.DeleteCustomGroup(OMDB.GetCustomGroups().Select(Function(g) g.ServerCustomGroupID))
+                CustomGroupHelper.RequestCustomGroups(String.Empty, True)
+            End If
             Actions.LoadDefaultMainOptions()
             ' The login screen leaves the designer's chat pane open: it shows only with chat tabs.
             ChangeDefaultView()
@@ -228,6 +234,7 @@ Partial Public Class frmMain
             UserServices.RaiseEvent_OnSignOff(UserServices.GetCurrentUser())
             If _xClient IsNot Nothing AndAlso _xClient.HasConnection() Then _xClient.Close()
             _xClient.Displayname = String.Empty
+            _xClient.PersonalMessage = String.Empty
             ShowRetryIcon(False)
             lblUsername.Text = String.Empty
             lblPersonalmsg.Text = ChangeLanguageForText(Constants.PERSONAL_MESSAGE)

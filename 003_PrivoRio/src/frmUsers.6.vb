@@ -270,7 +270,7 @@ Partial Public Class frmUsers
                 If usr Is Nothing Then
                     Return
                 End If
-                Dim st As OM.User.UserStatus = usr.Status
+                Dim st As OM.User.UserStatus = usr.UserStatus
                 img = Modcommon.GetUserPhoto(usr.UserId, usr.UserStatus, True, False, True, True, 5, False, "", "")
                 col = New String() {userLog.FromName & TEXT_SEPARATOR & usr.UserStatus.ToString & TEXT_SEPARATOR & textToPaint & TEXT_SEPARATOR & usr.Key & TEXT_SEPARATOR}
                 dgvFilterUsers.Rows.Add(col)

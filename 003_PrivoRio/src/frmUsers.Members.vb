@@ -97,6 +97,7 @@ Partial Public Class frmUsers
         Try
             dgvFilterUsers.Visible = False
             dgvFilterUsers.Rows.Clear()
+            SelIndex = -1
             dgvUsers.Visible = True
             SetNoUserText()
         Catch ex As Exception
@@ -792,11 +793,14 @@ Partial Public Class frmUsers
         Return If(cell Is Nothing, String.Empty, cell.ckey)
     End Function
 
-    ''' <summary>Opens the chat with the contact of the row (-1: the current row).</summary>
+    ''' <summary>Opens the chat with the contact of the row (-1: the row the list points at).</summary>
     Private Sub ShowChat(dgv As DataGridView, rowIndex As Integer)
         Try
-            If rowIndex < 0 AndAlso dgv.CurrentRow IsNot Nothing Then rowIndex = dgv.CurrentRow.Index
+            ' -1: the highlighted row, else the current one, else the first contact (row 1, under its group's heading)
+            If rowIndex < 0 Then rowIndex = If(GetCell(dgv, SelIndex) IsNot Nothing AndAlso GetCell(dgv, SelIndex).mrow, SelIndex, If(dgv.CurrentRow IsNot Nothing, dgv.CurrentRow.Index, 1))
             Dim cell = TryCast(If(rowIndex >= 0 AndAlso rowIndex < dgv.RowCount, dgv.Item(0, rowIndex), Nothing), TextAndImageCell)
+            ' the search's rows carry their contact in Key
+            If cell IsNot Nothing AndAlso String.IsNullOrEmpty(cell.ckey) AndAlso cell.Key IsNot Nothing Then cell.ckey = cell.Key.Bare
             If cell Is Nothing OrElse String.IsNullOrEmpty(cell.ckey) Then Exit Sub
             Select Case CStr(cell.Tag)
                 Case "CU"
