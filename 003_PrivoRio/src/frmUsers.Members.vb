@@ -796,8 +796,8 @@ Partial Public Class frmUsers
     ''' <summary>Opens the chat with the contact of the row (-1: the row the list points at).</summary>
     Private Sub ShowChat(dgv As DataGridView, rowIndex As Integer)
         Try
-            ' -1: the highlighted row, else the current one, else the first contact (row 1, under its group's heading)
-            If rowIndex < 0 Then rowIndex = If(GetCell(dgv, SelIndex) IsNot Nothing AndAlso GetCell(dgv, SelIndex).mrow, SelIndex, If(dgv.CurrentRow IsNot Nothing, dgv.CurrentRow.Index, 1))
+            ' -1: the highlighted row, else the first contact (row 1, under its group's heading)
+            If rowIndex < 0 Then rowIndex = If(GetCell(dgv, SelIndex) IsNot Nothing AndAlso GetCell(dgv, SelIndex).mrow, SelIndex, 1)
             Dim cell = TryCast(If(rowIndex >= 0 AndAlso rowIndex < dgv.RowCount, dgv.Item(0, rowIndex), Nothing), TextAndImageCell)
             ' the search's rows carry their contact in Key
             If cell IsNot Nothing AndAlso String.IsNullOrEmpty(cell.ckey) AndAlso cell.Key IsNot Nothing Then cell.ckey = cell.Key.Bare

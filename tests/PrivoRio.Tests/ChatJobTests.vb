@@ -114,6 +114,20 @@ Public Class ChatJobTests
     End Sub
 
     <Fact>
+    Public Sub TheChatCommandWritesToAUserWhoseChatIsNotOpen()
+        PrivoRio.SystemCommands.Init()
+        OM.User.UserCollection.Add(_bob.UserId, New OM.User.LUser With {.UserId = _bob.UserId, .Name = "BOB", .Key = BobJid.Bare, .JKey = BobJid, .UserStatus = OM.User.UserStatus.Online})
+        ' ann's chat with carl is open (the main window it loads starts a client of its own: ann's is the program's again)
+        Dim carl As New Jid("9100@test.local")
+        PrivoRio.Actions.OpenChatWindow(New OM.User.LUser With {.UserId = 9100, .Name = "CARL", .Key = carl.Bare, .JKey = carl})
+        ExClient.Init(_ann)
+
+        Assert.True(CommandService.ProcessChatCommand(carl.Bare, "/c BOB see you at 5"))
+
+        Assert.NotNull(AtBob(Of Message)(Function(m) m.Type = MessageType.chat AndAlso m.Body = "see you at 5"))
+    End Sub
+
+    <Fact>
     Public Sub AGroupMessageIsLoggedUnderItsGroup()
         Dim msg As New Message With {.Type = MessageType.groupchat, .From = New Jid("team@conference.test.local/BOB"), .To = New Jid(_ann.UserId & "@test.local"), .Body = "stand-up now", .Id = "g1"}
 

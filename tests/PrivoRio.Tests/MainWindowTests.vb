@@ -1,5 +1,8 @@
 Imports System.IO
+Imports OM.Client
 Imports OM.Common
+Imports OM.Packet
+Imports OM.Packet.protocol.client
 Imports Xunit
 
 ''' <summary>The plug-ins found at sign-in (PluginServices.FindPlugins over the Plugins folder), as frmMain binds them to the left rail.</summary>
@@ -20,6 +23,52 @@ Public Class PluginRailTests
         Assert.Equal("BELREDOR.Report.TempList", plugins.Single(Function(p) p.IModuleClassName = "BELREDOR.Report.ReportModule").ListingClassName)
         ' ToggleLocalPlugins looks Workflow up by its module class.
         Assert.Equal("BELREDOR.Workflow.TempList", plugins.Single(Function(p) p.IModuleClassName = "BELREDOR.Workflow.WorkflowModule").ListingClassName)
+    End Sub
+
+End Class
+
+''' <summary>The main window's search box as ann uses it: Enter on the contacts found, Enter on text that only her messages hold.</summary>
+Public Class MainWindowSearchTests
+    Inherits AnnAndBob
+
+    Private ReadOnly _main As PrivoRio.frmMain = PrivoRio.My.MyProject.Forms.frmMain
+    Private ReadOnly _bobUser As OM.User.LUser
+
+    Public Sub New()
+        Modcommon.CHATLOG_SAVE = True
+        Modcommon.ICHAT_TABS = New PrivoRio.BrowserChatTabs()
+        Dim bobJid As New Jid(_bob.UserId & "@test.local")
+        ' online, as his presence left him
+        _bobUser = New OM.User.LUser With {.UserId = _bob.UserId, .Name = "BOB", .Key = bobJid.Bare, .JKey = bobJid, .Status = "Available"}
+        OM.User.UserCollection.Add(_bob.UserId, _bobUser)
+        ' the main window shows the contact list (loaded, it starts a client of its own: ann's is the program's again)
+        _main.Show()
+        _main.LoadForms(Modcommon.FrmType.User, True, False)
+        ExClient.Init(_ann)
+    End Sub
+
+    Private Sub TypeAndPressEnter(text As String)
+        ' a click on "Search People or Message", then the text typed
+        _main.ShowSearch(text)
+        Windows.Forms.Application.DoEvents()
+        GetType(Windows.Forms.Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(_main.txtSearch, {New Windows.Forms.KeyEventArgs(Windows.Forms.Keys.Enter)})
+    End Sub
+
+    <Fact>
+    Public Sub EnterOpensTheChatOfTheContactFound()
+        TypeAndPressEnter("bo")
+
+        Assert.True(Modcommon.ICHAT_TABS.IsChatFormExsits(_bobUser.Key))
+    End Sub
+
+    <Fact>
+    Public Sub EnterListsTheMessagesThatHoldTheText()
+        PrivoRio.ChatMaster.ReceiveMessage(New Message With {.Type = MessageType.chat, .From = New Jid(_bob.UserId & "@test.local/pc"), .To = New Jid(_ann.UserId & "@test.local"), .Body = "lunch at noon", .Id = "m1"})
+
+        TypeAndPressEnter("lunch")
+
+        Dim rows = PrivoRio.My.MyProject.Forms.frmUsers.dgvFilterUsers.Rows.Cast(Of Windows.Forms.DataGridViewRow)()
+        Assert.Contains(rows, Function(r) CType(r.Cells(0), TextAndImageCell).UserId = _bob.UserId)
     End Sub
 
 End Class
