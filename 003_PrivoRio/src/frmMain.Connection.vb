@@ -234,7 +234,6 @@ Partial Public Class frmMain
             UserServices.RaiseEvent_OnSignOff(UserServices.GetCurrentUser())
             If _xClient IsNot Nothing AndAlso _xClient.HasConnection() Then _xClient.Close()
             _xClient.Displayname = String.Empty
-            _xClient.PersonalMessage = String.Empty
             ShowRetryIcon(False)
             lblUsername.Text = String.Empty
             lblPersonalmsg.Text = ChangeLanguageForText(Constants.PERSONAL_MESSAGE)

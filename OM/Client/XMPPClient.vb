@@ -181,12 +181,13 @@ Namespace Client
         Private Sub HandleSuccess(e As Element)
             Dim f = If(e.Value, "").Split(ControlChars.NullChar)
             LoginDetails = f
+            ' the same user's sign-in again keeps his personal message where the answer has none; another user's takes his own
+            If Field(f, 9) <> "" OrElse CLng(Val(Field(f, 1))) <> UserId Then PersonalMessage = Field(f, 9)
             UserId = CLng(Val(Field(f, 1)))
             UserKey = Field(f, 2)
             If Field(f, 3) <> "" Then Username = Field(f, 3)
             Displayname = Field(f, 4)
             Groupname = Field(f, 5)
-            If Field(f, 9) <> "" Then PersonalMessage = Field(f, 9)
             If Field(f, 10) <> "" Then Status = Field(f, 10)
             Role = Field(f, 12)
             If Field(f, 49) <> "" Then AccessKey = Field(f, 49)

@@ -96,17 +96,26 @@ Public Class MissingJobTests
     End Sub
 
     <Fact>
-    Public Sub AfterASignOutTheLoginScreenSignsInTheNextUser()
+    Public Sub AfterASignOutTheLoginScreenSignsInTheNextUserWithHisOwnMessageAndGroups()
         Using sv As New StandIn()
+            ' bob's own custom group, kept by the server
+            Dim bobGroups = IO.Path.Combine(sv.Dir, "CustomGroups", sv.Repo.GetUserByLoginName("bob").UserID & ".txt")
+            IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(bobGroups))
+            IO.File.WriteAllText(bobGroups, "1||Team||0||||Sales||||0")
             OnTheLoginScreen(Sub(main, login)
                                  SignInOn(login, sv, "ann")
                                  Assert.True(PumpUntil(Function() main.IsUserForm() AndAlso ExClient.Client().Authenticated))
+                                 ' ann's personal message, and her favourites in the local database
+                                 PrivoRio.Actions.SetAndSendPersonalMessage("In Paris today")
+                                 Modcommon.OMDB.AddCustomGroup(New OM.OMDB.DTO.CustomGroup With {.ServerCustomGroupID = 7, .CustomGroupName = "Favorites", .IsDefault = True})
 
                                  main.Signoff()
                                  Assert.True(PumpUntil(Function() main.IsLoginForm()))
                                  SignInOn(login, sv, "bob")
 
                                  Assert.True(PumpUntil(Function() main.IsUserForm() AndAlso ExClient.Client().Authenticated AndAlso ExClient.Client().Username = "bob"))
+                                 Assert.Equal("", ExClient.Client().PersonalMessage)
+                                 Assert.True(PumpUntil(Function() Modcommon.OMDB.GetCustomGroups().Select(Function(g) g.CustomGroupName).SequenceEqual({"Team"})))
                              End Sub)
         End Using
     End Sub
