@@ -116,13 +116,13 @@ Public Class ChatJobTests
     <Fact>
     Public Sub TheChatCommandWritesToAUserWhoseChatIsNotOpen()
         PrivoRio.SystemCommands.Init()
-        OM.User.UserCollection.Add(_bob.UserId, New OM.User.LUser With {.UserId = _bob.UserId, .Name = "BOB", .Key = BobJid.Bare, .JKey = BobJid, .UserStatus = OM.User.UserStatus.Online})
+        OM.User.UserCollection.Add(_bob.UserId, New OM.User.LUser With {.UserId = _bob.UserId, .Name = "BOBBY", .Key = BobJid.Bare, .JKey = BobJid, .UserStatus = OM.User.UserStatus.Online})
         ' ann's chat with carl is open (the main window it loads starts a client of its own: ann's is the program's again)
         Dim carl As New Jid("9100@test.local")
         PrivoRio.Actions.OpenChatWindow(New OM.User.LUser With {.UserId = 9100, .Name = "CARL", .Key = carl.Bare, .JKey = carl})
         ExClient.Init(_ann)
 
-        Assert.True(CommandService.ProcessChatCommand(carl.Bare, "/c BOB see you at 5"))
+        Assert.True(CommandService.ProcessChatCommand(carl.Bare, "/c BOBBY see you at 5"))
 
         Assert.NotNull(AtBob(Of Message)(Function(m) m.Type = MessageType.chat AndAlso m.Body = "see you at 5"))
     End Sub

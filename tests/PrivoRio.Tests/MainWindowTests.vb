@@ -39,7 +39,7 @@ Public Class MainWindowSearchTests
         Modcommon.ICHAT_TABS = New PrivoRio.BrowserChatTabs()
         Dim bobJid As New Jid(_bob.UserId & "@test.local")
         ' online, as his presence left him
-        _bobUser = New OM.User.LUser With {.UserId = _bob.UserId, .Name = "BOB", .Key = bobJid.Bare, .JKey = bobJid, .Status = "Available"}
+        _bobUser = New OM.User.LUser With {.UserId = _bob.UserId, .Name = "BOBBY", .Key = bobJid.Bare, .JKey = bobJid, .Status = "Available"}
         OM.User.UserCollection.Add(_bob.UserId, _bobUser)
         ' the main window shows the contact list (loaded, it starts a client of its own: ann's is the program's again)
         _main.Show()
@@ -56,7 +56,7 @@ Public Class MainWindowSearchTests
 
     <Fact>
     Public Sub EnterOpensTheChatOfTheContactFound()
-        TypeAndPressEnter("bo")
+        TypeAndPressEnter("bobb")
 
         Assert.True(Modcommon.ICHAT_TABS.IsChatFormExsits(_bobUser.Key))
     End Sub
