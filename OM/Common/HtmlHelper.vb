@@ -637,6 +637,7 @@ function selecttooltoptab(that, emoji) {
         Public Function GetCommonJs() As String
             Return "function $id(id){return document.getElementById(id);}" &
                    "function getElementsByClassName(n,c){return n.getElementsByClassName(c);}" &
+                   "function setbodyclassname(c){document.body.className=c;}" &
                    "function hasClass(e,c){return (' '+e.className+' ').indexOf(' '+c+' ')>-1;}" &
                    "function addClass(e,c){if(!hasClass(e,c)){e.className=(e.className+' '+c).replace(/^\s+/,'');}}" &
                    "function removeClass(e,c){e.className=(' '+e.className+' ').replace(' '+c+' ',' ').replace(/^\s+|\s+$/g,'');}"
@@ -698,7 +699,6 @@ function selecttooltoptab(that, emoji) {
             Return GetCommonJs() &
                    "function selectbackground(e,file){var l=document.getElementsByClassName('bg-item');for(var i=0;i<l.length;i++){removeClass(l[i],'selected');}addClass(e,'selected');window.external.SelectBackground(file);}" &
                    GetThemeImageJS() &
-                   "function setbodyclassname(c){document.body.className=c;}" &
                    "function selectmenu(e,id){var l=$id('theme-menu').getElementsByTagName('li'),c=['bubble-style','bubble-color','bg-chat','bubble-font'];activecard(l,e);for(var i=0;i<c.length;i++){$id(c[i]).style.display=c[i]==id?'':'none';}}" &
                    "function activecard(l,e){for(var i=0;i<l.length;i++){removeClass(l[i],'active');}addClass(e,'active');}" &
                    "function swapbodyclass(o,n){if(o){removeClass(document.body,o);}if(n){addClass(document.body,n);}}" &
@@ -824,7 +824,7 @@ function selecttooltoptab(that, emoji) {
         Public Function GetSharedFilesJS() As String
             Return GetCommonJs() &
                    "function selectfile(e,key){if(hasClass(e,'selected')){removeClass(e,'selected');}else{addClass(e,'selected');}window.external.SelectFile(key,hasClass(e,'selected'));}" &
-                   "var loadmore=false;function setbodyclassname(c){document.body.className=c;}" &
+                   "var loadmore=false;" &
                    "function clearfiles(){var b=$id('tblfilelist').tBodies[0];while(b.rows.length>0){b.deleteRow(0);}$id('btnsharelink').disabled=true;addClass($id('btnsharelink'),'disabled');}" &
                    "function addrowfile(td1,td2,td3,td4,td5,path,folder,date,shared,creator){var r=$id('tblfilelist').tBodies[0].insertRow(-1),c=['imgtype','fname','modifed-date','file-size','modifed-by'],h=[td1,td2,td3,td4,td5];for(var i=0;i<5;i++){var d=r.insertCell(-1);d.className=c[i];d.innerHTML=h[i];}" &
                    "if(folder){r.onclick=function(){clearfiles();window.external.OpenSubFolder(folder.replace(/\\\\/g,'\\'));};}else{r.file=[path.split(/[\\\/]/).pop(),path,date,shared,creator];r.onclick=function(){selectrowfile(r);};}}" &
@@ -849,7 +849,7 @@ function selecttooltoptab(that, emoji) {
 
         Public Function GetVoipNotificationJS() As String
             Return GetCommonJs() & "var voipcall={};" &
-                   "function voipelement(c){var l=$id('voip-notification').getElementsByTagName('*');for(var i=0;i<l.length;i++){if(hasClass(l[i],c)){return l[i];}}}" &
+                   "function voipelement(c){return $id('voip-notification').getElementsByClassName(c)[0];}" &
                    "function voiptext(c,t){var e=voipelement(c);e.innerHTML='';e.appendChild(document.createTextNode(t||''));}" &
                    "function showvoipnotification(name,imagepath,status,isvoice,key,channel,isphoto,roomtitle,photopath,isremotedesktop){" &
                    "voipcall={key:key,name:name,channel:channel,type:isremotedesktop=='1'?'remotedesktop':(isvoice=='1'?'voice':'video')};" &
