@@ -132,7 +132,8 @@ Partial Public Class frmMain
                 frmUsers.HideFilterUsers()
                 Exit Sub
             End If
-            frmUsers.dgvFilterUsers.Rows.Clear()
+            ' a new text lists contacts: an earlier message search (its rows and paging) ends
+            frmUsers.ResetLogSearch()
             For Each u In UserCollection.GetUsers().OfType(Of LUser)().Where(Function(x) x.Name IsNot Nothing AndAlso x.Name.ToLower().StartsWith(text)).OrderBy(Function(x) x.Name)
                 frmUsers.AddFilterUsersToGrid(u)
             Next
