@@ -8,6 +8,15 @@ Imports Xunit
 
 ' The program keeps its state in shared globals (Modcommon, ExClient) and its windows on one thread, so the tests of this project run one at a time on one thread.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True, MaxParallelThreads:=1)>
+' ...and always in the same order (by class name), so a run is the same on every machine.
+<Assembly: TestCollectionOrderer("PrivoRio.Tests.ByNameOrder", "PrivoRio.Tests")>
+
+Public Class ByNameOrder
+    Implements ITestCollectionOrderer
+    Public Function OrderTestCollections(collections As IEnumerable(Of Abstractions.ITestCollection)) As IEnumerable(Of Abstractions.ITestCollection) Implements ITestCollectionOrderer.OrderTestCollections
+        Return collections.OrderBy(Function(c) c.DisplayName, StringComparer.Ordinal)
+    End Function
+End Class
 
 ''' <summary>The chat window's jobs that run without a page engine: receiving a message, the bubble HTML of a sent one.</summary>
 Public Class ChatWindowTests

@@ -37,7 +37,7 @@ Public Class PreferencesTests
         sv.UseAsProgramUser(c)
         ' as the main window does after the roster came
         Dim host As New PrivoRio.UserHost()
-        OM.User.UserCollection.Add(c.UserId, New OM.User.LUser With {.UserId = c.UserId, .Name = name.ToUpper()})
+        OM.User.UserCollection.Add(c.UserId, New OM.User.LUser With {.UserId = c.UserId, .Name = name.ToUpper(), .JKey = c.MyJid})
         Return c
     End Function
 
