@@ -289,8 +289,8 @@ function setcustomscrollbar(theme) {
 
     ''' <summary>
     ''' Helpers both pages call: text through the host's language table, class lookup for IE
-    ''' versions without getElementsByClassName, and the body classes the host sets (theme,
-    ''' manager, ie9).
+    ''' versions without getElementsByClassName, the body classes the host sets (theme,
+    ''' manager, ie9), and an icon's hover image (mouseinimg / mouseoutimg, files in the icon's folder).
     ''' </summary>
     Private Shared Function GetCommonJs() As String
         Dim xjscript As New XElement(XName.Get("string", ""))
@@ -314,6 +314,10 @@ function getElementsByClassName(node, classname) {
 }
 function setbodyclassname(classname) {
   document.body.className = classname;
+}
+function changeimgonmouseover(that) {
+  var folder = that.src.substring(0, that.src.lastIndexOf('/') + 1);
+  that.src = folder + that.getAttribute(window.event.type == 'mouseover' ? 'mouseinimg' : 'mouseoutimg');
 }
 "))
         Return xjscript.Value
