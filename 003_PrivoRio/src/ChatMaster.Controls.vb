@@ -770,6 +770,7 @@ Partial Public Class ChatMaster
             Dim messageID As String = String.Empty
             Dim isPinMessage As Boolean
             If ICHAT_DESIGN.ShowCURDMenu(Me, pEvtObj, messageID, isPinMessage) Then
+                If isPinMessage Then _pinMessageID = messageID
                 mnuChatReceive.Show(webChat, New Point(pEvtObj.clientX, pEvtObj.clientY))
             End If
         Catch ex As Exception
@@ -939,8 +940,8 @@ Partial Public Class ChatMaster
     Private Sub mnuGoToMessage_Click(sender As Object, e As EventArgs) Handles mnuGoToMessage.Click
         Try
             Dim xArg As ExtendsChatArgs = GetExtendsArg()
-            Dim pinID As String = GetPinMessage(xArg)
-            If Not String.IsNullOrEmpty(pinID) Then FocusToMessage(pinID, xArg.Key, 6)
+            Dim pinID As String = _pinMessageID
+            If Not String.IsNullOrEmpty(pinID) Then FocusToMessage("c_" & pinID, xArg.Key, 6)
         Catch ex As Exception
             LogData(ex)
         End Try

@@ -327,6 +327,8 @@ Partial Public Class ChatMaster : Inherits OM.Plugin.Details
     Private _loaded As Boolean
 
     Private _activeElement As HtmlElement
+    ''' <summary>The pinned message's id (its pin element's "mid") when the menu was last opened on a pin.</summary>
+    Private _pinMessageID As String
 
     Private _buzztop As Integer
     Private _buzzleft As Integer
