@@ -1300,6 +1300,20 @@ text-decoration: none;
         Return ".message-data{margin-bottom:2px;font-size:8pt;}.message-data-name{font-weight:bold;}.message-data-time{color:#a8aab1;padding-left:6px;}"
     End Function
 
+    ''' <summary>
+    ''' The chat page's own functions beside the chat tabs' script: a chat body scrolled to its top asks for earlier
+    ''' messages (window.external.OnWebTabScroll) unless scrolling is off while messages load; the tab menus and the
+    ''' command help box.
+    ''' </summary>
+    Public Shared Function GetChatPageJS() As String
+        Return "function disablechatscroll(key){disable_scroll();}function resetscroll(key){instantenablescroll();}" &
+               "function setScrollListener(){var l=document.getElementsByClassName('panel-body');for(var i=0;i<l.length;i++){if(l[i].id.indexOf('cb_')==0){l[i].onscroll=function(){if(!chatscrolldisabled&&this.scrollTop==0){window.external.OnWebTabScroll(this.id.substring(3));}};}}}" &
+               "function onscrollwindow(){manualscrollwindow(getactivechattabkey());}" &
+               "function togglecontextmenu(key,id,top){var p=document.getElementById('au_'+id);if(!p){return;}p.style.top=top+'px';p.style.display=p.style.display=='block'?'none':'block';}" &
+               "function getDirectLiChildren(ul){var l=[];for(var i=0;i<ul.children.length;i++){if(ul.children[i].tagName=='LI'){l.push(ul.children[i]);}}return l;}" &
+               "function closechatcommand(e){var c=e.parentNode;c.parentNode.removeChild(c);}"
+    End Function
+
 #End Region
 
     ''' <summary>The chat form of a key (see Modcommon.GetChatForm); Nothing when none is open.</summary>

@@ -399,7 +399,7 @@ Partial Public Class ChatMaster
             Dim element As IHTMLScriptElement = scriptEl.DomElement
             If name.ToLower.Equals("webchat") Then
                 'Add javascript
-                element.text = HtmlHelper.GetJavascript & vbNewLine & Modcommon.ICHAT_TABS.GetChatTabsJS() & vbNewLine & Modcommon.ICHAT_TABS.GetSplitPanelJS()
+                element.text = HtmlHelper.GetJavascript & vbNewLine & Modcommon.ICHAT_TABS.GetChatTabsJS() & vbNewLine & Modcommon.ICHAT_TABS.GetSplitPanelJS() & vbNewLine & Modcommon.ICHAT_TABS.GetTopLoadImageJS() & vbNewLine & Modcommon.ICHAT_DESIGN.GetJS() & vbNewLine & BrowserHelper.GetVotePollJS() & vbNewLine & BrowserHelper.GetChatPageJS()
             Else
                 'Add javascript
                 element.text = HtmlHelper.GetJavascript()

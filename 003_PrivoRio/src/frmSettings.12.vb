@@ -508,7 +508,7 @@ Partial Public Class frmSettings
             Dim head As HtmlElement = wBrowser.Document.GetElementsByTagName("head")(0)
             Dim scriptEl As HtmlElement = wBrowser.Document.CreateElement("script")
             Dim element As mshtml.IHTMLScriptElement = CType(scriptEl.DomElement, mshtml.IHTMLScriptElement)
-            element.text = GetJavascript()
+            element.text = GetJavascript() & vbNewLine & EmojiMenu.GetJavascript()
             head.AppendChild(scriptEl)
             If Not wBrowser.Document Is Nothing Then
                 Dim varargin As String = String.Empty

@@ -167,7 +167,7 @@ Partial Public Class frmViewLog : Inherits frmBorder
             Dim headElement As HtmlElement = wBrowser.Document.GetElementsByTagName("head")(0)
             Dim scriptElement As HtmlElement = wBrowser.Document.CreateElement("script")
             Dim scriptObject As IHTMLScriptElement = scriptElement.DomElement
-            scriptObject.text = HtmlHelper.GetViewlogJavascript()
+            scriptObject.text = HtmlHelper.GetViewlogJavascript() & vbNewLine & Modcommon.ICHAT_TABS.GetTopLoadImageJS() & vbNewLine & Modcommon.ICHAT_DESIGN.GetJS(True) & vbNewLine & BrowserHelper.GetVotePollJS()
             headElement.AppendChild(scriptElement)
 
             If webViewLog.ObjectForScripting Is Nothing Then

@@ -405,9 +405,14 @@ Namespace Common
 
 #Region "Page pieces"
 
-        Public Function GetLoadMoreHtml(id As String, title As String, text As String) As String
-            Return String.Format("<div id='{0}' class='load-more' title='{1}' onclick='javascript:loadpreviousmessages(""{0}"")'><span>{2}</span></div>",
-                                 id, HttpHtmlEncode(title), HttpHtmlEncode(text))
+        ''' <summary>
+        ''' An earlier-messages link of the log page: its text runs clickCall; the loader image (class load) and the text
+        ''' (class info) are what the page's showprevmsgloader and hideprevmsgloader switch.
+        ''' </summary>
+        Public Function GetLoadMoreHtml(id As String, clickCall As String, text As String) As String
+            Dim src As String = EmbedImageToSourcePath(Modcommon.GetResourceImage("load_20", "load_20_2"), Modcommon.GetTemplateValue("load_20.gif", "load_20_2.gif"))
+            Return String.Format("<div id='{0}' class='load-more previous_message'><img class='load' src='{1}' style='display:none' /><span class='info' onclick='{2}'>{3}</span></div>",
+                                 id, src, clickCall, HttpHtmlEncode(text))
         End Function
 
         Public Function GetEmptyStateHtml(title As String, detail As String, Optional narrow As Boolean = False) As String
@@ -606,7 +611,6 @@ function selecttooltoptab(that, emoji) {
   }
 }
 " & GetCommonJs() &
-                   "function scrolltoelement(id){var e=document.getElementById(id);if(e){e.scrollIntoView();}}" &
                    "function openinnewtab(url){window.open(url);}" &
                    "function scrollbottom(){window.scrollTo(0,document.body.scrollHeight);}" &
                    "function filepart(hash,c){var f=$id(hash);return f?f.getElementsByClassName(c)[0]:null;}" &
@@ -631,7 +635,37 @@ function selecttooltoptab(that, emoji) {
                    "function openreceivedfile(hash,path){window.external.OpenReceivedFile(path);}" &
                    "function updatedownloadfilestatus(hash,msg){var f=$id(hash);if(!f){return;}var l=f.getElementsByClassName('status');if(l.length>0){l[l.length-1].innerHTML=msg;}}" &
                    "function appenddrivefileprogress(id,html){var e=$id(id);if(e){e.insertAdjacentHTML('beforeend',html);}}" &
-                   "function hidedrivefile(mid,hash,evt){if(evt){evt.stopPropagation();}var c=$id('c_'+mid);var d=c?c.getElementsByClassName('drive_file')[0]:null;if(d){d.parentNode.removeChild(d);}}"
+                   "function hidedrivefile(mid,hash,evt){if(evt){evt.stopPropagation();}var c=$id('c_'+mid);var d=c?c.getElementsByClassName('drive_file')[0]:null;if(d){d.parentNode.removeChild(d);}}" &
+                   "var chatscrolldisabled=false;function disable_scroll(){chatscrolldisabled=true;}function instantenablescroll(){chatscrolldisabled=false;}" &
+                   "function closest(e,c,stop){while(e&&e.className!==undefined){if(e.className.indexOf(c)>-1){return e;}if(e.className.indexOf(stop)>-1){return null;}e=e.parentElement;}return null;}" &
+                   "function msieversion(){var u=navigator.userAgent,i=u.indexOf('MSIE ');return i>-1?parseInt(u.substring(i+5)):0;}" &
+                   "function checkreplyarrowimg(){var p=document.getElementsByClassName('chat-pane active')[0];if(p){window.external.OnReplyMessageArrow(p.id.substring(5));}}" &
+                   "function hideackusers(mid){var p=$id('au_'+mid);if(p){p.style.display='none';}}" &
+                   "function collapsereactbar(e){var b=e.getElementsByClassName('react-bar-wrap')[0];if(b){b.style.display='none';}}" &
+                   "function updatereactmessage(mid,html){var e=$id('re_'+mid);if(e){e.innerHTML=html||'';e.style.display=html?'':'none';}}" &
+                   "function showreacttooltip(e){var t=e.getElementsByClassName('tooltip')[0];if(t){t.style.display='block';}}" &
+                   "function hidereacttooltip(e){var t=e.getElementsByClassName('tooltip')[0];if(t){t.style.display='none';}}" &
+                   "function autoselecttooltoptab(mid,emoji){var r=$id('re_'+mid),l=r?r.getElementsByClassName('tooltip-tabs')[0]:null;if(!l){return;}l=l.getElementsByTagName('li');for(var i=0;i<l.length;i++){if(l[i].getAttribute('uc')==emoji){selecttooltoptab(l[i],emoji);}}}" &
+                   "function showjustnotify(text){var n=$id('just-notify');if(!n){return;}n.innerHTML=text;n.style.display='block';setTimeout(function(){n.style.display='none';},3000);}" &
+                   "function errorimage(e,icon){e.onerror=null;e.src='" & GetTempFolderUri() & "'+icon;}" &
+                   "function showfileblock(e,c,d){var b=e.getElementsByClassName(c)[0];if(b){b.style.display=d;}}" &
+                   "function showfilename(e){showfileblock(e,'s_file_block_size','block');}function hidefilename(e){showfileblock(e,'s_file_block_size','none');}" &
+                   "function showopenfolder(e){showfileblock(e,'r_file_block_size','block');}function hideopenfolder(e){showfileblock(e,'r_file_block_size','none');}" &
+                   "function removeseal(e,mid){var s=hasClass(e,'msg_body')?e:e.parentNode,b=s.nextElementSibling;s.parentNode.removeChild(s);if(b){b.style.display='';}}" &
+                   "function ellipsizeelement(e){var w=e.innerHTML.split('<br>');while(e.scrollHeight>e.offsetHeight&&w.length>1){w.pop();e.innerHTML=w.join('<br>')+'...';}}" &
+                   "function ellipsizetext(c){var l=document.getElementsByClassName(c);for(var i=0;i<l.length;i++){ellipsizeelement(l[i]);}}" &
+                   "function ellipsizetextlastelement(c){var l=document.getElementsByClassName(c);if(l.length>0){ellipsizeelement(l[l.length-1]);}}"
+        End Function
+
+        ''' <summary>The file URI of TEMP_PATH with its closing slash: the file icons (ImageHandler.GetExtensionImgString) are there.</summary>
+        Private Function GetTempFolderUri() As String
+            Try
+                Dim uri As String = New Uri(Path.Combine(If(String.IsNullOrEmpty(TEMP_PATH), Path.GetTempPath(), TEMP_PATH), "x")).AbsoluteUri
+                Return ConvertApostrophe(uri.Substring(0, uri.Length - 1))
+            Catch ex As Exception
+                LogData(ex)
+                Return String.Empty
+            End Try
         End Function
 
         Public Function GetCommonJs() As String
@@ -769,7 +803,8 @@ function selecttooltoptab(that, emoji) {
         End Function
 
         Public Function GetViewlogJavascript() As String
-            Return "function selectsearchtext(id){var e=document.getElementById('c_'+id);if(!e){return;}var h=e.getElementsByClassName('search-highlight')[0]||e;var r=document.createRange();r.selectNodeContents(h);var s=window.getSelection();s.removeAllRanges();s.addRange(r);}" &
+            Return "function getelementbyquery(key,id){return document.getElementById(id);}function getgalleryelementbyquery(key,id){return document.getElementById(id);}" &
+                   "function selectsearchtext(id){var e=document.getElementById('c_'+id);if(!e){return;}var h=e.getElementsByClassName('search-highlight')[0]||e;var r=document.createRange();r.selectNodeContents(h);var s=window.getSelection();s.removeAllRanges();s.addRange(r);}" &
                    GetJavascript() & "function highlight(t){if(window.find){window.find(t);}}"
         End Function
 
@@ -785,6 +820,7 @@ function selecttooltoptab(that, emoji) {
 
         Public Function GetViewLogUserListjs() As String
             Return "function openfirstmessage(){var r=document.getElementsByClassName('message-row')[0];if(r){window.external.OpenMessage(r.id);}}" &
+                   "function showlog(e,id){window.external.OpenMessage(id);}" &
                    GetCommonJs() &
                    "function selectuser(e,key){var l=document.getElementsByClassName('user-item');for(var i=0;i<l.length;i++){removeClass(l[i],'selected');}addClass(e,'selected');window.external.SelectUser(key);}" &
                    "function showloadmoreloader(id){var e=$id(id);if(!e){return;}var l=e.getElementsByClassName('load')[0],s=e.getElementsByClassName('info')[0];if(l){l.style.display='inline';}if(s){s.style.display='none';}}" &

@@ -22,6 +22,15 @@ Public Class HtmlHelperTests
         Assert.Null(jm)
     End Sub
 
+    ''' <summary>The log's earlier-messages link runs the call View Log gives it and holds the loader and text that showprevmsgloader switches.</summary>
+    <Fact>
+    Public Sub EarlierMessagesLinkRunsItsCall()
+        Dim html As String = HtmlHelper.GetLoadMoreHtml("prevmsg_m1", "window.external.ShowMoreViewLog(""5"", 1,""m1"","""")", "Show Previous Messages")
+        Assert.Contains("<span class='info' onclick='window.external.ShowMoreViewLog(""5"", 1,""m1"","""")'>Show Previous Messages</span>", html)
+        Assert.Contains("<img class='load'", html)
+        Assert.Contains("id='prevmsg_m1' class='load-more previous_message'", html)
+    End Sub
+
     ''' <summary>An embedded image is written once into TEMP_PATH and the page gets its file URI.</summary>
     <Fact>
     Public Sub EmbeddedImageIsSavedIntoTempPath()
