@@ -184,14 +184,16 @@ Friend NotInheritable Class SystemCommands
                             CHAT_FORM = ICHAT_TABS.GetChatForm(toUser.Key)
                         End If
 
+                        ' The target chat is activated first (also when no message is sent), so the
+                        ' message and the lines typed next go to it in the tabbed view too.
+                        SetActiveChatWindow(toUser.Key)
+                        If CHAT_FORM IsNot Nothing AndAlso Not CHAT_FORM.IsActiveChatTab(toUser.Key) Then CHAT_FORM.ActiveChatTab(toUser.Key)
+
                         If msg IsNot Nothing AndAlso CHAT_FORM IsNot Nothing Then
                             CHAT_FORM.Send(msg)
                             CHAT_FORM.ScrollToBottom(xArg)
 
                         End If
-
-                        ' The target chat is activated even when no message was sent.
-                        SetActiveChatWindow(toUser.Key)
 
                     Else
                         Return False

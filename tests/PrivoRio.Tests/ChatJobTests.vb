@@ -128,6 +128,24 @@ Public Class ChatJobTests
     End Sub
 
     <Fact>
+    Public Sub TheChatCommandInCarlsTabWritesToBobsOpenTabAndSoDoTheNextLines()
+        PrivoRio.SystemCommands.Init()
+        Dim bobby As New OM.User.LUser With {.UserId = _bob.UserId, .Name = "BOBBY", .Key = BobJid.Bare, .JKey = BobJid, .UserStatus = OM.User.UserStatus.Online}
+        OM.User.UserCollection.Add(_bob.UserId, bobby)
+        ' in the tabbed view ann has bob's tab open and carl's active
+        PrivoRio.Actions.OpenChatWindow(bobby)
+        ExClient.Init(_ann)
+        Dim carl As New Jid("9100@test.local")
+        Dim chat = PrivoRio.Actions.OpenChatWindow(New OM.User.LUser With {.UserId = 9100, .Name = "CARL", .Key = carl.Bare, .JKey = carl})
+
+        Assert.True(CommandService.ProcessChatCommand(carl.Bare, "/c BOBBY see you at 5"))
+        chat.Send("bring the keys")
+
+        Assert.NotNull(AtBob(Of Message)(Function(m) m.Body = "see you at 5"))
+        Assert.NotNull(AtBob(Of Message)(Function(m) m.Body = "bring the keys"))
+    End Sub
+
+    <Fact>
     Public Sub AGroupMessageIsLoggedUnderItsGroup()
         Dim msg As New Message With {.Type = MessageType.groupchat, .From = New Jid("team@conference.test.local/BOB"), .To = New Jid(_ann.UserId & "@test.local"), .Body = "stand-up now", .Id = "g1"}
 
