@@ -236,7 +236,6 @@ Partial Public Class frmMain
             _xClient.Displayname = String.Empty
             ShowRetryIcon(False)
             lblUsername.Text = String.Empty
-            lblPersonalmsg.Text = ChangeLanguageForText(Constants.PERSONAL_MESSAGE)
             ' The next sign-in's roster fills the list again, and its presences tell who is online.
             frmUsers.ClearUsers()
             For Each u In OM.User.UserCollection.GetAllUsers()
@@ -244,6 +243,8 @@ Partial Public Class frmMain
             Next
             ResetToDefault()
             LoadForms(FrmType.Login, True, False)
+            ' Cleared once the login screen has the focus: the personal message box, losing it, writes its text back.
+            lblPersonalmsg.Text = ChangeLanguageForText(Constants.PERSONAL_MESSAGE)
             ChangeServerImage(ConnectionState.SignedOut)
         Catch ex As Exception
             LogData("Signoff", ex)

@@ -6,7 +6,7 @@ Imports OM.Packet.protocol.client
 Imports Xunit
 Imports Application = System.Windows.Forms.Application
 
-''' <summary>Jobs mended for issues 19, 20 and 26 that had no test: a video call's answer and a peer's video mute, signing in again after a sign-out, a refused connection.</summary>
+''' <summary>Jobs mended for issues 19, 20, 26 and 30 that had no test: a video call's answer and a peer's video mute, signing in again after a sign-out, the login screen's personal message after it, a refused connection.</summary>
 Public Class MissingJobTests
 
     <Fact>
@@ -121,6 +121,25 @@ Public Class MissingJobTests
                                  Assert.True(PumpUntil(Function() main.IsUserForm() AndAlso ExClient.Client().Authenticated AndAlso ExClient.Client().Username = "bob"))
                                  Assert.Equal("", ExClient.Client().PersonalMessage)
                                  Assert.True(PumpUntil(Function() Modcommon.OMDB.GetCustomGroups().Select(Function(g) g.CustomGroupName).SequenceEqual({"Team"})))
+                             End Sub)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AfterASignOutTheLoginScreenShowsNoPersonalMessageOfTheLastUser()
+        Using sv As New StandIn()
+            OnTheLoginScreen(Sub(main, login)
+                                 SignInOn(login, sv, "ann")
+                                 Assert.True(PumpUntil(Function() main.IsUserForm() AndAlso ExClient.Client().Authenticated))
+                                 ' ann clicks her personal message, types one and presses Enter
+                                 Click(main.lblPersonalmsg)
+                                 main.txtPersonalmsg.Text = "In Paris today"
+                                 GetType(Windows.Forms.Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(main.txtPersonalmsg, {New Windows.Forms.KeyEventArgs(Windows.Forms.Keys.Enter)})
+
+                                 main.Signoff()
+
+                                 Assert.True(PumpUntil(Function() main.IsLoginForm()))
+                                 Assert.Equal(PrivoRio.Constants.PERSONAL_MESSAGE, main.lblPersonalmsg.Text)
                              End Sub)
         End Using
     End Sub
