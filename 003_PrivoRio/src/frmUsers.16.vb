@@ -476,14 +476,17 @@ Partial Public Class frmUsers
             ' second tick.
             _delayOpenChatTimer.Enabled = False
 
-            Dim drv As DataGridViewRow = GetDataGridViewRow(CStr(_delayOpenChatTimer.Tag))
-            ' The row is found by chat key, and its index is then used on whichever grid is
-            ' visible.
+            Dim key = CStr(_delayOpenChatTimer.Tag)
+            ' The row is found by chat key on whichever grid is visible (the search's rows are not
+            ' in userstable).
+            Dim drv As DataGridViewRow = If(GetVisibleGrid() Is dgvFilterUsers, dgvFilterUsers.Rows.Cast(Of DataGridViewRow)().FirstOrDefault(Function(r) key.Equals(GetRowKey(dgvFilterUsers, r.Index))), GetDataGridViewRow(key))
             ShowChat(GetVisibleGrid, GetVisibleGrid.Item(0, drv.Index))
-            EndDelayOpenChatTimer()
 
         Catch ex As Exception
             Func.LogData(ex)
+        Finally
+            ' A failed tick ends the timer too, so later clicks can start it again.
+            EndDelayOpenChatTimer()
         End Try
     End Sub
     Private Function GetVisibleGrid() As DataGridView

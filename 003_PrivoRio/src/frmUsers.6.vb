@@ -85,6 +85,7 @@ Partial Public Class frmUsers
                 userCell.User = True
                 userCell.GroupName = "Online Users"
                 userCell.Key = guser.JKey
+                userCell.ckey = guser.Key
                 userCell.UserId = CInt(guser.UserId)
                 userCell.Rank = guser.Rank
                 userCell.IsUsersSearch = True
@@ -137,6 +138,7 @@ Partial Public Class frmUsers
                 userCell.IsUsersSearch = True
                 userCell.GroupName = "Offline UsersF"
                 userCell.Key = guser.JKey
+                userCell.ckey = guser.Key
                 userCell.UserId = CInt(guser.UserId)
                 userCell.Rank = guser.Rank
                 userCell.status = guser.UserStatus

@@ -62,6 +62,22 @@ Public Class MainWindowSearchTests
     End Sub
 
     <Fact>
+    Public Sub DoubleClickOpensTheChatOfTheContactFound()
+        _main.ShowSearch("bo")
+        Windows.Forms.Application.DoEvents()
+        Dim grid = PrivoRio.My.MyProject.Forms.frmUsers.dgvFilterUsers
+        Dim row = grid.Rows.Cast(Of Windows.Forms.DataGridViewRow)().First(Function(r) CType(r.Cells(0), TextAndImageCell).UserId = _bob.UserId).Index
+
+        ' the two clicks of a double click on the found row
+        Dim e As New Windows.Forms.DataGridViewCellMouseEventArgs(0, row, 10, 10, New Windows.Forms.MouseEventArgs(Windows.Forms.MouseButtons.Left, 1, 10, 10, 0))
+        For Each name In {"OnCellMouseClick", "OnCellMouseDoubleClick"}
+            GetType(Windows.Forms.DataGridView).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(grid, {e})
+        Next
+
+        Assert.True(PumpUntil(Function() Modcommon.ICHAT_TABS.IsChatFormExsits(_bobUser.Key)))
+    End Sub
+
+    <Fact>
     Public Sub EnterListsTheMessagesThatHoldTheText()
         PrivoRio.ChatMaster.ReceiveMessage(New Message With {.Type = MessageType.chat, .From = New Jid(_bob.UserId & "@test.local/pc"), .To = New Jid(_ann.UserId & "@test.local"), .Body = "lunch at noon", .Id = "m1"})
 
