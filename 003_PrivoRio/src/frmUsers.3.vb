@@ -331,7 +331,7 @@ Partial Public Class frmUsers
 
             UserToolTip.InitialDelay = 100
 
-            InitializeFilterUserGrid()
+            If dgvFilterUsers.ColumnCount = 0 Then InitializeFilterUserGrid()
 
             If Not UserAndSystemInfo.IsLatestOS Then
 
