@@ -343,8 +343,10 @@ Partial Public Class Main
     Private Sub resetButtons()
 
         ' Controls.Add moves a control that another parent holds, so this brings the list and
-        ' header back into pnlUsers before any view is built.
+        ' header back into pnlUsers before any view is built. The list goes back to its designer
+        ' place (index 1), so it is docked after the header panels, not under them.
         pnlUsers.Controls.Add(lstView)
+        pnlUsers.Controls.SetChildIndex(lstView, 1)
         pnlUsers.Controls.Add(pnlServiceHeader)
 
         btnAPI.Image = My.Resources.API_B
