@@ -18,6 +18,14 @@ Namespace Common
             Padding = New Padding(4, 3, 4, 3)
             Controls.Add(_cbox)
             FlatBackColor = _flatBackColor
+            ' Under Mono a form's scaling moves a UserControl only and leaves its size to its own AutoScaleMode:
+            ' Inherit takes the nearest container's factor, 1 inside a SplitContainer, so the box kept its width
+            ' over the controls beside it. ScaleControl below scales the size with the location, once.
+            AutoScaleMode = AutoScaleMode.None
+        End Sub
+
+        Protected Overrides Sub ScaleControl(factor As SizeF, specified As BoundsSpecified)
+            MyBase.ScaleControl(factor, specified Or BoundsSpecified.Size)
         End Sub
 
         ''' <summary>The combo box itself: items, selection and its events.</summary>
