@@ -39,6 +39,12 @@ Namespace Common
                                         End Sub
             AddHandler _lblClose.Click, AddressOf LblClose_Click
             AddHandler _lblSearch.Paint, AddressOf LblSearch_Paint
+            ' Scales its size with its location, once, as Roundedcombobox does (see there why, under Mono).
+            AutoScaleMode = AutoScaleMode.None
+        End Sub
+
+        Protected Overrides Sub ScaleControl(factor As SizeF, specified As BoundsSpecified)
+            MyBase.ScaleControl(factor, specified Or BoundsSpecified.Size)
         End Sub
 
         ''' <summary>The text box itself: its text, selection and events.</summary>
