@@ -280,6 +280,7 @@ Partial Public Class frmUsers
                 c.UserId = usr.UserId
                 c.Tag = "U"
                 c.Key = usr.JKey
+                c.ckey = usr.Key
             ElseIf userLog.IsMail = True Then
                 Dim col() As String
                 col = New String() {userLog.FromName & TEXT_SEPARATOR & userLog.MessageID & TEXT_SEPARATOR}

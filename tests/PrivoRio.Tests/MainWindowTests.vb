@@ -27,7 +27,7 @@ Public Class PluginRailTests
 
 End Class
 
-''' <summary>The main window's search box as ann uses it: Enter on the contacts found, Enter on text that only her messages hold.</summary>
+''' <summary>The main window's search box as ann uses it: Enter or a double click on the contacts and messages found, Enter on text that only her messages hold.</summary>
 Public Class MainWindowSearchTests
     Inherits AnnAndBob
 
@@ -66,15 +66,31 @@ Public Class MainWindowSearchTests
         _main.ShowSearch("bo")
         Windows.Forms.Application.DoEvents()
         Dim grid = PrivoRio.My.MyProject.Forms.frmUsers.dgvFilterUsers
-        Dim row = grid.Rows.Cast(Of Windows.Forms.DataGridViewRow)().First(Function(r) CType(r.Cells(0), TextAndImageCell).UserId = _bob.UserId).Index
 
+        DoubleClick(grid, grid.Rows.Cast(Of Windows.Forms.DataGridViewRow)().First(Function(r) CType(r.Cells(0), TextAndImageCell).UserId = _bob.UserId).Index)
+
+        Assert.True(PumpUntil(Function() Modcommon.ICHAT_TABS.IsChatFormExsits(_bobUser.Key)))
+    End Sub
+
+    <Fact>
+    Public Sub DoubleClickOnAFoundMessageOpensTheChatOfItsContact()
+        PrivoRio.ChatMaster.ReceiveMessage(New Message With {.Type = MessageType.chat, .From = New Jid(_bob.UserId & "@test.local/pc"), .To = New Jid(_ann.UserId & "@test.local"), .Body = "lunch at noon", .Id = "m1"})
+        ' ann closes the chat the message opened
+        Modcommon.ICHAT_TABS.CloseTab(_bobUser.Key)
+        TypeAndPressEnter("lunch")
+        Dim grid = PrivoRio.My.MyProject.Forms.frmUsers.dgvFilterUsers
+
+        DoubleClick(grid, grid.Rows.Cast(Of Windows.Forms.DataGridViewRow)().First(Function(r) CType(r.Cells(0), TextAndImageCell).IsMessage).Index)
+
+        Assert.True(PumpUntil(Function() Modcommon.ICHAT_TABS.IsChatFormExsits(_bobUser.Key)))
+    End Sub
+
+    Private Shared Sub DoubleClick(grid As Windows.Forms.DataGridView, row As Integer)
         ' the two clicks of a double click on the found row
         Dim e As New Windows.Forms.DataGridViewCellMouseEventArgs(0, row, 10, 10, New Windows.Forms.MouseEventArgs(Windows.Forms.MouseButtons.Left, 1, 10, 10, 0))
         For Each name In {"OnCellMouseClick", "OnCellMouseDoubleClick"}
             GetType(Windows.Forms.DataGridView).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(grid, {e})
         Next
-
-        Assert.True(PumpUntil(Function() Modcommon.ICHAT_TABS.IsChatFormExsits(_bobUser.Key)))
     End Sub
 
     <Fact>
