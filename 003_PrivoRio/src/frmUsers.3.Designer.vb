@@ -702,10 +702,10 @@ Partial Class frmUsers
         Me.Controls.Add(Me.lblSearchBottom)
         Me.Controls.Add(Me.lblHideScrollbar)
         Me.Controls.Add(Me.dgvUsers)
+        Me.Controls.Add(Me.dgvFilterUsers)
         Me.Controls.Add(Me.lblCreateGroup)
         Me.Controls.Add(Me.PnlFavouriteTab)
         Me.Controls.Add(Me.lblNouser)
-        Me.Controls.Add(Me.dgvFilterUsers)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.None
         Me.Name = "frmUsers"
         Me.Text = "frmUsers"
