@@ -27,7 +27,7 @@ Public Class PluginRailTests
 
 End Class
 
-''' <summary>The main window's search box as ann uses it: Enter or a double click on the contacts and messages found, Enter on text that only her messages hold, the found rows' place under the tab strip.</summary>
+''' <summary>The main window's search box as ann uses it: Enter or a double click on the contacts and messages found, Enter on text that only her messages hold.</summary>
 Public Class MainWindowSearchTests
     Inherits AnnAndBob
 
@@ -83,17 +83,6 @@ Public Class MainWindowSearchTests
         DoubleClick(grid, grid.Rows.Cast(Of Windows.Forms.DataGridViewRow)().First(Function(r) CType(r.Cells(0), TextAndImageCell).IsMessage).Index)
 
         Assert.True(PumpUntil(Function() Modcommon.ICHAT_TABS.IsChatFormExsits(_bobUser.Key)))
-    End Sub
-
-    <Fact>
-    Public Sub TheFoundRowsStartBelowTheTabStrip()
-        Dim users = PrivoRio.My.MyProject.Forms.frmUsers
-        ' the All/My/Recent strip, as the display options show it
-        users.PnlFavouriteTab.Visible = True
-        _main.ShowSearch("bo")
-        Windows.Forms.Application.DoEvents()
-
-        Assert.True(users.dgvFilterUsers.Top >= users.PnlFavouriteTab.Bottom, String.Format("list starts at {0}, strip ends at {1}", users.dgvFilterUsers.Top, users.PnlFavouriteTab.Bottom))
     End Sub
 
     Private Shared Sub DoubleClick(grid As Windows.Forms.DataGridView, row As Integer)

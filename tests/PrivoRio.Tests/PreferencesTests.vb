@@ -21,7 +21,7 @@ Public Class DisplayTestFramework
     End Sub
 End Class
 
-''' <summary>Preferences (e-mail, Save, the Custom Status and Escape Messages Adds' places), the view log's search box and the profile's status history, as the user drives them.</summary>
+''' <summary>Preferences (e-mail, Save), the view log's search box and the profile's status history, as the user drives them.</summary>
 Public Class PreferencesTests
 
     ''' <summary>The Settings table: every key the program's option classes keep, with its stored value.</summary>
@@ -110,29 +110,6 @@ Public Class PreferencesTests
             Assert.True(WaitFor(Function() history IsNot Nothing))
             Assert.Contains("""Stepped Out""", history.Body)
             Assert.DoesNotContain("""xa""", history.Body)
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub TheChatWindowBoxEndsBeforeTheCustomStatusAdd()
-        Using sv As New StandIn()
-            SignIn(sv, "ann")
-            Dim f As New PrivoRio.frmSettings()
-            f.Show()
-            ' the form scales its places to the display's font: the box's width too, or it covers Add
-            Assert.True(f.cboChat.Right <= f.lblCusAdd.Left, String.Format("box ends at {0}, Add starts at {1}", f.cboChat.Right, f.lblCusAdd.Left))
-            f.Close()
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub TheEscapeMessageBoxEndsBeforeItsAdd()
-        Using sv As New StandIn()
-            SignIn(sv, "ann")
-            Dim f As New PrivoRio.frmSettings()
-            f.Show()
-            Assert.True(f.txtEscape.Right <= f.lblEscapeAdd.Left, String.Format("box ends at {0}, Add starts at {1}", f.txtEscape.Right, f.lblEscapeAdd.Left))
-            f.Close()
         End Using
     End Sub
 

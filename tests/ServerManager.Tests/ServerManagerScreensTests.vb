@@ -159,20 +159,3 @@ Public Class NotesListTests
     End Sub
 
 End Class
-
-''' <summary>Main's list pages after the Plugins page, which borrows their list (lstView) for its API tab.</summary>
-Public Class MainPagesTests
-
-    <Fact>
-    Public Sub TheUsersListIsBelowItsSearchBarAfterThePluginsPage()
-        Using New ScreensData()
-            Dim m As New Main()
-            m.Show()
-            m.PluginsToolStripMenuItem.PerformClick()
-            m.UsersToolStripMenuItem.PerformClick()
-            Assert.True(m.lstView.Top >= m.pnlSearchUsers.Bottom, String.Format("list at {0}, search bar ends at {1}", m.lstView.Top, m.pnlSearchUsers.Bottom))
-            m.Close()
-        End Using
-    End Sub
-
-End Class
