@@ -77,6 +77,22 @@ Public Class PreferencesTests
     End Sub
 
     <Fact>
+    Public Sub ACustomStatusAddedAndSavedIsStoredWithItsChatWindow()
+        Using sv As New StandIn()
+            SignIn(sv, "ann")
+            Dim f As New PrivoRio.frmSettings()
+            f.Show()
+            Click(f.lblCustomStatus)
+            f.txtStatus.TBox.Text = "At lunch"
+            Click(f.lblCusAdd)
+            Click(f.lblSaveSettings)
+            Assert.True(PumpUntil(Function() f.IsDisposed))
+            Dim cs = Assert.Single(Modcommon.OMDB.GetCustomStatus())
+            Assert.Equal("At lunch|Open Normal", cs.Status & "|" & cs.ChatWindow)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub EnterInTheLogsSearchBoxRunsTheSearch()
         Using sv As New StandIn()
             SignIn(sv, "ann")

@@ -5,7 +5,7 @@ Namespace OMDB.DTO
         Public Property CustomStatusID As Long
         Public Property Status As String
         Public Property ReplyMessage As String
-        Public Property ChatWindow As Boolean?
+        Public Property ChatWindow As String
         Public Property CustomGroupName As String
     End Class
 
