@@ -22,7 +22,7 @@ Partial Friend NotInheritable Class Actions
                 If msg.HasAttribute("tcnt") Then NewMessageChatroomHelper.SetTotalLogCount(CShort(Val(msg.GetAttribute("tcnt"))))
                 NewMessageChatroomHelper.AddQueueAndCheck(msg) : Exit Sub
             End If
-            ' 53 the server's answer to Check for Updates, 60 to the preferences sync, 89 its activity log (asked by ChatLogHelper.ProcessQueue). Call signals: 54 TeamTalk screen, 55 video, 56 voice, 154 RD-Pro screen, 156 mobile video, 157 browser voice; 193 the server's codec answer to a call request; 142 a room's pin.
+            ' 53 the server's answer to Check for Updates, 60 to the preferences sync, 89 its activity log (asked by ChatLogHelper.ProcessQueue), 90 its answer to a log download with no logs. Call signals: 54 TeamTalk screen, 55 video, 56 voice, 154 RD-Pro screen, 156 mobile video, 157 browser voice; 193 the server's codec answer to a call request; 142 a room's pin.
             Select Case msg.GetAttribute("cmd")
                 Case "54" : RemoteDesktop(msg) : Exit Sub
                 Case "55" : VideoChat(msg) : Exit Sub
@@ -39,6 +39,7 @@ Partial Friend NotInheritable Class Actions
                 Case CStr(CInt(OM.Packet.CMD.ADaVA)) : ProcessVoiceCodecSettings(msg) : Exit Sub
                 Case "53" : UpdateVersion.SetVersion(msg) : Exit Sub
                 Case "89" : ActivityLogHelper.ProcessActivityLogs(msg) : Exit Sub
+                Case "90" : DownloadLogsHelper.ResponseDownloadLogs(msg) : Exit Sub
                 Case CStr(CInt(OM.Packet.protocol.client.IQSubTypeCommand.SyncClientSettings)) : SyncClientSettings.Process(msg) : Exit Sub
                 Case CStr(CInt(OM.Common.Commands.CAD.ClientSettings)) : frmMain.ApplyClientSettings(Split(msg.Body, ControlChars.NullChar)) : Exit Sub
             End Select

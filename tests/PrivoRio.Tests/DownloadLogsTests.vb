@@ -42,4 +42,21 @@ Public Class DownloadLogsTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub WithNoLogsOnTheServerTheDialogSaysSo()
+        Using sv As New StandIn()
+            Dim ann = sv.SignIn("ann")
+            sv.UseAsProgramUser(ann)
+            Modcommon.TEMP_PATH = Path.Combine(sv.Dir, "temp")
+            Dim atAnn = sv.Received(ann)
+            PrivoRio.DownloadLogsHelper.ShowDownloadLogsForm()
+            Dim f As PrivoRio.DownloadLogs = PrivoRio.DownloadLogsHelper.GetDownloadLogForm()
+            Click(f.lblDownload)
+            ' the server's answer, handed on as frmMain.OnMessage does
+            PrivoRio.Actions.ProcessMessage(ann, FirstReceived(Of Message)(atAnn, Function(m) m.GetAttribute("cmd") = "90"))
+            Assert.True(PumpUntil(Function() f.lblProgressTitle.Text = "No Logs in Server!"))
+            f.CloseForm()
+        End Using
+    End Sub
+
 End Class
