@@ -24,6 +24,7 @@ Public Class BubbleChatViewJS
         ' The page must already provide them.
         root.Add("
                   DEFAULT_SCROLL_TOP_SIZE = 9;
+                  DEFAULT_ACK_USER_TOP = 15;
 function scrolltoelement(id, key, times, rid, childdate, nofocus, nobgcolor) {
   var ele = document.getElementById(id);
   var msgdate='';
