@@ -37,8 +37,8 @@ Public Class frmCustomGroups
         _chattroom = chatrooms
 
         If chatrooms = False Then
-            Me.pnlPhotoTop.Visible = False
             pnlTop.Height = pnlNameTop.Height
+            Me.pnlPhotoTop.Visible = False
             pnlSettings.Visible = False
             ' The height shrinks here by 50, and again below by the photo panel height. Both
             ' reductions apply whenever the form is not a chat room.
