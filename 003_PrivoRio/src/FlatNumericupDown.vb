@@ -10,6 +10,12 @@ Public Class FlatNumericupDown
         Padding = New Padding(4, 3, 2, 3)
         Controls.Add(Nbox)
         Size = New Size(60, 26)
+        ' Scales its size with its location, once, as Roundedcombobox does (see there why, under Mono).
+        AutoScaleMode = AutoScaleMode.None
+    End Sub
+
+    Protected Overrides Sub ScaleControl(factor As SizeF, specified As BoundsSpecified)
+        MyBase.ScaleControl(factor, specified Or BoundsSpecified.Size)
     End Sub
 
     Protected Overrides Sub OnBackColorChanged(e As EventArgs)

@@ -13,7 +13,13 @@ Public Class SearchRoundedTextBox
         SetStyle(ControlStyles.SupportsTransparentBackColor Or ControlStyles.AllPaintingInWmPaint Or ControlStyles.OptimizedDoubleBuffer,
                  True)
         BackColor = Color.Transparent
+        ' Scales its size with its location, once, as Roundedcombobox does (see there why, under Mono).
+        AutoScaleMode = AutoScaleMode.None
         ' Add any initialization after the InitializeComponent() call.
+    End Sub
+
+    Protected Overrides Sub ScaleControl(factor As SizeF, specified As BoundsSpecified)
+        MyBase.ScaleControl(factor, specified Or BoundsSpecified.Size)
     End Sub
 
     Public Event UserAdded As EventHandler(Of UserEventArgs)

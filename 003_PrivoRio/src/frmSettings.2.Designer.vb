@@ -643,6 +643,7 @@ Partial Class frmSettings
         Me.pnldisplayoptions.Controls.Add(Me.lblEmail)
         Me.pnldisplayoptions.Controls.Add(Me.lblGroup)
         Me.pnldisplayoptions.Controls.Add(Me.lblDisplayname)
+        Me.pnldisplayoptions.AutoScroll = True
         Me.pnldisplayoptions.Dock = System.Windows.Forms.DockStyle.Fill
         Me.pnldisplayoptions.Location = New System.Drawing.Point(0, 0)
         Me.pnldisplayoptions.Margin = New System.Windows.Forms.Padding(4, 5, 4, 5)

@@ -9,6 +9,7 @@ Partial Class frmSettings
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(frmSettings))
         Me.pnlGeneral.Controls.Add(Me.lblRestoreDefault)
         Me.pnlGeneral.Controls.Add(Me.pnlSoundCard)
+        Me.pnlGeneral.AutoScroll = True
         Me.pnlGeneral.Dock = System.Windows.Forms.DockStyle.Fill
         Me.pnlGeneral.Font = New System.Drawing.Font("Segoe UI", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.pnlGeneral.ImeMode = System.Windows.Forms.ImeMode.[On]
