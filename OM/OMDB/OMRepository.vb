@@ -24,8 +24,6 @@ Namespace OMDB
             _db.EnsureTable("ChatRoomUser", GetType(ChatRoomUser), "ChatRoomUserID", skip:="ChatRoomKey,UserDisplayName")
             _db.EnsureTable("CustomGroup", GetType(CustomGroup), "CustomGroupID")
             _db.EnsureTable("CustomGroupUser", GetType(CustomGroupUser), "CustomGroupUserID", skip:="ServerCustomGroupId")
-            ' A file made while ChatWindow was a Boolean has it as INTEGER, which reads "Open Normal" back as 0; no status with a Chat Window could be saved there, so the table is made anew.
-            If CStr(_db.Scalar("SELECT type FROM pragma_table_info('CustomStatus') WHERE name='ChatWindow'")) = "INTEGER" Then _db.Execute("DROP TABLE CustomStatus")
             _db.EnsureTable("CustomStatus", GetType(CustomStatus), "CustomStatusID")
             _db.EnsureTable("PresetMessage", GetType(PresetMessage), "PresetMessageID")
             _db.EnsureTable("EscapeMessage", GetType(EscapeMessage), "EscapeMessageID")
