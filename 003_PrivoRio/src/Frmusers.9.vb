@@ -192,14 +192,15 @@ Partial Public Class frmUsers
             If groupname.Equals("Offline Users") Then
                 MoveUserRowsBulk(userstable, Hideuserstable, Function(cellgrid) cellgrid.Contains(TXTSEPARATOR + "OU" + TXTSEPARATOR) OrElse cellgrid.Contains(TXTSEPARATOR + "CU" + TXTSEPARATOR) OrElse cellgrid.Contains(TXTSEPARATOR + "AIU" + TXTSEPARATOR))
             ElseIf groupname.Trim().Equals("Favorites") Then
-                MoveUserRowsBulk(userstable, Hideuserstable, Function(cellgrid) cellgrid.Contains(TXTSEPARATOR + "F" + TXTSEPARATOR) OrElse cellgrid.Contains(gp))
+                ' the group's header ("G") stays, as on loading a closed group
+                MoveUserRowsBulk(userstable, Hideuserstable, Function(cellgrid) (cellgrid.Contains(TXTSEPARATOR + "F" + TXTSEPARATOR) OrElse cellgrid.Contains(gp)) AndAlso Not cellgrid.Contains(TXTSEPARATOR + "G" + TXTSEPARATOR))
             ElseIf groupname.Equals("Chat Rooms") Then
                 MoveUserRowsBulk(userstable, Hideuserstable, Function(cellgrid) cellgrid.Contains(TXTSEPARATOR + "CHR" + TXTSEPARATOR) OrElse cellgrid.Contains(gp))
             ElseIf groupname.Equals("AI Assistants") Then
                 MoveUserRowsBulk(userstable, Hideuserstable, Function(cellgrid) cellgrid.Contains(TXTSEPARATOR + "AIU" + TXTSEPARATOR))
             Else
                 If (Modcommon.SHOW_FAVOURITE_USERS AndAlso Not Modcommon.RECENT_TAB_SELECTED AndAlso Not Modcommon.ALL_USERS_TAB_SELECTED) Then
-                    MoveUserRowsBulk(userstable, Hideuserstable, Function(cellgrid) cellgrid.Contains(gp))
+                    MoveUserRowsBulk(userstable, Hideuserstable, Function(cellgrid) cellgrid.Contains(gp) AndAlso Not cellgrid.Contains(TXTSEPARATOR + "G" + TXTSEPARATOR))
                 Else
                     If Modcommon.OFFLINEUSER_SEPARATEGROUP Then
                         MoveUserRowsBulk(userstable, Hideuserstable, Function(cellgrid) cellgrid.Contains(TXTSEPARATOR + "OU" + TXTSEPARATOR) AndAlso cellgrid.Contains(TXTSEPARATOR)) 'offline

@@ -12,6 +12,7 @@ Module MainMod
 
         ' Process unhandled exception Handling here
         AddHandler AppDomain.CurrentDomain.UnhandledException, AddressOf MyHandler
+        AddHandler Application.ThreadException, AddressOf Application_ThreadException
 
         ' The named mutex is seen by other processes; it is owned only once WaitOne succeeds.
         Dim log As Mutex = New Mutex(False, "PrivoRioMutex")

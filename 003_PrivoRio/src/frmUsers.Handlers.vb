@@ -70,7 +70,8 @@ Partial Public Class frmUsers
             Dim cell = GetCell(dgv, e.RowIndex)
             If cell Is Nothing Then Exit Sub
             If IsHeaderRow(cell) Then
-                If dgv Is dgvUsers Then ExpandHideGroups(dgv, e.RowIndex, cell.GroupName, cell.Tag)
+                ' once the grid has finished its click: the group's rows change the row count
+                If dgv Is dgvUsers Then BeginInvoke(New MethodInvoker(Sub() ExpandHideGroups(dgv, e.RowIndex, cell.GroupName, cell.Tag)))
                 Exit Sub
             End If
             Dim isDoubleClick = Now.Subtract(_doubleClickTime).TotalMilliseconds <= SystemInformation.DoubleClickTime AndAlso _selU = cell.ckey
