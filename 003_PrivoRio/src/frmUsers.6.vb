@@ -368,6 +368,7 @@ Partial Public Class frmUsers
                 End If
                 c.Tag = "GC"
                 c.chatroomid = userLog.GroupChatKey
+                c.ckey = userLog.GroupChatKey
                 c.GroupName = "Group chat"
             End If
             ' cnt is the row the matching branch added. If no branch matched, no row exists and c

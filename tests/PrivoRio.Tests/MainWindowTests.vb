@@ -85,6 +85,19 @@ Public Class MainWindowSearchTests
         Assert.True(PumpUntil(Function() Modcommon.ICHAT_TABS.IsChatFormExsits(_bobUser.Key)))
     End Sub
 
+    <Fact>
+    Public Sub DoubleClickOnAFoundGroupChatMessageOpensTheGroupChat()
+        PrivoRio.ChatMaster.ReceiveMessage(New Message With {.Type = MessageType.groupchat, .From = New Jid("team@conference.test.local/BOB"), .To = New Jid(_ann.UserId & "@test.local"), .Body = "quarterly figures", .Id = "g1"})
+        ' ann closes the chat the message opened
+        Modcommon.ICHAT_TABS.CloseTab("team@conference.test.local")
+        TypeAndPressEnter("quarterly")
+        Dim grid = PrivoRio.My.MyProject.Forms.frmUsers.dgvFilterUsers
+
+        DoubleClick(grid, grid.Rows.Cast(Of Windows.Forms.DataGridViewRow)().First(Function(r) CStr(r.Cells(0).Tag) = "GC").Index)
+
+        Assert.True(PumpUntil(Function() Modcommon.ICHAT_TABS.IsChatFormExsits("team@conference.test.local")))
+    End Sub
+
     Private Shared Sub DoubleClick(grid As Windows.Forms.DataGridView, row As Integer)
         ' the two clicks of a double click on the found row
         Dim e As New Windows.Forms.DataGridViewCellMouseEventArgs(0, row, 10, 10, New Windows.Forms.MouseEventArgs(Windows.Forms.MouseButtons.Left, 1, 10, 10, 0))
