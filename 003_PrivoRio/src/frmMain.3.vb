@@ -200,6 +200,7 @@ Partial Public Class frmMain
             If DirectConnection() Then
                 ResetToDefault()
             Else
+                lblUsername.Text = String.Empty
                 LoadForms(0, True, False)
             End If
             ' The size starts at the collapsed minimum, and SetWindowSize may then change it.
