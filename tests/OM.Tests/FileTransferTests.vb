@@ -40,7 +40,7 @@ Public Class FileTransferTests
         sent.ThreadSendSiIq()
 
         Assert.True(WaitFor(Function() received IsNot Nothing AndAlso received.IsCompleted))
-        Assert.True(sent.IsCompleted)
+        Assert.True(WaitFor(Function() sent.IsCompleted))
         Dim target = received.GetFullPath(received.CreatedTime)
         Assert.StartsWith(Path.Combine(_sv.Dir, "bob", "Received Files"), target)
         Assert.Equal("report.bin", Path.GetFileName(target))

@@ -56,7 +56,12 @@ Public Class RoomsAndCallsTests
         Assert.True(WaitFor(Function() received IsNot Nothing AndAlso received.IsCompleted))
         Assert.True(received.UserOfflineFile)
         Assert.Equal(bytes, IO.File.ReadAllBytes(received.GetFullPath(received.CreatedTime)))
-        Dim row = Modcommon.OMLOGDB.GetLogMessage("", messageID:=sent.SaveHash, searchAllTables:=True)
+        ' CloseFile marks the transfer completed before it writes the row
+        Dim row As OM.OMDB.DTO.UserLog = Nothing
+        Assert.True(WaitFor(Function()
+                                row = Modcommon.OMLOGDB.GetLogMessage("", messageID:=sent.SaveHash, searchAllTables:=True)
+                                Return row IsNot Nothing
+                            End Function))
         Assert.Equal("R", row.Type)
         Assert.Equal("file received", row.FileMode)
         Assert.True(row.IsUnread.Value)
