@@ -502,7 +502,11 @@ Partial Public Class frmMain
     ''' <summary>Switches between chats in the main window (tabbed, single) and chats in their own windows (popup).</summary>
     Public Sub ChangeDefaultView()
         Try
+            ' The chats open in the old view close, as at a restart, and the view that decides
+            ' where a chat opens is made anew for the chosen one.
+            If ICHAT_TABS IsNot Nothing Then ICHAT_TABS.ClearWebChat()
             DEFAULTVIEW = WINDOW_VIEW <> WindowViewType.Popup
+            If ICHAT_TABS IsNot Nothing Then ICHAT_TABS.Init()
             HideChatPanel(Not (DEFAULTVIEW AndAlso ICHAT_TABS IsNot Nothing AndAlso ICHAT_TABS.IsTabExists))
             If Not DEFAULTVIEW Then Size = GetMinSizeForCollapsed()
         Catch ex As Exception

@@ -9,7 +9,7 @@ Imports Xunit
 
 ''' <summary>
 ''' The contact list's menu jobs: the chat a contact's row opens is the one the chat window sends
-''' to, Sort by Gender, Open Received Folder.
+''' to, View ▸ Popup, Sort by Gender, Open Received Folder.
 ''' </summary>
 Public Class ContactMenuTests
 
@@ -41,6 +41,39 @@ Public Class ContactMenuTests
 
             Assert.NotNull(FirstReceived(Of Message)(atCarl, Function(m) m.Body = "for carl"))
             Assert.DoesNotContain(atBob.OfType(Of Message)(), Function(m) m.Body = "for carl")
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AfterViewPopupEachChatHasItsWindowAndALineGoesToTheChatItNames()
+        Using sv As New StandIn()
+            Dim first = sv.Repo.GetUser(1)
+            sv.Repo.AddUser(New OM.OMLSDB.DTO.User With {.CompanyID = first.CompanyID, .DisplayName = "CARL", .LoginName = "carl", .Password = sv.Repo.SaltMd5AddSecret("carlpw"),
+                                                         .GroupId = first.GroupId, .Role = "U", .Active = True, .CreatedDate = Now, .LastLoggedIN = Now})
+            Dim ann = sv.SignIn("ann"), bob = sv.SignIn("bob"), carl = sv.SignIn("carl")
+            Dim atAnn = sv.Received(ann), atBob = sv.Received(bob)
+            sv.UseAsProgramUser(carl)
+            Modcommon.WINDOW_VIEW = Modcommon.WindowViewType.Tabbed
+            Modcommon.DEFAULTVIEW = True
+            Modcommon.ICHAT_TABS = New PrivoRio.BrowserChatTabs()
+            Dim annUser = Contact(ann, "ANN")
+            ' signed in Tabbed, ann's chat in the main window, then View ▸ Popup on the contact list's menu
+            PrivoRio.Actions.OpenChatWindow(annUser)
+            ExClient.Init(carl)
+            PrivoRio.My.MyProject.Forms.frmUsers.mnuPopup.PerformClick()
+
+            Dim bobChat = PrivoRio.Actions.OpenChatWindow(Contact(bob, "BOB"))
+            Dim annChat = PrivoRio.Actions.OpenChatWindow(annUser)
+            annChat.Send("for ann")
+            ' the other tests' view
+            Modcommon.DEFAULTVIEW = True
+            Modcommon.WINDOW_VIEW = Modcommon.WindowViewType.Tabbed
+
+            ' ann's chat is a window of its own, not the main window's tab host, nor bob's window
+            Assert.True(annChat.TopLevel)
+            Assert.NotSame(annChat, bobChat)
+            Assert.NotNull(FirstReceived(Of Message)(atAnn, Function(m) m.Body = "for ann"))
+            Assert.DoesNotContain(atBob.OfType(Of Message)(), Function(m) m.Body = "for ann")
         End Using
     End Sub
 
