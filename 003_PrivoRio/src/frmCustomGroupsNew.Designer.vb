@@ -348,6 +348,7 @@ Partial Class frmCustomGroupsNew
         'tplButtons
         '
         Me.tplButtons.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.tplButtons.AutoSize = True
         Me.tplButtons.ColumnCount = 3
         Me.tplButtons.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Percent, 100.0!))
         Me.tplButtons.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.AutoSize))
@@ -366,6 +367,7 @@ Partial Class frmCustomGroupsNew
         'lblSaveSettings
         '
         Me.lblSaveSettings.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.lblSaveSettings.AutoSize = True
         Me.lblSaveSettings.BackColor = System.Drawing.Color.Transparent
         Me.lblSaveSettings.BorderColor = System.Drawing.Color.Transparent
         Me.lblSaveSettings.BorderWidth = 0.0!
@@ -389,6 +391,7 @@ Partial Class frmCustomGroupsNew
         'lblCancelSettings
         '
         Me.lblCancelSettings.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.lblCancelSettings.AutoSize = True
         Me.lblCancelSettings.BackColor = System.Drawing.Color.Transparent
         Me.lblCancelSettings.BorderColor = System.Drawing.Color.Transparent
         Me.lblCancelSettings.BorderWidth = 0.0!

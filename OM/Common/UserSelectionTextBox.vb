@@ -37,14 +37,15 @@ Namespace Common
         Public Property ParentControl As Control
         ''' <summary>The panel that grows with the chips.</summary>
         Public Property ParentHeightIncreaseControl As Control
-        ''' <summary>Extra vertical offset of the suggestion list in ParentControl.</summary>
+        ''' <summary>The box's distance from the top of ParentControl, as the callers set it; the list is placed under the box without it.</summary>
         Public Property ParentXLocation As Short
 
         Public Sub New()
             _flow = New FlowLayoutPanel() With {.Dock = DockStyle.Fill, .WrapContents = True, .AutoScroll = True}
             txtUser = New TextBox() With {.BorderStyle = BorderStyle.None, .Width = 120, .Margin = New Padding(2, 6, 2, 2)}
             _lblWaterMark = New Label() With {.AutoSize = True, .ForeColor = Color.Gray, .Margin = New Padding(0, 6, 0, 0), .Cursor = Cursors.IBeam}
-            _lstSuggest = New ListBox() With {.Visible = False, .IntegralHeight = True, .Height = 120, .DisplayMember = "Name"}
+            ' Its own BindingContext: the list gets its DataSource before it has a parent.
+            _lstSuggest = New ListBox() With {.Visible = False, .IntegralHeight = True, .Height = 120, .DisplayMember = "Name", .BindingContext = New BindingContext()}
             _flow.Controls.Add(txtUser)
             _flow.Controls.Add(_lblWaterMark)
             Controls.Add(_flow)
@@ -192,7 +193,7 @@ Namespace Common
             End If
             If _lstSuggest.Parent IsNot host Then host.Controls.Add(_lstSuggest)
             Dim p As Point = host.PointToClient(PointToScreen(New Point(0, Height)))
-            _lstSuggest.Bounds = New Rectangle(p.X, p.Y + ParentXLocation, Width, _lstSuggest.Height)
+            _lstSuggest.Bounds = New Rectangle(p.X, p.Y, Width, _lstSuggest.Height)
             _lstSuggest.Visible = True
             _lstSuggest.BringToFront()
         End Sub

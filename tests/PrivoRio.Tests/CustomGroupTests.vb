@@ -28,4 +28,26 @@ Public Class CustomGroupTests
         Assert.Contains(members, Function(u) u.ChatroomKey = "room1@conference")
     End Sub
 
+    <Fact>
+    Public Sub TypedTextInTheAddUsersBoxOffersTheUserJustUnderItAndAClickAddsHim()
+        Using sv As New StandIn()
+            Dim ann = sv.SignIn("ann"), bob = sv.SignIn("bob")
+            sv.UseAsProgramUser(ann)
+            Dim host As New PrivoRio.UserHost() ' as frmMain makes it at sign-in: the box reads the users through UserServices
+            OM.User.UserCollection.Add(bob.UserId, New OM.User.LUser With {.UserId = bob.UserId, .Name = "Bobbie", .Key = bob.UserId & "@test.local"})
+            ' Preferences > Groups > Add on a directory of more than 200 users
+            Using f As New PrivoRio.frmCustomGroupsNew(True, False)
+                f.Show()
+                f.SearchUserBox.txtUser.Text = "Bo"
+
+                Dim list = f.Controls.OfType(Of Windows.Forms.ListBox)().Single()
+                Assert.True(list.Visible)
+                Assert.Equal(f.PointToClient(f.SearchUserBox.PointToScreen(New Drawing.Point(0, f.SearchUserBox.Height))).Y, list.Top)
+                list.SelectedIndex = list.FindStringExact("Bobbie")
+                Click(list)
+                Assert.Equal({"Bobbie"}, f.SearchUserBox.SelectedUsers.Select(Function(u) u.Name).ToArray())
+            End Using
+        End Using
+    End Sub
+
 End Class
