@@ -451,6 +451,8 @@ Partial Public Class ChatMaster
                                                      xArg.IsChatRoom, True, False, displayName, False,
                                                      rid, False, "", ack, False, Nothing, "", False, True, False, False, False, False, False)
                 End If
+                ' A one-to-one sender gets the custom status's reply and the chat its window rule.
+                CheckForAutoReply(True, xArg)
             End If
             ScrollToBottom(xArg, False, False)
         Catch ex As Exception
@@ -493,7 +495,9 @@ Partial Public Class ChatMaster
                 If u IsNot Nothing Then
                     ' Unread until the user looks at the chat (CheckNewMessageExists reports it then).
                     UnreadMessageCollection.Add(details.Key, msg.Id, Now, msg.HasAttribute("otr"))
-                    ICHAT_TABS.OpenChatWindow(u, msg)
+                    cForm = ICHAT_TABS.OpenChatWindow(u, msg)
+                    ' Its first line shows from the log, not through IncomingMessage: the custom status's reply is checked here.
+                    If cForm IsNot Nothing AndAlso msg.SelectSingleElement("replace") Is Nothing AndAlso UserID(msg.From) <> ExClient.Client().UserId Then cForm.CheckForAutoReply(True, ICHAT_TABS.GetExtendsArg(details.Key))
                     ' Marked in the list as IncomingMessage marks a message in an open chat.
                     If SHOW_RECENT_USERS Then frmUsers.ChangeRecentTabUserGrid(details.Key, False, msg.Body, False, False, False, False, u.Name)
                 End If

@@ -412,6 +412,8 @@ Partial Public Class ChatMaster
                         frmMain.WindowState = FormWindowState.Normal
                     End If
                 Case "Close"
+                    ' The chat answered, not the tab in view, is the one the timer closes.
+                    _closeTimerArg = xArg
                     StartCloseTimer()
                 Case "Minimize"
                     If WINDOW_VIEW = WindowViewType.Popup Then

@@ -460,7 +460,7 @@ Partial Class ChatMaster
         Try
             ' The timer is stopped before the chat closes, so the close runs only once.
             StopCloseTimer()
-            CloseChat(GetExtendsArg(), False)
+            CloseChat(_closeTimerArg, False)
         Catch ex As Exception
         End Try
     End Sub

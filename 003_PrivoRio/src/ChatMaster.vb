@@ -265,6 +265,7 @@ Partial Public Class ChatMaster : Inherits OM.Plugin.Details
     Public _rnotificationTimer As System.Timers.Timer
     Private _reqcmdTimer As System.Timers.Timer
     Private _closeTimer As System.Timers.Timer
+    Private _closeTimerArg As ExtendsChatArgs
     Private _oboErrorTimer As System.Timers.Timer
     Public Event SetStyleSheet As SetStyleSheetEventHandler
     Public Event PMessage As PMessageEventHandler

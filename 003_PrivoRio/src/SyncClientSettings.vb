@@ -234,6 +234,7 @@ Public Class SyncClientSettings
                         Modcommon.OMDB.DeleteCustomStatus()
                         Dim statuses As List(Of CustomStatus) = setting.CustomStatus.Select(Function(s) New CustomStatus With {.Status = s.Status, .ReplyMessage = s.ReplyMessage, .ChatWindow = s.ChatWindow}).ToList()
                         Modcommon.OMDB.AddCustomStatuses(statuses)
+                        CustomStatusHelper.Init()
                         frmUsers.LoadCustomStatus()
                     End If
                 End If

@@ -569,7 +569,7 @@ Partial Public Class frmMain
                 extArg = ICHAT_TABS.GetExtendsArg(fchat.Key)
                 sKey = extArg.Key
                 sIsSeal = extArg.IsSeal
-                ' When an auto-reply applies, it is sent and window state is left unchanged.
+                ' When an auto-reply applies, its window rule is applied (the reply is sent as the message comes) and the window state is left unchanged.
                 If (chatformPlugin.CheckAutoReplyMsg(extArg)) Then
                     chatformPlugin.CheckForAutoReply(False, extArg)
                     Exit Sub

@@ -187,6 +187,8 @@ Partial Public Class frmMain
             RecentCollection.Init()
             ApplyClientSettings(_xClient.LoginDetails)
             OpenDBConnection()
+            ' The saved custom statuses, whose reply and chat-window rule an arriving chat meets.
+            CustomStatusHelper.Init()
             ' The local custom groups are the last user's: another user gets his own from the server.
             If Not String.Equals(lastUser, _xClient.Username, StringComparison.OrdinalIgnoreCase) Then
                 OMDB.DeleteCustomGroup(OMDB.GetCustomGroups().Select(Function(g) g.ServerCustomGroupID))

@@ -157,4 +157,30 @@ Public Class ChatJobTests
         Assert.True(row.IsGroupChat.GetValueOrDefault)
     End Sub
 
+    <Fact>
+    Public Sub ACustomStatusRepliesOnceToASenderAndClosesHisChat()
+        OM.User.UserCollection.Add(_bob.UserId, New OM.User.LUser With {.UserId = _bob.UserId, .Name = "BOBBY", .Key = BobJid.Bare, .JKey = BobJid})
+        ' ann's saved status, loaded as at her sign-in, is her personal message
+        Modcommon.OMDB.AddCustomStatuses(New List(Of OM.OMDB.DTO.CustomStatus) From {New OM.OMDB.DTO.CustomStatus With {.Status = "Gone home", .ReplyMessage = "Back at 3", .ChatWindow = "Close"}})
+        PrivoRio.CustomStatusHelper.Init()
+        Modcommon.ICHAT_DESIGN = New PrivoRio.BubbleChatView()
+        _ann.PersonalMessage = "Gone home"
+        ' in the tabbed view ann is in her chat with carl (the main window it loads starts a client of its own: ann's is the program's again)
+        Dim carl As New Jid("9100@test.local")
+        PrivoRio.Actions.OpenChatWindow(New OM.User.LUser With {.UserId = 9100, .Name = "CARL", .Key = carl.Bare, .JKey = carl})
+        ExClient.Init(_ann)
+
+        PrivoRio.ChatMaster.ReceiveMessage(FromBob("m1", "are you there?"))
+
+        Assert.NotNull(AtBob(Of Message)(Function(m) m.Body = "Auto Reply : Back at 3"))
+        ' bob's chat closes after its timer, carl's stays
+        Assert.True(PumpUntil(Function() Not Modcommon.ICHAT_TABS.IsChatFormExsits(BobJid.Bare)))
+        Assert.True(Modcommon.ICHAT_TABS.IsChatFormExsits(carl.Bare))
+        ' a second line gets none (what ann's client sent before "last" has reached bob)
+        PrivoRio.ChatMaster.ReceiveMessage(FromBob("m2", "call me"))
+        _ann.Send(New Message With {.Type = MessageType.chat, .To = BobJid, .Body = "last"})
+        Assert.NotNull(AtBob(Of Message)(Function(m) m.Body = "last"))
+        Assert.Single(_atBob.OfType(Of Message)().Where(Function(m) m.Body = "Auto Reply : Back at 3"))
+    End Sub
+
 End Class
