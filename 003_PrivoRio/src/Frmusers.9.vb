@@ -142,15 +142,15 @@ Partial Public Class frmUsers
                 MoveUserRowsBulk(Hideuserstable, userstable, Function(cellgrid) cellgrid.Contains(TXTSEPARATOR + "AIU" + TXTSEPARATOR))
             Else
                 ' In the favourites view on a tab that is neither Recent nor All Users, rows are
-                ' matched by group name. Otherwise the group name is not used: all offline-tagged
-                ' rows are moved, or every tagged row except chat rooms.
+                ' matched by group name; on the other tabs by the department's name, as loading a
+                ' closed department puts its rows aside.
                 If (Modcommon.SHOW_FAVOURITE_USERS AndAlso Not Modcommon.RECENT_TAB_SELECTED AndAlso Not Modcommon.ALL_USERS_TAB_SELECTED) Then
                     MoveUserRowsBulk(Hideuserstable, userstable, Function(cellgrid) cellgrid.Contains(gp))
                 Else
                     If Modcommon.OFFLINEUSER_SEPARATEGROUP Then
-                        MoveUserRowsBulk(Hideuserstable, userstable, Function(cellgrid) cellgrid.Contains(TXTSEPARATOR + "OU" + TXTSEPARATOR) AndAlso cellgrid.Contains(TXTSEPARATOR)) 'offline
+                        MoveUserRowsBulk(Hideuserstable, userstable, Function(cellgrid) cellgrid.Contains(gp))
                     Else
-                        MoveUserRowsBulk(Hideuserstable, userstable, Function(cellgrid) cellgrid.Contains(TXTSEPARATOR) AndAlso Not cellgrid.Contains(TXTSEPARATOR + "CHR" + TXTSEPARATOR))
+                        MoveUserRowsBulk(Hideuserstable, userstable, Function(cellgrid) cellgrid.Contains(gp))
                     End If
                 End If
             End If
@@ -195,7 +195,8 @@ Partial Public Class frmUsers
                 ' the group's header ("G") stays, as on loading a closed group
                 MoveUserRowsBulk(userstable, Hideuserstable, Function(cellgrid) (cellgrid.Contains(TXTSEPARATOR + "F" + TXTSEPARATOR) OrElse cellgrid.Contains(gp)) AndAlso Not cellgrid.Contains(TXTSEPARATOR + "G" + TXTSEPARATOR))
             ElseIf groupname.Equals("Chat Rooms") Then
-                MoveUserRowsBulk(userstable, Hideuserstable, Function(cellgrid) cellgrid.Contains(TXTSEPARATOR + "CHR" + TXTSEPARATOR) OrElse cellgrid.Contains(gp))
+                ' the header ("C") stays, as for the other groups
+                MoveUserRowsBulk(userstable, Hideuserstable, Function(cellgrid) (cellgrid.Contains(TXTSEPARATOR + "CHR" + TXTSEPARATOR) OrElse cellgrid.Contains(gp)) AndAlso Not cellgrid.Contains(TXTSEPARATOR + "C" + TXTSEPARATOR))
             ElseIf groupname.Equals("AI Assistants") Then
                 MoveUserRowsBulk(userstable, Hideuserstable, Function(cellgrid) cellgrid.Contains(TXTSEPARATOR + "AIU" + TXTSEPARATOR))
             Else
@@ -203,9 +204,9 @@ Partial Public Class frmUsers
                     MoveUserRowsBulk(userstable, Hideuserstable, Function(cellgrid) cellgrid.Contains(gp) AndAlso Not cellgrid.Contains(TXTSEPARATOR + "G" + TXTSEPARATOR))
                 Else
                     If Modcommon.OFFLINEUSER_SEPARATEGROUP Then
-                        MoveUserRowsBulk(userstable, Hideuserstable, Function(cellgrid) cellgrid.Contains(TXTSEPARATOR + "OU" + TXTSEPARATOR) AndAlso cellgrid.Contains(TXTSEPARATOR)) 'offline
+                        MoveUserRowsBulk(userstable, Hideuserstable, Function(cellgrid) cellgrid.Contains(gp) AndAlso Not cellgrid.Contains(TXTSEPARATOR + "G" + TXTSEPARATOR))
                     Else
-                        MoveUserRowsBulk(userstable, Hideuserstable, Function(cellgrid) cellgrid.Contains(TXTSEPARATOR) AndAlso Not cellgrid.Contains(TXTSEPARATOR + "CHR" + TXTSEPARATOR))
+                        MoveUserRowsBulk(userstable, Hideuserstable, Function(cellgrid) cellgrid.Contains(gp) AndAlso Not cellgrid.Contains(TXTSEPARATOR + "G" + TXTSEPARATOR))
                     End If
                 End If
             End If
