@@ -479,7 +479,8 @@ Partial Public Class ChatMaster
             Dim cForm As ChatMaster = If(ICHAT_TABS.IsChatFormExsits(details.Key), ICHAT_TABS.GetChatForm(details.Key), Nothing)
             Actions.SaveLogFirst(ExClient.Client(), cForm, details.Key, msg)
             ' A new message from someone else is reported delivered (an edit reports in EditMessage).
-            If msg.Type = MessageType.chat AndAlso msg.SelectSingleElement("replace") Is Nothing AndAlso UserID(msg.From) <> ExClient.Client().UserId Then MessageAcknowledgement.SendDeliveryReport(msg)
+            Dim isNewChatFromOther As Boolean = msg.Type = MessageType.chat AndAlso msg.SelectSingleElement("replace") Is Nothing AndAlso UserID(msg.From) <> ExClient.Client().UserId
+            If isNewChatFromOther Then MessageAcknowledgement.SendDeliveryReport(msg)
             If cForm Is Nothing Then
                 If msg.Body Is Nothing Then Exit Sub
                 ' A room or group with no window opens it (blinking) as the queued replay in ToDoTask does.
@@ -497,7 +498,7 @@ Partial Public Class ChatMaster
                     UnreadMessageCollection.Add(details.Key, msg.Id, Now, msg.HasAttribute("otr"))
                     cForm = ICHAT_TABS.OpenChatWindow(u, msg)
                     ' Its first line shows from the log, not through IncomingMessage: the custom status's reply is checked here.
-                    If cForm IsNot Nothing AndAlso msg.SelectSingleElement("replace") Is Nothing AndAlso UserID(msg.From) <> ExClient.Client().UserId Then cForm.CheckForAutoReply(True, ICHAT_TABS.GetExtendsArg(details.Key))
+                    If cForm IsNot Nothing AndAlso isNewChatFromOther Then cForm.CheckForAutoReply(True, ICHAT_TABS.GetExtendsArg(details.Key))
                     ' Marked in the list as IncomingMessage marks a message in an open chat.
                     If SHOW_RECENT_USERS Then frmUsers.ChangeRecentTabUserGrid(details.Key, False, msg.Body, False, False, False, False, u.Name)
                 End If

@@ -141,18 +141,9 @@ Partial Public Class frmUsers
             ElseIf groupname.Equals("AI Assistants") Then
                 MoveUserRowsBulk(Hideuserstable, userstable, Function(cellgrid) cellgrid.Contains(TXTSEPARATOR + "AIU" + TXTSEPARATOR))
             Else
-                ' In the favourites view on a tab that is neither Recent nor All Users, rows are
-                ' matched by group name; on the other tabs by the department's name, as loading a
-                ' closed department puts its rows aside.
-                If (Modcommon.SHOW_FAVOURITE_USERS AndAlso Not Modcommon.RECENT_TAB_SELECTED AndAlso Not Modcommon.ALL_USERS_TAB_SELECTED) Then
-                    MoveUserRowsBulk(Hideuserstable, userstable, Function(cellgrid) cellgrid.Contains(gp))
-                Else
-                    If Modcommon.OFFLINEUSER_SEPARATEGROUP Then
-                        MoveUserRowsBulk(Hideuserstable, userstable, Function(cellgrid) cellgrid.Contains(gp))
-                    Else
-                        MoveUserRowsBulk(Hideuserstable, userstable, Function(cellgrid) cellgrid.Contains(gp))
-                    End If
-                End If
+                ' Rows are matched by the group's name: a custom group's in the favourites view, a
+                ' department's on the other tabs, as loading a closed group puts its rows aside.
+                MoveUserRowsBulk(Hideuserstable, userstable, Function(cellgrid) cellgrid.Contains(gp))
             End If
             ' Changes are accepted on both tables before the grid is recounted and sorted.
             Hideuserstable.AcceptChanges()
@@ -200,15 +191,8 @@ Partial Public Class frmUsers
             ElseIf groupname.Equals("AI Assistants") Then
                 MoveUserRowsBulk(userstable, Hideuserstable, Function(cellgrid) cellgrid.Contains(TXTSEPARATOR + "AIU" + TXTSEPARATOR))
             Else
-                If (Modcommon.SHOW_FAVOURITE_USERS AndAlso Not Modcommon.RECENT_TAB_SELECTED AndAlso Not Modcommon.ALL_USERS_TAB_SELECTED) Then
-                    MoveUserRowsBulk(userstable, Hideuserstable, Function(cellgrid) cellgrid.Contains(gp) AndAlso Not cellgrid.Contains(TXTSEPARATOR + "G" + TXTSEPARATOR))
-                Else
-                    If Modcommon.OFFLINEUSER_SEPARATEGROUP Then
-                        MoveUserRowsBulk(userstable, Hideuserstable, Function(cellgrid) cellgrid.Contains(gp) AndAlso Not cellgrid.Contains(TXTSEPARATOR + "G" + TXTSEPARATOR))
-                    Else
-                        MoveUserRowsBulk(userstable, Hideuserstable, Function(cellgrid) cellgrid.Contains(gp) AndAlso Not cellgrid.Contains(TXTSEPARATOR + "G" + TXTSEPARATOR))
-                    End If
-                End If
+                ' the group's header ("G") stays, as on loading a closed group
+                MoveUserRowsBulk(userstable, Hideuserstable, Function(cellgrid) cellgrid.Contains(gp) AndAlso Not cellgrid.Contains(TXTSEPARATOR + "G" + TXTSEPARATOR))
             End If
             Hideuserstable.AcceptChanges()
             userstable.AcceptChanges()

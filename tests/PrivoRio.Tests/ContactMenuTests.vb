@@ -19,18 +19,25 @@ Public Class ContactMenuTests
         Return u
     End Function
 
+    ''' <summary>ann, bob and carl (added to ann's group) signed in, in that order; the program is the one named, in the tabbed view.</summary>
+    Private Shared Function SignInThreeTabbed(sv As StandIn, programUser As String) As XMPPClient()
+        Dim first = sv.Repo.GetUser(1)
+        sv.Repo.AddUser(New OM.OMLSDB.DTO.User With {.CompanyID = first.CompanyID, .DisplayName = "CARL", .LoginName = "carl", .Password = sv.Repo.SaltMd5AddSecret("carlpw"),
+                                                     .GroupId = first.GroupId, .Role = "U", .Active = True, .CreatedDate = Now, .LastLoggedIN = Now})
+        Dim users = {"ann", "bob", "carl"}.Select(Function(n) sv.SignIn(n)).ToArray()
+        sv.UseAsProgramUser(users.First(Function(c) c.Username = programUser))
+        Modcommon.WINDOW_VIEW = Modcommon.WindowViewType.Tabbed
+        Modcommon.DEFAULTVIEW = True
+        Modcommon.ICHAT_TABS = New PrivoRio.BrowserChatTabs()
+        Return users
+    End Function
+
     <Fact>
     Public Sub ALineSentAfterOpeningASecondChatReachesTheSecondContact()
         Using sv As New StandIn()
-            Dim first = sv.Repo.GetUser(1)
-            sv.Repo.AddUser(New OM.OMLSDB.DTO.User With {.CompanyID = first.CompanyID, .DisplayName = "CARL", .LoginName = "carl", .Password = sv.Repo.SaltMd5AddSecret("carlpw"),
-                                                         .GroupId = first.GroupId, .Role = "U", .Active = True, .CreatedDate = Now, .LastLoggedIN = Now})
-            Dim ann = sv.SignIn("ann"), bob = sv.SignIn("bob"), carl = sv.SignIn("carl")
+            Dim users = SignInThreeTabbed(sv, "ann")
+            Dim ann = users(0), bob = users(1), carl = users(2)
             Dim atCarl = sv.Received(carl), atBob = sv.Received(bob)
-            sv.UseAsProgramUser(ann)
-            Modcommon.WINDOW_VIEW = Modcommon.WindowViewType.Tabbed
-            Modcommon.DEFAULTVIEW = True
-            Modcommon.ICHAT_TABS = New PrivoRio.BrowserChatTabs()
 
             ' a double click on a row, and Send ▸ File / Clipboard Text, open the chat through Actions.OpenChatWindow
             PrivoRio.Actions.OpenChatWindow(Contact(bob, "BOB"))
@@ -47,15 +54,9 @@ Public Class ContactMenuTests
     <Fact>
     Public Sub AfterViewPopupEachChatHasItsWindowAndALineGoesToTheChatItNames()
         Using sv As New StandIn()
-            Dim first = sv.Repo.GetUser(1)
-            sv.Repo.AddUser(New OM.OMLSDB.DTO.User With {.CompanyID = first.CompanyID, .DisplayName = "CARL", .LoginName = "carl", .Password = sv.Repo.SaltMd5AddSecret("carlpw"),
-                                                         .GroupId = first.GroupId, .Role = "U", .Active = True, .CreatedDate = Now, .LastLoggedIN = Now})
-            Dim ann = sv.SignIn("ann"), bob = sv.SignIn("bob"), carl = sv.SignIn("carl")
+            Dim users = SignInThreeTabbed(sv, "carl")
+            Dim ann = users(0), bob = users(1), carl = users(2)
             Dim atAnn = sv.Received(ann), atBob = sv.Received(bob)
-            sv.UseAsProgramUser(carl)
-            Modcommon.WINDOW_VIEW = Modcommon.WindowViewType.Tabbed
-            Modcommon.DEFAULTVIEW = True
-            Modcommon.ICHAT_TABS = New PrivoRio.BrowserChatTabs()
             Dim annUser = Contact(ann, "ANN")
             ' signed in Tabbed, ann's chat in the main window, then View ▸ Popup on the contact list's menu
             PrivoRio.Actions.OpenChatWindow(annUser)
