@@ -163,6 +163,10 @@ Namespace Common
                 list.AddRange(UserServices.GetUserGroupsOnly().Select(Function(g) New SearchUser With {
                     .Name = If(ShowUsersCountInGroup, g.Groupname & " (" & g.UsersCount & ")", g.Groupname), .OriginalName = g.Groupname, .UserKey = "G", .IsGroup = True}))
             End If
+            If CustomGroup Then
+                ' Named as Forward's To menu names the group, which its send finds by that name.
+                list.AddRange(UserServices.GetCustomGroups().Select(Function(g) New SearchUser With {.Name = g.Groupname & " (" & g.UsersCount & ")", .UserKey = "", .IsCustomGroup = True}))
+            End If
             If IsIncludeChatRoom Then
                 list.AddRange(UserServices.GetChatRooms().Select(Function(c) New SearchUser With {.Name = c.ChatRoomName, .UserKey = c.ChatRoomKey, .IsChatRoom = True}))
             End If

@@ -58,6 +58,10 @@ Namespace User
             Return If(_host Is Nothing, New List(Of GroupInfo), _host.GetUserGroupsOnly())
         End Function
 
+        Public Shared Function GetCustomGroups() As List(Of GroupInfo)
+            Return If(_host Is Nothing, New List(Of GroupInfo), _host.GetCustomGroups())
+        End Function
+
         Public Shared Function GetManagerUserGroupsOnly() As List(Of GroupInfo)
             Return If(_host Is Nothing, Nothing, _host.GetManagerUserGroupsOnly())
         End Function

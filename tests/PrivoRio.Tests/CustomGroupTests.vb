@@ -50,4 +50,38 @@ Public Class CustomGroupTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub TypedTextInForwardsToBoxOffersACustomGroupWhoseChipForwardsToItsMembers()
+        Using sv As New StandIn()
+            Dim ann = sv.SignIn("ann"), bob = sv.SignIn("bob")
+            sv.UseAsProgramUser(ann)
+            Dim host As New PrivoRio.UserHost()
+            Dim ids = {bob.UserId, 9372L} ' bob and carl, in OM.db3's custom group Team
+            For Each id In ids
+                OM.User.UserCollection.Add(id, New OM.User.LUser With {.UserId = id, .Name = If(id = 9372, "CARL", "BOB"), .Key = id & "@test.local"})
+            Next
+            Dim team = Modcommon.OMDB.AddCustomGroup(New OM.OMDB.DTO.CustomGroup With {.ServerCustomGroupID = 5, .CustomGroupName = "Team"})
+            Modcommon.OMDB.AddCusGroupUsers(team, ids.Select(Function(id) New OM.OMDB.DTO.CustomGroupUser With {.ServerUserID = id, .IsActive = True}))
+            Using f As New PrivoRio.ForwardMessage()
+                f.Show()
+                f.ToUserBox.txtUser.Text = "Te"
+                Dim list = f.Controls.OfType(Of Windows.Forms.ListBox)().Single()
+                list.SelectedIndex = list.FindStringExact("Team (2)")
+                Click(list)
+                Assert.True(f.ToUserBox.SelectedUsers.Single().IsCustomGroup)
+                ' the send's own collect code, once the To menu it reads the members from is loaded
+                Assert.True(PumpUntil(Function() f.mnuChatGroups.DropDownItems.ContainsKey("Team (2)")))
+                Dim servers As New Microsoft.VisualBasic.Collection
+                GetType(PrivoRio.ForwardMessage).GetMethod("CollectUserCollection", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {False, False, servers, Nothing, Nothing, New List(Of String)})
+                Assert.Equal(ids.Select(Function(id) id & "@test.local"), DirectCast(servers("test.local"), Microsoft.VisualBasic.Collection).Cast(Of String)())
+            End Using
+            ' Preferences > Groups > Add offers no custom group
+            Using g As New PrivoRio.frmCustomGroupsNew(True, False)
+                g.Show()
+                g.SearchUserBox.txtUser.Text = "Te"
+                Assert.DoesNotContain(g.Controls.OfType(Of Windows.Forms.ListBox)().SelectMany(Function(l) l.Items.Cast(Of SearchUser)()), Function(s) s.IsCustomGroup)
+            End Using
+        End Using
+    End Sub
+
 End Class
