@@ -66,6 +66,7 @@ Public Class ChatRoomRequests
             Next
         Next
         Dim room = server.Db(Function(r) r.GetChatRoomByRoomKey(roomKey))
+        Dim before = server.RoomMembers(iq.To)
         If room Is Nothing Then room = New ChatRoom With {.CompanyID = session.User.CompanyID, .RoomKey = roomKey, .OwnerName = session.User.DisplayName}
         If Not String.IsNullOrEmpty(name) Then room.RoomName = name
         room.UserCount = members.Count
@@ -81,6 +82,10 @@ Public Class ChatRoomRequests
             For Each s In server.SessionsOf(m.UserID.Value)
                 s.Send(server.RoomConfigIq(saved, s.FullJid))
             Next
+        Next
+        ' and the members it took out lose the room
+        For Each id In before.Except(server.RoomMembers(iq.To))
+            server.SendRoomRemoved(iq.To, id, False)
         Next
         Return True
     End Function

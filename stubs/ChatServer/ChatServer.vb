@@ -304,6 +304,18 @@ Public Class ChatServer
         Return iq
     End Function
 
+    ''' <summary>Tells the user's clients that he is out of the room (destroy: the room was deleted).</summary>
+    Public Sub SendRoomRemoved(room As Jid, userID As Long, destroy As Boolean)
+        Dim pres As New Presence With {.From = room.BareJid, .Type = PresenceType.unavailable}
+        Dim x As New Element("x", "http://jabber.org/protocol/muc#user")
+        If destroy Then x.AddChild(New Element("destroy"))
+        pres.AddChild(x)
+        pres.SetAttribute("chatroom", "1")
+        For Each s In SessionsOf(userID)
+            s.Send(pres)
+        Next
+    End Sub
+
     ''' <summary>Delivers to every session of the user, or stores it for the next sign-in; True when delivered now.</summary>
     Public Function Deliver(userID As Long, el As Element, Optional except As ClientSession = Nothing) As Boolean
         Dim targets = SessionsOf(userID).Where(Function(s) s IsNot except).ToList()

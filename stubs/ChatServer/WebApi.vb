@@ -198,14 +198,7 @@ Public Class WebApi
                     Next
                 End If
                 For Each id In removed
-                    Dim pres As New Presence With {.From = room.BareJid, .Type = PresenceType.unavailable}
-                    Dim x As New Element("x", "http://jabber.org/protocol/muc#user")
-                    If type = "chatroomdelete" Then x.AddChild(New Element("destroy"))
-                    pres.AddChild(x)
-                    pres.SetAttribute("chatroom", "1")
-                    For Each s In _server.SessionsOf(id)
-                        s.Send(pres)
-                    Next
+                    _server.SendRoomRemoved(room, id, type = "chatroomdelete")
                 Next
                 Return "1"
             Case "updateclient"

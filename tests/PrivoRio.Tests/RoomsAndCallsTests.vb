@@ -203,6 +203,41 @@ Public Class RoomsAndCallsTests
     End Sub
 
     <Fact>
+    Public Sub AMemberTakenOutInTheRoomFormLosesTheRoom()
+        Dim key = "r3@conference.test.local"
+        Dim ann = _sv.SignIn("ann"), bob = _sv.SignIn("bob")
+        Dim atBob = _sv.Received(bob)
+        Dim room = _sv.Repo.AddChatRoom(New OM.OMLSDB.DTO.ChatRoom With {.CompanyID = 1, .RoomKey = key, .RoomName = "Planning", .UpdatedDate = Now})
+        _sv.Repo.AddChatRoomUser(room.ChatRoomID, ann.UserId & "|" & ann.UserId & "@test.local|O;" & bob.UserId & "|" & bob.UserId & "@test.local|M")
+        Dim planning = Function() New OM.OMDB.DTO.ChatRoom With {.ChatRoomName = "Planning", .ChatRoomKey = key, .NewChatRoomName = "Planning", .NewChatRoomKey = key, .UpdatedDate = Now,
+                                                                  .ChatRoomNotification = True, .LeaveRoom = True, .AdminOnlyChat = False, .PhotoKey = ""}
+        UseLocalDatabases(bob)
+        Modcommon.OMDB.AddChatRoom(planning())
+        UseLocalDatabases(ann)
+        Dim localID = Modcommon.OMDB.AddChatRoom(planning())
+        Modcommon.OMDB.AddChatRoomUsers(localID, ann.UserId & "|O;" & bob.UserId & "|M", False)
+        Dim host As New PrivoRio.UserHost()
+        For Each c In {ann, bob}
+            OM.User.UserCollection.Add(c.UserId, New OM.User.LUser With {.UserId = c.UserId, .Name = c.Username.ToUpper(), .Key = c.UserId & "@test.local", .JKey = New Jid(c.UserId & "@test.local"), .UserStatus = OM.User.UserStatus.Online})
+        Next
+
+        ' ann's Edit Chat Room: bob taken out, then Save
+        Dim f As New PrivoRio.frmCustomGroups(False, True, "", "Planning", localID)
+        f.Show()
+        f.dgvGroupusers.ClearSelection()
+        f.dgvGroupusers.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CStr(r.Cells(0).Value) = "BOB").Selected = True
+        Click(f.lblRemove)
+        Click(f.lblSaveSettings)
+        Assert.True(PumpUntil(Function() f.IsDisposed))
+
+        ' bob's client takes what the server told him
+        UseLocalDatabases(bob)
+        bob.IsRosterEnd = True
+        PrivoRio.Actions.ProcessPresence(bob, FirstReceived(Of Presence)(atBob, Function(p) p.Type = PresenceType.unavailable AndAlso p.From.Bare = key))
+        Assert.Null(Modcommon.OMDB.GetChatRoom(key))
+    End Sub
+
+    <Fact>
     Public Sub ADeclinedCallIsAnsweredToTheCaller()
         Dim ann = _sv.SignIn("ann"), bob = _sv.SignIn("bob")
         Dim answer As Message = Nothing
