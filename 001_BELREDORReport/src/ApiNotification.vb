@@ -14,7 +14,7 @@ Public Class ApiNotification
 
         'html tag
         Return "<div " & dvID & " class='notify_container' ><div class='notify' style='" & backColor & "'>" &
-               IIf(String.IsNullOrEmpty(displayName), "", "<span class='nickname'>" & displayName & ": </span>") &
+               IIf(String.IsNullOrEmpty(displayName), "", "<span class='nickname'>" & System.Net.WebUtility.HtmlEncode(displayName) & ": </span>") &
                "<div class='msg_time'>" & IIf(displayTime, ModCommon.ToFullDateTimeFormat(displayDate), "") & "</div>" &
                "<div class='sep'></div>" & "<div class='msg_body'>" & message & "</div>" &
                "</div></div><br />"
@@ -31,15 +31,20 @@ Public NotInheritable Class ChatScriptHelper
         _centralLog = cLog
     End Sub
 
+    Private Shared Function IsLinkUrl(url As String) As Boolean
+        Dim target As Uri = Nothing
+        Return Uri.TryCreate(url, UriKind.Absolute, target) AndAlso (target.Scheme = Uri.UriSchemeHttp OrElse target.Scheme = Uri.UriSchemeHttps OrElse target.Scheme = Uri.UriSchemeFtp OrElse target.Scheme = Uri.UriSchemeMailto OrElse target.IsFile)
+    End Function
+
     Public Sub OpenURL(url As String)
 
-        System.Diagnostics.Process.Start(url)
+        If IsLinkUrl(url) Then System.Diagnostics.Process.Start(url)
     End Sub
 
     Public Sub DownloadFile(url As String, fileAvailable As String)
 
         If fileAvailable.ToLower() = "true" Then
-            System.Diagnostics.Process.Start(url)
+            If IsLinkUrl(url) Then System.Diagnostics.Process.Start(url)
         Else
             MsgBox("File does not exits!")
         End If
