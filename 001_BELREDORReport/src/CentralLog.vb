@@ -419,7 +419,8 @@ Public Class CentralLog
                     "<meta http-equiv='X-UA-Compatible' content='IE=edge'>" & _
                     "<style>html,body{{background-color:{0};}}</style></head><body></body></html>",
                     PageBackColor())
-                webLog.DocumentText = html
+                webLog.Navigate("about:blank")
+                webLog.Document.OpenNew(True)
                 webLog.Document.Write(html)
                 LoadStyleSheet(CType(webLog.Document.DomDocument, IHTMLDocument2))
             End If
@@ -532,6 +533,7 @@ Public Class CentralLog
             ' Lets page script call into _chatScript.
             webLog.ObjectForScripting = _chatScript
         Catch ex As Exception
+            LogData(ex)
         End Try
     End Sub
 
@@ -1315,7 +1317,7 @@ Public Class CentralLog
             Dim newFilterUsers As List(Of String) = (From m As Match In Regex.Matches(fileData, ",(?<uid>\d*),[R|S],") Select m.Groups("uid").Value Distinct).ToList()
             newFilterUsers.Add(CStr(_filterUserID))
             Dim allUserIDs As Long() = (From u In UserServices.GetAllUsers Select u.UserId).ToArray
-            Dim filterUsers As List(Of Long) = (From u In newFilterUsers Where Not allUserIDs.Contains(CLng(u)) Select uid = CLng(u) Where uid > 0).ToList()
+            Dim filterUsers As List(Of Long) = (From u In newFilterUsers Where Not String.IsNullOrEmpty(u) AndAlso Not allUserIDs.Contains(CLng(u)) Select uid = CLng(u) Where uid > 0).ToList()
 
             If filterUsers.Count > 0 Then
                 _filterUsers = filterUsers
@@ -1332,8 +1334,8 @@ Public Class CentralLog
 
     ''' <summary>
     ''' Replies for other rooms or users are ignored. An empty rootPath means the download failed.
-    ''' Only the first failure triggers a new request; later failures just count up until
-    ''' _retryCount is reset by a new filter.
+    ''' Only the first failure triggers a new request; later failures hide the loading pill and
+    ''' show the failure message until _retryCount is reset by a new filter.
     ''' </summary>
     Private Sub OnReceivedReportLog(key As String, rootPath As String)
         Try
@@ -1341,7 +1343,15 @@ Public Class CentralLog
 
             If String.IsNullOrEmpty(rootPath) Then
                 _retryCount += 1
-                If _retryCount = 1 Then RequestDownloadLogs()
+                If _retryCount = 1 Then
+                    RequestDownloadLogs()
+                Else
+                    Me.BeginInvoke(New MethodInvoker( _
+                        Sub()
+                            lblCLLoading.Visible = False
+                            ToggleLog(False)
+                        End Sub))
+                End If
                 Exit Sub
             End If
 
