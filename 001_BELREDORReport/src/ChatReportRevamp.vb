@@ -109,7 +109,7 @@ Public Class Actions
                 Dim destFile As String
                 For Each sourceFile As String In Directory.GetFiles(sourceDir)
                     destFile = Path.Combine(targetDir, Path.GetFileName(sourceFile))
-                    File.Copy(sourceFile, destFile)
+                    File.Copy(sourceFile, destFile, True)
                 Next
                 OM.Common.Func.DeleteDir(sourceDir)
                 OM.Common.Func.DeleteFile(String.Format("{0}.zip", sourceDir))
