@@ -241,6 +241,8 @@ Public Class DailyReport
             ' The three ranges longer than a week are removed once. A Tag of "2" marks that this
             ' has been done.
             If Not _dailySummary.IsMaxUsers OrElse cboDate.Tag = "2" Then Return
+            ' A selected range that is about to be removed is replaced by Last 7 Days first.
+            If cboDate.CBox.SelectedIndex >= 0 AndAlso {ModCommon.ChangeLanguageForText(DaysTextType.LAST_30_DAYS), ModCommon.ChangeLanguageForText(DaysTextType.THIS_MONTH), ModCommon.ChangeLanguageForText(DaysTextType.LAST_MONTH)}.Contains(CStr(cboDate.CBox.SelectedItem)) Then Set7DaysToMyTab()
             cboDate.CBox.Items.Remove(ModCommon.ChangeLanguageForText(DaysTextType.LAST_30_DAYS))
             cboDate.CBox.Items.Remove(ModCommon.ChangeLanguageForText(DaysTextType.THIS_MONTH))
             cboDate.CBox.Items.Remove(ModCommon.ChangeLanguageForText(DaysTextType.LAST_MONTH))
@@ -721,7 +723,8 @@ Public Class DailyReport
         Try
             ' A resize after the first reply asks for another page so a taller grid fills up. It
             ' runs only once departments have been bound.
-            If Not _isReceivedFromServer OrElse _dailySummary Is Nothing OrElse _dailySummary.IsDone OrElse cboDepartment.Tag <> "1" Then Return
+            If Not _isReceivedFromServer OrElse _isScrollSending OrElse _dailySummary Is Nothing OrElse _dailySummary.IsDone OrElse cboDepartment.Tag <> "1" Then Return
+            _isScrollSending = True
             RequestDailyReport(True)
         Catch ex As Exception
             Func.LogData(ex)
