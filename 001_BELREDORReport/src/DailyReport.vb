@@ -47,6 +47,10 @@ Public Class DailyReport
                 _slimScrollDaily = Nothing
             End If
             dgvDailyReport.Rows.Clear()
+            For Each img As Image In _photoCache.Values
+                If img IsNot Nothing Then img.Dispose()
+            Next
+            _photoCache.Clear()
             _dailySummary = Nothing
             _groupsRooms = Nothing
         Catch ex As Exception
@@ -290,6 +294,8 @@ Public Class DailyReport
             ' Runs once per form. After the ranges longer than a week are removed, Tag "2" skips
             ' this. Only LoadDates fills the list, and it runs only on Load.
             If Not _dailySummary.IsMaxUsers OrElse cboDate.Tag = "2" Then Exit Sub
+            ' A selected range that is about to be removed is replaced by Last 7 Days first.
+            If cboDate.CBox.SelectedIndex >= 0 AndAlso {ChangeLanguageForText(DaysTextType.LAST_30_DAYS), ChangeLanguageForText(DaysTextType.THIS_MONTH), ChangeLanguageForText(DaysTextType.LAST_MONTH)}.Contains(CStr(cboDate.CBox.SelectedItem)) Then Set7DaysToMyTab()
             cboDate.CBox.Items.Remove(ChangeLanguageForText(DaysTextType.LAST_30_DAYS))
             cboDate.CBox.Items.Remove(ChangeLanguageForText(DaysTextType.THIS_MONTH))
             cboDate.CBox.Items.Remove(ChangeLanguageForText(DaysTextType.LAST_MONTH))
@@ -706,7 +712,8 @@ Public Class DailyReport
             RefreshHeadStrip()
             ' Growing the form can leave room below the rows, so another page is requested. This
             ' needs a first reply, the department setup, and paging not finished.
-            If Not _isReceivedFromServer OrElse _dailySummary Is Nothing OrElse _dailySummary.IsDone OrElse CStr(cboDepartment.Tag) <> "1" Then Exit Sub
+            If Not _isReceivedFromServer OrElse _isScrollSending OrElse _dailySummary Is Nothing OrElse _dailySummary.IsDone OrElse CStr(cboDepartment.Tag) <> "1" Then Exit Sub
+            _isScrollSending = True
             RequestDailyReport(True)
         Catch ex As Exception
             LogData(ex)
