@@ -468,8 +468,8 @@ Public Class ViewLog
                     Dim sb As New Text.StringBuilder
                     For Each file As String In attachedFiles.Split(";"c)
                         If Not String.IsNullOrEmpty(file) Then
-                            If IO.File.Exists(f) Then
-                                f = New Uri(f).AbsoluteUri
+                            If IO.File.Exists(file) Then
+                                f = New Uri(file).AbsoluteUri
                                 sb.AppendFormat("<span class='file_link' onclick=""window.external.OpenURL('{1}')"" >{0}</span>; ", WebUtility.HtmlEncode(file), f)
                             Else
                                 sb.Append(WebUtility.HtmlEncode(file)).Append("; ")
@@ -758,7 +758,7 @@ Public Class ViewLog
 
                     AppendGroupChatLog(chattime, displayname, g.Message, localUsers, subject, pluginID, CBoolean(g.IsRightsideNotify), CBoolean(g.IsVoiceCall), CBoolean(g.IsPluginFile), g.MessageID, replyMessage, IsEdited, IsDeleted, g.ReplyMessageID)
                     _prevGroupchatKey = g.GroupChatKey
-                    _prevName = g.DisplayName
+                    _prevName = displayname
                     _prevDate = chattime
                 End If
             Next
@@ -818,7 +818,7 @@ Public Class ViewLog
             End If
             Dim reactedEmojis As String = GetReactedEmojiHtml(messageID, Nothing, False)
             If isRightsideNotify Then
-                AppendChatLog("<div class='sep'></div><div id=""" + _clrbk + """ class=""msg_leftgc"" >" & msg & "</div><div class='sep'></div>")
+                AppendChatLog("<div class='sep'></div><div id=""" + _clrbk + """ class=""msg_leftgc"" >" & strMsg & "</div><div class='sep'></div>")
             ElseIf isVoiceCall Then
                 AppendChatLog("<div id=""" + _clrbk + """ class=""msg_alertstatus_main""><div class='radius_box'>" & GetCallImage(strMsg) & "<span class=""msg_alertstatus"">" & strMsg & "</span></div><div id=""newmsg""  class=""msg_time"">" & chatTime.ToFullDateTimeFormat & "</div></div>")
             Else
@@ -919,7 +919,7 @@ Public Class ViewLog
     Private Sub AddReactVoteLog(ByVal cLog As CsvLogDetails)
         Try
             If cLog.IsReactedMessage = "1" AndAlso _reactVoteLogs.Where(Function(log) log.MessageID = cLog.MessageID AndAlso ((Not String.IsNullOrEmpty(cLog.UserID) AndAlso log.UserID = cLog.UserID) OrElse (Not String.IsNullOrEmpty(cLog.DisplayName) AndAlso log.DisplayName = cLog.DisplayName))).Count > 0 Then
-                _reactVoteLogs.RemoveAll(Function(log) log.MessageID = cLog.MessageID AndAlso log.UserID = cLog.UserID)
+                _reactVoteLogs.RemoveAll(Function(log) log.MessageID = cLog.MessageID AndAlso ((Not String.IsNullOrEmpty(cLog.UserID) AndAlso log.UserID = cLog.UserID) OrElse (Not String.IsNullOrEmpty(cLog.DisplayName) AndAlso log.DisplayName = cLog.DisplayName)))
             End If
             _reactVoteLogs.Add(cLog)
         Catch ex As Exception
@@ -938,8 +938,8 @@ Public Class ViewLog
         Try
 
             ClearLog()
-            _displayedUsers = Nothing
-            _displayedRooms = Nothing
+            _displayedUsers = New List(Of Long)
+            _displayedRooms = New List(Of String)
             _chatLogs = Nothing
             _reactVoteLogs.Clear()
             _aUsers = Nothing
