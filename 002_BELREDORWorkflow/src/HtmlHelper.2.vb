@@ -98,7 +98,7 @@ function getworkflowrowdetails(wfid) {
   var details = '';
   if (row) {
     details += row.cells[0].innerHTML;
-    var cell6 = row.cells[6];
+    var cell6 = row.cells[5];
     var checkbox = cell6.querySelector('input[type=""checkbox""]');
     details += '||' + checkbox.checked;
   }
