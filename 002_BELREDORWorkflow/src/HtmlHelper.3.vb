@@ -675,7 +675,7 @@ function addworkflow(that) {
     return false;
   }
   if (checkvalidconditionwf() == false) {
-    if(document.getElementById('displayconditionwf').style.display != 'none' || document.getElementById('displayconditionapiwf').style.display != 'none' || document.getElementById('displayconditionmcwf').style.display != 'none'){
+    if(document.getElementById('displayconditionwf').style.display != 'none' || document.getElementById('displayconditionapiwf').style.display != 'none' || document.getElementById('displayconditionmcwf').style.display != 'none' || document.getElementById('displayconditionouwf').style.display != 'none' || document.getElementById('displayconditionleavewf').style.display != 'none'){
       showeditconditionwfonly();
     }
     return false;
