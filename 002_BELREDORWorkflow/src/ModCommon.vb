@@ -18,8 +18,9 @@ Module ModCommon
             If PLUGIN_HOST Is Nothing Then Return msg
             Return PLUGIN_HOST.ConvertTextLanguage(msg)
         Catch ex As Exception
-            ' After logging, the caller gets Nothing rather than the original msg.
+            ' After logging, the caller gets the original msg.
             Func.LogData(ex)
+            Return msg
         End Try
     End Function
 
