@@ -421,6 +421,7 @@ Public Class WorkflowActions
             Dim userList As List(Of UserInfo) = UserServices.GetUserList()
             If userList Is Nothing Then userList = New List(Of UserInfo)()
             Dim workflowList As List(Of OTWorkflowArgs) = ParseWorkflowToList(workflowsDetail)
+            oWorkFlow.AddWorkflows(OTDB, workflowList, UserServices.GetCurrentUserID())
 
             If workflowList IsNot Nothing AndAlso workflowList.Count > 0 Then
                 Dim oMinTask = (From t In workflowList Order By t.ModifiedDate Select t.ModifiedDate).FirstOrDefault()
@@ -436,7 +437,6 @@ Public Class WorkflowActions
                 oOTSettings.AddSetting(OTDB, "workflow_sync_date", ConvertFullDate(oMaxWorkflow))
             End If
 
-            oWorkFlow.AddWorkflows(OTDB, workflowList, UserServices.GetCurrentUserID())
             WorkflowEventHandlers.RaiseReloadWorkflows(workflowList)
 
         Catch err As Exception
@@ -608,7 +608,7 @@ Public Class WorkflowActions
                         dateResult = DateAdd(DateInterval.Month, 1, dateResult)
                     End If
                 Case 3
-                    dateResult = New DateTime(todayYear, startDate.Month, lastMonthDay, startDate.Hour, startDate.Minute, 0)
+                    dateResult = New DateTime(todayYear, startDate.Month, TaskActions.CheckAndConvertToLastMonthDay(startDate, todayYear, startDate.Month), startDate.Hour, startDate.Minute, 0)
                     If dateResult < today Then
                         dateResult = DateAdd(DateInterval.Year, 1, dateResult)
                     End If
