@@ -159,7 +159,7 @@ Public Class WorkflowMain
 
     Private Sub DisposeChildForms(ByVal pnl As Panel)
         Try
-            If pnlMain.Controls.Count > 0 Then
+            If pnl.Controls.Count > 0 Then
                 For Each cx As Control In pnl.Controls
                     If cx.GetType() Is GetType(AddWorkflow) Then
                         CType(cx, Form).Close()
