@@ -58,7 +58,7 @@ Partial Friend NotInheritable Class Actions
             ' JSON list in the body.
             If msg.HasAttribute("mode") AndAlso msg.GetAttribute("mode") = "Add" Then
                 Modcommon.OMDB.UpdatePinMessage(Modcommon.UserID(msg.From), msg.Body)
-                Dim user As LUser = UserCollection.GetUser(Modcommon.UserID(msg.To))
+                Dim user As LUser = UserCollection.GetUser(Modcommon.UserID(msg.From))
                 ' The pin is shown only when a chat form for that user is already open.
                 If user IsNot Nothing AndAlso Modcommon.ICHAT_TABS.IsChatFormExsits(user.Key) Then
                     Dim ExtendsArg As ExtendsChatArgs = Modcommon.ICHAT_TABS.GetExtendsArg(My.Forms.ChatMaster, user.Key)
@@ -226,7 +226,7 @@ Partial Friend NotInheritable Class Actions
     End Sub
 
     ''' <summary>
-    ''' Exceptions here are swallowed without logging. A failure before SetDefaultAttributes leaves
+    ''' Exceptions here are logged. A failure before SetDefaultAttributes leaves
     ''' no defaults saved, though the debug flag, font and startup entry may already be set.
     ''' </summary>
     Private Shared Sub LoadDefaultAttributes()
@@ -322,7 +322,7 @@ Partial Friend NotInheritable Class Actions
             If Not String.IsNullOrEmpty(config.KeepSignedIn) Then RegistryHelper.SaveKeepMeSignedIn(Func.CBoolean(config.KeepSignedIn))
 
         Catch ex As Exception
-
+            Func.LogData(ex)
         End Try
     End Sub
 
