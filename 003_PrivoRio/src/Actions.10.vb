@@ -68,10 +68,9 @@ Partial Module Actions
             ' The comparison is case-sensitive, so any mode other than exactly "Add" is handled as
             ' a full list.
             If msg.HasAttribute("mode") AndAlso msg.GetAttribute("mode") = "Add" Then
-                ' The pin is stored under the sender's id, but it is shown in the chat form of the
-                ' user the message was addressed to.
+                ' The pin is stored under the sender's id and shown in the sender's chat form.
                 OMDB.UpdatePinMessage(Modcommon.UserID(msg.From), msg.Body)
-                Dim user = UserCollection.GetUser(CInt(Modcommon.UserID(msg.To)))
+                Dim user = UserCollection.GetUser(CInt(Modcommon.UserID(msg.From)))
                 If user IsNot Nothing AndAlso ICHAT_TABS.IsChatFormExsits(user.Key) Then
                     Dim extArg = ICHAT_TABS.GetExtendsArg(ChatMaster, user.Key)
                     ICHAT_TABS.GetChatForm(user.Key).DisplayPinMessage(extArg, msg.Body, True)
@@ -360,12 +359,13 @@ Partial Module Actions
             If Not String.IsNullOrEmpty(configs.EchoCancellation) Then attrib.EchoCancel = CBoolean(configs.EchoCancellation)
             If Not String.IsNullOrEmpty(configs.DefaultLanguage) Then attrib.Language = configs.DefaultLanguage
             ' Any exception before this point means none of the preset attributes are saved. The
-            ' catch below swallows it without logging.
+            ' catch below logs it.
             UserSettings.SetDefaultAttributes(attrib)
 
             If Not String.IsNullOrEmpty(configs.DarkMode) Then ChangeTheme(CBoolean(configs.DarkMode))
             If Not String.IsNullOrEmpty(configs.KeepSignedIn) Then RegistryHelper.SaveKeepMeSignedIn(CBoolean(configs.KeepSignedIn))
         Catch ex As Exception
+            LogData(ex)
         End Try
 
 
