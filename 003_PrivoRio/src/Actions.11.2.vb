@@ -45,7 +45,6 @@ Partial Friend NotInheritable Class Actions
             If CLOSE_INACTIVE_CHAT_MIN = 0 AndAlso CLOSE_INACTIVE_CHAT Then
                 CLOSE_INACTIVE_CHAT = False
             End If
-            Actions.EnableCloseInactiveChatsSingleView()
             Modcommon.ADD_OFFLINEUSER_GROUP_CHAT = oMainOptions.AddOffline
 
             ' Before authentication these come from the saved options. Afterwards the values
@@ -82,6 +81,7 @@ Partial Friend NotInheritable Class Actions
             Else
                 Modcommon.WINDOW_VIEW = WindowViewType.Tabbed
             End If
+            Actions.EnableCloseInactiveChatsSingleView()
 
             ' ChangeDefaultView is called only when DEFAULTVIEW disagrees with the view. Popup
             ' expects it False; tabbed and single expect it True.
@@ -101,7 +101,6 @@ Partial Friend NotInheritable Class Actions
             If Not Modcommon.ENABLE_LOG_AND_FILE_STORAGE_IN_LOCAL Then
                 Modcommon.CHATLOG_SAVE = False
             End If
-            SetChatLogSaveRelatedSettings()
 
             Modcommon.CHAT_AUTOCOPY = oMainOptions.AutoCopy
             Modcommon.CHAT_IDLE = oMainOptions.ChatIdle
@@ -125,6 +124,7 @@ Partial Friend NotInheritable Class Actions
             If Modcommon.IS_SERVER_DONOT_FILE_AUTO_DOWNLOAD Then
                 ExClient.Client().IsDonotFileAutoDownload = True
             End If
+            SetChatLogSaveRelatedSettings()
 
             Modcommon.CHAT_FONT_COLOR = oMainOptions.FontColor
             ' Black, given as "#000000" or as the name in any case, is replaced by the template's
@@ -499,6 +499,7 @@ Partial Friend NotInheritable Class Actions
             End If
             xClient.Send(historyMsg)
         Catch ex As Exception
+            Func.LogData(ex)
         End Try
     End Sub
 
@@ -519,6 +520,10 @@ Partial Friend NotInheritable Class Actions
             historyMsg.To = uJid
             xClient.Send(historyMsg)
         Catch ex As Exception
+            If user IsNot Nothing Then
+                user.IsStatusRequested = False
+            End If
+            Func.LogData(ex)
         End Try
     End Sub
 
