@@ -38,7 +38,6 @@ Partial Friend NotInheritable Class Actions
             If Modcommon.CLOSE_INACTIVE_CHAT_MIN = 0 AndAlso Modcommon.CLOSE_INACTIVE_CHAT Then
                 Modcommon.CLOSE_INACTIVE_CHAT = False
             End If
-            EnableCloseInactiveChatsSingleView()
             Modcommon.ADD_OFFLINEUSER_GROUP_CHAT = Options.AddOffline
             ' These two options come from saved settings only before authentication. Once
             ' authenticated, they keep their current values.
@@ -69,6 +68,7 @@ Partial Friend NotInheritable Class Actions
                 Case Else
                     Modcommon.WINDOW_VIEW = WindowViewType.Tabbed
             End Select
+            EnableCloseInactiveChatsSingleView()
             ' ChangeDefaultView is called only on a mismatch: Popup with DEFAULTVIEW set, or
             ' another view without it.
             If Modcommon.WINDOW_VIEW = WindowViewType.Popup Then
@@ -87,7 +87,6 @@ Partial Friend NotInheritable Class Actions
             If Not ENABLE_LOG_AND_FILE_STORAGE_IN_LOCAL Then
                 Modcommon.CHATLOG_SAVE = False
             End If
-            SetChatLogSaveRelatedSettings()
             Modcommon.CHAT_AUTOCOPY = Options.AutoCopy
             Modcommon.CHAT_IDLE = Options.ChatIdle
             Modcommon.SPELL_CHECK = Options.SpellCheck
@@ -105,6 +104,7 @@ Partial Friend NotInheritable Class Actions
             If Modcommon.IS_SERVER_DONOT_FILE_AUTO_DOWNLOAD Then
                 ExClient.Client.IsDonotFileAutoDownload = True
             End If
+            SetChatLogSaveRelatedSettings()
             Modcommon.CHAT_FONT_COLOR = Options.FontColor
             ' Plain black is replaced by the template's foreground color. "#000000" must match
             ' exactly; "black" matches in any case.
@@ -441,8 +441,7 @@ Partial Friend NotInheritable Class Actions
             msg.SetAttribute("td", StringHelper.FormatDate(endDate))
             msg.SetAttribute("tz", Func.GetCurrentOffset())
 
-            ' The network ID and scroll marker are sent only when given. Errors are swallowed
-            ' without logging.
+            ' The network ID and scroll marker are sent only when given. Errors are logged.
             If Not String.IsNullOrEmpty(networkID) Then
                 msg.SetAttribute("nid", networkID)
             End If
@@ -451,13 +450,14 @@ Partial Friend NotInheritable Class Actions
             End If
             xClient.Send(msg)
         Catch ex As Exception
+            LogData(ex)
         End Try
     End Sub
 
     Public Shared Sub RequestLastStatus(xClient As OM.Client.XMPPClient, user As LUser, uJid As OM.Packet.Jid)
         Try
-            ' The flag is set before Send, so each user is asked once. A send that throws still
-            ' counts as requested.
+            ' The flag is set before Send, so each user is asked once. A send that throws clears it
+            ' again.
             If user.IsStatusRequested Then Exit Sub
             user.IsStatusRequested = True
 
@@ -470,6 +470,8 @@ Partial Friend NotInheritable Class Actions
             xClient.Send(msg)
 
         Catch ex As Exception
+            If user IsNot Nothing Then user.IsStatusRequested = False
+            LogData(ex)
         End Try
     End Sub
 
