@@ -224,6 +224,7 @@ Partial Friend NotInheritable Class Actions
             m.Body = users
             ExClient.Client.Send(m)
         Catch ex As Exception
+            Func.LogData(ex)
         End Try
     End Sub
     ''' <summary>
@@ -242,6 +243,7 @@ Partial Friend NotInheritable Class Actions
             m.Body = users
             ExClient.Client.Send(m)
         Catch ex As Exception
+            Func.LogData(ex)
         End Try
     End Sub
     Public Shared Function IsChatWindowActive(fChat As ChatMaster, xArg As ExtendsChatArgs) As Boolean
@@ -290,7 +292,7 @@ Partial Friend NotInheritable Class Actions
             End If
             ' Group names match case-insensitively. A match on either the user id or the group
             ' name hides the user.
-            Dim userGr As HideUserGroup = HIDE_USER_GROUPS.Where(Function(u) u.UserID = userID OrElse u.GroupName.ToLower = gName.ToLower).FirstOrDefault
+            Dim userGr As HideUserGroup = HIDE_USER_GROUPS.Where(Function(u) u.UserID = userID OrElse (u.GroupName IsNot Nothing AndAlso u.GroupName.ToLower = gName.ToLower)).FirstOrDefault
             If userGr IsNot Nothing Then
                 Return True
             End If
