@@ -221,7 +221,7 @@ Partial Friend NotInheritable Class Actions
                 ' Walks from the end of the list back toward the requester's last message ID,
                 ' collecting everything after it newest-first. If that ID is not in the log, the
                 ' whole log is collected.
-                For index As Int16 = CShort(msgLst.Count - 1) To 0 Step -1
+                For index As Integer = msgLst.Count - 1 To 0 Step -1
                     Dim details = msgLst(index)
                     If details.MessageID.Equals(lastMessageID) Then Exit For
                     filteredLst.Add(details)
@@ -277,6 +277,8 @@ Partial Friend NotInheritable Class Actions
         End Try
     End Sub
 
+    Private Shared syncZipStartTime As DateTime
+
     Private Shared Sub SyncPeerMessage()
         Try
             Dim peerDir = Path.Combine(FILE_PATH, "PeerServer")
@@ -287,10 +289,11 @@ Partial Friend NotInheritable Class Actions
             Func.DeleteFile(zipPath)
             Dim fz As New FastZip()
             ' Recurse is True, so files in subfolders of PeerServer go into the zip as well.
+            syncZipStartTime = DateTime.UtcNow
             fz.CreateZip(zipPath, peerDir, True, "", "")
             If System.IO.File.Exists(zipPath) Then
                 Dim ft As New FileTransfer()
-                ' The folder and zip are deleted only in this handler, after the transfer
+                ' The zipped files and zip are deleted only in this handler, after the transfer
                 ' completes, so the file is not removed while it is still being sent.
                 AddHandler ft.FileCompleted, AddressOf OnSyncFileCompleted
                 ft.Init(ExClient.Client().MyJid, zipPath, "", True, "", False, "", "", ClientTypes.Win, "", True, "", False, "", "", "", "", False, False, False, True, False, False, False, False, #1/1/1900#, "", "", "", False, "", False, False, False, False, False, "", "", False, 0L)
@@ -304,9 +307,12 @@ Partial Friend NotInheritable Class Actions
         Try
             Dim peerDir = Path.Combine(FILE_PATH, "PeerServer")
             If Not Directory.Exists(peerDir) Then Return
-            ' Deletes the whole PeerServer folder recursively, including anything written to it
-            ' after the zip was made.
-            Directory.Delete(peerDir, True)
+            ' Deletes only files last written before the zip was made. Anything written to the
+            ' folder after that is kept, and the folder is removed only once it holds no files.
+            For Each filePath In Directory.GetFiles(peerDir, "*", SearchOption.AllDirectories)
+                If System.IO.File.GetLastWriteTimeUtc(filePath) < syncZipStartTime Then System.IO.File.Delete(filePath)
+            Next
+            If Directory.GetFiles(peerDir, "*", SearchOption.AllDirectories).Length = 0 Then Directory.Delete(peerDir, True)
             Dim zipPath = Path.Combine(TEMP_PATH, "PeerServer.zip")
             Func.DeleteFile(zipPath)
         Catch ex As Exception
@@ -358,7 +364,7 @@ Partial Friend NotInheritable Class Actions
                     If u.Rank > 0 Then roster.SetAttribute("rank", u.Rank.ToString())
                 End If
                 rosterIQ.Query.AddChild(roster)
-                If isNewGroup Then Actions.RequestVCard(ExClient.Client(), u.UserKey)
+                If isNewGroup Then Actions.RequestVCard(ExClient.Client(), If(String.IsNullOrEmpty(u.UserKey), CStr(u.UserID), u.UserKey))
             Next
             If skipPresence Then rosterIQ.SetAttribute("skippresence", "1")
             ' BeginInvoke queues the update on the form's UI thread and returns without waiting
@@ -390,7 +396,7 @@ Partial Friend NotInheritable Class Actions
                 End If
             End If
             Dim readElement = chatForm.webChat.Document.GetElementById(String.Format("b_{0}", msgDetails.MessageId))
-            If readElement IsNot Nothing Then msgDetails.ReadClassName = readElement.GetElementsByTagName("img")(0).GetAttribute("className")
+            If readElement IsNot Nothing AndAlso readElement.GetElementsByTagName("img").Count > 0 Then msgDetails.ReadClassName = readElement.GetElementsByTagName("img")(0).GetAttribute("className")
             msgDetails.IsDriveFile = RegexHelper.IsDriveFileLink(ele.innerHTML)
             msgDetails.IsPollMessage = RegexHelper.IsPollMessage(ele.innerHTML)
             msgDetails.IsWorkflowMessage = RegexHelper.IsWorkflowMessage(ele.innerHTML)
@@ -410,7 +416,7 @@ Partial Friend NotInheritable Class Actions
                 If Not IsDBNull(ele.getAttribute("tm", 0)) Then msgDetails.MessageTime = CStr(ele.getAttribute("tm", 0))
                 If Not IsDBNull(ele.getAttribute("un", 0)) Then msgDetails.DisplayName = CStr(ele.getAttribute("un", 0))
                 Dim readElement = vlog.webViewLog.Document.GetElementById(String.Format("b_{0}", msgDetails.MessageId))
-                If readElement IsNot Nothing Then msgDetails.ReadClassName = readElement.GetElementsByTagName("img")(0).GetAttribute("className")
+                If readElement IsNot Nothing AndAlso readElement.GetElementsByTagName("img").Count > 0 Then msgDetails.ReadClassName = readElement.GetElementsByTagName("img")(0).GetAttribute("className")
                 msgDetails.IsDriveFile = RegexHelper.IsDriveFileLink(ele.innerHTML)
                 msgDetails.IsLargerFileSize = RegexHelper.IsLargerFileSize(ele.innerHTML)
             End If
