@@ -276,9 +276,8 @@ Partial Friend NotInheritable Class Actions
 
                 ' Walks newest to oldest and stops at the requester's last known id. With logs
                 ' A,B,C,D and mid B it collects D,C; the reverse below gives C,D. If mid is not
-                ' found, the whole list is collected. A Short counter means a list over 32767
-                ' entries overflows, the Catch logs it and nothing is sent.
-                For i As Short = lstUlogs.Count - 1 To 0 Step -1
+                ' found, the whole list is collected.
+                For i As Integer = lstUlogs.Count - 1 To 0 Step -1
                     Dim u As UserLog = lstUlogs(i)
 
                     If u.MessageID.Equals(mID) Then
@@ -342,6 +341,8 @@ Partial Friend NotInheritable Class Actions
         End Try
     End Sub
 
+    Private Shared _syncZipStartTime As Date
+
     'If Peer Server have file then need to send each PC for this
     Private Shared Sub SyncPeerMessage()
         Try
@@ -352,6 +353,7 @@ Partial Friend NotInheritable Class Actions
             OM.Common.Func.DeleteFile(pZipFile)
 
             Dim zp As New FastZip()
+            _syncZipStartTime = Date.UtcNow
             zp.CreateZip(pZipFile, pFolder, True, "", "")
 
             If IO.File.Exists(pZipFile) Then
@@ -373,9 +375,12 @@ Partial Friend NotInheritable Class Actions
             ' If the folder is already gone, the zip is left in TEMP_PATH.
             If Not IO.Directory.Exists(pFolder) Then Exit Sub
 
-            ' This deletes the whole folder, including anything written into it after the zip was
-            ' made.
-            IO.Directory.Delete(pFolder, True)
+            ' Only files last written before the zip was made are deleted; the folder goes once it
+            ' holds no files.
+            For Each f As String In IO.Directory.GetFiles(pFolder, "*", IO.SearchOption.AllDirectories)
+                If IO.File.GetLastWriteTimeUtc(f) < _syncZipStartTime Then IO.File.Delete(f)
+            Next
+            If IO.Directory.GetFiles(pFolder, "*", IO.SearchOption.AllDirectories).Length = 0 Then IO.Directory.Delete(pFolder, True)
             OM.Common.Func.DeleteFile(IO.Path.Combine(TEMP_PATH, "PeerServer.zip"))
         Catch ex As Exception
             OM.Common.Func.LogData(ex)
@@ -432,7 +437,7 @@ Partial Friend NotInheritable Class Actions
 
                 If isNewUser Then
                     'Get vcard for new user
-                    RequestVCard(ExClient.Client(), u.UserKey)
+                    RequestVCard(ExClient.Client(), If(String.IsNullOrEmpty(u.UserKey), CStr(u.UserID), u.UserKey))
                 End If
             Next
 
@@ -476,10 +481,9 @@ Partial Friend NotInheritable Class Actions
                 m.IsPinMessage = True
             End If
 
-            ' The read-state element is "b_<id>". If it has no img, the indexing throws, and the
-            ' Regex flags below keep their defaults in the returned object.
+            ' The read-state element is "b_<id>". If it has no img, ReadClassName is left unset.
             Dim elebl As HtmlElement = chatForm.webChat.Document.GetElementById(String.Format("b_{0}", m.MessageId))
-            If elebl IsNot Nothing Then
+            If elebl IsNot Nothing AndAlso elebl.GetElementsByTagName("img").Count > 0 Then
                 m.ReadClassName = elebl.GetElementsByTagName("img")(0).GetAttribute("className")
             End If
 
@@ -512,7 +516,7 @@ Partial Friend NotInheritable Class Actions
             If Not IsDBNull(ele.getAttribute("un", 0)) Then m.DisplayName = CStr(ele.getAttribute("un", 0))
 
             Dim elebl As HtmlElement = vlog.webViewLog.Document.GetElementById(String.Format("b_{0}", m.MessageId))
-            If elebl IsNot Nothing Then
+            If elebl IsNot Nothing AndAlso elebl.GetElementsByTagName("img").Count > 0 Then
                 m.ReadClassName = elebl.GetElementsByTagName("img")(0).GetAttribute("className")
             End If
             m.IsDriveFile = RegexHelper.IsDriveFileLink(ele.innerHTML)
