@@ -27,11 +27,11 @@ Partial NotInheritable Class Actions
                 For Each msg In lstMsg
                     Try
                         Dim strTable As String = Modcommon.OMLOGDB.CTableName(msg.CreatedTime)
-                        Dim ui As LUser
+                        Dim ui As LUser = Nothing
                         Dim gname As String
-                        Dim remoteserverId As Long
+                        Dim remoteserverId As Long = 0
                         Dim m As Message
-                        Dim fReTry As Boolean
+                        Dim fReTry As Boolean = False
                         Dim msgJid As Jid
                         ' Group messages are addressed as room/own display name. A row with UserID
                         ' 0 is handled this way even when it is not a chat room.
@@ -249,7 +249,8 @@ Partial NotInheritable Class Actions
                     ElseIf id.IsAcknowledge Then
                         If id.UserID > 0 Then
                             Dim ui = UserCollection.GetUser(id.UserID)
-                            If ui IsNot Nothing Then tojid = ui.JKey
+                            If ui Is Nothing Then Continue For
+                            tojid = ui.JKey
                         Else
                             tojid = New Jid(id.GroupChatKey)
                             isChatroom = Not id.IsChatRoom
@@ -258,7 +259,8 @@ Partial NotInheritable Class Actions
                     ElseIf id.IsAcknowledged Then
                         If id.UserID > 0 Then
                             Dim ui = UserCollection.GetUser(id.UserID)
-                            If ui IsNot Nothing Then tojid = ui.JKey
+                            If ui Is Nothing Then Continue For
+                            tojid = ui.JKey
                         Else
                             tojid = New Jid(id.GroupChatKey)
                             isChatroom = Not id.IsChatRoom
