@@ -66,8 +66,8 @@ Partial Friend NotInheritable Class Actions
                         ' votes replace it with Subject when Subject is set.
                         Dim tblname As String = OMLOGDB.CTableName(offlinemsg.CreatedTime)
                         Dim username As String, jkey As Jid
-                        Dim rsid As Long
-                        Dim u As LUser
+                        Dim rsid As Long = 0
+                        Dim u As LUser = Nothing
 
                         ' Chatrooms, and rows with UserID 0, are addressed by ToName with the
                         ' own display name as resource. Only chatrooms look up a remote server
@@ -104,7 +104,7 @@ Partial Friend NotInheritable Class Actions
                             ' included.
                             OFFLINE_FILE_LIST.Add(offlinemsg.MessageID)
                             message.SetAttribute("dt", StringHelper.UTCFormatDate(offlinemsg.CreatedTime))
-                            Dim isretry As Boolean
+                            Dim isretry As Boolean = False
                             ' A missing retry flag counts as False.
                             If offlinemsg.IsRetryFile IsNot Nothing Then isretry = offlinemsg.IsRetryFile
                             If offlinemsg.IsChatRoom Then
@@ -303,7 +303,7 @@ Partial Friend NotInheritable Class Actions
                         If messageoffline.IsAcknowledged Is Nothing Then messageoffline.IsAcknowledged = False
                         If messageoffline.IsChatRoom Is Nothing Then messageoffline.IsChatRoom = False
 
-                        Dim j As Jid
+                        Dim j As Jid = Nothing
                         ' "SR" rows replay a starred-message deletion instead of a receipt.
                         If messageoffline.Type = "SR" Then
                             StarredMessagesHelper.SendDeleteStarredMessage(messageoffline.MessageID, messageoffline.UserID, messageoffline.GroupChatKey, messageoffline.MessageReadDate)
@@ -336,12 +336,11 @@ Partial Friend NotInheritable Class Actions
                             MessageAcknowledgement.SendAcknowledgedReport(j, messageoffline.MessageID, messageoffline.TableName, False, False, messageoffline.IsChatRoom, 0)
                         Else
                             ' Rows are batched into one displayed report per run of rows. A
-                            ' batch is sent only when both the user and the table differ from
-                            ' the previous row. For example, rows (5,T1,a), (5,T1,b), (7,T2,c)
+                            ' batch is sent when the user or the table differs from the
+                            ' previous row. For example, rows (5,T1,a), (5,T1,b), (7,T2,c)
                             ' send "a,b" to user 5 under T1, then "c" to user 7. A row that
-                            ' changes only the user or only the table joins the current batch,
-                            ' which is sent under the last row's user and table.
-                            If lastUserID <> messageoffline.UserID AndAlso lastTableName <> messageoffline.TableName Then
+                            ' changes only the user or only the table also starts a new batch.
+                            If lastUserID <> messageoffline.UserID OrElse lastTableName <> messageoffline.TableName Then
                                 If sb.Length > 0 Then
                                     ' This drops the trailing comma left by the append below.
                                     sb.Remove(sb.Length - 1, 1)
