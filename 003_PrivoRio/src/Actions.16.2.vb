@@ -399,9 +399,11 @@ Partial Class Actions
                 msg.SetAttribute("rsid", remoteServerID)
             End If
             UserServices.SendMessage(msg)
+            Return msg
         Catch ex As Exception
             OM.Common.Func.LogData(ex)
         End Try
+        Return Nothing
     End Function
 
     Private Shared Sub ProcessDriveFileVersionKey(ByVal msg As OM.Packet.protocol.client.Message)
@@ -518,7 +520,7 @@ Partial Class Actions
                     For Each userInfo In userInfos
                         luinfo = userInfo
                         seenUsers.Append("<li class='ack-item'>")
-                        seenUsers.AppendFormat("<span class='ack-user'>{0}</span>", luinfo.Name)
+                        seenUsers.AppendFormat("<span class='ack-user'>{0}</span>", System.Net.WebUtility.HtmlEncode(luinfo.Name))
                         seenUsers.Append("</li>")
                     Next
                 End If
