@@ -95,7 +95,7 @@ Partial Friend NotInheritable Class Actions
                 If users IsNot Nothing AndAlso users.Count > 0 Then
                     For Each user As LUser In users
                         sb.Append("<li class='ack-item'>")
-                        sb.AppendFormat("<span class='ack-user'>{0}</span>", user.Name)
+                        sb.AppendFormat("<span class='ack-user'>{0}</span>", System.Net.WebUtility.HtmlEncode(user.Name))
                         sb.Append("</li>")
                     Next user
                 End If
@@ -203,6 +203,7 @@ Partial Friend NotInheritable Class Actions
             End If
             PluginServices.SendMessageToPlugin("Meeting", m)
         Catch ex As Exception
+            Func.LogData(ex)
         End Try
     End Sub
 
@@ -236,6 +237,7 @@ Partial Friend NotInheritable Class Actions
             m.SetAttribute("openmonthcalendar", 1)
             PluginServices.SendMessageToPlugin("Meeting", m)
         Catch ex As Exception
+            Func.LogData(ex)
         End Try
     End Sub
 
