@@ -65,6 +65,7 @@ Partial Friend NotInheritable Class Actions
             End If
             PluginServices.SendMessageToPlugin("Meeting", msg)
         Catch ex As Exception
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 
@@ -98,6 +99,7 @@ Partial Friend NotInheritable Class Actions
             msg.SetAttribute("openmonthcalendar", 1)
             PluginServices.SendMessageToPlugin("Meeting", msg)
         Catch ex As Exception
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 
