@@ -561,7 +561,7 @@ Partial Friend NotInheritable Class Actions
                         End If
                     End If
                     If Not String.IsNullOrEmpty(log.FileDescription) Then
-                        pin.Message = String.Format("{0}, {1}", log.Message, log.FileDescription)
+                        pin.Message = String.Format("{0}, {1}", pin.Message, log.FileDescription)
                     End If
                 End If
 
