@@ -366,15 +366,15 @@ Partial Friend NotInheritable Class Actions
             ToDoTask.DoTask("IQSI")
             ToDoTask.DoTask("Message")
 
-            ' During a roster refresh the remaining UI steps are skipped.
-            If ExClient.Client.IsRefreshRoster Then Return
+            ' During a roster refresh the user processing steps are skipped.
+            If Not ExClient.Client.IsRefreshRoster Then
+                frmMain.UserProcess()
 
-            frmMain.UserProcess()
-
-            ' Tag "D" is cleared after one use, so the user is added only once.
-            If frmMain.lblServer.Tag = "D" Then
-                frmUsers.AddUserOnline(u)
-                frmMain.lblServer.Tag = String.Empty
+                ' Tag "D" is cleared after one use, so the user is added only once.
+                If frmMain.lblServer.Tag = "D" Then
+                    frmUsers.AddUserOnline(u)
+                    frmMain.lblServer.Tag = String.Empty
+                End If
             End If
             frmUsers.dgvUsers.Refresh()
             frmUsers.dgvUsers.VirtualMode = True
