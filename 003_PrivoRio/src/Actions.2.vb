@@ -421,13 +421,14 @@ Partial Friend NotInheritable Class Actions
             End If
 
             frmUsers.dgvUsers.Refresh()
+        Catch ex As Exception
+            Common.Func.LogData(ex)
+        Finally
             frmUsers.dgvUsers.VirtualMode = True
 
             frmUsers.dgvUsers.ResumeLayout()
 
             ExClient.Signout = False
-        Catch ex As Exception
-            Common.Func.LogData(ex)
         End Try
     End Sub
 
