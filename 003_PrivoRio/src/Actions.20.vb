@@ -106,11 +106,15 @@ Public Class NewGroupChatHelper
                     ' field 3 its group key. Shorter entries are skipped.
                     Dim removedGroupChatArr = removedGroupChat.Split("|"c)
                     If removedGroupChatArr.Length > 3 Then
-                        Dim removedGroupDetails As New RemovedGroupDetails With {
-                        .Key = removedGroupChatArr(3),
-                        .CreatedTime = CDate(OM.OMDB.Common.ConvertFullDate(CDate(removedGroupChatArr(1))))
-                    }
-                        removedGroupDetailsList.Add(removedGroupDetails)
+                        Try
+                            Dim removedGroupDetails As New RemovedGroupDetails With {
+                            .Key = removedGroupChatArr(3),
+                            .CreatedTime = CDate(OM.OMDB.Common.ConvertFullDate(CDate(removedGroupChatArr(1))))
+                        }
+                            removedGroupDetailsList.Add(removedGroupDetails)
+                        Catch ex As Exception
+                            LogData(ex)
+                        End Try
                     End If
                 End If
             Next
