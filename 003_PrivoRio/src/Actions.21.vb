@@ -47,6 +47,7 @@ Partial Friend NotInheritable Class Actions
             ' The full refresh flag applies to one save only and is cleared after it.
             Client().IsFullRefresh = False
         Catch ex As Exception
+            LogData("AddUsersToDB", ex)
         End Try
     End Sub
 
