@@ -221,7 +221,8 @@ Partial Friend NotInheritable Class Actions
                             GroupChatForm.SendVoiceVideocallMessage(False, UserCollection.GetUser(toUserId).Name, False, msg.From.Bare)
                             ' The refusing member is removed by name before the count is checked,
                             ' so the last refusal empties the list and triggers the teardown.
-                            arg.CallRequsers.Remove(UserCollection.GetUser(UserID(msg.From)).Name)
+                            Dim decliner As LUser = UserCollection.GetUser(UserID(msg.From))
+                            If decliner IsNot Nothing Then arg.CallRequsers.Remove(decliner.Name)
                             ' Same teardown rule as for group messages: nothing is reset while a
                             ' connection exists or other members are still being asked.
                             If arg.RDVC Is Nothing AndAlso GroupChatForm.CheckCallRequestUsersCount(arg) = 0 Then
@@ -353,6 +354,7 @@ Partial Friend NotInheritable Class Actions
                                 End If
                             End If
                             CALLREQUEST = False
+                            If ChatForm Is Nothing Then Exit Sub
                             arg.CallStartTime = Now.ToLocalTime
                             VOICECALL = True
                             VOICECALL_KEY = frmkey
@@ -366,16 +368,18 @@ Partial Friend NotInheritable Class Actions
                             ChatForm.StopRinging()
                             ChatForm.StopVoiceRequestTimer()
 
-                            ' A new connection object is created for every accepted one-to-one
-                            ' call. Its handlers are attached before ConnectToServer is called.
-                            arg.RDVC = New RemoteDesktop
-                            ChatForm.ADDRDVChandler(arg)
-                            Dim Ismultiuserchat As Boolean = False
-                            ' Same rule as for groups: the multi-user flag follows arg.IsGroupChat
-                            ' or arg.IsChatRoom.
-                            If arg.IsGroupChat OrElse arg.IsChatRoom Then Ismultiuserchat = True
-                            arg.RDVC.ConnectToServer(IS_SSL_VOIP_SERVER, CLIENT.ServerIP, True, CLIENT.Displayname, UserCollection.GetUser(UserID(msg.From.Bare)).Name, msg.GetAttribute("K"), False, False, True, IntPtr.Zero, Ismultiuserchat, 0, False, Is_Above_1_9_22_Server())
-                            ChatForm.RDPopupInPopupView(arg)
+                            ' A new connection object is created unless the one-to-one call is
+                            ' already connected. Its handlers are attached before ConnectToServer is called.
+                            If arg.RDVC Is Nothing OrElse Not arg.RDVC.Voicechat Then
+                                arg.RDVC = New RemoteDesktop
+                                ChatForm.ADDRDVChandler(arg)
+                                Dim Ismultiuserchat As Boolean = False
+                                ' Same rule as for groups: the multi-user flag follows arg.IsGroupChat
+                                ' or arg.IsChatRoom.
+                                If arg.IsGroupChat OrElse arg.IsChatRoom Then Ismultiuserchat = True
+                                arg.RDVC.ConnectToServer(IS_SSL_VOIP_SERVER, CLIENT.ServerIP, True, CLIENT.Displayname, UserCollection.GetUser(UserID(msg.From.Bare)).Name, msg.GetAttribute("K"), False, False, True, IntPtr.Zero, Ismultiuserchat, 0, False, Is_Above_1_9_22_Server())
+                                ChatForm.RDPopupInPopupView(arg)
+                            End If
                         End If
                     End If
 
