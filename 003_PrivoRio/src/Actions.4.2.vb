@@ -99,7 +99,10 @@ Partial Friend NotInheritable Class Actions
                                 ' Each rejecting user is removed from the pending list. The call
                                 ' is torn down only when nobody is left pending and no session
                                 ' exists; otherwise processing continues with the checks below.
-                                P.CallRequsers.Remove(UserCollection.GetUser(CInt(UserID(msg.From))).Name)
+                                Dim RUSER As LUser = UserCollection.GetUser(CInt(UserID(msg.From)))
+                                If RUSER IsNot Nothing Then
+                                    P.CallRequsers.Remove(RUSER.Name)
+                                End If
                                 If P.RD Is Nothing Then
                                     If P.CallRequsers.Count = 0 Then
                                         CALLREQUEST = False
@@ -123,13 +126,14 @@ Partial Friend NotInheritable Class Actions
                                 REMOTEDESK = True
                                 REMOTEDESK_KEY = Gkey
                                 ' An existing session object is not reconnected here, and the
-                                ' message then falls through to the D and R checks.
+                                ' message is not processed any further.
                                 If P.RD Is Nothing Then
                                     P.RD = New OM.RD.RemoteDesktop
                                     GW.ADDRDhandler(P)
                                     P.RD.ConnectToServer(IS_SSL_VOIP_SERVER, ExClient.Client.ServerIP, True, ExClient.Client.Displayname, "Group Chat", msg.GetAttribute("K"), True, False, False, IntPtr.Zero, True, 0, False, Is_Above_1_9_22_Server)
                                     Exit Sub
                                 End If
+                                Exit Sub
                             End If
 
                         End If
