@@ -15,8 +15,8 @@ Imports OM.Client
 Partial Friend NotInheritable Class Actions
 
     ''' <summary>
-    ''' Handles one incoming call signal. Any exception ends handling of this message without
-    ''' notice, because the outer Catch is empty.
+    ''' Handles one incoming call signal. Any exception ends handling of this message, and the
+    ''' outer Catch logs it.
     ''' </summary>
     Private Shared Sub VideoChat(msg As Message)
         Dim xa As ExtendsChatArgs
@@ -267,7 +267,8 @@ Partial Friend NotInheritable Class Actions
                             ' when no relay connection exists and nobody is left pending. For
                             ' example, with 3 invited and 2 declined, the count is 1, so ringing
                             ' continues.
-                            xa.CallRequsers.Remove(OM.User.UserCollection.GetUser(UserID(msg.From)).Name)
+                            Dim decliner As OM.User.LUser = OM.User.UserCollection.GetUser(UserID(msg.From))
+                            If decliner IsNot Nothing Then xa.CallRequsers.Remove(decliner.Name)
                             If xa.RDV Is Nothing AndAlso xa.CallRequsers.Count = 0 Then
                                 CALLREQUEST = False
                                 chatForm.Togglevideobuttons(xa, xa.VideoChatTag, "E")
@@ -352,12 +353,14 @@ Partial Friend NotInheritable Class Actions
                                 chatForm = ICHAT_TABS.GetChatForm(chatKey)
                             End If
                             xa = ICHAT_TABS.GetExtendsArg(chatKey)
-                            chatForm.SendVoiceVideocallMessage(False, OM.User.UserCollection.GetUser(UserID(msg.To.Bare)).Name, False, chatKey)
                             ChatMaster.DropP2PVideo(chatKey)
-                            chatForm.Togglevideobuttons(xa, xa.VideoChatTag, "E")
-                            chatForm.ChangeVideochatImage(xa, "")
-                            chatForm.StopRinging()
-                            chatForm.StopVoiceRequestTimer()
+                            If chatForm IsNot Nothing Then
+                                chatForm.SendVoiceVideocallMessage(False, OM.User.UserCollection.GetUser(UserID(msg.To.Bare)).Name, False, chatKey)
+                                chatForm.Togglevideobuttons(xa, xa.VideoChatTag, "E")
+                                chatForm.ChangeVideochatImage(xa, "")
+                                chatForm.StopRinging()
+                                chatForm.StopVoiceRequestTimer()
+                            End If
 
                             ''Video Chat Accepted
                         ElseIf msg.GetAttribute("A").Equals("1") Then
@@ -372,6 +375,7 @@ Partial Friend NotInheritable Class Actions
                                 chatForm = ICHAT_TABS.GetChatForm(chatKey)
                             End If
                             xa = ICHAT_TABS.GetExtendsArg(chatKey)
+                            If chatForm Is Nothing Then Return
                             VIDEOCALL = True
                             VOICECALL_KEY = chatKey
                             chatForm.ChangeVideochatImage(xa, "G")
@@ -423,6 +427,7 @@ Partial Friend NotInheritable Class Actions
 
 
         Catch ex As Exception
+            OM.Common.Func.LogData(ex)
         End Try
     End Sub
 
