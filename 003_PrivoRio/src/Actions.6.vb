@@ -183,7 +183,8 @@ Partial Friend NotInheritable Class Actions
                                 ' shown in that conversation as sent, unless silent.
                                 If UserID(iq.From).Equals(CLng(ExClient.Client.UserId)) Then
                                     If Not UserID(iq.To).Equals(CLng(ExClient.Client.UserId)) AndAlso Not isSilentMode Then
-                                        AppendFileHtml(iq, iq.To.Bare, UserCollection.GetUser(CInt(UserID(iq.To))).Name, False, False)
+                                        Dim toUser As LUser = UserCollection.GetUser(CInt(UserID(iq.To)))
+                                        AppendFileHtml(iq, iq.To.Bare, If(toUser Is Nothing, iq.To.User, toUser.Name), False, False)
                                         Exit Sub
                                     End If
                                 End If
@@ -534,12 +535,12 @@ ExitLoop:
                                 ' example, user 42 at 03:07:09 on 5 January gives U420105030709.
                                 _letterKey = String.Format("U{0}{1}", uId, Now.ToString("MMddhhmmss", Globalization.CultureInfo.InvariantCulture))
                             Else
-                                _letterKey = drPhoto.PhotoKey
+                                _letterKey = IO.Path.GetFileName(drPhoto.PhotoKey)
                                 ' When the stored key differs from the user's current one, the old
                                 ' file is removed and the current key is used.
                                 If Not u Is Nothing AndAlso Not _letterKey.Equals(u.PhotoKey) Then
                                     DeleteUserPhoto(_letterKey)
-                                    _letterKey = u.PhotoKey
+                                    _letterKey = IO.Path.GetFileName(u.PhotoKey)
                                 End If
                             End If
 
