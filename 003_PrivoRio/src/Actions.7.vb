@@ -315,8 +315,9 @@ Partial Friend NotInheritable Class Actions
 
     Public Shared Sub RequestVCardPhotoOnly(ByVal key As String)
         Try
-            ' Asks for every filtered field except PHOTO itself, including the photo key.
-            RequestFilterVCard(key, True, True, True, True, True, False, True, True, True, True, "", "", False, True, "")
+            ' Asks for every filtered field, the photo included. The nickname keeps it clear of the
+            ' duplicate check, so a changed photo is fetched again.
+            RequestFilterVCard(key, True, True, True, True, True, True, True, True, True, True, "", "", False, True, "")
         Catch ex As Exception
             Func.LogData(ex)
         End Try
