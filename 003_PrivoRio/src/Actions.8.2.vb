@@ -699,6 +699,8 @@ Partial Friend NotInheritable Class Actions
                 End If
 
                 If sLog.IsEdit Then
+                    tableName = sLog.TableName
+
                     If chkEditMessageInDb AndAlso Not Modcommon.OMLOGDB.CheckGroupChatMessageLogTable(tableName, sLog.GroupChatKey, sLog.messageId, sLog.CreatedTime) AndAlso Not msg.HasAttribute("todotask") Then
                         ToDoTask.Add(ExClient.Client(), "EDITEDMESSAGE", msg, False, False, 0)
                         ToDoIntervalTask.Add("EDITEDMESSAGE", AddressOf ReSaveEditLog, 3)
