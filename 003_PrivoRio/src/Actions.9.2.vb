@@ -48,10 +48,10 @@ Partial Friend NotInheritable Class Actions
                 ' Room and group members are named by the resource of the sender's address. In
                 ' one-to-one chats our own name is used when we sent the event, otherwise the
                 ' peer's name.
-                If instantArg.IsChatRoom OrElse instantArg.IsGroupChat Then
+                If instantArg?.IsChatRoom OrElse instantArg?.IsGroupChat Then
                     displayName = msg.From.Resource
                 Else
-                    If instantArg.ToUser IsNot Nothing Then
+                    If instantArg?.ToUser IsNot Nothing Then
                         displayName = instantArg.ToUser.Name
                         If UserID(msg.From) = ExClient.Client.UserId Then
                             displayName = ExClient.Client().Displayname
@@ -66,7 +66,7 @@ Partial Friend NotInheritable Class Actions
                 ' use the split list. The other updates pass the whole id string.
                 Dim msgIds As String() = msgId.Split(",")
                 Dim toUserId As Long = 0
-                If instantArg.ToUser IsNot Nothing Then
+                If instantArg?.ToUser IsNot Nothing Then
                     toUserId = instantArg.ToUser.UserID
                 End If
                 ' Offline events change no rows, but the packet is still marked below.
@@ -85,20 +85,20 @@ Partial Friend NotInheritable Class Actions
                             UpdateDeliveredMessage(toUserId, msgIdSplit, tableName)
                         Next
                     ElseIf eventInfo.Acknowledge = True Then
-                        If instantArg.IsGroupChat OrElse instantArg.IsChatRoom Then
+                        If instantArg?.IsGroupChat OrElse instantArg?.IsChatRoom Then
                             UpdateGroupChatAcknowledgementMessage(instantArg.Key, msgId, tableName, True, False, True, True, False)
-                        Else
+                        ElseIf instantArg?.ToUser IsNot Nothing Then
                             UpdateAcknowledgementMessage(instantArg.ToUser.UserId, msgId, tableName, True, False, True, True)
                         End If
                     ElseIf eventInfo.Acknowledged = True Then
-                        If instantArg.IsChatRoom OrElse instantArg.IsGroupChat Then
+                        If instantArg?.IsChatRoom OrElse instantArg?.IsGroupChat Then
                             UpdateGroupAcknowledgedUsers(instantArg.Key, eventInfo.Id, msg.From.Resource, tableName)
                             ' Our own acknowledgement, matched by display name, also clears the
                             ' unread flag on those group messages.
                             If displayName = ExClient.Client.Displayname Then
                                 UpdateGroupUnreadMessage(instantArg.Key, msgIds, tableName, False)
                             End If
-                        Else
+                        ElseIf instantArg IsNot Nothing Then
                             UpdateUnreadMessage(UserID(instantArg.Key), msgIds, tableName, True, True)
                             UpdateSingleChatAcknowledgedUser(UserID(instantArg.Key), eventInfo.Id, displayName, tableName)
 
@@ -119,9 +119,9 @@ Partial Friend NotInheritable Class Actions
                         ' The "vm" or "rm" attribute holds the id of the voted or reacted message,
                         ' chosen the same way as in the update just above.
                         Dim msgActualId = If(eventInfo.Voted, msg.GetAttribute("vm"), msg.GetAttribute("rm"))
-                        If eventInfo.Voted = True Then
+                        If instantArg IsNot Nothing AndAlso eventInfo.Voted = True Then
                             SetVoteMessageInRecentTab(tableName, instantArg.Key, eventInfo.Id, displayName, msgActualId, Not instantArg.NewMessageExists, instantArg.IsGroupChat, instantArg.IsChatRoom)
-                        Else
+                        ElseIf instantArg IsNot Nothing Then
                             SetReactMessageInRecentTab(tableName, instantArg.Key, eventInfo.Id, displayName, msgActualId, Not instantArg.NewMessageExists, instantArg.IsGroupChat, instantArg.IsChatRoom)
                         End If
                     End If
@@ -273,8 +273,8 @@ Partial Friend NotInheritable Class Actions
         Try
             Dim dtoLog = New UserLog()
             dtoLog.Type = "R"
-            dtoLog.CreatedTime = Now
-            If iq.HasAttribute("dt") Then dtoLog.CreatedTime = StringHelper.UTCFormatDate(iq.GetAttribute("dt")).ToLocalTime()
+            dtoLog.CreatedTime = ToStandardDateString(Now)
+            If iq.HasAttribute("dt") Then dtoLog.CreatedTime = ToStandardDateString(StringHelper.UTCFormatDate(iq.GetAttribute("dt")).ToLocalTime())
             dtoLog.GroupChatKey = iq.From.Bare
             If iq.HasAttribute("orghash") Then
                 dtoLog.MessageID = iq.GetAttribute("orghash")
@@ -504,7 +504,7 @@ Partial Friend NotInheritable Class Actions
                               Optional ByVal isAcknowledgement As Boolean = False, Optional ByVal isFile As Boolean = False, Optional ByVal tableName As String = "")
         Try
             ' Uses the current time as the message date, which also picks the table.
-            EditLog(userID, messageId, message, Now, isUnread, isDelivered, isServerDelivered, isAcknowledgement, isFile, "")
+            EditLog(userID, messageId, message, Now, isUnread, isDelivered, isServerDelivered, isAcknowledgement, isFile, tableName)
         Catch ex As Exception
             Func.LogData(ex)
         End Try
