@@ -34,9 +34,9 @@ Partial Friend NotInheritable Class Actions
                 ' In rooms and groups the sender's resource is the member name. In one-to-one
                 ' chats, an event from this account is given the own display name. If neither
                 ' branch applies, toName stays Nothing.
-                If fArg.IsChatRoom OrElse fArg.IsGroupChat Then
+                If fArg?.IsChatRoom OrElse fArg?.IsGroupChat Then
                     toName = msg.From.Resource
-                ElseIf fArg.ToUser IsNot Nothing Then
+                ElseIf fArg?.ToUser IsNot Nothing Then
                     toName = fArg.ToUser.Name
                     If Modcommon.UserID(msg.From) = ExClient.Client.UserId Then
                         toName = ExClient.Client.Displayname
@@ -52,7 +52,7 @@ Partial Friend NotInheritable Class Actions
                 Dim _userID As Long
                 ' This stays 0 for groups and rooms, which limits the server-delivered update
                 ' below to one-to-one chats.
-                If fArg.ToUser IsNot Nothing Then _userID = fArg.ToUser.UserId
+                If fArg?.ToUser IsNot Nothing Then _userID = fArg.ToUser.UserId
 
                 ' Offline events change nothing, but they still reach the saveddb mark below.
                 If eve.Offline = False Then
@@ -67,13 +67,13 @@ Partial Friend NotInheritable Class Actions
                             UpdateDeliveredMessage(_userID, itm, tableName)
                         Next
                     ElseIf eve.Acknowledge Then
-                        If fArg.IsGroupChat OrElse fArg.IsChatRoom Then
+                        If fArg?.IsGroupChat OrElse fArg?.IsChatRoom Then
                             UpdateGroupChatAcknowledgementMessage(fArg.Key, ids, tableName, True, False, True, True, False)
-                        Else
+                        ElseIf fArg?.ToUser IsNot Nothing Then
                             UpdateAcknowledgementMessage(fArg.ToUser.UserId, ids, tableName, True, False, True, True)
                         End If
                     ElseIf eve.Acknowledged Then
-                        If fArg.IsChatRoom OrElse fArg.IsGroupChat Then
+                        If fArg?.IsChatRoom OrElse fArg?.IsGroupChat Then
                             UpdateGroupAcknowledgedUsers(fArg.Key, eve.Id, msg.From.Resource, tableName)
                             ' The acknowledger is this user on another device, so the messages are
                             ' marked read here too.
@@ -81,7 +81,7 @@ Partial Friend NotInheritable Class Actions
                                 ''may be in other devices
                                 UpdateGroupUnreadMessage(fArg.Key, splitids, tableName, False)
                             End If
-                        Else
+                        ElseIf fArg IsNot Nothing Then
                             UpdateUnreadMessage(Modcommon.UserID(fArg.Key), splitids, tableName, True, True)
                             UpdateSingleChatAcknowledgedUser(Modcommon.UserID(fArg.Key), eve.Id, toName, tableName)
                         End If
@@ -99,10 +99,10 @@ Partial Friend NotInheritable Class Actions
                         Else
                             UpdateReactMessageUsers(eve.Id, msg.GetAttribute("rm"), toName, 0, tableName, createdDate, True)
                         End If
-                        If eve.Voted Then
+                        If fArg IsNot Nothing AndAlso eve.Voted Then
                             Dim v = msg.GetAttribute("vm")
                             SetVoteMessageInRecentTab(tableName, fArg.Key, eve.Id, toName, v, Not fArg.NewMessageExists, fArg.IsGroupChat, fArg.IsChatRoom)
-                        Else
+                        ElseIf fArg IsNot Nothing Then
                             Dim r = msg.GetAttribute("rm")
                             SetReactMessageInRecentTab(tableName, fArg.Key, eve.Id, toName, r, Not fArg.NewMessageExists, fArg.IsGroupChat, fArg.IsChatRoom)
                         End If
@@ -245,9 +245,9 @@ Partial Friend NotInheritable Class Actions
         Try
             Dim userLog As New UserLog()
             userLog.Type = "R"
-            userLog.CreatedTime = CStr(Now)
+            userLog.CreatedTime = Modcommon.ToStandardDateString(Now)
             If iq.HasAttribute("dt") Then
-                userLog.CreatedTime = CStr(StringHelper.UTCFormatDate(iq.GetAttribute("dt")).ToLocalTime())
+                userLog.CreatedTime = Modcommon.ToStandardDateString(StringHelper.UTCFormatDate(iq.GetAttribute("dt")).ToLocalTime())
             End If
             userLog.GroupChatKey = iq.From.Bare
             ' orghash takes precedence over hash. With neither attribute, MessageID stays unset.
