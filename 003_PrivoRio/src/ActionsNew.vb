@@ -209,7 +209,8 @@ Partial Friend NotInheritable Class Actions
                             ' it is processed as a received file.
                             If Modcommon.UserID(iq.From).Equals(CStr(ExClient.Client.UserId)) Then
                                 If Not Modcommon.UserID(iq.To).Equals(CStr(ExClient.Client.UserId)) AndAlso Not SilentMode Then
-                                    AppendFileHtml(iq, iq.To.Bare, UserCollection.GetUser(Modcommon.UserID(iq.To)).Name, False, False)
+                                    Dim toUser As LUser = UserCollection.GetUser(Modcommon.UserID(iq.To))
+                                    AppendFileHtml(iq, iq.To.Bare, If(toUser Is Nothing, iq.To.User, toUser.Name), False, False)
                                     Exit Sub
                                 End If
                             End If
@@ -289,7 +290,10 @@ continueProcess:
                             Dim mId As String = FileTransfer1.SaveHash
                             If iq.HasAttribute("rid") AndAlso iq.HasAttribute("messageid") Then mId = iq.GetAttribute("messageid")
                             DisplayName = OMLOGDB.GetFromName(mId, MessageDT)
-                            If String.IsNullOrEmpty(DisplayName) Then DisplayName = UserCollection.GetUser(Modcommon.UserID(FileTransfer1._from)).Name
+                            If String.IsNullOrEmpty(DisplayName) Then
+                                Dim logUser As LUser = UserCollection.GetUser(Modcommon.UserID(FileTransfer1._from))
+                                DisplayName = If(logUser Is Nothing, FileTransfer1._from.User, logUser.Name)
+                            End If
                             Dim viewlogFileProcess As New ViewLogFileWorker(frmViewLog, FileTransfer1, roomname, DisplayName, False, MessageDT)
                         Else
                             If iq.HasAttribute("usersasfile") Then
@@ -422,7 +426,10 @@ continueProcess:
                                     Dim mId As String = FileTransfer1.SaveHash
                                     If iq.HasAttribute("rid") AndAlso iq.HasAttribute("messageid") Then mId = iq.GetAttribute("messageid")
                                     DisplayName = OMLOGDB.GetFromName(mId, MessageDT)
-                                    If String.IsNullOrEmpty(DisplayName) Then DisplayName = UserCollection.GetUser(Modcommon.UserID(FileTransfer1._from)).Name
+                                    If String.IsNullOrEmpty(DisplayName) Then
+                                        Dim logUser As LUser = UserCollection.GetUser(Modcommon.UserID(FileTransfer1._from))
+                                        DisplayName = If(logUser Is Nothing, FileTransfer1._from.User, logUser.Name)
+                                    End If
 
                                     Dim FileProcess As New FileWorker(GroupForm, extendArgs, FileTransfer1, DisplayName, False, MessageDT)
                                 End If
@@ -597,17 +604,17 @@ continueProcess:
                                     ' example, user 42 on 14 March at 09:05:07 gives
                                     ' "U420314090507". hh is the 12-hour clock, so 21:05:07 gives
                                     ' the same digits.
-                                    PhotoKey = If(vUser IsNot Nothing AndAlso Not String.IsNullOrEmpty(vUser.PhotoKey), vUser.PhotoKey,
+                                    PhotoKey = If(vUser IsNot Nothing AndAlso Not String.IsNullOrEmpty(vUser.PhotoKey), IO.Path.GetFileName(vUser.PhotoKey),
                                                   String.Format("U{0}{1}", uId, Now.ToString("MMddhhmmss", Globalization.CultureInfo.InvariantCulture)))
                                 Else
-                                    PhotoKey = photo.PhotoKey
+                                    PhotoKey = IO.Path.GetFileName(photo.PhotoKey)
 
                                     If Not vUser Is Nothing Then
                                         ' When the stored key differs from the user's current key,
                                         ' the stored file is deleted and the user's key is used.
                                         If Not PhotoKey.Equals(vUser.PhotoKey) Then
                                             Actions.DeleteUserPhoto(PhotoKey)
-                                            PhotoKey = vUser.PhotoKey
+                                            PhotoKey = IO.Path.GetFileName(vUser.PhotoKey)
                                         End If
                                     End If
                                 End If
