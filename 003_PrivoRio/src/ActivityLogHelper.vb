@@ -54,7 +54,7 @@ Public Class ActivityLogHelper
                     ' If the stored entry's third field is a later date than this log's
                     ' UpdatedDate, the request is built from the stored entry instead.
                     If values.Length > 2 AndAlso OM.Common.Modcommon.ToDateTime(values(2)) > dtoActivityLog.UpdatedDate Then
-                        msgIDS = String.Format("{0}|{1}||||{2}", values(0), values(1), values(2))
+                        msgIDS = String.Format("{0}|{1}|||{2}", values(0), values(1), values(2))
                     End If
                 End If
 
