@@ -28,7 +28,10 @@ Public Class AutoSendMessage
         Dim user As LUser
         For i As Integer = 1 To 1
             Console.WriteLine(Now & ": " & Modcommon.IDLECOUNT)
-            user = CType(UserCollection.GetUsers().OrderBy(Function(u) u.Name).ToArray()(_iCnt), LUser)
+            Dim users As Object() = UserCollection.GetUsers().OrderBy(Function(u) u.Name).ToArray()
+            If users.Length = 0 Then Exit For
+            If _iCnt >= users.Length Then _iCnt = 0
+            user = CType(users(_iCnt), LUser)
             _iCnt += CShort(1)
             If _iCnt >= UserCollection.GetUsersCount() Then _iCnt = 0
 
