@@ -10,11 +10,12 @@ Public Class BrowserChat
 
     End Sub
     Public Sub AddTab(isActive As Boolean)
-        ' Unlike the other methods here, an error while adding the tab is dropped without logging.
+        ' Like the other methods here, an error while adding the tab is logged.
         Try
             Modcommon.ICHAT_TABS.AddWebChatTab(ChatForm, ExtendsArgs, isActive)
 
         Catch ex As Exception
+            LogData(ex)
         End Try
     End Sub
 
