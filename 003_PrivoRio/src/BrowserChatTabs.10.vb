@@ -144,7 +144,9 @@ function showprevmsgloader(key, lastmessageid, forward){
       }
     }else{
       showloadimage(key);
-      par.className ="previous_message previous_message_img";
+      if(par){
+        par.className ="previous_message previous_message_img";
+      }
     }
     if(!par){
       return;
