@@ -2522,7 +2522,7 @@ function isworkflowfile(key) {
 }
 function changeloadicon(classname, newpath){
   var imgs = getElementsByClassName(document, classname);
-  for (var i=0 ; i<imgs.length-1; i++){
+  for (var i=0 ; i<imgs.length; i++){
     imgs[i].src = newpath;
   }
 }
@@ -2633,7 +2633,7 @@ function addquickleave(key, html) {
   if (quickleave) {
     quickleave.remove();
   }
-  par.innerHTML += html;
+  par.insertAdjacentHTML('beforeend', html);
 }
 function removequickleave(key) {
   var par = document.getElementById('chat_' + key);
