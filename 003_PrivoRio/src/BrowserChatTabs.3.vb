@@ -507,7 +507,7 @@ box-shadow: 0px 0px 6px darkblue;
 box-sizing: border-box;
 }
 li.tab > a:hover .tab-user-photo .imgShade, li.tab > a:hover .tab-user-photo .grpimgShade {
-background: linear-gradient(to right, rgb(49, 140, 231) 0%, rgb(49, 140, 231) 0%, rgb(4 9, 140, 231) 0%) 0px 0px rgba(0, 0, 0, 0);
+background: linear-gradient(to right, rgb(49, 140, 231) 0%, rgb(49, 140, 231) 0%, rgb(49, 140, 231) 0%) 0px 0px rgba(0, 0, 0, 0);
 }
 li.tab.active a:hover .tab-user-photo .imgShade, li.tab.active .tab-user-photo .imgShade {
 background: linear-gradient(to right, rgb(49, 140, 231) 0%, rgb(49, 140, 231) 0%, rgb(49, 140, 231) 0%) 0px 0px rgba(0, 0, 0, 0);
