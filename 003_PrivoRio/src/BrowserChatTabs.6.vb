@@ -587,6 +587,7 @@ Partial Public Class BrowserChatTabs
             Next
 
             ExClient.Client.Send(msg)
+            Return chatMaster
         Catch ex As Exception
             LogData(ex)
         End Try
