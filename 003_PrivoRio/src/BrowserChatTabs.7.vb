@@ -493,8 +493,8 @@ Partial Public Class BrowserChatTabs
         Try
             Dim x As New protocol.client.Message
             ' A voice invitation takes precedence, and video is sent only when the voice tag is
-            ' not "G". A desktop-share invitation is sent in addition whenever RD exists, reusing
-            ' the same message object.
+            ' not "G". A desktop-share invitation is sent in addition whenever RD exists, in its
+            ' own message object.
             If xArg.VoiceChatTag.Equals("G") Then
                 x.Type = client.MessageType.Groupchat
                 x.To = toUserKey
@@ -519,6 +519,7 @@ Partial Public Class BrowserChatTabs
                 ExClient.Client.Send(x)
             End If
             If xArg.RD IsNot Nothing Then
+                x = New protocol.client.Message
                 x.Type = client.MessageType.Groupchat
                 x.To = toUserKey
                 x.SetAttribute("cmd", 54)
@@ -551,7 +552,7 @@ Partial Public Class BrowserChatTabs
             If pres.Type = PresenceType.unavailable AndAlso PluginServices.IsPluginGroupChat(handle) Then
                 If ActualHandle.Equals(ExClient.Client().Displayname) OrElse
                     ActualHandle.Equals(ExClient.Client().UserKey) Then
-                    Modcommon.OMLOGDB.UpdateGroupChatExit(xArg.Key, True)
+                    Modcommon.OMLOGDB.UpdateGroupChatExit(handle, True)
                 End If
             End If
 
