@@ -120,7 +120,7 @@ Partial Public Class BrowserChatTabs
 
             ' The count and send-box state are refreshed even when no name was new.
             SetTotalUserCountInGroup(cForm, xArg)
-            ToDoIntervalTask.Add(String.Format("GCDisableSend_", xArg.Key), New IntervalTaskArgDelegate(AddressOf ToDoGroupChatDisableSend), 1, {xArg.Key})
+            ToDoIntervalTask.Add(String.Format("GCDisableSend_{0}", xArg.Key), New IntervalTaskArgDelegate(AddressOf ToDoGroupChatDisableSend), 1, {xArg.Key})
         Catch ex As Exception
             OM.Common.Func.LogData(ex)
         End Try
