@@ -231,8 +231,8 @@ Partial Public Class BrowserChatTabs
 					cForm.VoiceVideoTerminate()
 					RemoveVoiceChatIcon(cForm, xArg)
 				End If
-			ElseIf xArg.VideoChatTag.Equals("R") OrElse xArg.VideoChatTag.Equals("G") Then
-				If (Not xArg.RDV.CheckUsersInChannel(False)) Then
+			ElseIf xArg.VoiceChatTag.Equals("R") OrElse xArg.VoiceChatTag.Equals("G") Then
+				If (Not xArg.RDVC.CheckUsersInChannel(False)) Then
 					cForm.VoiceVideoTerminate()
 					RemoveVoiceChatIcon(cForm, xArg)
 				End If
@@ -507,7 +507,7 @@ function veetsplitterMouseDown(e) {
 }
 function veetsplitterMouseUp(e) {
   window.removeEventListener('mousemove', veetsplitterMouseMove, true);
-  window.removeEventListener('mouseup', veetsplitterMouseUp, true);
+  window.removeEventListener('mouseup', veetsplitterMouseUp, false);
 }
 function veetsplitterMouseMove(e) {
   e.preventDefault();
