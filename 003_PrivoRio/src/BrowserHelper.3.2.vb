@@ -427,7 +427,7 @@ body.dark-theme .msg_body:not(.img-message):not(.has-img-msg) .meter-wrap{
 .msg_body.has-img-msg .downloadfile,
 .message.has-img-msg .cancelled,
 .message.has-img-msg .downloadfile{
-  display:inline-block !important;
+  display:inline-block;
   line-height:18px !important;
   vertical-align:middle !important;
   padding:0 !important;
