@@ -514,14 +514,14 @@ body.dark-theme.bcolor-rcolor21-gfull .other-message,body.dark-theme.bcolor-rcol
    :not(.custom-theme) excludes the user-set-bg-image variant — there the bubble surface is
    translucent white and the bg image may be light, so white text fails contrast. Custom-theme
    has its own .msg_time color (#5B5B5D) and dark .notify-text colors which we leave alone. */
-body.dark-theme[class*=""bcolor-rcolor""]:not([class*=""bcolor-rcolor19""]) .other-message,
-body.dark-theme[class*=""bcolor-rcolor""]:not([class*=""bcolor-rcolor19""]) .other-message .nickname,
-body.dark-theme[class*=""bcolor-rcolor""]:not([class*=""bcolor-rcolor19""]) .other-message .msg_time,
-body.dark-theme[class*=""bcolor-rcolor""]:not([class*=""bcolor-rcolor19""]) .other-message .message-data-time,
-body.dark-theme[class*=""bcolor-rcolor""]:not([class*=""bcolor-rcolor19""]) .other-message .msg_body,
-body.dark-theme[class*=""bcolor-rcolor""]:not([class*=""bcolor-rcolor19""]) .other-message .message-text,
-body.dark-theme[class*=""bcolor-rcolor""]:not([class*=""bcolor-rcolor19""]) .other-message .msg-text,
-body.dark-theme[class*=""bcolor-rcolor""]:not([class*=""bcolor-rcolor19""]) .other-message > pre{
+body.dark-theme:not(.custom-theme)[class*=""bcolor-rcolor""]:not([class*=""bcolor-rcolor19""]) .other-message,
+body.dark-theme:not(.custom-theme)[class*=""bcolor-rcolor""]:not([class*=""bcolor-rcolor19""]) .other-message .nickname,
+body.dark-theme:not(.custom-theme)[class*=""bcolor-rcolor""]:not([class*=""bcolor-rcolor19""]) .other-message .msg_time,
+body.dark-theme:not(.custom-theme)[class*=""bcolor-rcolor""]:not([class*=""bcolor-rcolor19""]) .other-message .message-data-time,
+body.dark-theme:not(.custom-theme)[class*=""bcolor-rcolor""]:not([class*=""bcolor-rcolor19""]) .other-message .msg_body,
+body.dark-theme:not(.custom-theme)[class*=""bcolor-rcolor""]:not([class*=""bcolor-rcolor19""]) .other-message .message-text,
+body.dark-theme:not(.custom-theme)[class*=""bcolor-rcolor""]:not([class*=""bcolor-rcolor19""]) .other-message .msg-text,
+body.dark-theme:not(.custom-theme)[class*=""bcolor-rcolor""]:not([class*=""bcolor-rcolor19""]) .other-message > pre{
   color:#ffffff !important;
 }
 /* rcolor19 is the only incoming color whose bg is a bright pastel (#B9F98E lime) even in
@@ -585,14 +585,14 @@ html body .message.important-message .message-text,
 html body[class*=""bcolor""] .message.important-message > pre,
 html body[class*=""bcolor""] .message.important-message .nickname,
 html body[class*=""bcolor""] .message.important-message .message-data-name,
-html body.dark-theme[class*=""bcolor""] .message.important-message > pre,
-html body.dark-theme[class*=""bcolor""] .message.important-message .nickname,
-html body.dark-theme[class*=""bcolor""] .message.important-message .message-data-name,
+html body.dark-theme:not(.custom-theme)[class*=""bcolor""] .message.important-message > pre,
+html body.dark-theme:not(.custom-theme)[class*=""bcolor""] .message.important-message .nickname,
+html body.dark-theme:not(.custom-theme)[class*=""bcolor""] .message.important-message .message-data-name,
 html body .msg_body.important-message > pre,
 html body .msg_body.important-message .msg-text,
 html body .msg_body.important-message .message-text,
 html body[class*=""bcolor""] .msg_body.important-message > pre,
-html body.dark-theme[class*=""bcolor""] .msg_body.important-message > pre{
+html body.dark-theme:not(.custom-theme)[class*=""bcolor""] .msg_body.important-message > pre{
   color:#000000 !important;
 }
 
@@ -602,8 +602,8 @@ html body .message.important-message .message-data-time,
 html body .message.important-message .msg_time,
 html body[class*=""bcolor""] .message.important-message .message-data-time,
 html body[class*=""bcolor""] .message.important-message .msg_time,
-html body.dark-theme[class*=""bcolor""] .message.important-message .message-data-time,
-html body.dark-theme[class*=""bcolor""] .message.important-message .msg_time{
+html body.dark-theme:not(.custom-theme)[class*=""bcolor""] .message.important-message .message-data-time,
+html body.dark-theme:not(.custom-theme)[class*=""bcolor""] .message.important-message .msg_time{
   color:#6b7280 !important;
   opacity:1 !important;
 }
