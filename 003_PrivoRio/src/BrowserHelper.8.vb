@@ -558,8 +558,8 @@ function addoptionrow() {
         ' This path closes the src attribute opened in the previous piece.
         scriptele.Add(strtrashsource)
         ' Typing in the last row adds a new row, so the table keeps an empty trailing row. In
-        ' checkvalidoption, empty options are skipped and values are compared exactly as typed, so
-        ' the comparison is case-sensitive and untrimmed. Only the later copy of a duplicate gets
+        ' checkvalidoption, empty or blank options are skipped and values are compared after trimming
+        ' leading and trailing spaces; the comparison is case-sensitive. Only the later copy of a duplicate gets
         ' the danger class; the first occurrence stays unmarked.
         scriptele.Add(<![CDATA[">';
 }
@@ -586,10 +586,10 @@ function checkvalidoption() {
   cleardangerrows();
   for (var i = 0 ; i < rowscount; i++) {
     txt = getElementsByClassName(lis[i], 'txt-option')[0];
-    if (txt.value == '') continue;
+    if (txt.value.trim() == '') continue;
     for (var j = i+1 ; j < rowscount; j++) {
       txt2 = getElementsByClassName(lis[j], 'txt-option')[0];
-      if (txt.value == txt2.value) {
+      if (txt.value.trim() == txt2.value.trim()) {
         lis[j].className += ' danger';
         isvalid = false;
       }
@@ -694,7 +694,7 @@ function createpoll(that) {
   }
   for (var i = 0 ; i < rowscount; i++) {
     txtoption = getElementsByClassName(lis[i], 'txt-option')[0];
-    if (txtoption.value != '') {
+    if (txtoption.value.trim() != '') {
       options[options.length] = txtoption.value.trim();
     }
   }
