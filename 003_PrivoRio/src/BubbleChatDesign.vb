@@ -50,7 +50,7 @@ Public Class BubbleChatDesign
             If filePath Is Nothing Then filePath = String.Empty
             If fileName Is Nothing Then fileName = String.Empty
             If Not String.IsNullOrEmpty(filePath) Then
-                fullFileName = New Uri(filePath).AbsoluteUri
+                If IO.Path.IsPathRooted(filePath) Then fullFileName = New Uri(filePath).AbsoluteUri
                 isimage = ImageHandler.IsValidImageExtension(filePath)
                 If isimage = False Then
                     isAudiofile = ImageHandler.IsAudioFile(filePath)
@@ -58,7 +58,7 @@ Public Class BubbleChatDesign
             End If
             If fullFileName IsNot Nothing Then
                 If fullFileName.Contains("'") OrElse fullFileName.Contains("%E2%80%99") OrElse fullFileName.Contains("’") Then
-                    fullFileName = fullFileName.Replace("'", "&#39;")
+                    fullFileName = fullFileName.Replace("'", "%27")
                     fullFileName = fullFileName.Replace("’", "&#8217;")
                     fullFileName = fullFileName.Replace("%E2%80%99", "&#8217;")
                 End If
@@ -83,11 +83,9 @@ Public Class BubbleChatDesign
                 Else
                     converted = filePath
                 End If
-                If filePath.Contains("&#8217;") Then
-                    converted = filePath.Replace("&#8217;", "’")
+                If converted.Contains("&#8217;") Then
+                    converted = converted.Replace("&#8217;", "’")
                     isimage = False
-                Else
-                    converted = filePath
                 End If
                 If String.IsNullOrEmpty(filePath) Then
                     filePath = plainFileName
@@ -133,7 +131,7 @@ Public Class BubbleChatDesign
 
                             If isfileExist = False AndAlso SAVE_FILE_ON_SERVER Then
                                 .AppendFormat("<br /><div class='openfile' style='display:inline;width:auto;'>").Append(vbCrLf)
-                                .Append("<span onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.DownloadFile('" + chatForm.Key + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + StringHelper.EscapeSingleQuotes(fileName) + "', '" + StringHelper.EscapeSingleQuotes(fromName) + "','','" + messageID + "','" + fileID + "') "">" + ChangeLanguageForText("Download") + "</span>").Append(vbCrLf)
+                                .Append("<span onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.DownloadFile('" + chatForm.Key + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fileName)) + "', '" + WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fromName)) + "','','" + messageID + "','" + fileID + "') "">" + ChangeLanguageForText("Download") + "</span>").Append(vbCrLf)
                                 .Append("<div class='status'></div>")
                                 .Append("</div>").Append(vbCrLf)
                             End If
@@ -237,7 +235,7 @@ Public Class BubbleChatDesign
                                 .Append("</div>").Append(vbCrLf)
                             Else
                                 .AppendFormat("<div class='openfile' style='display:inline;width:auto;'>").Append(vbCrLf)
-                                .Append("<span onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.DownloadFile('" + chatForm.Key + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + StringHelper.EscapeSingleQuotes(fileName) + "', '" + StringHelper.EscapeSingleQuotes(fromName) + "','','" + messageID + "','" + fileID + "') "">" + ChangeLanguageForText("Download") + "</span>").Append(vbCrLf)
+                                .Append("<span onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.DownloadFile('" + chatForm.Key + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fileName)) + "', '" + WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fromName)) + "','','" + messageID + "','" + fileID + "') "">" + ChangeLanguageForText("Download") + "</span>").Append(vbCrLf)
                                 .Append("<div class='status'></div>")
                                 .Append("</div>").Append(vbCrLf)
                             End If
@@ -264,7 +262,7 @@ Public Class BubbleChatDesign
                             .AppendFormat("<div class='status'>{0}</div>", ChangeLanguageForText(status))
                             .Append("</div>")
                             .AppendFormat("<div class='openfile' style='display:inline;width:auto;'>")
-                            .Append("<span onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.DownloadFile('" + chatForm.Key + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + StringHelper.EscapeSingleQuotes(fileName) + "', '" + StringHelper.EscapeSingleQuotes(fromName) + "','','" + messageID + "','" + fileID + "') "">" + ChangeLanguageForText("Download") + "</span>")
+                            .Append("<span onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.DownloadFile('" + chatForm.Key + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fileName)) + "', '" + WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fromName)) + "','','" + messageID + "','" + fileID + "') "">" + ChangeLanguageForText("Download") + "</span>")
                             .Append("</div>").Append(vbCrLf)
                             .Append("</div>")
                         End With
@@ -340,7 +338,7 @@ Public Class BubbleChatDesign
                                 .Append("</div>").Append(vbCrLf)
                             Else
                                 .AppendFormat("<div class='openfile' style='display:inline;width:auto;'>").Append(vbCrLf)
-                                .Append("<span onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.DownloadFile('" + chatForm.Key + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + StringHelper.EscapeSingleQuotes(fileName) + "', '" + StringHelper.EscapeSingleQuotes(fromName) + "','','" + messageID + "','" + fileID + "') "">" + ChangeLanguageForText("Download") + "</span>")
+                                .Append("<span onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.DownloadFile('" + chatForm.Key + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fileName)) + "', '" + WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fromName)) + "','','" + messageID + "','" + fileID + "') "">" + ChangeLanguageForText("Download") + "</span>")
                                 .Append("<div class='status'></div>")
                                 .Append("</div>").Append(vbCrLf)
                             End If
