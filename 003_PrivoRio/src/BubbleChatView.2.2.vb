@@ -67,8 +67,10 @@ Partial Public Class BubbleChatView
 
 
             If Not String.IsNullOrEmpty(filePath) Then
-                fileURL = New Uri(filePath, True).AbsoluteUri
-                DecodeURL = New Uri(filePath, True).AbsoluteUri
+                If System.IO.Path.IsPathRooted(filePath) Then
+                    fileURL = New Uri(filePath, True).AbsoluteUri
+                    DecodeURL = New Uri(filePath, True).AbsoluteUri
+                End If
                 imageCheck = ImageHandler.IsValidImageExtension(filePath)
 
                 If imageCheck = False Then
@@ -96,7 +98,7 @@ Partial Public Class BubbleChatView
             fileSize = GetTextSize(imgname)
 
             If imageCheck Then
-                If xArg.GalleryView <> GalleryView.None Then
+                If xArg IsNot Nothing AndAlso xArg.GalleryView <> GalleryView.None Then
                     maxWidth = 250
                     maxHeight = 250
 
@@ -119,11 +121,9 @@ Partial Public Class BubbleChatView
                     localPath = filePath
                 End If
 
-                If filePath.Contains("&#8217;") Then
-                    localPath = filePath.Replace("&#8217;", "’")
+                If localPath.Contains("&#8217;") Then
+                    localPath = localPath.Replace("&#8217;", "’")
                     imageCheck = False
-                Else
-                    localPath = filePath
                 End If
 
                 If String.IsNullOrEmpty(filePath) Then
@@ -194,13 +194,13 @@ Partial Public Class BubbleChatView
                         strBody.AppendFormat("<div id='{0}' class='file_container' onmouseover='showfilename(this)' onmouseout='hidefilename(this)' {1} {2}>", fileHash, GetUnArg(fromName), GetTmArg(createdTime)).Append(vbCrLf)
 
                         If imageCheck Then
-                            strBody.AppendFormat("<div class='small_file{0}' style='display:inline;'><img src=""" & DecodeURL & """ onerror=""javascript:errorimage(this, '" & filesize2 & "')"" width='" & maxWidth & "' height='" & maxHeight & "' onclick=""window.external.OpenOrDownloadFile('" & fileURL & "','" & userKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & StringHelper.EscapeSingleQuotes(fileName) & "', '{1}','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" />", GetBigImageCss(maxWidth, maxHeight), StringHelper.EscapeSingleQuotes(fromName))
+                            strBody.Append("<div class='small_file" & GetBigImageCss(maxWidth, maxHeight) & "' style='display:inline;'><img src=""" & DecodeURL & """ onerror=""javascript:errorimage(this, '" & filesize2 & "')"" width='" & maxWidth & "' height='" & maxHeight & "' onclick=""window.external.OpenOrDownloadFile('" & fileURL & "','" & userKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & HttpUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fileName)) & "', '" & HttpUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fromName)) & "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" />")
                             strBody.Append("</div>")
                         ElseIf audioCheck Then
                             strBody.Append("<div class='audio_file' style='display:inline;'>").Append(HtmlHelper.GetAudioHTML(DecodeURL))
                             strBody.Append("</div>")
                         Else
-                            strBody.Append("<div class='file_format'><img src=""" & imagePath & """ onclick=""window.external.OpenOrDownloadFile('" & fileURL & "','" & userKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & StringHelper.EscapeSingleQuotes(fileName) & "', '" & StringHelper.EscapeSingleQuotes(fromName) & "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" /></div>")
+                            strBody.Append("<div class='file_format'><img src=""" & imagePath & """ onclick=""window.external.OpenOrDownloadFile('" & fileURL & "','" & userKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & HttpUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fileName)) & "', '" & HttpUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fromName)) & "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" /></div>")
                         End If
 
 
@@ -230,7 +230,7 @@ Partial Public Class BubbleChatView
 
 
                             strBody.AppendFormat("<br /><div class='openfile' style='display:inline;width:auto;'>").Append(vbCrLf)
-                            strBody.Append("<span class='autodownloadfile' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.DownloadFile('" & userKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & StringHelper.EscapeSingleQuotes(fileName) & "', '" & StringHelper.EscapeSingleQuotes(fromName) & "','','" & messageID & "','" & fileID & "','" & parentKey & "') "">" & ChangeLanguageForText("Download") & "</span>").Append(vbCrLf)
+                            strBody.Append("<span class='autodownloadfile' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.DownloadFile('" & userKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & HttpUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fileName)) & "', '" & HttpUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fromName)) & "','','" & messageID & "','" & fileID & "','" & parentKey & "') "">" & ChangeLanguageForText("Download") & "</span>").Append(vbCrLf)
                             strBody.Append("<div class='status'></div>")
                             strBody.Append("</div>").Append(vbCrLf)
 
@@ -242,10 +242,10 @@ Partial Public Class BubbleChatView
                         strBody.AppendFormat("<div id='{0}' class='file_container' {1} {2}>", fileHash, GetUnArg(fromName), GetTmArg(createdTime)).Append(Microsoft.VisualBasic.vbCrLf)
 
                         If imageCheck Then
-                            strBody.AppendFormat("<div class='small_file{0}' style='display:inline;'><img id='s_" & fileHash & "' src=""" & DecodeURL & """  onerror=""javascript:errorimage(this, '" & filesize2 & "')""  width='" & maxWidth & "' height='" & maxHeight & "' onclick=""window.external.OpenOrDownloadFile('" & fileURL & "','" & userKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & StringHelper.EscapeSingleQuotes(fileName) & "', '{1}','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" />", GetBigImageCss(maxWidth, maxHeight), StringHelper.EscapeSingleQuotes(fromName))
+                            strBody.Append("<div class='small_file" & GetBigImageCss(maxWidth, maxHeight) & "' style='display:inline;'><img id='s_" & fileHash & "' src=""" & DecodeURL & """  onerror=""javascript:errorimage(this, '" & filesize2 & "')""  width='" & maxWidth & "' height='" & maxHeight & "' onclick=""window.external.OpenOrDownloadFile('" & fileURL & "','" & userKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & HttpUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fileName)) & "', '" & HttpUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fromName)) & "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" />")
                             strBody.Append("</div>")
                         Else
-                            strBody.Append("<div class='file_format'><img id='s_" & fileHash & "' src=""" & imagePath & """ onclick=""window.external.OpenOrDownloadFile('" & fileURL & "','" & userKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & StringHelper.EscapeSingleQuotes(fileName) & "', '" & StringHelper.EscapeSingleQuotes(fromName) & "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" /></div>")
+                            strBody.Append("<div class='file_format'><img id='s_" & fileHash & "' src=""" & imagePath & """ onclick=""window.external.OpenOrDownloadFile('" & fileURL & "','" & userKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & HttpUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fileName)) & "', '" & HttpUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fromName)) & "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" /></div>")
                         End If
 
                         Dim errClass As String = String.Empty
@@ -280,12 +280,12 @@ Partial Public Class BubbleChatView
 
                         If showOpenFile = False AndAlso SAVE_FILE_ON_SERVER AndAlso Not iErrGreaterSize Then
                             strBody.AppendFormat("<br /><div class='openfile' style='display:inline;width:auto;'>").Append(vbCrLf)
-                            strBody.Append("<span class='autodownloadfile' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.DownloadFile('" & userKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & StringHelper.EscapeSingleQuotes(fileName) & "', '" & StringHelper.EscapeSingleQuotes(fromName) & "','','" & messageID & "','" & fileID & "','" & parentKey & "') "">" & ChangeLanguageForText("Download") & "</span>").Append(vbCrLf)
+                            strBody.Append("<span class='autodownloadfile' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.DownloadFile('" & userKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & HttpUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fileName)) & "', '" & HttpUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fromName)) & "','','" & messageID & "','" & fileID & "','" & parentKey & "') "">" & ChangeLanguageForText("Download") & "</span>").Append(vbCrLf)
                             strBody.Append("<div class='status'></div>")
                             strBody.Append("</div>").Append(vbCrLf)
                         ElseIf Not iErrGreaterSize Then
                             strBody.Append("<div class='retryfile' style='display:inline;'>")
-                            strBody.Append("<span class='retryfilespan' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick='clickretry(this, """ & userKey & """,""" & ToStandardDateString(createdTime) & """, """ & fileHash & """, """ & fileURL & """) '>" & ChangeLanguageForText("Retry") & "</span>")
+                            strBody.Append("<span class='retryfilespan' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick='clickretry(this, """ & userKey & """,""" & ToStandardDateString(createdTime) & """, """ & fileHash & """, """ & If(fileURL, "").Replace("\'", "&#39;") & """) '>" & ChangeLanguageForText("Retry") & "</span>")
                             strBody.Append("</div>")
                         End If
 
@@ -302,7 +302,7 @@ Partial Public Class BubbleChatView
                         strBody.AppendFormat("<div id='{0}' class='file_container' {1} {2}>", fileTransValue.Hash, GetUnArg(fromName), GetTmArg(createdTime)).Append(vbCrLf)
 
                         If imageCheck Then
-                            strBody.AppendFormat("<div class='small_file{0}' style='display:inline;'><img id='" & "s_" & fileTransValue.Hash & "' src=""" & fileURL & """  onerror=""javascript:errorimage(this, '" & filesize2 & "')""  width='" & maxWidth & "' height='" & maxHeight & "' onclick=""window.external.OpenReceivedFile('" & fileURL & "')"" />", GetBigImageCss(maxWidth, maxHeight))
+                            strBody.Append("<div class='small_file" & GetBigImageCss(maxWidth, maxHeight) & "' style='display:inline;'><img id='" & "s_" & fileTransValue.Hash & "' src=""" & fileURL & """  onerror=""javascript:errorimage(this, '" & filesize2 & "')""  width='" & maxWidth & "' height='" & maxHeight & "' onclick=""window.external.OpenReceivedFile('" & fileURL & "')"" />")
                             strBody.Append("</div>")
                         Else
                             strBody.Append("<div class='file_format'><img id='" & "s_" & fileTransValue.Hash & "' src=""" & imagePath & """ onclick=""window.external.OpenReceivedFile('" & fileURL & "')"" /></div>")
@@ -338,7 +338,7 @@ Partial Public Class BubbleChatView
                         strBody.Append("</div>") '  <!-- sending -->
 
                         strBody.Append("<div class='retryfile' style='display:none;white-space: nowrap;overflow: visible'>").Append(vbCrLf)
-                        strBody.Append("<span class='retryfilespan' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick='clickretry(this, """ & userKey & """,""" & ToStandardDateString(createdTime) & """, """ & fileTransValue.SaveHash & """, """ & fileURL & """) '>" & ChangeLanguageForText("Retry") & "</span>").Append(vbCrLf)
+                        strBody.Append("<span class='retryfilespan' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick='clickretry(this, """ & userKey & """,""" & ToStandardDateString(createdTime) & """, """ & fileTransValue.SaveHash & """, """ & If(fileURL, "").Replace("\'", "&#39;") & """) '>" & ChangeLanguageForText("Retry") & "</span>").Append(vbCrLf)
                         strBody.Append("</div>")
 
 
@@ -351,13 +351,13 @@ Partial Public Class BubbleChatView
                         strBody.AppendFormat("<div id='{0}' class='file_container' onmouseover='showopenfolder(this)' onmouseout='hideopenfolder(this)' {1} {2}>", fileHash, GetUnArg(fromName), GetTmArg(createdTime)).Append(vbCrLf)
 
                         If imageCheck Then
-                            strBody.AppendFormat("<div class='small_file{0}' style='display:inline;'><img id='s_" & fileHash & "' src=""" & DecodeURL & """  onerror=""javascript:errorimage(this, '" & filesize2 & "')""  width='" & maxWidth & "' height='" & maxHeight & "' onclick=""window.external.OpenOrDownloadFile('" & fileURL & "','" & userKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & StringHelper.EscapeSingleQuotes(fileName) & "', '{1}','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" />", GetBigImageCss(maxWidth, maxHeight), StringHelper.EscapeSingleQuotes(fromName))
+                            strBody.Append("<div class='small_file" & GetBigImageCss(maxWidth, maxHeight) & "' style='display:inline;'><img id='s_" & fileHash & "' src=""" & DecodeURL & """  onerror=""javascript:errorimage(this, '" & filesize2 & "')""  width='" & maxWidth & "' height='" & maxHeight & "' onclick=""window.external.OpenOrDownloadFile('" & fileURL & "','" & userKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & HttpUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fileName)) & "', '" & HttpUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fromName)) & "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" />")
                             strBody.Append("</div>")
                         ElseIf audioCheck Then
                             strBody.Append("<div class='audio_file' style='display:inline;'>").Append(HtmlHelper.GetAudioHTML(DecodeURL))
                             strBody.Append("</div>")
                         Else
-                            strBody.Append("<div class='file_format'><img id='s_" & fileHash & "' src=""" & imagePath & """ onclick=""window.external.OpenOrDownloadFile('" & fileURL & "','" & userKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & StringHelper.EscapeSingleQuotes(fileName) & "', '" & StringHelper.EscapeSingleQuotes(fromName) & "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" /></div>")
+                            strBody.Append("<div class='file_format'><img id='s_" & fileHash & "' src=""" & imagePath & """ onclick=""window.external.OpenOrDownloadFile('" & fileURL & "','" & userKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & HttpUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fileName)) & "', '" & HttpUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fromName)) & "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" /></div>")
                         End If
 
                         Dim szStyle As String = String.Empty
@@ -375,7 +375,7 @@ Partial Public Class BubbleChatView
 
                         If showOpenFile Then
                             strBody.AppendFormat("<div class='openfile' style='white-space: nowrap;overflow: visible;{0};'>", IIf(If(imageCheck, True, audioCheck), "", "display:block;"))
-                            strBody.Append("<span onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.OpenOrDownloadFile('" & fileURL & "','" & userKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & StringHelper.EscapeSingleQuotes(fileName) & "', '" & StringHelper.EscapeSingleQuotes(fromName) & "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"">" & ChangeLanguageForText("Open") & "</span>")
+                            strBody.Append("<span onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.OpenOrDownloadFile('" & fileURL & "','" & userKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & HttpUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fileName)) & "', '" & HttpUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fromName)) & "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"">" & ChangeLanguageForText("Open") & "</span>")
                             strBody.Append("<span class='fsep'>.</span>")
                             strBody.Append("<span onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.ShowInFolder('" & fileURL & "')"">" & ChangeLanguageForText("Open Folder") & "</span>")
                             strBody.Append("<span class='fsep'>.</span>")
@@ -383,7 +383,7 @@ Partial Public Class BubbleChatView
                             strBody.Append("</div>").Append(vbCrLf)
                         Else
                             strBody.AppendFormat("<div class='openfile' style='display:inline;width:auto;'>").Append(vbCrLf)
-                            strBody.Append("<span class='autodownloadfile' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.DownloadFile('" & userKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & StringHelper.EscapeSingleQuotes(fileName) & "', '" & StringHelper.EscapeSingleQuotes(fromName) & "','','" & messageID & "','" & fileID & "','" & parentKey & "') "">" & ChangeLanguageForText("Download") & "</span>").Append(vbCrLf)
+                            strBody.Append("<span class='autodownloadfile' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.DownloadFile('" & userKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & HttpUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fileName)) & "', '" & HttpUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fromName)) & "','','" & messageID & "','" & fileID & "','" & parentKey & "') "">" & ChangeLanguageForText("Download") & "</span>").Append(vbCrLf)
                             strBody.Append("<div class='status'></div>")
                             strBody.Append("</div>").Append(vbCrLf)
                         End If
@@ -423,7 +423,7 @@ Partial Public Class BubbleChatView
 
                         If iErrGreaterSize = False Then
                             strBody.AppendFormat("<div class='openfile' style='display:inline;width:auto;'>")
-                            strBody.Append("<span class='autodownloadfile' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.DownloadFile('" & userKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & StringHelper.EscapeSingleQuotes(fileName) & "', '" & StringHelper.EscapeSingleQuotes(fromName) & "','','" & messageID & "','" & fileID & "','" & parentKey & "') "">" & ChangeLanguageForText("Download") & "</span>")
+                            strBody.Append("<span class='autodownloadfile' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.DownloadFile('" & userKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & HttpUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fileName)) & "', '" & HttpUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fromName)) & "','','" & messageID & "','" & fileID & "','" & parentKey & "') "">" & ChangeLanguageForText("Download") & "</span>")
                             strBody.Append("</div>").Append(vbCrLf)
                         End If
 
@@ -437,8 +437,8 @@ Partial Public Class BubbleChatView
 
                         strBody.AppendFormat("<div id='c_{0}' {1} {2}>", fileHash, GetUnArg(fromName), GetTmArg(createdTime)).Append(vbCrLf)
                         strBody.AppendFormat("<div id='{0}' class='file_container' onmouseover='showopenfolder(this)' onmouseout='hideopenfolder(this)' {1} {2}>", fileTransValue.Hash, GetUnArg(fromName), GetTmArg(createdTime)).Append(vbCrLf)
-                        strBody.Append("<div class='file_format'><img src=""" & imagePath & """ onclick='window.external.OpenReceivedFile(""" & fileURL & """)' /></div>")
-                        strBody.Append("<div class='small_file'><img id='" & "s_" & fileTransValue.Hash & "' onerror=""javascript:errorimage(this, '" & filesize2 & "')"" onclick='window.external.OpenReceivedFile(""" & fileURL & """)' />").Append("</div>")
+                        strBody.Append("<div class='file_format'><img src=""" & imagePath & """ onclick='window.external.OpenReceivedFile(""" & If(fileURL, "").Replace("\'", "&#39;") & """)' /></div>")
+                        strBody.Append("<div class='small_file'><img id='" & "s_" & fileTransValue.Hash & "' onerror=""javascript:errorimage(this, '" & filesize2 & "')"" onclick='window.external.OpenReceivedFile(""" & If(fileURL, "").Replace("\'", "&#39;") & """)' />").Append("</div>")
 
 
                         strBody.AppendFormat("<div class='single_inline_block {0}'>", IIf(imageCheck, "r_file_block_size", ""))
@@ -477,7 +477,7 @@ Partial Public Class BubbleChatView
                         strBody.Append("<div class='rc_status'>" & ChangeLanguageForText("Cancelled") & "</div>").Append(vbCrLf)
                         strBody.Append("</div>").Append(vbCrLf)
                         strBody.Append("<div class='downloadfile' style='display:none;white-space: nowrap;overflow: visible'>").Append(vbCrLf)
-                        strBody.Append("<span class='downloadfilespan' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.DownloadFile('" & userKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & StringHelper.EscapeSingleQuotes(imgname) & "', '" & StringHelper.EscapeSingleQuotes(fromName) & "', '" & StringHelper.EscapeSingleQuotes(fileTransValue.SessionID) & "','','','') "">" & ChangeLanguageForText("Download") & "</span>").Append(vbCrLf)
+                        strBody.Append("<span class='downloadfilespan' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.DownloadFile('" & userKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & HttpUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(imgname)) & "', '" & HttpUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fromName)) & "', '" & HttpUtility.JavaScriptStringEncode(fileTransValue.SessionID) & "','','','') "">" & ChangeLanguageForText("Download") & "</span>").Append(vbCrLf)
                         strBody.Append("</div>")
 
                         strBody.Append("</div>") '  <!-- single_inline_block -->
@@ -489,13 +489,13 @@ Partial Public Class BubbleChatView
 
                         strBody.AppendFormat("<div id='{0}' class='file_container' onmouseover='showopenfolder(this)' onmouseout='hideopenfolder(this)' {1} {2}>", fileHash, GetUnArg(fromName), GetTmArg(createdTime)).Append(vbCrLf)
                         If imageCheck Then
-                            strBody.AppendFormat("<div class='small_file{0}' style='display:inline;'><img id='s_" & fileHash & "' src=""" & DecodeURL & """  onerror=""javascript:errorimage(this, '" & filesize2 & "')""  width='" & maxWidth & "' height='" & maxHeight & "' onclick=""window.external.OpenOrDownloadFile('" & fileURL & "','" & userKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & StringHelper.EscapeSingleQuotes(fileName) & "', '{1}','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" />", GetBigImageCss(maxWidth, maxHeight), StringHelper.EscapeSingleQuotes(fromName))
+                            strBody.Append("<div class='small_file" & GetBigImageCss(maxWidth, maxHeight) & "' style='display:inline;'><img id='s_" & fileHash & "' src=""" & DecodeURL & """  onerror=""javascript:errorimage(this, '" & filesize2 & "')""  width='" & maxWidth & "' height='" & maxHeight & "' onclick=""window.external.OpenOrDownloadFile('" & fileURL & "','" & userKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & HttpUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fileName)) & "', '" & HttpUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fromName)) & "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" />")
                             strBody.Append("</div>")
                         ElseIf audioCheck Then
                             strBody.Append("<div class='audio_file' style='display:inline;'>").Append(HtmlHelper.GetAudioHTML(DecodeURL))
                             strBody.Append("</div>")
                         Else
-                            strBody.Append("<div class='file_format'><img id='s_" & fileHash & "' src=""" & imagePath & """ onclick=""window.external.OpenOrDownloadFile('" & fileURL & "','" & userKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & StringHelper.EscapeSingleQuotes(fileName) & "', '" & StringHelper.EscapeSingleQuotes(fromName) & "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" /></div>")
+                            strBody.Append("<div class='file_format'><img id='s_" & fileHash & "' src=""" & imagePath & """ onclick=""window.external.OpenOrDownloadFile('" & fileURL & "','" & userKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & HttpUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fileName)) & "', '" & HttpUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fromName)) & "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" /></div>")
                         End If
 
                         Dim szStyle As String = String.Empty
@@ -507,7 +507,7 @@ Partial Public Class BubbleChatView
                         If showOpenFile Then
                             strBody.AppendFormat("<div class='openfile {2}' style='white-space: nowrap;overflow: visible;{0};{1}'>", IIf(If(imageCheck, True, audioCheck), "", "display:block;"), BrowserHelper.GetOpenFileLeftTopStyle(maxWidth, maxHeight), IIf(audioCheck, "audio-open", ""))
 
-                            strBody.Append("<span onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.OpenOrDownloadFile('" & fileURL & "','" & userKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & StringHelper.EscapeSingleQuotes(fileName) & "', '" & StringHelper.EscapeSingleQuotes(fromName) & "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"">" & ChangeLanguageForText("Open") & "</span>")
+                            strBody.Append("<span onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.OpenOrDownloadFile('" & fileURL & "','" & userKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & HttpUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fileName)) & "', '" & HttpUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fromName)) & "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"">" & ChangeLanguageForText("Open") & "</span>")
                             strBody.Append("<span class='fsep'>.</span>")
                             strBody.Append("<span onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.ShowInFolder('" & fileURL & "')"">" & ChangeLanguageForText("Open Folder") & "</span>")
                             strBody.Append("<span class='fsep'>.</span>")
@@ -515,7 +515,7 @@ Partial Public Class BubbleChatView
                             strBody.Append("</div>") '  <!-- openfile -->
                         Else
                             strBody.AppendFormat("<div class='openfile' style='display:inline;width:auto;'>").Append(vbCrLf)
-                            strBody.Append("<span class='autodownloadfile' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.DownloadFile('" & userKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & StringHelper.EscapeSingleQuotes(fileName) & "', '" & StringHelper.EscapeSingleQuotes(fromName) & "','','" & messageID & "','" & fileID & "','" & parentKey & "') "">" & ChangeLanguageForText("Download") & "</span>")
+                            strBody.Append("<span class='autodownloadfile' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.DownloadFile('" & userKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & HttpUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fileName)) & "', '" & HttpUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fromName)) & "','','" & messageID & "','" & fileID & "','" & parentKey & "') "">" & ChangeLanguageForText("Download") & "</span>")
                             strBody.Append("<div class='status'></div>")
                             strBody.Append("</div>").Append(vbCrLf)
                         End If
