@@ -25,7 +25,7 @@ Partial Public Class BubbleChatView
         With str
 
             Dim bulletresult As String = GetBubbleBulletMessage(hash, "filebullet", "", readImg, "",
-                                                                isChatRoom, sentDate, xArg.Key, ExClient.Client.Displayname,)
+                                                                isChatRoom, sentDate, xArg?.Key, ExClient.Client.Displayname,)
             Dim bubbleClass As String = String.Empty
 
             If Not String.IsNullOrEmpty(fileHTML) Then
@@ -340,7 +340,7 @@ Partial Public Class BubbleChatView
 
                 ' The prefix follows direction: "s-" for sent ("S") entries, "r-" for all others.
                 ' The suffix follows the acknowledged flag.
-                If Not isAcknowledged Then
+                If Not isAcknowledged.GetValueOrDefault() Then
                     If type.Equals("S") Then
                         ackClass = "s-inactive"
                     Else
@@ -502,13 +502,14 @@ Partial Public Class BubbleChatView
             End If
 
 
+            Dim subjectText As String = msg
             If isPluginFile Then
                 str = HtmlHelper.GetPluginFileHTML(msg, False)
             Else
 
                 ' Voice call entries keep msg unchanged and are rendered by GetVoiceMessage
                 ' further down.
-                If isVoicecall = False Then
+                If Not isVoicecall.GetValueOrDefault() Then
 
                     If String.IsNullOrEmpty(filestr) Then
                         msg = ReplaceEmojiSymbolToImage(msg)
@@ -551,9 +552,9 @@ Partial Public Class BubbleChatView
                         str = filestr
                         filebulletclass = " filebullet"
                         If RegexHelper.IsImageFileMessage(str) Then
-                            ' Plain '=' here replaces any class set from replyMessageID, including
-                            ' important-message from code "6".
-                            reply_bubbleclass = Actions.GetFileImageCss(fileDescription)
+                            ' Plain '=' here replaces any class set from replyMessageID, so
+                            ' important-message from code "6" is added again.
+                            reply_bubbleclass = Actions.GetFileImageCss(fileDescription) & If(replyMessageID = "6", " important-message", "")
                         End If
 
                     End If
@@ -602,7 +603,7 @@ Partial Public Class BubbleChatView
                             ' in html is dropped for a subject entry. The text is HTML-encoded
                             ' before newlines become <br> and URLs become links, so those inserted
                             ' tags are not escaped.
-                            html = String.Format("<div id='subject_{1}' class='subject'>{0}</div>", OM.Common.Func.HttpHtmlEncode(str), xArg.Key)
+                            html = String.Format("<div id='subject_{1}' class='subject'>{0}</div>", OM.Common.Func.HttpHtmlEncode(subjectText), xArg.Key)
                             html = StringHelper.ReplaceNewlineToBR(html)
                             html = Pathing.ConvertUrl(html)
 
@@ -689,7 +690,7 @@ Partial Public Class BubbleChatView
                     Else
 
                         If isGroupChatSubject = True Then
-                            html = String.Format("<div id='subject_{1}' class='subject'>{0}</div>", OM.Common.Func.HttpHtmlEncode(str), xArg.Key)
+                            html = String.Format("<div id='subject_{1}' class='subject'>{0}</div>", OM.Common.Func.HttpHtmlEncode(subjectText), xArg.Key)
                             html = StringHelper.ReplaceNewlineToBR(html)
                             html = Pathing.ConvertUrl(html)
 
