@@ -121,7 +121,7 @@ Partial Public Class BubbleChatView
 
         Dim _strmsg As New Text.StringBuilder
         With _strmsg
-            Dim bulletString As String = CStr(GetBubbleBulletMessage(hash, "filebullet", "", readImg, "", isChatRoom, sentDate, xArg.Key, ExClient.Client.Displayname, False))
+            Dim bulletString As String = CStr(GetBubbleBulletMessage(hash, "filebullet", "", readImg, "", isChatRoom, sentDate, If(xArg Is Nothing, String.Empty, xArg.Key), ExClient.Client.Displayname, False))
 
             Dim bigImgCss As String = String.Empty
             ' The "small_file big_file" marker in the file HTML decides the large-image layout. A
@@ -249,7 +249,7 @@ Partial Public Class BubbleChatView
             ' The prefix follows the direction: "s-" for sent ("S") entries, "r-" for received.
             ' The "-active" suffix means acknowledged.
             If isAcknowledgement = True Then 'Text class used to highlight acknowledgement messages
-                If Not isAcknowledged Then
+                If Not isAcknowledged.GetValueOrDefault() Then
                     If type.Equals("S") Then
                         textClass = "s-inactive"
                     Else
@@ -376,10 +376,11 @@ Partial Public Class BubbleChatView
             End If
 
 
+            Dim subjectText As String = msg
             If isPluginFile Then
                 ImageHtml = CStr(HtmlHelper.GetPluginFileHTML(msg, False))
             Else
-                If isVoicecall = False Then
+                If Not isVoicecall.GetValueOrDefault() Then
                     If String.IsNullOrEmpty(filestr) Then
                         ' Emoji symbols become images before ReplaceToPRE wraps the text.
                         msg = Modcommon.ReplaceEmojiSymbolToImage(msg)
@@ -412,7 +413,7 @@ Partial Public Class BubbleChatView
                         ImageHtml = filestr
                         ' File entries use the raw file HTML, with no text conversion.
                         fileClass = " filebullet"
-                        If RegexHelper.IsImageFileMessage(ImageHtml) Then imagemessagecss = Actions.GetFileImageCss(fileDescription)
+                        If RegexHelper.IsImageFileMessage(ImageHtml) Then imagemessagecss = Actions.GetFileImageCss(fileDescription) & If(replyMessageID = "6", " important-message", "")
                     End If
                 Else
                     ImageHtml = msg
@@ -447,7 +448,7 @@ Partial Public Class BubbleChatView
                         ' This assigns rather than appends, so any date header built above is
                         ' dropped. The text is HTML-encoded before newlines become <br>, so the
                         ' inserted tags are not escaped.
-                        bHTML = String.Format("<div id='subject_{1}' class='subject'>{0}</div>", OM.Common.Func.HttpHtmlEncode(ImageHtml), xArg.Key)
+                        bHTML = String.Format("<div id='subject_{1}' class='subject'>{0}</div>", OM.Common.Func.HttpHtmlEncode(subjectText), xArg.Key)
                         bHTML = StringHelper.ReplaceNewlineToBR(bHTML)
                         bHTML = Pathing.ConvertUrl(bHTML)
 
