@@ -65,7 +65,7 @@ Partial Public Class BubbleChatView
 
             If isAcknowledgement Then
                 Dim status As String
-                If Not isAcknowledged Then
+                If Not isAcknowledged.GetValueOrDefault() Then
                     If type.Equals("S") Then
                         status = "s-inactive"
                     Else
@@ -206,11 +206,12 @@ Partial Public Class BubbleChatView
             End If
 
 
+            Dim subjectText As String = msg
             Dim actualMessage As String
             If isPluginFile Then
                 actualMessage = CStr(GetPluginFileHTML(msg, False))
             Else
-                If Not isVoicecall Then
+                If Not isVoicecall.GetValueOrDefault() Then
                     If String.IsNullOrEmpty(filestr) Then
                         msg = ReplaceEmojiSymbolToImage(msg)
                         actualMessage = ReplaceToPRE(msg, "", txtleft)
@@ -258,7 +259,7 @@ Partial Public Class BubbleChatView
             ElseIf isGroupChatSubject Then
                 ' This assigns rather than appends, so any date header built above is not part of
                 ' the subject output.
-                htmlChat = String.Format("<div id='subject_{1}' class='subject'>{0}</div>", HttpHtmlEncode(actualMessage), xArg.Key)
+                htmlChat = String.Format("<div id='subject_{1}' class='subject'>{0}</div>", HttpHtmlEncode(subjectText), xArg.Key)
                 ' The text is encoded before the breaks and links are inserted, so the inserted
                 ' tags are not escaped.
                 htmlChat = ReplaceNewlineToBR(htmlChat)
@@ -361,7 +362,7 @@ Partial Public Class BubbleChatView
             If Not skipMultiSelection Then
                 htmlChat = GetMultiSelectionMessageHtml(xArg, messageID)
             End If
-            htmlChat += GetMessageHTML(xArg, displayName, replyMessage & content & forwardMessage, messageID, bulletClass, bulletStyle, readImg, sameUser, sentDate, ackMessage, False, "", False, "", "", fileDescription, nameHtml, customCss, "", "", False, "", "")
+            htmlChat += GetMessageHTML(xArg, displayName, replyMessage & content & forwardMessage, messageID, bulletClass, bulletStyle, readImg, sameUser, sentDate, ackMessage, False, "", False, sealMsg, textStyle, fileDescription, nameHtml, customCss, "", "", False, "", "")
             Return htmlChat
         Catch ex As Exception
             Func.LogData(ex)
