@@ -73,7 +73,7 @@ Partial Public Class BubbleChatView
             If isAcknowledgement.GetValueOrDefault Then
 
                 Dim bulletClass As String
-                If Not isAcknowledged Then
+                If Not isAcknowledged.GetValueOrDefault Then
                     If type.Equals("S") Then
                         bulletClass = "s-inactive"
                     Else
@@ -190,11 +190,12 @@ Partial Public Class BubbleChatView
 
             End If
 
+            Dim subjectText As String = msg
             ' Plugin files take precedence, then plain text, then file markup. Call entries keep
             ' the raw text for GetVoiceMessage.
             If isPluginFile Then
                 finalText = CStr(HtmlHelper.GetPluginFileHTML(msg, False))
-            ElseIf Not isVoicecall Then
+            ElseIf Not isVoicecall.GetValueOrDefault Then
                 If String.IsNullOrEmpty(filestr) Then
                     msg = ReplaceEmojiSymbolToImage(msg)
                     finalText = ReplaceToPRE(msg, "", RTLSideClass)
@@ -250,7 +251,7 @@ Partial Public Class BubbleChatView
                 ' This assigns rather than appends, so a date header built above is not part of a
                 ' subject entry. The text is encoded before newlines and URLs are converted, so
                 ' the markup those steps add is kept.
-                msgbuffer = String.Format("<div id='subject_{1}' class='subject'>{0}</div>", Func.HttpHtmlEncode(finalText), xArg.Key)
+                msgbuffer = String.Format("<div id='subject_{1}' class='subject'>{0}</div>", Func.HttpHtmlEncode(subjectText), xArg.Key)
                 msgbuffer = ReplaceNewlineToBR(msgbuffer)
                 msgbuffer = Pathing.ConvertUrl(msgbuffer)
 
@@ -341,8 +342,7 @@ Partial Public Class BubbleChatView
 
     ''' <summary>
     ''' Builds a sent bubble with the same replyMessageID rules as received ones. In addition, "1"
-    ''' adds image CSS when the forwarded content is an image file message. sealMsg and textStyle
-    ''' are not passed on here.
+    ''' adds image CSS when the forwarded content is an image file message.
     ''' </summary>
     Public Function GetOutgoingMessage(xArg As ExtendsChatArgs, messageID As String, sameUser As Boolean,
                                        displayName As String, sentDate As DateTime, bulletClass As String,
@@ -379,7 +379,7 @@ Partial Public Class BubbleChatView
 
             messageHtml &= GetMessageHTML(xArg, displayName, replyMessage & content & forwardMessage, messageID,
                                           bulletClass, bulletStyle, readImg, sameUser, sentDate, ackMessage,
-                                          False, "", False, "", "", fileDescription, displayNameHtml, customCss, "", "", False, "", "")
+                                          False, "", False, sealMsg, textStyle, fileDescription, displayNameHtml, customCss, "", "", False, "", "")
 
             Return messageHtml
         Catch ex As Exception
