@@ -552,7 +552,7 @@ Dont_Show_Menu:
                 divHtml = StringHelper.ReplaceHtmlEmojiToSymbol(divHtml)
                 divHtml = StringHelper.ReplaceEmojiCodeToUniCode(divHtml)
                 divHtml = StringHelper.ReplaceVblfToVbcrlf(divHtml)
-                divHtml = divHtml.Replace(vbCrLf & "<DIV class=emotion>", "<DsIV class=emotion>")
+                divHtml = divHtml.Replace(vbCrLf & "<DIV class=emotion>", "<DIV class=emotion>")
                 divHtml = StringHelper.ReplacePREToEmpty(divHtml)
                 divHtml = StringHelper.ReplaceReplyMessageToEmpty(divHtml)
                 divHtml = StringHelper.ReplaceBRamp(divHtml)
