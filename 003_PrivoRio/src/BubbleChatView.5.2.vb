@@ -578,7 +578,7 @@ Partial Public Class BubbleChatView
                 editElem = StringHelper.ReplaceHtmlEmojiToSymbol(editElem)
                 editElem = StringHelper.ReplaceEmojiCodeToUniCode(editElem)
                 editElem = StringHelper.ReplaceVblfToVbcrlf(editElem)
-                editElem = editElem.Replace(vbCrLf & "<DIV class=emotion>", "<DsIV class=emotion>")
+                editElem = editElem.Replace(vbCrLf & "<DIV class=emotion>", "<DIV class=emotion>")
 
                 editElem = StringHelper.ReplacePREToEmpty(editElem)
                 editElem = StringHelper.ReplaceReplyMessageToEmpty(editElem)
