@@ -66,9 +66,11 @@ Partial Public Class BubbleChatView
                 End If
             End If
             If Not String.IsNullOrEmpty(filepath) Then
-                Dim uriFile = New System.Uri(filepath, True)
-                foldername = uriFile.AbsoluteUri
-                filesrc = uriFile.AbsoluteUri
+                If Path.IsPathRooted(filepath) Then
+                    Dim uriFile = New System.Uri(filepath, True)
+                    foldername = uriFile.AbsoluteUri
+                    filesrc = uriFile.AbsoluteUri
+                End If
             Else
                 filepath = filename
             End If
@@ -117,7 +119,7 @@ Partial Public Class BubbleChatView
                         html.AppendFormat("<div id='{0}' class='file_container' onmouseover='showfilename(this)' onmouseout='hidefilename(this)' {1} {2}>", _
                                               filehash, GetUnArg(fromname), GetTmArg(createdTime)).AppendLine()
                         If isImage Then
-                            html.AppendFormat("<div class='small_file{0}' style='display:inline;'><img src=""" & filesrc & """ onerror=""javascript:errorimage(this, '" & statusUrl & "')"" width='" & fileimagewidth & "' height='" & fileimageheight & "' onclick=""" & openFunction & """ />", Actions.GetBigImageCss(fileimagewidth, fileimageheight)).Append("</div>")
+                            html.Append("<div class='small_file" & Actions.GetBigImageCss(fileimagewidth, fileimageheight) & "' style='display:inline;'><img src=""" & filesrc & """ onerror=""javascript:errorimage(this, '" & statusUrl & "')"" width='" & fileimagewidth & "' height='" & fileimageheight & "' onclick=""" & openFunction & """ />").Append("</div>")
                         ElseIf isAudio Then
                             html.Append("<div class='audio_file' style='display:inline;'>").Append(HtmlHelper.GetAudioHTML(filesrc))
                             html.Append("</div>")
@@ -152,7 +154,7 @@ Partial Public Class BubbleChatView
                                           filehash, GetUnArg(fromname), GetTmArg(createdTime)).AppendLine()
 
                         If isImage Then
-                            html.AppendFormat("<div class='small_file{0}' style='display:inline;'><img id='s_" & filehash & "' src=""" & filesrc & """ onerror=""javascript:errorimage(this, '" & statusUrl & "')"" width='" & fileimagewidth & "' height='" & fileimageheight & "' onclick=""" & openFunction & """ />", Actions.GetBigImageCss(fileimagewidth, fileimageheight)).Append("</div>")
+                            html.Append("<div class='small_file" & Actions.GetBigImageCss(fileimagewidth, fileimageheight) & "' style='display:inline;'><img id='s_" & filehash & "' src=""" & filesrc & """ onerror=""javascript:errorimage(this, '" & statusUrl & "')"" width='" & fileimagewidth & "' height='" & fileimageheight & "' onclick=""" & openFunction & """ />").Append("</div>")
                         Else
                             html.Append("<div class='file_format'><img id='s_" & filehash & "' src=""" & img & """ onclick=""" & openFunction & """ /></div>")
                         End If
@@ -190,7 +192,7 @@ Partial Public Class BubbleChatView
                             html.Append("</div>").AppendLine()
                         ElseIf Not isAlertFail Then
                             html.Append("<div class='retryfile' style='display:inline;'>")
-                            html.Append("<span class='retryfilespan' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick='clickretry(this, """ & chatKey & """,""" & timeString & """, """ & filehash & """, """ & foldername & """) '>" & ChangeLanguageForText("Retry") & "</span>")
+                            html.Append("<span class='retryfilespan' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick='clickretry(this, """ & chatKey & """,""" & timeString & """, """ & filehash & """, """ & foldername.Replace("'", "&#39;") & """) '>" & ChangeLanguageForText("Retry") & "</span>")
 
                             html.Append("</div>")
                         End If
@@ -201,7 +203,7 @@ Partial Public Class BubbleChatView
                         html.AppendFormat("<div id='{0}' class='file_container' onmouseover='showopenfolder(this)' onmouseout='hideopenfolder(this)' {1} {2}>", _
                                              filehash, GetUnArg(fromname), GetTmArg(createdTime)).AppendLine()
                         If isImage Then
-                            html.AppendFormat("<div class='small_file{0}' style='display:inline;'><img id='s_" & filehash & "' src=""" & filesrc & """ onerror=""javascript:errorimage(this, '" & statusUrl & "')"" width='" & fileimagewidth & "' height='" & fileimageheight & "' onclick=""" & openFunction & """ />", Actions.GetBigImageCss(fileimagewidth, fileimageheight)).Append("</div>")
+                            html.Append("<div class='small_file" & Actions.GetBigImageCss(fileimagewidth, fileimageheight) & "' style='display:inline;'><img id='s_" & filehash & "' src=""" & filesrc & """ onerror=""javascript:errorimage(this, '" & statusUrl & "')"" width='" & fileimagewidth & "' height='" & fileimageheight & "' onclick=""" & openFunction & """ />").Append("</div>")
                         ElseIf isAudio Then
                             html.Append("<div class='audio_file' style='display:inline;'>").Append(HtmlHelper.GetAudioHTML(filesrc))
                             html.Append("</div>")
@@ -275,7 +277,7 @@ Partial Public Class BubbleChatView
                             .AppendFormat("<div id='{0}' class='file_container' onmouseover='showopenfolder(this)' onmouseout='hideopenfolder(this)' {1} {2}>",
                                           filehash, GetUnArg(fromname), GetTmArg(createdTime)).AppendLine()
                             If isImage Then
-                                .AppendFormat("<div class='small_file{0}' style='display:inline;'><img id='s_" & filehash & "' src=""" & filesrc & """ onerror=""javascript:errorimage(this, '" & statusUrl & "')"" width='" & fileimagewidth & "' height='" & fileimageheight & "' onclick=""" & openFunction & """ />", Actions.GetBigImageCss(fileimagewidth, fileimageheight)).Append("</div>")
+                                .Append("<div class='small_file" & Actions.GetBigImageCss(fileimagewidth, fileimageheight) & "' style='display:inline;'><img id='s_" & filehash & "' src=""" & filesrc & """ onerror=""javascript:errorimage(this, '" & statusUrl & "')"" width='" & fileimagewidth & "' height='" & fileimageheight & "' onclick=""" & openFunction & """ />").Append("</div>")
                             ElseIf isAudio Then
                                 .Append("<div class='audio_file' style='display:inline;'>").Append(HtmlHelper.GetAudioHTML(filesrc))
                                 .Append("</div>")
@@ -311,6 +313,7 @@ Partial Public Class BubbleChatView
             Return html.ToString
         Catch ex As Exception
             Func.LogData(ex)
+            Return String.Empty
         End Try
     End Function
 
