@@ -10,7 +10,7 @@ Imports OM.RD
 Partial Public Class BubbleChatView
     Implements IChatView
     Public Function GetViewFileLogHtml(chatKey As String, createdTime As Date, filename As String, filepath As String, filemode As String, fromname As String, filehash As String, Optional isGroupFile As Boolean = False, Optional imageWidth As Long = 0, Optional imageHeight As Long = 0, Optional userID As Long = 0, Optional fileType As String = "", Optional messageID As String = "", Optional fileID As String = "", Optional parentKey As String = "", Optional errorMessage As String = "") As String Implements IChatView.GetViewFileLogHtml
-        Dim res As String
+        Dim res As String = String.Empty
         Dim fileAudio As Boolean
         Dim isFileSkip As Boolean
         Dim html As New StringBuilder
@@ -31,8 +31,8 @@ Partial Public Class BubbleChatView
         Dim fileInGrid As Boolean = Not String.IsNullOrEmpty(fileID)
         Dim rFileWidth As Short = 0
 
-        Dim fNM As String = StringHelper.EscapeSingleQuotes(filename)
-        Dim fromNM As String = StringHelper.EscapeSingleQuotes(fromname)
+        Dim fNM As String = System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(filename))
+        Dim fromNM As String = System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fromname))
         Dim crTimeAg As String = ToStandardDateString(createdTime)
         Dim res2 As String = String.Format("window.external.ViewLogDownloadFile('{0}','{1}', '{2}', '{3}', '{4}','','{5}','{6}','{7}')", chatKey, crTimeAg, filehash, fNM, fromNM, messageID, fileID, parentKey)
         Dim res3 As String = String.Format("window.external.OpenOrDownloadFile('{0}','{1}','{2}', '{3}', '{4}', '{5}','','{6}','{7}','{8}','{9}')", directory, chatKey, crTimeAg, filehash, fNM, fromNM, messageID, fileID, parentKey, filemode)
@@ -61,7 +61,7 @@ Partial Public Class BubbleChatView
 
             If String.IsNullOrEmpty(filepath) Then
                 filepath = filename
-            Else
+            ElseIf Path.IsPathRooted(filepath) Then
                 directory = (New Uri(filepath, True)).AbsoluteUri
                 srcPath = (New Uri(filepath, True)).AbsoluteUri
             End If
@@ -117,7 +117,7 @@ Partial Public Class BubbleChatView
                                 html.Append("<div class='audio_file' style='display:inline;'>").Append(HtmlHelper.GetAudioHTML(srcPath))
                                 html.Append("</div>")
                             Else
-                                html.Append(String.Concat("<div class='file_format'><img src=""", imgsrc, """ onclick=""", res3, """ /></div>"))
+                                html.Append(String.Concat("<div class='file_format'><img src=""", imgsrc, """ onclick=""", res3.Replace("""", "&quot;").Replace("<", "&lt;").Replace(">", "&gt;"), """ /></div>"))
                             End If
                         End If
                         If fileImage OrElse fileAudio Then
@@ -190,7 +190,7 @@ Partial Public Class BubbleChatView
                             html.Append("<span class='retryfilespan' " &
                                         "onmouseover=""this.style.textDecoration='underline'"" " &
                                         "onmouseout=""this.style.textDecoration='none'"" " &
-                                        "onclick='clickretry(this, """ & chatKey & """,""" & crTimeAg & """, """ & filehash & """, """ & directory & """) '>" & ChangeLanguageForText("Retry") & "</span>")
+                                        "onclick='clickretry(this, """ & chatKey & """,""" & crTimeAg & """, """ & filehash & """, """ & directory.Replace("'", "&#39;") & """) '>" & ChangeLanguageForText("Retry") & "</span>")
                             html.Append("</div>")
                         End If
                         html.Append("</div>")
