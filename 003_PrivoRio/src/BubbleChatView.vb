@@ -86,8 +86,10 @@ Partial Public Class BubbleChatView : Implements IChatView
             End If
 
             If Not String.IsNullOrEmpty(filePath) Then
-                filePathForImage = New System.Uri(filePath, True).AbsoluteUri
-                filePath_ = New System.Uri(filePath, True).AbsoluteUri
+                If IO.Path.IsPathRooted(filePath) Then
+                    filePathForImage = New System.Uri(filePath, True).AbsoluteUri
+                    filePath_ = New System.Uri(filePath, True).AbsoluteUri
+                End If
 
                 isImageExtension = ImageHandler.IsValidImageExtension(filePath)
                 If isImageExtension = False Then
@@ -200,14 +202,14 @@ Partial Public Class BubbleChatView : Implements IChatView
 
                         If isImageExtension Then
 
-                            sb.AppendFormat("<div class='small_file{0}' style='display:inline;'><img src=""" & filePath_ & """ onerror=""javascript:errorimage(this, '" & imageAlertText & "')"" width='" & width & "' height='" & height & "' onclick=""window.external.OpenOrDownloadFile('" + filePathForImage + "','" + keyy + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + StringHelper.EscapeSingleQuotes(fileName) + "', '{1}','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" />", Actions.GetBigImageCss(width, height), StringHelper.EscapeSingleQuotes(fromName))
+                            sb.Append("<div class='small_file" & Actions.GetBigImageCss(width, height) & "' style='display:inline;'><img src=""" & filePath_ & """ onerror=""javascript:errorimage(this, '" & imageAlertText & "')"" width='" & width & "' height='" & height & "' onclick=""window.external.OpenOrDownloadFile('" + filePathForImage + "','" + keyy + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fromName)) + "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" />")
                             sb.Append("</div>")
 
                         ElseIf isAudioFile Then
                             sb.Append("<div class='audio_file' style='display:inline;'>").Append(HtmlHelper.GetAudioHTML(filePath_))
                             sb.Append("</div>")
                         Else
-                            sb.Append("<div class='file_format'><img src=""" & extensionImg & """ onclick=""window.external.OpenOrDownloadFile('" + filePathForImage + "','" + keyy + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + StringHelper.EscapeSingleQuotes(fileName) + "', '" + StringHelper.EscapeSingleQuotes(fromName) + "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" /></div>")
+                            sb.Append("<div class='file_format'><img src=""" & extensionImg & """ onclick=""window.external.OpenOrDownloadFile('" + filePathForImage + "','" + keyy + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fromName)) + "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" /></div>")
                         End If
 
                         If isImageExtension OrElse isAudioFile Then
@@ -241,7 +243,7 @@ Partial Public Class BubbleChatView : Implements IChatView
                             sb.Append("<span class='autodownloadfile' " &
                                       "onmouseover=""this.style.textDecoration='underline'"" " &
                                       "onmouseout=""this.style.textDecoration='none'"" " &
-                                      "onclick=""window.external.DownloadFile('" & keyy & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & StringHelper.EscapeSingleQuotes(fileName) & "', '" & StringHelper.EscapeSingleQuotes(fromName) & "','','" & messageID & "','" & fileID & "','" & parentKey & "') "">" & ChangeLanguageForText("Download") & "</span>").Append(vbNewLine)
+                                      "onclick=""window.external.DownloadFile('" & keyy & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fileName)) & "', '" & System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fromName)) & "','','" & messageID & "','" & fileID & "','" & parentKey & "') "">" & ChangeLanguageForText("Download") & "</span>").Append(vbNewLine)
                             sb.Append("<div class='status'></div>")
                             sb.Append("</div>").Append(vbNewLine)
 
@@ -255,10 +257,10 @@ Partial Public Class BubbleChatView : Implements IChatView
                         sb.AppendFormat("<div id='{0}' class='file_container' {1} {2}>", fileHash, GetUnArg(fromName), GetTmArg(createdTime)).Append(vbNewLine)
 
                         If isImageExtension Then
-                            sb.AppendFormat("<div class='small_file{0}' style='display:inline;'><img id='s_" & fileHash & "' src=""" & filePath_ & """  onerror=""javascript:errorimage(this, '" & imageAlertText & "')""  width='" & width & "' height='" & height & "' onclick=""window.external.OpenOrDownloadFile('" + filePathForImage + "','" + keyy + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + StringHelper.EscapeSingleQuotes(fileName) + "', '{1}','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" />", Actions.GetBigImageCss(width, height), StringHelper.EscapeSingleQuotes(fromName))
+                            sb.Append("<div class='small_file" & Actions.GetBigImageCss(width, height) & "' style='display:inline;'><img id='s_" & fileHash & "' src=""" & filePath_ & """  onerror=""javascript:errorimage(this, '" & imageAlertText & "')""  width='" & width & "' height='" & height & "' onclick=""window.external.OpenOrDownloadFile('" + filePathForImage + "','" + keyy + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fromName)) + "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" />")
                             sb.Append("</div>")
                         Else
-                            sb.Append("<div class='file_format'><img id='s_" & fileHash & "' src=""" & extensionImg & """ onclick=""window.external.OpenOrDownloadFile('" + filePathForImage + "','" + keyy + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + StringHelper.EscapeSingleQuotes(fileName) + "', '" + StringHelper.EscapeSingleQuotes(fromName) + "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" /></div>")
+                            sb.Append("<div class='file_format'><img id='s_" & fileHash & "' src=""" & extensionImg & """ onclick=""window.external.OpenOrDownloadFile('" + filePathForImage + "','" + keyy + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fromName)) + "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" /></div>")
                         End If
 
                         Dim extCss = String.Empty
@@ -299,7 +301,7 @@ Partial Public Class BubbleChatView : Implements IChatView
                             sb.Append("<span class='autodownloadfile' " &
                                       "onmouseover=""this.style.textDecoration='underline'"" " &
                                       "onmouseout=""this.style.textDecoration='none'"" " &
-                                      "onclick=""window.external.DownloadFile('" & keyy & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & StringHelper.EscapeSingleQuotes(fileName) & "', '" & StringHelper.EscapeSingleQuotes(fromName) & "','','" & messageID & "','" & fileID & "','" & parentKey & "') "">" & ChangeLanguageForText("Download") & "</span>").Append(vbNewLine)
+                                      "onclick=""window.external.DownloadFile('" & keyy & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fileName)) & "', '" & System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fromName)) & "','','" & messageID & "','" & fileID & "','" & parentKey & "') "">" & ChangeLanguageForText("Download") & "</span>").Append(vbNewLine)
                             sb.Append("<div class='status'></div>")
                             sb.Append("</div>").Append(vbNewLine)
 
@@ -310,7 +312,7 @@ Partial Public Class BubbleChatView : Implements IChatView
                             sb.Append("<span class='retryfilespan' " &
                                       "onmouseover=""this.style.textDecoration='underline'"" " &
                                       "onmouseout=""this.style.textDecoration='none'"" " &
-                                      "onclick='clickretry(this, """ & keyy & """,""" & ToStandardDateString(createdTime) & """, """ & fileHash & """, """ & filePathForImage & """) '>" & ChangeLanguageForText("Retry") & "</span>")
+                                      "onclick='clickretry(this, """ & keyy & """,""" & ToStandardDateString(createdTime) & """, """ & fileHash & """, """ & If(filePathForImage, "").Replace("\'", "&#39;") & """) '>" & ChangeLanguageForText("Retry") & "</span>")
 
                             sb.Append("</div>")
 
@@ -328,7 +330,7 @@ Partial Public Class BubbleChatView : Implements IChatView
                             .AppendFormat("<div id='{0}' class='file_container' {1} {2}>", fileform_.Hash, GetUnArg(fromName), GetTmArg(createdTime)).Append(vbNewLine)
 
                             If isImageExtension Then
-                                .AppendFormat("<div class='small_file{0}' style='display:inline;'><img id='s_" & fileform_.Hash & "' src=""" & filePathForImage & """  onerror=""javascript:errorimage(this, '" & imageAlertText & "')""  width='" & width & "' height='" & height & "' onclick=""window.external.OpenReceivedFile('" & filePathForImage & "')"" />", Actions.GetBigImageCss(width, height))
+                                .Append("<div class='small_file" & Actions.GetBigImageCss(width, height) & "' style='display:inline;'><img id='s_" & fileform_.Hash & "' src=""" & filePath_ & """  onerror=""javascript:errorimage(this, '" & imageAlertText & "')""  width='" & width & "' height='" & height & "' onclick=""window.external.OpenReceivedFile('" & filePathForImage & "')"" />")
                                 .Append("</div>")
                             Else
                                 .Append("<div class='file_format'><img id='s_" & fileform_.Hash & "' src=""" & extensionImg & """ onclick=""window.external.OpenReceivedFile('" & filePathForImage & "')"" /></div>")
@@ -364,7 +366,7 @@ Partial Public Class BubbleChatView : Implements IChatView
                             .Append("<span class='retryfilespan' " &
                                     "onmouseover=""this.style.textDecoration='underline'"" " &
                                     "onmouseout=""this.style.textDecoration='none'"" " &
-                                    "onclick='clickretry(this, """ & keyy & """,""" & ToStandardDateString(createdTime) & """, """ & fileform_.SaveHash & """, """ & filePathForImage & """) '>" & ChangeLanguageForText("Retry") & "</span>").Append(vbNewLine)
+                                    "onclick='clickretry(this, """ & keyy & """,""" & ToStandardDateString(createdTime) & """, """ & fileform_.SaveHash & """, """ & If(filePathForImage, "").Replace("\'", "&#39;") & """) '>" & ChangeLanguageForText("Retry") & "</span>").Append(vbNewLine)
                             .Append("</div>")
 
                             .Append("</div>")
@@ -377,13 +379,13 @@ Partial Public Class BubbleChatView : Implements IChatView
                         sb.AppendFormat("<div id='{0}' class='file_container' onmouseover='showopenfolder(this)' onmouseout='hideopenfolder(this)' {1} {2}>", fileHash, GetUnArg(fromName), GetTmArg(createdTime)).Append(vbNewLine)
 
                         If isImageExtension Then
-                            sb.AppendFormat("<div class='small_file{0}' style='display:inline;'><img id='s_" & fileHash & "' src=""" & filePath_ & """  onerror=""javascript:errorimage(this, '" & imageAlertText & "')""  width='" & width & "' height='" & height & "' onclick=""window.external.OpenOrDownloadFile('" + filePathForImage + "','" + keyy + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + StringHelper.EscapeSingleQuotes(fileName) + "', '{1}','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" />", Actions.GetBigImageCss(width, height), StringHelper.EscapeSingleQuotes(fromName))
+                            sb.Append("<div class='small_file" & Actions.GetBigImageCss(width, height) & "' style='display:inline;'><img id='s_" & fileHash & "' src=""" & filePath_ & """  onerror=""javascript:errorimage(this, '" & imageAlertText & "')""  width='" & width & "' height='" & height & "' onclick=""window.external.OpenOrDownloadFile('" + filePathForImage + "','" + keyy + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fromName)) + "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" />")
                             sb.Append("</div>")
                         ElseIf isAudioFile Then
                             sb.Append("<div class='audio_file' style='display:inline;'>").Append(HtmlHelper.GetAudioHTML(filePath_))
                             sb.Append("</div>")
                         Else
-                            sb.Append("<div class='file_format'><img id='s_" & fileHash & "' src=""" & extensionImg & """ onclick=""window.external.OpenOrDownloadFile('" + filePathForImage + "','" + keyy + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + StringHelper.EscapeSingleQuotes(fileName) + "', '" + StringHelper.EscapeSingleQuotes(fromName) + "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" /></div>")
+                            sb.Append("<div class='file_format'><img id='s_" & fileHash & "' src=""" & extensionImg & """ onclick=""window.external.OpenOrDownloadFile('" + filePathForImage + "','" + keyy + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fromName)) + "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" /></div>")
                         End If
 
                         Dim style1 = ""
@@ -400,7 +402,7 @@ Partial Public Class BubbleChatView : Implements IChatView
                         If show_ Then
 
                             sb.AppendFormat("<div class='openfile' style='white-space: nowrap;overflow: visible;{0};'>", IIf(isImageExtension OrElse isAudioFile, "", "display:block;"))
-                            sb.Append("<span onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.OpenOrDownloadFile('" + filePathForImage + "','" + keyy + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + StringHelper.EscapeSingleQuotes(fileName) + "', '" + StringHelper.EscapeSingleQuotes(fromName) + "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"">" & ChangeLanguageForText("Open") & "</span>")
+                            sb.Append("<span onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.OpenOrDownloadFile('" + filePathForImage + "','" + keyy + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fromName)) + "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"">" & ChangeLanguageForText("Open") & "</span>")
 
                             sb.Append("<span class='fsep'>.</span>")
                             sb.Append("<span onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.ShowInFolder('" + filePathForImage + "')"">" & ChangeLanguageForText("Open Folder") & "</span>")
@@ -416,7 +418,7 @@ Partial Public Class BubbleChatView : Implements IChatView
                             sb.Append("<span class='autodownloadfile' " &
                                       "onmouseover=""this.style.textDecoration='underline'"" " &
                                       "onmouseout=""this.style.textDecoration='none'"" " &
-                                      "onclick=""window.external.DownloadFile('" & keyy & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & StringHelper.EscapeSingleQuotes(fileName) & "', '" & StringHelper.EscapeSingleQuotes(fromName) & "','','" & messageID & "','" & fileID & "','" & parentKey & "') "">" & ChangeLanguageForText("Download") & "</span>").Append(vbNewLine)
+                                      "onclick=""window.external.DownloadFile('" & keyy & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fileName)) & "', '" & System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fromName)) & "','','" & messageID & "','" & fileID & "','" & parentKey & "') "">" & ChangeLanguageForText("Download") & "</span>").Append(vbNewLine)
                             sb.Append("<div class='status'></div>")
                             sb.Append("</div>").Append(vbNewLine)
                         End If
@@ -462,7 +464,7 @@ Partial Public Class BubbleChatView : Implements IChatView
                                 .Append("<span class='autodownloadfile' " &
                                           "onmouseover=""this.style.textDecoration='underline'"" " &
                                           "onmouseout=""this.style.textDecoration='none'"" " &
-                                          "onclick=""window.external.DownloadFile('" & keyy & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & StringHelper.EscapeSingleQuotes(fileName) & "', '" & StringHelper.EscapeSingleQuotes(fromName) & "','','" & messageID & "','" & fileID & "','" & parentKey & "') "">" & ChangeLanguageForText("Download") & "</span>")
+                                          "onclick=""window.external.DownloadFile('" & keyy & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fileName)) & "', '" & System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fromName)) & "','','" & messageID & "','" & fileID & "','" & parentKey & "') "">" & ChangeLanguageForText("Download") & "</span>")
                                 .Append("</div>").Append(vbNewLine)
                             End If
 
@@ -478,9 +480,9 @@ Partial Public Class BubbleChatView : Implements IChatView
 
                             .AppendFormat("<div id='{0}' class='file_container' onmouseover='showopenfolder(this)' onmouseout='hideopenfolder(this)' {1} {2}>", fileform_.Hash, GetUnArg(fromName), GetTmArg(createdTime)).Append(vbNewLine)
 
-                            .Append("<div class='file_format'><img src=""" & extensionImg & """ onclick='window.external.OpenReceivedFile(""" & filePathForImage & """)' /></div>")
+                            .Append("<div class='file_format'><img src=""" & extensionImg & """ onclick='window.external.OpenReceivedFile(""" & If(filePathForImage, "").Replace("\'", "&#39;") & """)' /></div>")
 
-                            .Append("<div class='small_file'><img id='s_" & fileform_.Hash & "' onerror=""javascript:errorimage(this, '" & imageAlertText & "')"" onclick='window.external.OpenReceivedFile(""" & filePathForImage & """)' />").Append("</div>")
+                            .Append("<div class='small_file'><img id='s_" & fileform_.Hash & "' onerror=""javascript:errorimage(this, '" & imageAlertText & "')"" onclick='window.external.OpenReceivedFile(""" & If(filePathForImage, "").Replace("\'", "&#39;") & """)' />").Append("</div>")
 
                             .AppendFormat("<div class='single_inline_block {0}'>", IIf(isImageExtension, "r_file_block_size", ""))
 
@@ -524,7 +526,7 @@ Partial Public Class BubbleChatView : Implements IChatView
                             .Append("<span class='downloadfilespan' " &
                                     "onmouseover=""this.style.textDecoration='underline'"" " &
                                     "onmouseout=""this.style.textDecoration='none'"" " &
-                                    "onclick=""window.external.DownloadFile('" & keyy & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & StringHelper.EscapeSingleQuotes(imgFileName) & "', '" & StringHelper.EscapeSingleQuotes(fromName) & "', '" & StringHelper.EscapeSingleQuotes(fileform_.SessionID) & "','','','') "">" & ChangeLanguageForText("Download") & "</span>").Append(vbNewLine)
+                                    "onclick=""window.external.DownloadFile('" & keyy & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(imgFileName)) & "', '" & System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fromName)) & "', '" & HttpUtility.JavaScriptStringEncode(fileform_.SessionID) & "','','','') "">" & ChangeLanguageForText("Download") & "</span>").Append(vbNewLine)
                             .Append("</div>")
 
                             .Append("</div>")
@@ -538,13 +540,13 @@ Partial Public Class BubbleChatView : Implements IChatView
                             .AppendFormat("<div id='{0}' class='file_container' onmouseover='showopenfolder(this)' onmouseout='hideopenfolder(this)' {1} {2}>", fileHash, GetUnArg(fromName), GetTmArg(createdTime)).Append(vbNewLine)
 
                             If isImageExtension Then
-                                .AppendFormat("<div class='small_file{0}' style='display:inline;'><img id='s_" & fileHash & "' src=""" & filePath_ & """  onerror=""javascript:errorimage(this, '" & imageAlertText & "')""  width='" & width & "' height='" & height & "' onclick=""window.external.OpenOrDownloadFile('" + filePathForImage + "','" + keyy + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + StringHelper.EscapeSingleQuotes(fileName) + "', '{1}','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" />", Actions.GetBigImageCss(width, height), StringHelper.EscapeSingleQuotes(fromName))
+                                .Append("<div class='small_file" & Actions.GetBigImageCss(width, height) & "' style='display:inline;'><img id='s_" & fileHash & "' src=""" & filePath_ & """  onerror=""javascript:errorimage(this, '" & imageAlertText & "')""  width='" & width & "' height='" & height & "' onclick=""window.external.OpenOrDownloadFile('" + filePathForImage + "','" + keyy + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fromName)) + "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" />")
                                 .Append("</div>")
                             ElseIf isAudioFile Then
                                 .Append("<div class='audio_file' style='display:inline;'>").Append(HtmlHelper.GetAudioHTML(filePath_))
                                 .Append("</div>")
                             Else
-                                .Append("<div class='file_format'><img id='s_" & fileHash & "' src=""" & extensionImg & """ onclick=""window.external.OpenOrDownloadFile('" + filePathForImage + "','" + keyy + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + StringHelper.EscapeSingleQuotes(fileName) + "', '" + StringHelper.EscapeSingleQuotes(fromName) + "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" /></div>")
+                                .Append("<div class='file_format'><img id='s_" & fileHash & "' src=""" & extensionImg & """ onclick=""window.external.OpenOrDownloadFile('" + filePathForImage + "','" + keyy + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fromName)) + "','','" & System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(messageID)) & "','" & System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fileID)) & "','" & System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(parentKey)) & "','" & fileMode & "')"" /></div>")
                             End If
 
                             Dim n As String = String.Empty
@@ -556,7 +558,7 @@ Partial Public Class BubbleChatView : Implements IChatView
                             If show_ Then
 
                                 .AppendFormat("<div class='openfile {2}' style='white-space: nowrap;overflow: visible;{0};{1}'>", IIf(isImageExtension OrElse isAudioFile, "", "display:block;"), BrowserHelper.GetOpenFileLeftTopStyle(width, height), IIf(isAudioFile, "audio-open", ""))
-                                .Append("<span onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.OpenOrDownloadFile('" + filePathForImage + "','" + keyy + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + StringHelper.EscapeSingleQuotes(fileName) + "', '" + StringHelper.EscapeSingleQuotes(fromName) + "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"">" & ChangeLanguageForText("Open") & "</span>")
+                                .Append("<span onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.OpenOrDownloadFile('" + filePathForImage + "','" + keyy + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fromName)) + "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"">" & ChangeLanguageForText("Open") & "</span>")
 
                                 .Append("<span class='fsep'>.</span>")
                                 .Append("<span onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.ShowInFolder('" + filePathForImage + "')"">" & ChangeLanguageForText("Open Folder") & "</span>")
@@ -572,7 +574,7 @@ Partial Public Class BubbleChatView : Implements IChatView
                                 .Append("<span class='autodownloadfile' " &
                                           "onmouseover=""this.style.textDecoration='underline'"" " &
                                           "onmouseout=""this.style.textDecoration='none'"" " &
-                                          "onclick=""window.external.DownloadFile('" & keyy & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & StringHelper.EscapeSingleQuotes(fileName) & "', '" & StringHelper.EscapeSingleQuotes(fromName) & "','','" & messageID & "','" & fileID & "','" & parentKey & "') "">" & ChangeLanguageForText("Download") & "</span>")
+                                          "onclick=""window.external.DownloadFile('" & keyy & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fileName)) & "', '" & System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fromName)) & "','','" & messageID & "','" & fileID & "','" & parentKey & "') "">" & ChangeLanguageForText("Download") & "</span>")
                                 .Append("<div class='status'></div>")
                                 .Append("</div>").Append(vbNewLine)
                             End If
