@@ -138,11 +138,13 @@ Public Class ChangePassword
                                                  ExClient.Client.IqGrabber.Remove(iq.Id)
 
                                                  ' Only an error reply that carries a register query
-                                                 ' counts as a wrong old password. Any other reply,
-                                                 ' including an error without a query, closes the
+                                                 ' counts as a wrong old password. Any other error
+                                                 ' keeps the dialog open; a success reply closes the
                                                  ' dialog and signs the user off.
                                                  If iq.Type = IqType.error AndAlso iq.Query IsNot Nothing AndAlso iq.Query.Namespace = "jabber:iq:register" Then
                                                      MsgBox(ChangeLanguageForText("Invalid Old Password!"))
+                                                 ElseIf iq.Type = IqType.error Then
+                                                     MsgBox(ChangeLanguageForText("Password could not be changed!"))
                                                  Else
                                                      'close change password...
                                                      Me.Close()
