@@ -23,6 +23,8 @@ Public Class ChatCommandFunc
 
             ' Unlike the instance copy, there is no empty check here. Empty or Nothing input
             ' throws; the exception is logged and Nothing is returned.
+            message = message.Replace("<p>", "").Replace("</p>", "").Replace("<P>", "").Replace("</P>", "")
+
             If message(0) = sathi Then
                 message = message.Substring(1)
                 validAt = True
@@ -41,8 +43,6 @@ Public Class ChatCommandFunc
             ' @ User1 "This is my chatroom"=>@ User1 "This is my chatroom"
             ' "This is my chatroom" User1=>"This is my chatroom" User1 
             ' "This is my chatroom"User1=>"This is my chatroom"User1
-
-            message = message.Replace("<p>", "").Replace("</p>", "").Replace("<P>", "").Replace("</P>", "")
 
             ' This uses the same pattern and array layout as
             ' ChatCommandListBoxArgType.ConvertToArray, so change both together. "@bob x" gives
