@@ -347,6 +347,7 @@ Public Class ChatCommandListBoxArgType
     ''' <remarks></remarks>
     Private Function ConvertToArray(message As String) As String()
         Try
+            message = ReplaceParagraphTag(message)
             ' Callers must handle Nothing for empty text.
             If String.IsNullOrEmpty(message) Then Return Nothing
             Dim result() As String = Nothing
@@ -373,8 +374,6 @@ Public Class ChatCommandListBoxArgType
             ' @ User1 "This is my chatroom"=>@ User1 "This is my chatroom"
             ' "This is my chatroom" User1=>"This is my chatroom" User1 
             ' "This is my chatroom"User1=>"This is my chatroom"User1
-
-            message = ReplaceParagraphTag(message)
 
             ' The alternatives are tried in order: a whole anchor element, a double-quoted run,
             ' then any non-space run. Inside the bracket class, | and ^ are literal, so a quoted
@@ -699,9 +698,8 @@ Public Class ChatCommandListBoxArgType
     ''' <remarks></remarks>
     Private Sub ListBoxAutoComplete_DoubleClick(sender As Object, e As System.EventArgs)
         Try
-            ' Rows.Count includes hidden rows, so double-click inserts only when the grid holds
-            ' exactly one row.
-            If dgvAutoComplete.Rows.Count = 1 Then
+            ' Double-click inserts the current row, whether or not other rows are hidden.
+            If Not dgvAutoComplete.CurrentRow Is Nothing Then
                 SelectItem()
                 dgvAutoComplete.Hide()
                 _typed = String.Empty
@@ -734,10 +732,14 @@ Public Class ChatCommandListBoxArgType
 
             End If
 
+            ' Until the list has been shown once there may be no grid; only Space and the
+            ' shortcut keys build it.
+            If dgvAutoComplete Is Nothing AndAlso keycode <> Keys.Space AndAlso Not showAutoComplete Then Return True
+
             ' Space opens a hidden list; on a visible list it inserts the selected entry and
             ' closes the list.
             If keycode = Keys.Space Then
-                If Not dgvAutoComplete.Visible Then
+                If dgvAutoComplete Is Nothing OrElse Not dgvAutoComplete.Visible Then
                     _lastCharacter = " "
                     ShowListBoxAutoComplete()
                 Else
@@ -749,7 +751,7 @@ Public Class ChatCommandListBoxArgType
                 End If
             ElseIf showAutoComplete Then
 
-                If Not dgvAutoComplete.Visible Then
+                If dgvAutoComplete Is Nothing OrElse Not dgvAutoComplete.Visible Then
                     ' Marking @ makes ShowListBoxAutoComplete re-place the cursor at the selection
                     ' start.
                     _lastCharacter = ChatCommandConstants.AT
