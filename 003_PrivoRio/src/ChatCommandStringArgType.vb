@@ -216,14 +216,14 @@ Public Class ChatCommandStringArgType
             Dim arrMsg As String() = Nothing
             Dim specialCmd As Char = Chr(64)
 
+            ' Paragraph tags are removed so they do not stick to the neighbouring words.
+            message = message.Replace("<p>", "").Replace("</p>", "").Replace("<P>", "").Replace("</P>", "")
             ' Empty input throws here. The exception is logged and Nothing is returned.
             If message.Chars(0) = CType(specialCmd, Char) Then
                 message = message.Substring(1)
                 hasSpecialCmd = True
             End If
 
-            ' Paragraph tags are removed so they do not stick to the neighbouring words.
-            message = message.Replace("<p>", "").Replace("</p>", "").Replace("<P>", "").Replace("</P>", "")
             Dim rg As New Regex("(<a[^>]*>([^<]+)</a>)|(""[^""|^<]*"")|([^\s]+)",
                 RegexOptions.IgnoreCase Or RegexOptions.Multiline Or RegexOptions.Compiled Or RegexOptions.IgnorePatternWhitespace)
             Dim matches As MatchCollection = rg.Matches(message)
@@ -279,14 +279,14 @@ Public Class ChatCommandStringArgType
             Me._txtArgToolTip.Width = Me._txtArgToolTip.Text.Length * 8
             Me._txtArgToolTip.Size = New Size((Me._txtArgToolTip.Text.Length * 8), Me._txtArgToolTip.Height)
 
-            ' Width is capped at 300 px and the box grows in height instead. The VB "/" is a
-            ' floating division rounded into the Integer, so 120 characters give 2.4, which rounds
-            ' to 2, for a height of 30 px.
+            ' Width is capped at 300 px and the box grows in height instead. The line count is the
+            ' caption width divided by 300 px, rounded up, so 120 characters (960 px) give 3.2,
+            ' which rounds up to 4, for a height of 60 px.
             If Me._txtArgToolTip.Width > 300 Then
                 Me._txtArgToolTip.Width = 300
 
                 Dim len As Integer = 0
-                len = Me._txtArgToolTip.Text.Length / 50
+                len = CInt(Math.Ceiling(Me._txtArgToolTip.Text.Length * 8 / 300))
                 Me._txtArgToolTip.Height = len * 15
             End If
 
