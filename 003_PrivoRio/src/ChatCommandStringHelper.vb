@@ -205,10 +205,12 @@ Public Class ChatCommandStringHelper
     Public Shared Function MeasureString(f As Font, t As String) As SizeF
         Try
             ' The bitmap only supplies a Graphics to measure with. Its size does not matter.
-            Dim img As New Bitmap(1, 1)
-            Dim drawing As Graphics = Graphics.FromImage(img)
+            Using img As New Bitmap(1, 1)
+                Using drawing As Graphics = Graphics.FromImage(img)
 
-            Return drawing.MeasureString(t, f)
+                    Return drawing.MeasureString(t, f)
+                End Using
+            End Using
         Catch ex As Exception
             Common.Func.LogData(ex)
         End Try
