@@ -225,7 +225,7 @@ Public Class ChatLogHelper
                         If bLastNotify AndAlso iMsgCount > 0 Then
                             iMsgCount = 0
                             Dim uUnseenLogs As List(Of OM.OMDB.DTO.UserLog) = _userLogs _
-                                                                        .Where(Function(m) m.Type = "R") _
+                                                                        .Where(Function(m) m.UserID = uid AndAlso m.Type = "R") _
                                                                         .Select(Function(m)
                                                                                     m.IsUnread = False
                                                                                     Return m
