@@ -90,9 +90,9 @@ Partial Public Class ChatMaster
             Else
                 duration = False
             End If
-            ' Minutes and Seconds are components of the span, e.g. 125 seconds gives "02" and
-            ' "05", shown as "(02:05)".
-            Dim scexpired As String = Format(span.Minutes, "00")
+            ' Whole minutes (hours included) and the Seconds component of the span, e.g. 125 seconds
+            ' gives "02" and "05", shown as "(02:05)".
+            Dim scexpired As String = Format(CInt(Math.Floor(span.TotalMinutes)), "00")
             Dim sccount As String = Format(span.Seconds, "00")
             DisplayDateHeader(xChatArgs.Key, Now, False, False)
 
@@ -100,10 +100,10 @@ Partial Public Class ChatMaster
             If xChatArgs.IsGroupChat Then
                 xChatArgs._duration = True
                 If missedcall Then
-                    msg.Body = ChangeLanguageForText("Missed call from " & xChatArgs.Vsender)
+                    msg.Body = ChangeLanguageForText("Missed call from") & " " & xChatArgs.Vsender
                 Else
                     If Not duration Then
-                        msg.Body = ChangeLanguageForText("Call from " & xChatArgs.Vsender)
+                        msg.Body = ChangeLanguageForText("Call from") & " " & xChatArgs.Vsender
                     Else
                         msg.Body = ChangeLanguageForText("Call from") & " " & xChatArgs.Vsender & " (" & scexpired & ":" & sccount & ")"
                     End If
@@ -271,6 +271,8 @@ Partial Public Class ChatMaster
 
                 xArg._replyMessage = ReplaceEmojiSymbolToImage(xArg._replyMessage)
 
+                If replyDetails IsNot Nothing Then
+
                 ' Normalised so that Equals("1") below cannot be called on Nothing.
                 If replyDetails.IsDriveFile Is Nothing Then
                     replyDetails.IsDriveFile = String.Empty
@@ -283,6 +285,7 @@ Partial Public Class ChatMaster
 
 
                 msg.SetAttribute("rid", replyRid)
+                End If
             End If
 
             If xArg.IsChatRoom Then
