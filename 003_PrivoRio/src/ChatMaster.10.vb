@@ -571,7 +571,7 @@ Partial Public Class ChatMaster
                         txtSend.Text = String.Empty
                         message.Body = content
                         Select Case replyID
-                            Case 3, "popup"
+                            Case "3", "popup"
                                 ' For leave answers the body is replaced by the details the page
                                 ' collected.
                                 message.Body = CStr(webChat.Document.InvokeScript("getquickleavedetails", {xArg.Key}))
