@@ -60,9 +60,9 @@ Partial Public Class ChatMaster
                 duration = False
             End If
 
-            ' Only the Minutes and Seconds components are formatted. For example, 3 min 7 s gives
-            ' "03:07", and hours do not appear in the text.
-            Dim ts As String = Format(dur.Minutes, "00")
+            ' Whole minutes and the Seconds component are formatted. For example, 3 min 7 s gives
+            ' "03:07", and 1 h 3 min 7 s gives "63:07".
+            Dim ts As String = Format(CInt(Math.Floor(dur.TotalMinutes)), "00")
             Dim tss As String = Format(dur.Seconds, "00")
             DisplayDateHeader(argExtends.Key, Now, False, False)
 
@@ -70,10 +70,10 @@ Partial Public Class ChatMaster
             If argExtends.IsGroupChat Then
                 argExtends._duration = True
                 If missedcall Then
-                    vmesg.Body = Modcommon.ChangeLanguageForText("Missed call from " + argExtends.Vsender)
+                    vmesg.Body = Modcommon.ChangeLanguageForText("Missed call from") + " " + argExtends.Vsender
                 Else
                     If Not duration Then
-                        vmesg.Body = Modcommon.ChangeLanguageForText("Call from " + argExtends.Vsender)
+                        vmesg.Body = Modcommon.ChangeLanguageForText("Call from") + " " + argExtends.Vsender
                     Else
                         vmesg.Body = Modcommon.ChangeLanguageForText("Call from") + " " + argExtends.Vsender + " (" + ts + ":" + tss + ")"
                     End If
@@ -204,6 +204,7 @@ Partial Public Class ChatMaster
                             isFileId = message.FileID
                         End If
                     End If
+                    If messagedetails Is Nothing Then messagedetails = StringHelper.GetReplyMessageDetails(argExtends._replyMessage, isMesage, isFileId)
                 Else
                     messagedetails = StringHelper.GetReplyMessageDetails(argExtends._replyMessage, isMesage, isFileId)
                 End If
