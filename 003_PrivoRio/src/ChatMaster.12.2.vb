@@ -296,7 +296,7 @@ Partial Public Class ChatMaster
     Public Sub AssignStyleSheet(ByVal wBrowser As WebBrowser)
         Try
             Dim browserName As String = wBrowser.Name
-            Dim doc As IHTMLDocument = wBrowser.Document.DomDocument
+            Dim doc As IHTMLDocument2 = wBrowser.Document.DomDocument
             ' Index 0 puts the base sheet first, so any sheet added later overrides it.
             Dim style As IHTMLStyleSheet = doc.createStyleSheet("", 0)
             ' Only the browser named "webchat" (any case) gets the tab, emoji, theme and button
