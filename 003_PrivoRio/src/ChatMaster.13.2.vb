@@ -112,7 +112,7 @@ Partial Public Class ChatMaster
                             frmMain.WindowState = FormWindowState.Minimized
                         End If
 
-                        Me.FlashBeginChat(xArg, Me.Handle, message)
+                        Me.FlashBeginChat(xArg, frmMain.Handle, message)
 
                         Exit Sub
                     End If
@@ -400,7 +400,7 @@ Partial Public Class ChatMaster
                 Select Case True
                     ' Select Case True takes the first match, so entry order matters.
                     ' Split(":")(1) keeps only the text up to a second colon.
-                    Case style(i).Contains("COLOR:")
+                    Case style(i).Contains("COLOR:") AndAlso Not style(i).Contains("BACKGROUND-COLOR:")
                         FONTCOLOR = style(i).Split(":"c)(1).Trim()
                     Case style(i).Contains("FONT-FAMILY:")
                         FONTFAMILY = style(i).Split(":"c)(1).Trim()
