@@ -369,7 +369,7 @@ Partial Public Class ChatMaster
         Try
             Dim name As String = wBrowser.Name
 
-            Dim headTag As IHTMLDocument = wBrowser.Document.DomDocument
+            Dim headTag As IHTMLDocument2 = wBrowser.Document.DomDocument
             ' Index 0 inserts this sheet first, so sheets appended later take precedence.
             Dim styleSheet As IHTMLStyleSheet = headTag.createStyleSheet("", 0)
 
