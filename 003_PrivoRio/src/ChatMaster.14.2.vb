@@ -460,7 +460,7 @@ Partial Public Class ChatMaster
                 dnamehtml = ICHAT_DESIGN.GetToUserDisplaynameHTML(displayName, createdTime, xArg.Gcolor(displayName))
             End If
             xArg.PrevName = displayName
-            xArg.PrevDate = Now
+            xArg.PrevDate = createdTime
             Return dnamehtml
         Catch ex As Exception
             LogData(ex)
