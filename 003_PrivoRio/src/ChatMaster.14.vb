@@ -72,7 +72,7 @@ Partial Public Class ChatMaster
                             frmMain.SendToBack()
                             frmMain.WindowState = FormWindowState.Minimized
                         End If
-                        FlashBeginChat(xArg, Me.Handle, msg)
+                        FlashBeginChat(xArg, frmMain.Handle, msg)
                         Exit Sub
                     End If
                 Catch ex As Exception
@@ -95,7 +95,7 @@ Partial Public Class ChatMaster
                                     frmMain.WindowState = FormWindowState.Maximized
                                 Else
                                     frmMain.WindowState = FormWindowState.Normal
-                                    If frmMain.Height < MAIN_HEIGHT AndAlso frmMain.Height = P2PVideoIconRetryMs Then
+                                    If frmMain.Height < MAIN_HEIGHT Then
                                         frmMain.SetWindowSize()
                                     End If
                                 End If
@@ -306,7 +306,7 @@ Partial Public Class ChatMaster
                 Select Case True
                     ' Select Case True takes the first matching case, so this key is tested before
                     ' the others.
-                    Case s(xI).Contains("COLOR:")
+                    Case s(xI).Contains("COLOR:") AndAlso Not s(xI).Contains("BACKGROUND-COLOR:")
                         font_Color = s(xI).Split(":")(1).Trim
                     Case s(xI).Contains("FONT-FAMILY:")
                         font_bgcolor = s(xI).Split(":")(1).Trim
