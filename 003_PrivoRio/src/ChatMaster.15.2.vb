@@ -198,7 +198,8 @@ Partial Public Class ChatMaster
                 txtSearchLog.Tag = Nothing
                 Return False
             End If
-        Catch
+        Catch ex As Exception
+            LogData(ex)
         End Try
     End Function
 
@@ -209,7 +210,7 @@ Partial Public Class ChatMaster
             webChat.Document.InvokeScript("unhighlight")
             Dim indexNumber As Short = -1
             If Not String.IsNullOrEmpty(text) Then
-                Dim tempIndexNumberStr As String
+                Dim tempIndexNumberStr As String = "-1"
                 Dim arg As ExtendsChatArgs = GetExtendsArg()
                 Dim tempIndexNumber As Object = webChat.Document.InvokeScript("findit", New String() {text, _
                                                                                1, arg.Key, False, String.Format("c_{0}", arg.SearchMessageId)})
