@@ -515,7 +515,7 @@ Partial Public Class ChatMaster
                 html = ICHAT_DESIGN.GetToUserDisplaynameHTML(displayName, createdTime, CStr(xArg.Gcolor(displayName)))
             End If
             xArg.PrevName = displayName
-            xArg.PrevDate = Now
+            xArg.PrevDate = createdTime
             Return html
         Catch ex As Exception
             LogData(ex)
