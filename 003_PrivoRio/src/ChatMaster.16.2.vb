@@ -480,7 +480,7 @@ Partial Public Class ChatMaster
                             ScreenClipper(_sendKey.Bare, False)
                         End If
                     Case Keys.F2 To Keys.F12
-                        SendPresetMessage("Ctrl+" & Chr(e.KeyCode))
+                        SendPresetMessage("Ctrl+" & BuildFunctionKey(e.KeyCode))
                     ' For A to Z the key code equals the letter's character code, so Chr gives the
                     ' preset name; for example, Ctrl+Q sends "Ctrl+Q".
                     Case Keys.A To Keys.Z
