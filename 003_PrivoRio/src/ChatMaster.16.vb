@@ -189,12 +189,13 @@ Partial Class ChatMaster
             txtSearchLog.Tag = Nothing
             Return False
         Catch ex As Exception
+            OM.Common.Func.LogData(ex)
         End Try
         Return False
     End Function
 
     Private Function FindFilterNext(text As String) As Boolean
-        Dim resultText As String = Nothing
+        Dim resultText As String = "-1"
         Try
             webChat.Document.InvokeScript("unhighlight")
             Dim index As Short = -1
