@@ -145,7 +145,7 @@ Partial Public Class ChatMaster
                     xArg.IsSeal = False
                 Else
                     If flater = False Then xArg.IsSeal = True
-                    If SealHelper.IsOTRUser(xArg.ToUser.UserId) Then
+                    If xArg.ToUser IsNot Nothing AndAlso SealHelper.IsOTRUser(xArg.ToUser.UserId) Then
                         xArg.IsOTRStarter = True
                     Else
                         xArg.IsOTRStarter = False
@@ -512,16 +512,15 @@ Partial Public Class ChatMaster
     Public Function HTMLToText(ByVal HTMLCode As String) As String
         Try
             ' Remove new lines since they are not visible in HTML
-            HTMLCode = HTMLCode.Replace("\n", " ")
+            HTMLCode = HTMLCode.Replace(vbCr, " ").Replace(vbLf, " ")
 
             ' Remove tab spaces
-            HTMLCode = HTMLCode.Replace("\t", " ")
+            HTMLCode = HTMLCode.Replace(vbTab, " ")
 
-            ' Real carriage returns and line feeds are removed, not turned into spaces. Words on
-            ' either side of a source line break join together.
+            ' Any carriage returns and line feeds still left are removed.
             HTMLCode = HTMLCode.Replace(vbCr, "").Replace(vbLf, "")
 
-            HTMLCode = Regex.Replace(HTMLCode, "\\s+", "  ")
+            HTMLCode = Regex.Replace(HTMLCode, "\s+", " ")
 
             'Remove HEAD tag
             HTMLCode = Regex.Replace(HTMLCode, "<head.*?</head>", "", _
@@ -563,9 +562,9 @@ Partial Public Class ChatMaster
 
             ' Remove "remaining" HTML codes.
             ' self define <br on new line
-            sBuilder.Replace("<br>", "\n<br>")
-            sBuilder.Replace("<br ", "\n<br ")
-            sBuilder.Replace("<p ", "\n<p ")
+            sBuilder.Replace("<br>", vbLf & "<br>")
+            sBuilder.Replace("<br ", vbLf & "<br ")
+            sBuilder.Replace("<p ", vbLf & "<p ")
             ' html new line split
             HTMLCode = StringHelper.ReplaceBRToNewline(sBuilder.ToString())
             ' Remove any remaining HTML tags using Regex
@@ -591,7 +590,8 @@ Partial Public Class ChatMaster
             If ([String].IsNullOrEmpty(txt)) Then Return
             Clipboard.SetText(txt)
             SelectElemntText(textNode.DomElement)
-        Catch
+        Catch ex As Exception
+            LogData(ex)
         End Try
     End Sub
 
