@@ -157,8 +157,9 @@ Partial Public Class ChatMaster
     Private Function GetAudioFileName() As String
         Try
             ' Colons are stripped from the time part, giving a name such as
-            ' Audio_<yyyyMM>_030405.wav, because a colon is not allowed in a Windows file name.
-            Return "Audio_" & DateAndTime.Now.ToString("yyyyMM", System.Globalization.CultureInfo.InvariantCulture) & "_" & DateAndTime.Now.ToString("hh:mm:ss", System.Globalization.CultureInfo.InvariantCulture).Replace(":", "") & ".wav"
+            ' Audio_<yyyyMMdd>_150405.wav, because a colon is not allowed in a Windows file name.
+            Dim stamp As DateTime = DateAndTime.Now
+            Return "Audio_" & stamp.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "_" & stamp.ToString("HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture).Replace(":", "") & ".wav"
         Catch ex As Exception
             Func.LogData("GetAudioFileName", ex)
         End Try
@@ -194,6 +195,7 @@ Partial Public Class ChatMaster
             RemoveHandler waveIn.RecordingStopped, AddressOf WaveIn_RecordingStopped
             ' A fresh WaveInEvent is created on every recording start, so the finished one is
             ' dropped after its handlers are detached.
+            waveIn.Dispose()
             waveIn = Nothing
 
             Try
@@ -201,11 +203,15 @@ Partial Public Class ChatMaster
                     MediaFoundationApi.Startup()
                     ' 192000 is the MP3 bitrate in bits per second (192 kbps); Media Foundation is
                     ' started and shut down around each encode.
-                    MediaFoundationEncoder.EncodeToMp3(reader, outputMp3File, 192000)
-                    MediaFoundationApi.Shutdown()
+                    Try
+                        MediaFoundationEncoder.EncodeToMp3(reader, outputMp3File, 192000)
+                    Finally
+                        MediaFoundationApi.Shutdown()
+                    End Try
                 End Using
             Catch ex As Exception
                 Func.LogData("Error converting to MP3: ", ex)
+                Exit Sub
             End Try
 
             WaitFileWithCaptionAndSend(outputMp3File, "101", "", #1/1/1900#)
@@ -244,9 +250,14 @@ Partial Public Class ChatMaster
                 Try
                     waveIn.StartRecording()
                 Catch ex As Exception
+                    waveWriter.Dispose()
+                    RemoveHandler waveIn.DataAvailable, AddressOf WaveIn_DataAvailable
+                    RemoveHandler waveIn.RecordingStopped, AddressOf WaveIn_RecordingStopped
                     picAudioRec.Image = My.Resources.add_rec_g4
                     xArg.audiorec = False
                     MessageBox.Show(ChangeLanguageForText("Sound device unavailable"))
+                    ' Last, as it throws too where the sound library is missing (Mono).
+                    waveIn.Dispose()
                     Exit Sub
                 End Try
 
@@ -547,7 +558,9 @@ Handles TmrAutoCopy.Tick
             If Not IsValidWinLocation(Location) Then
                 ' When the current location is off screen, the saved position is checked instead
                 ' and applied with any correction.
-                IsValidWinLocation(New Point(CInt(CHAT_LEFT), CInt(CHAT_TOP)), True)
+                If IsValidWinLocation(New Point(CInt(CHAT_LEFT), CInt(CHAT_TOP)), True) Then
+                    Location = New Point(CInt(CHAT_LEFT), CInt(CHAT_TOP))
+                End If
             End If
         Catch ex As Exception
             Func.LogData(ex)
