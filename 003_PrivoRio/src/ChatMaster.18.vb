@@ -167,7 +167,7 @@ Partial Public Class ChatMaster
                             xArg.IsSeal = True
                         End If
 
-                        xArg.IsOTRStarter = SealHelper.IsOTRUser(xArg.ToUser.UserId)
+                        xArg.IsOTRStarter = xArg.ToUser IsNot Nothing AndAlso SealHelper.IsOTRUser(xArg.ToUser.UserId)
 
                         ChangeSealImage(xArg)
                     End If
@@ -212,7 +212,7 @@ Partial Public Class ChatMaster
                 ' before the queue is drained.
                 SyncLock _lock
                     _loaded = True
-                    xArg.IsLoaded = True
+                    If xArg IsNot Nothing Then xArg.IsLoaded = True
                     ExtendsArgs.IsLoaded = True
 
                     ProcessMessageFromQueue(xArg)
@@ -536,7 +536,7 @@ Partial Public Class ChatMaster
                         ElseIf datamdSpan IsNot Nothing AndAlso Not String.IsNullOrEmpty(GetDataMdAttr(datamdSpan)) Then
                             htmlucedit = DataMdToPlainText(DecodeDataMd(GetDataMdAttr(datamdSpan))).Trim()
 
-                        ElseIf datamdSpan.InnerText IsNot Nothing Then
+                        ElseIf datamdSpan IsNot Nothing AndAlso datamdSpan.InnerText IsNot Nothing Then
                             htmlucedit = datamdSpan.InnerText.Trim()
                         End If
 
@@ -607,14 +607,14 @@ Partial Public Class ChatMaster
     Public Function HTMLToText(ByVal HTMLCode As String) As String
         Try
             ' Remove new lines since they are not visible in HTML
-            HTMLCode = HTMLCode.Replace("\n", " ")
+            HTMLCode = HTMLCode.Replace(vbCr, " ").Replace(vbLf, " ")
 
             ' Remove tab spaces
-            HTMLCode = HTMLCode.Replace("\t", " ")
+            HTMLCode = HTMLCode.Replace(vbTab, " ")
 
             ' Remove multiple white spaces from HTML
             HTMLCode = HTMLCode.Replace(vbCr, "").Replace(vbLf, "")
-            HTMLCode = Regex.Replace(HTMLCode, "\\s+", "  ")
+            HTMLCode = Regex.Replace(HTMLCode, "\s+", " ")
 
             ' Remove HEAD tag
             HTMLCode = Regex.Replace(HTMLCode, "<head.*?</head>", "", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
@@ -641,9 +641,9 @@ Partial Public Class ChatMaster
                 sb1.Replace(oldWords(i), newWords(i))
             Next
 
-            sb1.Replace("<br>", "\n<br>")
-            sb1.Replace("<br ", "\n<br ")
-            sb1.Replace("<p ", "\n<p ")
+            sb1.Replace("<br>", vbLf & "<br>")
+            sb1.Replace("<br ", vbLf & "<br ")
+            sb1.Replace("<p ", vbLf & "<p ")
 
             HTMLCode = ReplaceBRToNewline(sb1.ToString())
 
@@ -682,7 +682,8 @@ Partial Public Class ChatMaster
             SelectElemntText(lastMessageElement.DomElement)
 
 
-        Catch
+        Catch ex As Exception
+            LogData(ex)
         End Try
     End Sub
 
