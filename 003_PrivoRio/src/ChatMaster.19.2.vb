@@ -263,6 +263,8 @@ Partial Public Class ChatMaster
             ICHAT_TABS.EnableDragDrop(CHAT_KEY)
             CreateAndShowCaret()
         Catch ex As Exception
+            LogData(ex)
+            DisableDragControls(GetExtendsArg(), True)
         End Try
     End Sub
 
@@ -284,6 +286,7 @@ Partial Public Class ChatMaster
             If e.Data.GetDataPresent(DataFormats.Html) Then
                 e.Effect = DragDropEffects.Move
                 Dim data As String = e.Data.GetData(DataFormats.Html, True)
+                isfiledrop = False
                 Dim pos As Integer = data.ToString().IndexOf("<html>", StringComparison.InvariantCultureIgnoreCase)
                 If pos > 0 Then
                     isfiledrop = True
@@ -296,6 +299,7 @@ Partial Public Class ChatMaster
             ' DragLeave and DragDrop turn them back on.
             DisableDragControls(xArg, False)
         Catch ex As Exception
+            LogData(ex)
         End Try
     End Sub
 
@@ -311,8 +315,8 @@ Partial Public Class ChatMaster
                     _ichat = ICHAT_TABS.GetChatForm(CHATDRAG)
                 End If
                 If _ichat IsNot Nothing Then
-                    xArg = modcommon.ICHAT_TABS.GetExtendsArg(Me, CHATDRAG)
-                    _ichat.DisableDragControls(xArg, True)
+                    Dim dragArg As ExtendsChatArgs = modcommon.ICHAT_TABS.GetExtendsArg(_ichat, CHATDRAG)
+                    _ichat.DisableDragControls(dragArg, True)
                 End If
                 CHATDRAG = String.Empty
             Else
@@ -373,12 +377,13 @@ Partial Public Class ChatMaster
             Dim len As Integer = e.FormattedValue.ToString().Length
             ' Text starts at x+30, past the 24-pixel icon drawn at x+2.
             Dim pTextLocation As New Point(e.CellBounds.X + 30, e.CellBounds.Y + 9)
-            Dim ft As New Font("Segoe UI", 10, FontStyle.Regular)
+            Using ft As New Font("Segoe UI", 10, FontStyle.Regular)
             Dim img As Image = CType(dgv.Item(0, e.RowIndex), PlainTextAndImageCell).Image
             e.Graphics.DrawImage(img, e.CellBounds.X + 2, e.CellBounds.Y + 6, 24, 24)
             Dim isSelected As Boolean = dgv.Item(e.ColumnIndex, e.RowIndex).Selected
             Dim Text As String = dgv.Item(e.ColumnIndex, e.RowIndex).Value.ToString()
             TextRenderer.DrawText(e.Graphics, Text, ft, pTextLocation, Color.Black)
+            End Using
 
         Catch ex As Exception
             LogData(ex)
@@ -487,7 +492,7 @@ Partial Public Class ChatMaster
                     ' @-mentions always use slot 0, whatever the argument count.
                     If isattextboxcmd Then ChatArgsIndex = 0
                     ' An index past the known argument slots hides every suggestion control.
-                    If ChatArgsIndex < Me._iChatArgType.Length OrElse ChatArgsIndex < Me._iChatArgType.Length AndAlso isattextboxcmd Then
+                    If (ChatArgsIndex < Me._iChatArgType.Length OrElse ChatArgsIndex < Me._iChatArgType.Length AndAlso isattextboxcmd) AndAlso Me._iChatArgType(ChatArgsIndex) IsNot Nothing Then
                         Me.HideListBoxes(Me._iChatArgType(ChatArgsIndex))
                         Dim processed As Boolean = Me._iChatArgType(ChatArgsIndex).TextBoxKeyDown(e)
                         If Not processed Then
@@ -495,8 +500,10 @@ Partial Public Class ChatMaster
                                 If ChatArgsIndex = 0 Then
                                     Select Case e.KeyCode
                                         Case Keys.Tab
-                                            ChatArgsIndex += 1S
-                                            Me._iChatArgType(ChatArgsIndex).TextBoxKeyDown(e)
+                                            If ChatArgsIndex + 1 < Me._iChatArgType.Length AndAlso Me._iChatArgType(ChatArgsIndex + 1) IsNot Nothing Then
+                                                ChatArgsIndex += 1S
+                                                Me._iChatArgType(ChatArgsIndex).TextBoxKeyDown(e)
+                                            End If
                                         Case Keys.Enter
                                             ' On a successful command the text and all command
                                             ' state are reset, so the next key starts fresh.
