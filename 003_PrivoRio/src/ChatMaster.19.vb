@@ -244,9 +244,9 @@ Partial Public Class ChatMaster
                     For i As Integer = 0 To fileDescriptors.Length - 1
                         Dim st As String = Path.GetFileName(fileDescriptors(i))
                         Dim Ms As MemoryStream = fileContents(i)
-                        Dim fs As FileStream = File.Create(TEMP_PATH & "\" & st)
-                        Ms.WriteTo(fs)
-                        fs.Close()
+                        Using fs As FileStream = File.Create(TEMP_PATH & "\" & st)
+                            Ms.WriteTo(fs)
+                        End Using
                         ' A blank descriptor is still written to disk but is never sent.
                         If Not fileDescriptors(i).ToString.Equals("") Then
                             SendDropFile(TEMP_PATH & "\" & st)
@@ -275,6 +275,13 @@ Partial Public Class ChatMaster
             ICHAT_TABS.EnableDragDrop(CHAT_KEY)
             CreateAndShowCaret()
         Catch ex As Exception
+            LogData(ex)
+            Try
+                DisableDragControls(Me.GetExtendsArg, True)
+                CreateAndShowCaret()
+            Catch restoreEx As Exception
+                LogData(restoreEx)
+            End Try
         End Try
     End Sub
 
@@ -355,12 +362,12 @@ Partial Public Class ChatMaster
 
                 e.Effect = DragDropEffects.Move
                 Dim html As String = e.Data.GetData(DataFormats.Html, True)
+                isfiledrop = False
                 Dim startIX As Integer = html.ToString.IndexOf("<html>", StringComparison.InvariantCultureIgnoreCase)
                 If startIX > 0 Then
                     isfiledrop = True
                     Dim htmlstring As String = html.ToString.Substring(startIX)
-                    ' isfiledrop, which DragOver reads, is updated only when the HTML contains
-                    ' markup. Otherwise it keeps its previous value.
+                    ' isfiledrop, which DragOver reads, is True only when the HTML holds images.
                     isfiledrop = GetHtmlImages(htmlstring)
                 End If
             End If
@@ -369,6 +376,7 @@ Partial Public Class ChatMaster
             ' DragDrop enable them again.
             DisableDragControls(xArg, False)
         Catch ex As Exception
+            LogData(ex)
         End Try
     End Sub
 
@@ -386,8 +394,8 @@ Partial Public Class ChatMaster
                     sender = ICHAT_TABS.GetChatForm(CHATDRAG)
                 End If
                 If Not sender Is Nothing Then
-                    xArg = ICHAT_TABS.GetExtendsArg(Me, CHATDRAG)
-                    sender.DisableDragControls(xArg, True)
+                    Dim senderArg As ExtendsChatArgs = ICHAT_TABS.GetExtendsArg(sender, CHATDRAG)
+                    sender.DisableDragControls(senderArg, True)
                 End If
                 CHATDRAG = String.Empty
             Else
@@ -476,11 +484,12 @@ Partial Public Class ChatMaster
             ' The text starts 30 pixels in to clear the 24x24 icon drawn 2 pixels from the left
             ' edge.
             Dim _pt As New Point(e.CellBounds.X + spacing, e.CellBounds.Y + 9)
-            Dim fnt As New Font("Segoe UI", 10, FontStyle.Regular)
+            Using fnt As New Font("Segoe UI", 10, FontStyle.Regular)
             e.Graphics.DrawImage(CType(dgv(0, e.RowIndex), OM.Common.PlainTextAndImageCell).Image, e.CellBounds.X + 2 _
                         , e.CellBounds.Y + 6, 24, 24)
             Dim selected As Boolean = dgv(e.ColumnIndex, e.RowIndex).Selected
             TextRenderer.DrawText(e.Graphics, dgv(e.ColumnIndex, e.RowIndex).Value.ToString, fnt, _pt, Color.Black)
+            End Using
         Catch ex As Exception
             LogData(ex)
         End Try
@@ -590,11 +599,13 @@ Partial Public Class ChatMaster
                         If rtn = False Then
                             If isAtCommand AndAlso ix = 0 Then
                                 Select Case e.KeyCode
-                                    ' Tab on an @ mention hands the key to the second slot, so at
-                                    ' least two slots must exist.
+                                    ' Tab on an @ mention hands the key to the second slot, when
+                                    ' there is one.
                                     Case Keys.Tab
-                                        ix = ix + 1
-                                        _iChatArgType(ix).TextBoxKeyDown(e)
+                                        If ix + 1 < _iChatArgType.Length Then
+                                            ix = ix + 1
+                                            _iChatArgType(ix).TextBoxKeyDown(e)
+                                        End If
                                     Case Keys.Enter
                                         ' When the command is processed, SuppressKeyPress keeps
                                         ' Enter from inserting a newline, and the command state is
