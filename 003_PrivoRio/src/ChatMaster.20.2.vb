@@ -540,6 +540,7 @@ Partial Public Class ChatMaster
         Try
             If xArg.RDVC Is Nothing Then Return
             RemoveHandler xArg.RDVC.OnMuteMic, AddressOf OnMuteMicIcon
+            RemoveHandler xArg.RDVC.OnVoiceChatCall, AddressOf OnVoiceChatcall
             RemoveHandler xArg.RDVC.VoiceOrVideoTerminate, AddressOf OnVoiceVideoTerminate
             RemoveHandler xArg.RDVC.UserJoinVoicechat, AddressOf OnUserJoinedVoiceChat
             RemoveHandler xArg.RDVC.UserLeftVoicechat, AddressOf OnUserLeftVoicechat
@@ -604,7 +605,7 @@ Partial Public Class ChatMaster
             Dim chats As BrowserChat() = BrowserChatCollection.GetChats()
             For Each ch As BrowserChat In chats
                 xArg2 = ICHAT_TABS.GetExtendsArg(ch.Key)
-                If xArg2 Is Nothing AndAlso xArg2.IsGroupChat Then Return
+                If xArg2 Is Nothing OrElse xArg2.IsGroupChat Then Continue For
                 ' The active chat's draft is the live box text. Other chats use their stored
                 ' SendBox.
                 If IsActiveChatKey(xArg2) Then
