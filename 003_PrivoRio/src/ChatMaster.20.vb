@@ -335,6 +335,7 @@ Partial Public Class ChatMaster
                         SetRDProDirTag(key, BELREDOR.RDPro.RdProRole.Viewer, "R")
                         presenter = PresentRDProView(xArg)
                     Else
+                        oldTagShareScreen = RDProDirTag(key, BELREDOR.RDPro.RdProRole.Viewer)
                         hider = HideRDProView(key, True)
                     End If
                     SendRDProOffer(xArg, BELREDOR.RDPro.RdProSessions.StartHost(key, allowControl), allowControl)
@@ -546,7 +547,8 @@ Partial Public Class ChatMaster
                 Else
 
                     ClearRDProFallbackPending(xArg.Key)
-                    DisarmRDProFallbackTimer()
+                    If String.Equals(_rdProFallbackTimerKey, xArg.Key) Then DisarmRDProFallbackTimer()
+                    DisarmRDProCapabilityProbeFor(xArg.Key)
                     ClearRDProDirTags(xArg.Key)
                     ResetRDProUiToDefault(xArg, If(String.IsNullOrEmpty(reason), "session stopped", reason))
                 End If
@@ -670,7 +672,7 @@ Partial Public Class ChatMaster
 
 
                                            If reqHostEnded Then
-                                               If reason.Equals("rdpro-timeout") Then
+                                               If String.Equals(reason, "rdpro-timeout") Then
                                                    CancelRDProAfterTimeoutFallback(xArg, reason)
                                                End If
                                                OM.Common.Func.LogData("RDPro: stopped hosting " & xArg.Key & " (stop request; was host_tag=" & hostTag & ")")
