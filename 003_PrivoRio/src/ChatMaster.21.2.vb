@@ -243,7 +243,8 @@ Partial Public Class ChatMaster
                     Return My.Resources.micoffc
                 End If
             End If
-        Catch
+        Catch ex As Exception
+            LogData("GetmuteImage", ex)
         End Try
     End Function
 
@@ -260,7 +261,8 @@ Partial Public Class ChatMaster
             Else
                 Return My.Resources.lockgreen
             End If
-        Catch
+        Catch ex As Exception
+            LogData("GetSealImage", ex)
         End Try
     End Function
 
@@ -500,8 +502,7 @@ Partial Public Class ChatMaster
                             REMOTEDESK = False
                         End If
                     Case "V"
-                        If xArg.VoiceChatTag.Equals("G") AndAlso (xArg.IsGroupChat OrElse xArg.IsChatRoom) _
-                            AndAlso xArg.RDVC IsNot Nothing Then
+                        If xArg.VoiceChatTag.Equals("G") AndAlso (xArg.IsGroupChat OrElse xArg.IsChatRoom) Then
                             If xArg.RDVC Is Nothing Then
                                 ChangeVoicechatImage(xArg, "", False, False)
                                 xArg.Iscallmsg = False
@@ -627,6 +628,7 @@ Partial Public Class ChatMaster
             ' No timer is started while minimized, so _isScrollTimerEnd is never set in that case.
             If WinMod.IsWindowMinimized(WindowState) Then Exit Sub
 
+            EndScrollTimer()
             _tmrScroll = New Timers.Timer
             _tmrScroll.Enabled = True
             _tmrScroll.Interval = 1000
@@ -667,6 +669,7 @@ Partial Public Class ChatMaster
             If _tmrScroll Is Nothing Then Exit Sub
 
             _tmrScroll.Enabled = False
+            _tmrScroll.Dispose()
             _tmrScroll = Nothing
         Catch
         End Try
