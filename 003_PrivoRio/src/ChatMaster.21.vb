@@ -368,6 +368,10 @@ Partial Public Class ChatMaster
     ''' Called (UI thread) when the direct connection of a chat key fails.
     ''' </summary>
     Private Sub OnRDProP2PFailed(chatKey As String, reason As String)
+        OnRDProP2PFailed(chatKey, reason, RdProRole.Host)
+    End Sub
+
+    Private Sub OnRDProP2PFailed(chatKey As String, reason As String, role As RdProRole)
         Try
             Dim xArg As ExtendsChatArgs = GetRDProArg(chatKey)
             ' Returns when a different chat window owns this chat key.
@@ -376,12 +380,12 @@ Partial Public Class ChatMaster
             ' A pending TeamTalk fallback takes the failed connection over.
             Dim fallbackHost As IntPtr
             Dim fallbackJoin As Boolean
-            ' A pending fallback stops the host direction with notice to the peer and hands the
+            ' A pending fallback stops the failed direction with notice to the peer and hands the
             ' desktop to TeamTalk; no error dialog follows.
             If TakeRDProFallbackPending(chatKey, fallbackHost, fallbackJoin) Then
                 LogData("RDPro connect failed -> TeamTalk fallback for " _
                     & chatKey & ": " & reason)
-                StopRDProSession(xArg, True, "p2p-failed", reason, RdProRole.Host)
+                StopRDProSession(xArg, True, "p2p-failed", reason, role)
                 StartTeamTalkDesktopFallback(xArg, fallbackHost, fallbackJoin,
                     "connect failed")
                 Return
@@ -390,12 +394,12 @@ Partial Public Class ChatMaster
             ' With the TeamTalk fallback switched on, no error dialog is shown.
             If RdProSettings.FallbackToTeamTalk Then
                 LogData("RDPro: P2P failed but TeamTalk fallback already handled it - suppressing error dialog for " & chatKey)
-                ' The False argument stops the host direction differently from the paths below,
+                ' The False argument stops the failed direction differently from the paths below,
                 ' and no dialog or calling-UI cleanup follows.
-                StopRDProSession(xArg, False, "p2p-failed", reason, RdProRole.Host)
+                StopRDProSession(xArg, False, "p2p-failed", reason, role)
                 Return
             End If
-            StopRDProSession(xArg, True, "p2p-failed", reason, RdProRole.Host)
+            StopRDProSession(xArg, True, "p2p-failed", reason, role)
             EndRDProCallingUi(chatKey)
 
             ShowRDProStatus("DIRECT P2P FAILED: " & reason)
@@ -719,7 +723,7 @@ Partial Public Class ChatMaster
                                                    ' fallback.
                                                    MarkRDProP2PDead(chatKey, role)
                                                    If Not isGroup Then
-                                                       OnRDProP2PFailed(chatKey, detail)
+                                                       OnRDProP2PFailed(chatKey, detail, role)
                                                    End If
                                                ElseIf String.Equals(state, "Connected", StringComparison.OrdinalIgnoreCase) Then
                                                    ClearRDProP2PDead(chatKey, role)
