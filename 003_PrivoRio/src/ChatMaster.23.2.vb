@@ -67,7 +67,7 @@ Partial Public Class ChatMaster
             If String.IsNullOrEmpty(path) Then
                 Return ""
             End If
-            Return "file: ///" + path.Replace("\", "/")
+            Return "file:///" + path.Replace("\", "/")
         Catch ex As Exception
             Func.LogData("IsImageFile", ex)
         End Try
@@ -85,7 +85,7 @@ Partial Public Class ChatMaster
             Dim totalCount As Integer = images.Count
             ' groupKey links the container, every image and the "+N" overlay, so openViewer can
             ' find all images of one group.
-            Dim groupKey = "grp_" & DateTime.UtcNow.Ticks.ToString()
+            Dim groupKey = "grp_" & Guid.NewGuid().ToString("N")
             ' Sender name and time come from the first image only; the whole group is shown as one
             ' message.
             sb.AppendFormat("<div data-group='{0}' class='filegroup-container' un='{1}' tm='{2}'>", groupKey, System.Web.HttpUtility.HtmlEncode(firstImage.FromName), System.Web.HttpUtility.HtmlEncode(firstImage.CreatedTime.ToString()))
@@ -373,6 +373,10 @@ Partial Public Class ChatMaster
                 GraphicsHelper.FillRoundedRectangle(e.Graphics, New Rectangle(lblSearchStatus.ClientRectangle.X, lblSearchStatus.ClientRectangle.Y, lblSearchStatus.Width, lblSearchStatus.ClientRectangle.Height), sbrushWhite, 10)
                 e.Graphics.DrawString(lblSearchStatus.Text, lblSearchStatus.Font, sbrushGrey, stringRect, sf)
             End Using
+            sbrushWhite.Dispose()
+            sbrushGrey.Dispose()
+            sf.Dispose()
+            newFont.Dispose()
         Catch ex As Exception
             Func.LogData(ex)
         End Try
