@@ -686,7 +686,7 @@ Partial Public Class ChatMaster
 
             ' Only group chats that are not chat rooms ask before discarding. Answering No
             ' keeps the window open, and Yes also clears the draft from the recent list.
-            If txtSend.Text.Trim.Equals("") = False AndAlso txtSend.Text.Trim.Equals("/q") = False AndAlso xArg.IsChatRoom = False AndAlso xArg.IsGroupChat Then
+            If String.IsNullOrEmpty(_sendMessage) = False AndAlso _sendMessage.Equals("/q") = False AndAlso xArg.IsChatRoom = False AndAlso xArg.IsGroupChat Then
                 If String.IsNullOrEmpty(_sendMessage) = False AndAlso _sendMessage.Equals("/q") = False Then
                     If MessageBox.Show(ChangeLanguageForText("There is an unsent message. Discard it?"), PRODUCT_NAME, MessageBoxButtons.YesNo) = Windows.Forms.DialogResult.No Then
                         Return True
