@@ -189,7 +189,7 @@ Partial Public Class ChatMaster
             RemoveReactLogs(xArg)
             CLOSETAB_CANCEL = False
         Catch ex As Exception
-
+            CLOSETAB_CANCEL = False
             LogData(ex)
 
         End Try
@@ -290,7 +290,7 @@ Partial Public Class ChatMaster
             #End Region
 
         Catch ex As Exception
-
+            LogData(ex)
         End Try
 
     End Sub
@@ -524,7 +524,7 @@ Partial Public Class ChatMaster
             For x = ROW_FIRST To index
                 Dim userId As Long
                 Dim row As DataGridViewRow = lstUserArg.Rows(x)
-                Long.TryParse(row.Tag, userId)
+                Long.TryParse(row.Cells(0).Tag, userId)
 
                 Dim u As LUser = UserCollection.GetUser(userId)
 
