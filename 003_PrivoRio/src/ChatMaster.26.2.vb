@@ -265,6 +265,7 @@ Partial Public Class ChatMaster
             End If
             If s.Length > 0 Then
                 s.Remove(s.Length - 2, 2)
+                If sb.Length > 0 Then txtSend.Text = txtSend.Text + ControlChars.NewLine
                 txtSend.Text = txtSend.Text + s.ToString
             End If
             If sb.Length > 0 OrElse s.Length > 0 Then txtSend.SelectionStart = txtSend.TextLength
@@ -392,7 +393,14 @@ Partial Public Class ChatMaster
             imageReq.Timeout = 30000
             imageReq.ServicePoint.ConnectionLeaseTimeout = 5000
             imageReq.ServicePoint.MaxIdleTime = 5000
-            img = System.Drawing.Image.FromStream(imageReq.GetResponse.GetResponseStream)
+            Using imageResp As Net.WebResponse = imageReq.GetResponse
+                Using respStream As Stream = imageResp.GetResponseStream
+                    Dim ms As New MemoryStream
+                    respStream.CopyTo(ms)
+                    ms.Position = 0
+                    img = System.Drawing.Image.FromStream(ms)
+                End Using
+            End Using
             imageReq.ServicePoint.CloseConnectionGroup(imageReq.ConnectionGroupName)
             imageReq = Nothing
         Catch ex As Exception
