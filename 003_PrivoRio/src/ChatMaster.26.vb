@@ -270,7 +270,7 @@ Partial Public Class ChatMaster
                 Return My.Resources.micoffc
             End If
         Catch ex As Exception
-
+            OM.Common.Func.LogData("GetmuteImage", ex)
         End Try
     End Function
 
@@ -287,7 +287,7 @@ Partial Public Class ChatMaster
                 Return My.Resources.lockgreen
             End If
         Catch ex As Exception
-
+            OM.Common.Func.LogData("GetSealImage", ex)
         End Try
     End Function
 
@@ -684,6 +684,7 @@ Partial Public Class ChatMaster
             If WinMod.IsWindowMinimized(Me.WindowState) Then
                 Exit Sub
             End If
+            EndScrollTimer()
             _tmrScroll = New Timers.Timer()
             Me._tmrScroll.Enabled = True
             Me._tmrScroll.Interval = 1000
@@ -725,6 +726,7 @@ Partial Public Class ChatMaster
             If _tmrScroll Is Nothing Then Exit Sub
 
             _tmrScroll.Enabled = False
+            _tmrScroll.Dispose()
             _tmrScroll = Nothing
         Catch ex As Exception
 
