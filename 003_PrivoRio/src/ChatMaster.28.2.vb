@@ -273,7 +273,7 @@ Partial Public Class ChatMaster
                             ' cannot change while it is being enumerated.
                             keys.Add(key)
                             xArg = Modcommon.ICHAT_TABS.GetExtendsArg(splitText(1))
-                            xmlString = GetFileLogHtml(xArg, ConvertDateString(splitText(3)), IO.Path.GetFileName(splitText(0)), splitText(0), "file received", splitText(2), key, 0, 0, 0, "", splitText(5), splitText(6), splitText(7), False, "")
+                            xmlString = GetFileLogHtml(xArg, ConvertDateString(splitText(3)), IO.Path.GetFileName(splitText(0)), splitText(0), "file received", splitText(2), key, 0, 0, 0, "", splitText(5), splitText(6), If(splitText.Count > 7, splitText(7), ""), False, "")
                             ' The placeholder under the collection key is tried first, then the
                             ' one under field 4.
                             If Not LoadContentToElementOuterHtml(key, xmlString) Then
@@ -313,6 +313,7 @@ Partial Public Class ChatMaster
 
     Private Sub ShowVoipNotification(ByVal key As String, ByVal name As String, ByVal channel As String, ByVal isVoice As Boolean, ByVal isVisible As Boolean, Optional isremotedesktop As Boolean = False)
         Try
+            If _voipNotification IsNot Nothing Then _voipNotification.HideVoipNotification()
             _voipNotification = New VoipNotification
             _voipNotification.Show()
             _voipNotification.ShowVoipNotification(key, name, channel, isVoice, isremotedesktop)
