@@ -94,9 +94,8 @@ Partial Public Class ChatMaster
             Dim maxDisplay As Integer = 4
             Dim total As Integer = images.Count
 
-            ' The group id comes from the current UTC tick count, so groups built in the same tick
-            ' would get the same id.
-            Dim galleryId As String = "grp_" & DateTime.UtcNow.Ticks.ToString()
+            ' The group id comes from a new GUID, so every group gets its own id.
+            Dim galleryId As String = "grp_" & Guid.NewGuid().ToString("N")
 
             sb.AppendFormat("<div data-group='{0}' class='filegroup-container' un='{1}' tm='{2}'>", galleryId, HttpUtility.HtmlEncode(firstImage.FromName), HttpUtility.HtmlEncode(firstImage.CreatedTime.ToString()))
 
@@ -391,15 +390,13 @@ Partial Public Class ChatMaster
             Dim rect As New RectangleF(6, 1, lblSearchStatus.Width, lblSearchStatus.Height)
             Dim rect1 As New Rectangle(lblSearchStatus.ClientRectangle.X, lblSearchStatus.ClientRectangle.Y, lblSearchStatus.Width, lblSearchStatus.ClientRectangle.Height)
             ' Alpha 75 makes the rounded background mostly transparent over the chat.
-            Dim brush As New SolidBrush(Color.FromArgb(75, 215, 215, 215))
-            Dim brush1 As New SolidBrush(Color.FromArgb(255, 170, 170, 170))
-            Dim strFormat As New StringFormat()
+            Using brush As New SolidBrush(Color.FromArgb(75, 215, 215, 215)), brush1 As New SolidBrush(Color.FromArgb(255, 170, 170, 170)), strFormat As New StringFormat()
 
             strFormat.Alignment = StringAlignment.Near
-            Dim fnt As New Font(lblSearchStatus.Font.Name, lblSearchStatus.Font.Size, FontStyle.Regular)
-            Using borderPen As New Pen(Color.LightYellow, 1.0F)
+            Using fnt As New Font(lblSearchStatus.Font.Name, lblSearchStatus.Font.Size, FontStyle.Regular), borderPen As New Pen(Color.LightYellow, 1.0F)
                 GraphicsHelper.FillRoundedRectangle(e.Graphics, rect1, brush, 10)
                 e.Graphics.DrawString(lblSearchStatus.Text, lblSearchStatus.Font, brush1, rect, strFormat)
+            End Using
             End Using
 
         Catch ex As Exception
