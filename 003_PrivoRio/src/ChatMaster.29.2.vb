@@ -55,6 +55,7 @@ Partial Public Class ChatMaster
                 e.Effect = DragDropEffects.Move
 
                 Dim data As String = e.Data.GetData(DataFormats.Html, True)
+                isfiledrop = False
                 Dim htmlstartindex As Integer = data.ToString().IndexOf("<html>", StringComparison.InvariantCultureIgnoreCase)
                 ' The HTML clipboard format puts a header before "<html>", so only an index above
                 ' zero is taken as real HTML. isfiledrop then holds the result of GetHtmlImages.
@@ -118,11 +119,13 @@ Partial Public Class ChatMaster
     Private Sub lblCallCancel_MouseHover(sender As Object, e As EventArgs) Handles lblCallCancel.MouseHover
         Dim lblFont = lblCallCancel.Font
         lblCallCancel.Font = New Font(lblFont, FontStyle.Underline)
+        If lblCallCancel.Font IsNot lblFont AndAlso lblCallCancel.Parent IsNot Nothing AndAlso lblFont IsNot lblCallCancel.Parent.Font Then lblFont.Dispose()
     End Sub
 
     Private Sub lblCallCancel_MouseLeave(sender As Object, e As EventArgs) Handles lblCallCancel.MouseLeave
         Dim lblFont = lblCallCancel.Font
         lblCallCancel.Font = New Font(lblFont, FontStyle.Regular)
+        If lblCallCancel.Font IsNot lblFont AndAlso lblCallCancel.Parent IsNot Nothing AndAlso lblFont IsNot lblCallCancel.Parent.Font Then lblFont.Dispose()
     End Sub
 
 #End Region
@@ -552,17 +555,17 @@ Partial Public Class ChatMaster
             Dim xargs As ExtendsChatArgs = ICHAT_TABS.GetExtendsArg(chatkey)
             If xargs Is Nothing Then Return
             Dim amsg As String = message
-            ' Turns the literal text "VbCrLf" and bare LF into CRLF so the TextBox shows line
-            ' breaks. The quote and backtick check below changes only amsg, not this value.
-            Dim formattedMsg As String = amsg.Replace("VbCrLf", vbCrLf).Replace(vbLf, vbCrLf)
             Select Case amsg
                 Case """", """""", "```" ' need to show only Alternate reply message so the entire message is received instead of replace the value by empty.
                     amsg = ""
             End Select
+            ' Turns the literal text "VbCrLf" and bare LF into CRLF so the TextBox shows line
+            ' breaks.
+            Dim formattedMsg As String = amsg.Replace("VbCrLf", vbCrLf).Replace(vbLf, vbCrLf)
             Dim current_active_chatkey As String = ICHAT_TABS.GetActiveChatKey()
             ' A reply for a tab that is not in front must not touch txtSend, which shows the
             ' active tab. It is added to that tab's SendBox instead, and the tab's processing flag
-            ' is cleared even for a partial streamed chunk.
+            ' is cleared once the last streamed chunk is in.
             If Not current_active_chatkey.Equals(chatkey) Then
                 formattedMsg = xargs.SendBox & formattedMsg ' append the response with the existing message in textbox in current chatarg.
                 ' Leading whitespace is trimmed only on the first chunk: an empty SendBox plus "
@@ -576,6 +579,7 @@ Partial Public Class ChatMaster
                     formattedMsg = Func.GetAIResponseReplace(formattedMsg)
                 End If
                 xargs.SendBox = formattedMsg ' assign the value to the textbox text value in current chatarg.
+                If Not isDone AndAlso isStream Then Return
                 xargs.IsOboProcessing = False
                 HideChatStatus(False)
                 Return
