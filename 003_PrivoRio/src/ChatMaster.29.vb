@@ -750,7 +750,7 @@ Partial Public Class ChatMaster
             If sendboxtext IsNot Nothing Then sendboxtext = sendboxtext.Trim
             ' Only group chats, not chat rooms, ask before discarding. The prompt appears when
             ' text other than "/q" is present; "/q" alone counts as empty.
-            If Not txtSend.Text.Trim.Equals("") AndAlso Not txtSend.Text.Trim.Equals("/q") AndAlso Not xArg.IsChatRoom AndAlso xArg.IsGroupChat Then
+            If Not String.IsNullOrEmpty(sendboxtext) AndAlso Not sendboxtext.Equals("/q") AndAlso Not xArg.IsChatRoom AndAlso xArg.IsGroupChat Then
                 If String.IsNullOrEmpty(sendboxtext) OrElse sendboxtext.Equals("/q") Then
                     Return False
                 Else
