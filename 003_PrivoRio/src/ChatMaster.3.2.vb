@@ -222,11 +222,11 @@ Partial Public Class ChatMaster
 
             End If
 
-            ' Clearing the preset message means a later call does not display or send it again.
-            xArg.DefaultMessage = Nothing
             If xArg.DefaultMessage IsNot Nothing AndAlso Not xArg.IsNotes Then
                 xArg.NewChat = True
             End If
+            ' Clearing the preset message means a later call does not display or send it again.
+            xArg.DefaultMessage = Nothing
             ' Handlers are registered again with the updated arguments after the opening message
             ' is shown.
             ICHAT_TABS.AddControlsHandler(Me, xArg)
@@ -241,7 +241,8 @@ Partial Public Class ChatMaster
             If webChat.Document Is Nothing Then
                 Dim html As String
                 html = GetBrowserDocumentText()
-                webChat.DocumentText = html
+                webChat.Navigate("about:blank")
+                webChat.Document.OpenNew(True)
                 webChat.Document.Write(html)
             End If
         Catch ex As Exception
@@ -479,6 +480,7 @@ Partial Public Class ChatMaster
                 Dim tgxarg As ExtendsChatArgs = ICHAT_TABS.GetExtendsArg(VOICECALL_KEY)
                 If tgxarg IsNot Nothing AndAlso tgxarg.RDV IsNot Nothing AndAlso tgxarg.RDV.Videochat AndAlso tgxarg.VideoChatTag.Equals("G") Then
                     If REMOTEDESK AndAlso REMOTEDESK_KEY.Equals(VOICECALL_KEY) AndAlso tgxarg.RD IsNot Nothing AndAlso tgxarg.RD.Senderr Then
+                        tgxarg.RD.DeActivatePopup()
                         tgxarg.RDV.ActivatePopup(tgxarg.MuteChatTag, True, False, REMOTEDESK, tgxarg.VoiceChatTag)
                     ElseIf REMOTEDESK AndAlso Not REMOTEDESK_KEY.Equals(VOICECALL_KEY) Then
                         Dim rdargs As ExtendsChatArgs = ICHAT_TABS.GetExtendsArg(REMOTEDESK_KEY)
