@@ -241,6 +241,7 @@ Partial Public Class ChatMaster
 
             CLOSETAB_CANCEL = False
         Catch ex As Exception
+            CLOSETAB_CANCEL = False
             Call LogData(ex)
         End Try
     End Sub
@@ -336,7 +337,8 @@ Partial Public Class ChatMaster
             CType(lstUserArg.Item(0, rIndex), PlainTextAndImageCell).Image = CropToCircle(GetUserPhoto(lu.UserId, lu.UserStatus, True, False, True, True, 5, False, "", ""), 21)
             lstUserArg.Rows(rIndex).DefaultCellStyle.SelectionBackColor = ToColor("#EAEAEA")
             SetShortCutCommandUserHeight()
-        Catch
+        Catch ex As Exception
+            Call LogData(ex)
         End Try
     End Sub
 
