@@ -376,6 +376,7 @@ Partial Public Class ChatMaster
                 txtSend.Text += dirText.ToString()
             End If
             If fileText.Length > 0 Then
+                If dirText.Length > 0 Then txtSend.Text += vbCrLf
                 fileText.Remove(fileText.Length - 2, 2)
                 txtSend.Text += fileText.ToString()
             End If
@@ -503,7 +504,14 @@ Partial Public Class ChatMaster
             wc.Timeout = 30000
             wc.ServicePoint.ConnectionLeaseTimeout = 5000
             wc.ServicePoint.MaxIdleTime = 5000
-            img = Image.FromStream(wc.GetResponse().GetResponseStream())
+            Using resp As Net.WebResponse = wc.GetResponse()
+                Using respStream As IO.Stream = resp.GetResponseStream()
+                    Dim ms As New IO.MemoryStream()
+                    respStream.CopyTo(ms)
+                    ms.Position = 0
+                    img = Image.FromStream(ms)
+                End Using
+            End Using
             wc.ServicePoint.CloseConnectionGroup(wc.ConnectionGroupName)
             wc = Nothing
 
