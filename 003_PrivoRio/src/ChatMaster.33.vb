@@ -359,7 +359,7 @@ Partial Public Class ChatMaster
                             removeItems.Add(item)
                             xParam = ICHAT_TABS.GetExtendsArg(clientMessage(1))
                             htmlContent = GetFileLogHtml(xParam, ConvertDateString(clientMessage(3)), IO.Path.GetFileName(clientMessage(0)), clientMessage(0), "file received", clientMessage(2), item,
-                                                     0, 0, 0, "", clientMessage(5), clientMessage(6), clientMessage(7), False, "")
+                                                     0, 0, 0, "", clientMessage(5), clientMessage(6), If(clientMessage.Count > 7, clientMessage(7), ""), False, "")
                             If Not LoadContentToElementOuterHtml(item, htmlContent) Then
                                 'try with client generated ID if exists 
                                 LoadContentToElementOuterHtml(clientMessage(4), htmlContent)
@@ -415,6 +415,7 @@ Partial Public Class ChatMaster
 
             ' A new alert form is created on each call and kept in _voipNotification, which
             ' ToggleVoipNotification uses to hide it.
+            If _voipNotification IsNot Nothing Then _voipNotification.HideVoipNotification()
             _voipNotification = New VoipNotification()
             _voipNotification.Show()
             _voipNotification.ShowVoipNotification(key, name, channel, isVoice, isremotedesktop)
