@@ -146,6 +146,7 @@ Partial Public Class ChatMaster
                 e.Effect = DragDropEffects.Move
 
                 Dim html As String = e.Data.GetData(DataFormats.Html, True)
+                isfiledrop = False
 
                 Dim fragment As Integer = html.ToString().IndexOf("<html>", StringComparison.InvariantCultureIgnoreCase)
                 If fragment > 0 Then
@@ -231,11 +232,13 @@ Partial Public Class ChatMaster
     Private Sub lblCallCancel_MouseHover(sender As Object, e As EventArgs) Handles lblCallCancel.MouseHover
         Dim textType As Font = lblCallCancel.Font
         lblCallCancel.Font = New Font(textType, FontStyle.Underline)
+        If lblCallCancel.Font IsNot textType AndAlso (lblCallCancel.Parent Is Nothing OrElse textType IsNot lblCallCancel.Parent.Font) Then textType.Dispose()
     End Sub
 
     Private Sub lblCallCancel_MouseLeave(sender As Object, e As EventArgs) Handles lblCallCancel.MouseLeave
         Dim textType As Font = lblCallCancel.Font
         lblCallCancel.Font = New Font(textType, FontStyle.Regular)
+        If lblCallCancel.Font IsNot textType AndAlso (lblCallCancel.Parent Is Nothing OrElse textType IsNot lblCallCancel.Parent.Font) Then textType.Dispose()
     End Sub
 
     ''' <summary>
