@@ -34,10 +34,10 @@ Partial Public Class ChatMaster
                 Return
             End If
             Dim ts = message
-            Dim lastMsg = ts.Replace("VbCrLf", vbCrLf).Replace(vbLf, vbCrLf)
             If (ts = """" OrElse ts = """""" OrElse ts = "```") Then 'In AI answer ``` mean avoid answer this message.
                 ts = ""
             End If
+            Dim lastMsg = ts.Replace("VbCrLf", vbCrLf).Replace(vbLf, vbCrLf)
             Dim activeKey = ICHAT_TABS.GetActiveChatKey()
             ' The reply belongs to a background tab. It is kept in that tab's SendBox, because
             ' txtSend shows only the active tab.
@@ -53,6 +53,9 @@ Partial Public Class ChatMaster
                     lastMsg = Func.GetAIResponseReplace(lastMsg)
                 End If
                 xArg.SendBox = lastMsg
+                If Not isDone AndAlso isStream Then
+                    Return
+                End If
                 xArg.IsOboProcessing = False
                 Me.HideChatStatus(False)
                 Return
