@@ -2,6 +2,9 @@ Imports OM.ChatCommands
 Imports BELREDOR.RDPro
 Partial Public Class ChatMaster : Inherits OM.Plugin.Details
 
+  'grace timers still waiting to end a call; kept here until they fire
+  Private Shared ReadOnly _p2pGraceTimers As New System.Collections.Generic.List(Of Threading.Timer)
+
   'one place ends a P2P voice call: it drops the call from the running
   'calls and, unless this end already knows the call is over, falls
   'back (not yet connected) or ends it (connected).
@@ -40,7 +43,16 @@ Partial Public Class ChatMaster : Inherits OM.Plugin.Details
         Dim t As Threading.Timer = Nothing
         ' Period -1 makes the timer fire once, graceMs after it is created, on a thread-pool
         ' thread.
-        t = New Threading.Timer(Sub() doEnd.Invoke(), Nothing, graceMs, -1)
+        SyncLock _p2pVoiceLock
+          t = New Threading.Timer(Sub()
+                                    SyncLock _p2pVoiceLock
+                                      _p2pGraceTimers.Remove(t)
+                                    End SyncLock
+                                    t.Dispose()
+                                    doEnd.Invoke()
+                                  End Sub, Nothing, graceMs, -1)
+          _p2pGraceTimers.Add(t)
+        End SyncLock
       End If
     Catch ex As Exception
       OM.Common.Func.LogData("OnP2PVoiceEnded", ex)
