@@ -97,6 +97,7 @@ Partial Public Class ChatMaster
                         xArg.GalleryHistoryFirstMessageID = prevID
                         xArg.GalleryHistoryFirstMessageDate = prevDate
                     End If
+                    html.Clear()
                     GalleryScrollMessage(xArg, messageID)
                 End If
                 HideGalleryPrevMessageLoader(xArg, messageID)
