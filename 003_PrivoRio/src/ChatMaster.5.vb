@@ -165,6 +165,7 @@ Partial Public Class ChatMaster
                 Dim xARG1 As ExtendsChatArgs = ICHAT_TABS.GetExtendsArg(VOICECALL_KEY)
                 If xARG1 IsNot Nothing AndAlso xARG1.RDV IsNot Nothing AndAlso xARG1.RDV.Videochat AndAlso xARG1.VideoChatTag.Equals("G") Then
                     If REMOTEDESK AndAlso REMOTEDESK_KEY.Equals(VOICECALL_KEY) AndAlso xARG1.RD IsNot Nothing AndAlso xARG1.RD.Senderr Then
+                        xARG1.RD.DeActivatePopup()
                         xARG1.RDV.ActivatePopup(xARG1.MuteChatTag, True, False, REMOTEDESK, xARG1.VoiceChatTag)
                     ElseIf REMOTEDESK AndAlso Not REMOTEDESK_KEY.Equals(VOICECALL_KEY) Then
                         Dim xARG As ExtendsChatArgs = ICHAT_TABS.GetExtendsArg(REMOTEDESK_KEY)
@@ -485,6 +486,7 @@ Partial Public Class ChatMaster
                 ' whole page.
                 firstMessageUnread = chatlog(chatlog.Count - 1).IsUnread.Value
                 previouslogs.Append(AppendChatLogs(xArg, chatlog, False, False))
+                count = chatlog.Count
             End If
             If chatlog IsNot Nothing AndAlso chatlog.Count > 0 Then
                 chatlog.Clear()
