@@ -227,7 +227,7 @@ Partial Public Class ChatMaster
                 If isLoadingPrevious Then
                     ' Finds the index of the requested month. If no table exists for it and it is
                     ' older than the oldest local table, the local logs are exhausted and loading
-                    ' continues from the server. Otherwise monthCnt is left as it is.
+                    ' continues from the server. Otherwise the next older table is read whole.
                     Dim monthTable As TableLog = monthTables.Where(Function(t) t.MonthTableName = monthTableName).FirstOrDefault()
                     If monthTable IsNot Nothing Then
                         monthCnt = CShort(monthTables.IndexOf(monthTable))
@@ -239,6 +239,8 @@ Partial Public Class ChatMaster
                             LoadUserLogsFromServer(xArg.HistoryFirstMessageDate, xArg.HistoryFirstMessageID, GalleryType.None)
                             Exit Sub
                         End If
+                        monthCnt = CShort(monthTables.FindIndex(Function(t) String.CompareOrdinal(t.MonthTableName, monthTableName) < 0))
+                        isLoadingPrevious = False
                     End If
                 End If
 
@@ -287,6 +289,7 @@ Partial Public Class ChatMaster
                 ' the oldest table, history continues from the server.
                 If monthCnt < monthTables.Count - 1 Then
                     monthCnt = CShort(monthCnt + 1)
+                    isLoadingPrevious = False
                     If html.Length > 0 Then
                         html.Clear()
                         Exit Do
