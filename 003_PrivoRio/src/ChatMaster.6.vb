@@ -441,6 +441,7 @@ Partial Public Class ChatMaster
 
                 If s.Length > 0 Then
                     InsertGalleryHtml(xArg.Key, s.ToString())
+                    s.Clear()
                 End If
 
 
