@@ -199,6 +199,8 @@ LoadPrevios:
                         LoadUserLogsFromServer(xArg.HistoryFirstMessageDate, xArg.HistoryFirstMessageID)
                         Return
                     End If
+                    monthCnt = CShort(tblLogList.FindIndex(Function(t) String.CompareOrdinal(t.MonthTableName, tableInfo) < 0))
+                    scrollByMonth = False
                 End If
 
             End If
@@ -214,6 +216,7 @@ LoadPrevios:
                 ' The scroll path takes only the days before the current from-date, so rows
                 ' already on the page are not repeated.
                 uLog = OMLOGDB.GetLogofUserBetweenDates(tblName, tableStartDay, tableEndDay, CInt(UserID(_sendKey)))
+                scrollByMonth = False
             Else
                 uLog = OMLOGDB.GetLogofUser(tblName, CInt(UserID(xArg.Key)))
             End If
