@@ -92,7 +92,7 @@ Partial Public Class ChatMaster
         Try
             webChat.Document.InvokeScript("disablechatscroll", New String() {xArg.Key})
 
-            LoadSmoothChatLogsOnly(xArg, fromDate, lastMessageID, isInitialLoad, isFromSearch, noScrolling)
+            LoadSmoothChatLogs = LoadSmoothChatLogsOnly(xArg, fromDate, lastMessageID, isInitialLoad, isFromSearch, noScrolling)
             Application.DoEvents()
 
             webChat.Document.InvokeScript("resetscroll", New String() {xArg.Key})
@@ -124,7 +124,7 @@ Partial Public Class ChatMaster
                 ' With local logging off, history comes only from the server, and the method
                 ' returns False without rendering anything.
                 If Not CHATLOG_SAVE Then
-                    LoadChatRoomLogsFromServer(xArg, fromDate, lastMessageID, GalleryType.None)
+                    If Not LoadChatRoomLogsFromServer(xArg, fromDate, lastMessageID, GalleryType.None) Then HidePrevMessageLoader(xArg, lastMessageID, False)
                     Return False
                 End If
 
@@ -669,7 +669,7 @@ Partial Public Class ChatMaster
                     ' A click within 600 ms of a double-click, at the same point, counts as a
                     ' triple click and selects the element's text. The flag is cleared on every
                     ' click either way.
-                    If triggerTime.Seconds = 0 AndAlso triggerTime.Milliseconds < 600 AndAlso _mousePosition.Equals(New Point(pEvtObj.clientX, pEvtObj.clientY)) Then
+                    If triggerTime.TotalMilliseconds < 600 AndAlso _mousePosition.Equals(New Point(pEvtObj.clientX, pEvtObj.clientY)) Then
                         SelectElemntText(pEvtObj)
                     End If
                 End If
