@@ -63,7 +63,7 @@ Partial Public Class ChatMaster
             ' Scrolling is disabled while the page loads. DoEvents lets the browser lay out the
             ' new content before the scroll is reset.
             webChat.Document.InvokeScript("disablechatscroll", New String() {xArg.Key})
-            LoadSmoothChatLogsOnly(xArg, fromDate, lastMessageID, isInitialLoad, isFromSearch, noScrolling)
+            LoadSmoothChatLogs = LoadSmoothChatLogsOnly(xArg, fromDate, lastMessageID, isInitialLoad, isFromSearch, noScrolling)
             Application.DoEvents()
             webChat.Document.InvokeScript("resetscroll", New String() {xArg.Key})
         Catch ex As Exception
@@ -96,7 +96,9 @@ Partial Public Class ChatMaster
                 End If
                 ' When chat logs are not saved locally, history comes only from the server.
                 If CHATLOG_SAVE = False Then
-                    LoadChatRoomLogsFromServer(xArg, fromDate, lastMessageID)
+                    If LoadChatRoomLogsFromServer(xArg, fromDate, lastMessageID) = False Then
+                        HidePrevMessageLoader(xArg, lastMessageID)
+                    End If
                     Return False
                 End If
 
@@ -598,11 +600,9 @@ Partial Public Class ChatMaster
             Else
                 If _isDoubleClicked Then
                     Dim xTimeSpan = Now - _doubleClickTime
-                    ' TimeSpan.Seconds is only the seconds part of the gap, so this passes when
-                    ' that part is 0 and the milliseconds part is under 600. When it passes and
-                    ' the click lands on the exact client point of the double-click, the whole
-                    ' element's text is selected, like a triple-click.
-                    If xTimeSpan.Seconds = 0 AndAlso xTimeSpan.Milliseconds < 600 AndAlso _mousePosition.Equals(New Point(pEvtObj.clientX, pEvtObj.clientY)) Then
+                    ' A click within 600 ms of the double-click, on its exact client point,
+                    ' selects the whole element's text, like a triple-click.
+                    If xTimeSpan.TotalMilliseconds < 600 AndAlso _mousePosition.Equals(New Point(pEvtObj.clientX, pEvtObj.clientY)) Then
                         SelectElemntText(pEvtObj)
                     End If
                 End If
