@@ -652,6 +652,7 @@ Partial Public Class ChatMaster
         Try
             If xArg.RDVC Is Nothing Then Return
             RemoveHandler xArg.RDVC.OnMuteMic, AddressOf OnMuteMicIcon
+            RemoveHandler xArg.RDVC.OnVoiceChatCall, AddressOf OnVoiceChatcall
             RemoveHandler xArg.RDVC.VoiceOrVideoTerminate, AddressOf OnVoiceVideoTerminate
             RemoveHandler xArg.RDVC.UserJoinVoicechat, AddressOf OnUserJoinedVoiceChat
             RemoveHandler xArg.RDVC.UserLeftVoicechat, AddressOf OnUserLeftVoicechat
