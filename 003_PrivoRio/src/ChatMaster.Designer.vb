@@ -878,7 +878,7 @@ Partial Class ChatMaster
         Me.lstBooleanArg.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.lstBooleanArg.FormattingEnabled = True
         Me.lstBooleanArg.ItemHeight = 17
-        Me.lstBooleanArg.Items.AddRange(New Object() {"True", "False", "True", "False"})
+        Me.lstBooleanArg.Items.AddRange(New Object() {"True", "False"})
         Me.lstBooleanArg.Location = New System.Drawing.Point(216, 20)
         Me.lstBooleanArg.Name = "lstBooleanArg"
         Me.lstBooleanArg.Size = New System.Drawing.Size(63, 2)
