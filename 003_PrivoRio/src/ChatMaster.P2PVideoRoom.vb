@@ -210,7 +210,7 @@ Partial Public Class ChatMaster
                     If roomCall Is Nothing OrElse roomCall.Ended OrElse Not roomCall.IsStarter Then Return
                     If roomCall.Room Is Nothing OrElse roomCall.Room.HasPeer() Then Return
 
-                    SendP2PVideoRoomDirect(roomCall, ExClient.Client().Displayname, "join", Nothing, Nothing)
+                    SendP2PVideoRoomBroadcast(roomCall, "join")
                 End Sub, Nothing, 15000, System.Threading.Timeout.Infinite)
             Return True
 
