@@ -142,9 +142,9 @@ Partial Public Class ChatMaster
     Private Function GetAudioFileName() As String
         Dim FileName As String
         Try
-            ' The name holds year and month but no day. hh is the 12-hour clock, so 2:05:09 PM
-            ' gives "020509".
-            FileName = "Audio_" + Now.ToString("yyyyMM", System.Globalization.CultureInfo.InvariantCulture) + "_" + Now.ToString("hh:mm:ss", System.Globalization.CultureInfo.InvariantCulture).Replace(":", "") + ".wav"
+            ' The name holds year, month and day. HH is the 24-hour clock, so 2:05:09 PM
+            ' gives "140509".
+            FileName = "Audio_" + Now.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) + "_" + Now.ToString("HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture).Replace(":", "") + ".wav"
         Catch ex As Exception
             LogData("GetAudioFileName", ex)
         End Try
@@ -182,18 +182,23 @@ Partial Public Class ChatMaster
             RemoveHandler waveIn.RecordingStopped, AddressOf WaveIn_RecordingStopped
             ' Dropping the device means the next record click builds a new WaveInEvent with fresh
             ' handlers.
+            waveIn.Dispose()
             waveIn = Nothing
             Try
                 Using reader As New AudioFileReader(Filez)
                     MediaFoundationApi.Startup()
                     ' 192000 is the MP3 bit rate in bits per second, that is 192 kbps.
-                    MediaFoundationEncoder.EncodeToMp3(reader, outputMp3File, 192000)
-                    MediaFoundationApi.Shutdown()
+                    Try
+                        MediaFoundationEncoder.EncodeToMp3(reader, outputMp3File, 192000)
+                    Finally
+                        MediaFoundationApi.Shutdown()
+                    End Try
                 End Using
             Catch ex As Exception
+                ' Nothing is sent when conversion failed; the WAV stays.
                 LogData("Error converting to MP3: ", ex)
+                Exit Sub
             End Try
-            ' The send is attempted even when conversion failed and was only logged.
             WaitFileWithCaptionAndSend(outputMp3File, "101", "", #1/1/1900#)
             ' Only the temporary WAV is deleted. The MP3 is kept.
             If File.Exists(Filez) Then
@@ -229,9 +234,12 @@ Partial Public Class ChatMaster
                     ' refresh below is skipped.
                     waveIn.StartRecording()
                 Catch ex As Exception
+                    waveWriter.Dispose()
                     picAudioRec.Image = My.Resources.add_rec_g4
                     xArg.audiorec = False
                     MessageBox.Show(ChangeLanguageForText("Sound device unavailable"))
+                    ' Last, as it throws too where the sound library is missing (Mono).
+                    waveIn.Dispose()
                     Exit Sub
                 End Try
                 picAudioRec.Image = My.Resources.add_rec_green3
@@ -520,8 +528,10 @@ Partial Public Class ChatMaster
             If Me.WindowState = FormWindowState.Maximized Then Exit Sub
             If Not IsValidWinLocation(Me.Location) Then
                 ' When the current location is off screen, the saved location is checked instead,
-                ' and moved if needed.
-                IsValidWinLocation(New Point(CHAT_LEFT, CHAT_TOP), True)
+                ' and the window is moved there, corrected if needed.
+                If IsValidWinLocation(New Point(CHAT_LEFT, CHAT_TOP), True) Then
+                    Me.Location = New Point(CHAT_LEFT, CHAT_TOP)
+                End If
             End If
 
         Catch ex As Exception
