@@ -116,7 +116,7 @@ Public Class ChatRoom
                 ' requests missed messages for all of them in one call and clears the list.
                 ToDoIntervalTask.Add("REQUESTNEWCHATROOMMESSAGE", AddressOf RequestNewChatRoomMessage, 5, remoteServerID)
             Else
-                frmUsers.EditChatRoomsInGrid(cRoom.GetRoomKey, cRoom.GetRoomName, roomName, curUserRole, sbuilder.ToString.Split(";").Count, cRoom.ChatRoomNotification.Value,
+                frmUsers.EditChatRoomsInGrid(cRoom.GetRoomKey, cRoom.GetRoomName, roomName, curUserRole, sbuilder.ToString.Split(";").Count, [notify],
                                              leaveroom, adminOnlyChat, photoKey)
                 If pinMessage Is Nothing Then pinMessage = String.Empty
                 UpdateChatRoomWindow(roomKey, pinMessage)
@@ -156,6 +156,11 @@ Public Class ChatRoom
             Dim rsID As Long = 0
             If args.Count > 0 Then
                 Long.TryParse(args(0), rsID)
+            End If
+            If rsID > 0 Then
+                Dim keys As List(Of String) = _newRooms
+                Dim allRooms = Modcommon.OMDB.GetChatRooms()
+                If allRooms IsNot Nothing AndAlso allRooms.Any(Function(c) keys.Contains(c.GetRoomKey) AndAlso c.RemoteServerID.GetValueOrDefault <> rsID) Then rsID = 0
             End If
             RequestChatroomMessage(_newRooms.ToArray, , , rsID)
             _newRooms = Nothing
@@ -422,6 +427,7 @@ Public Class ChatRoom
                             Actions.DeleteRoomPhoto(room.PhotoKey)
                             frmUsers.InvodeDeleteChatRoomInGrid(room.GetRoomName, room.GetRoomKey)
                             Modcommon.OMDB.DeleteChatRoom(room.ChatRoomID)
+                            ClearChatRoomsInMemory()
                         End If
                     Catch ex As Exception
                         LogData("RequestChatRoomLog1", ex)
@@ -444,7 +450,7 @@ Public Class ChatRoom
 
                         ' A room may be matched by its current key or its new key.
                         room = lcRooms.Where(Function(c) c.ChatRoomKey = channels(0) OrElse c.NewChatRoomKey = channels(0)).FirstOrDefault
-                        If room IsNot Nothing AndAlso Not String.IsNullOrEmpty(channels(1)) Then
+                        If room IsNot Nothing AndAlso channels.Length > 1 AndAlso Not String.IsNullOrEmpty(channels(1)) Then
                             ' Equal UpdatedDate values mean the stored configuration is current.
                             ' CreateChatRoom stores the server's "dt" here.
                             If room.UpdatedDate = StringHelper.UTCFormatDate(channels(1)) Then
@@ -719,8 +725,8 @@ Public Class ChatRoom
             If pinMessage IsNot Nothing Then
                 chatForm.DisplayPinMessage(xArg, pinMessage, False)
             End If
-        Catch
-
+        Catch ex As Exception
+            LogData(ex)
         End Try
     End Sub
 
