@@ -76,7 +76,8 @@ Public Class ChooseTheme
 </body></html>
 ]]></html>
                 Dim xml = xBuilder.Value
-                webTheme.DocumentText = xml
+                webTheme.Navigate("about:blank")
+                webTheme.Document.OpenNew(True)
                 webTheme.Document.Write(xml)
             End If
 
@@ -125,9 +126,15 @@ Public Class ChooseTheme
         End Try
     End Sub
 
+    Private Shared Function IsSameFile(ByVal a As String, ByVal b As String) As Boolean
+        If String.IsNullOrEmpty(a) OrElse String.IsNullOrEmpty(b) Then Return False
+        Return String.Equals(IO.Path.GetFullPath(a), IO.Path.GetFullPath(b), StringComparison.OrdinalIgnoreCase)
+    End Function
+
     ''' <summary>
-    ''' The current image is deleted first, then the new one is copied into THEME_PATH under its own
-    ''' name. For example, C:\pics\a.png becomes THEME_PATH\a.png, and "a.png" is stored.
+    ''' The current image is deleted first unless it is the chosen file, then the new one is copied
+    ''' into THEME_PATH under its own name. For example, C:\pics\a.png becomes THEME_PATH\a.png,
+    ''' and "a.png" is stored.
     ''' </summary>
     Public Sub SaveTheme()
         Try
@@ -135,7 +142,7 @@ Public Class ChooseTheme
                 Dim file As String
                 If Not String.IsNullOrEmpty(Template.TEMPLATE_FILE_NAME) Then
                     file = IO.Path.Combine(THEME_PATH, Template.TEMPLATE_FILE_NAME)
-                    Call Func.DeleteFile(file)
+                    If Not IsSameFile(file, _cThemeOptions.ChatThemeFile) Then Call Func.DeleteFile(file)
                 End If
                 Dim filename As String = String.Empty
                 If Not String.IsNullOrEmpty(_cThemeOptions.ChatThemeFile) Then
@@ -143,8 +150,10 @@ Public Class ChooseTheme
                     file = IO.Path.Combine(Modcommon.THEME_PATH, filename)
                     ' A file with that name is deleted first because File.Copy here does not
                     ' overwrite.
-                    Call Func.DeleteFile(file)
-                    IO.File.Copy(_cThemeOptions.ChatThemeFile, file)
+                    If Not IsSameFile(_cThemeOptions.ChatThemeFile, file) Then
+                        Call Func.DeleteFile(file)
+                        IO.File.Copy(_cThemeOptions.ChatThemeFile, file)
+                    End If
                 End If
                 ' When clearing, filename stays "" and "" is stored.
                 Template.TEMPLATE_FILE_NAME = filename
@@ -171,19 +180,20 @@ Public Class ChooseTheme
     ''' </summary>
     Public Function SelectImage()
         Try
-            Dim ofdImage As New OpenFileDialog
-            ofdImage.Multiselect = False
-            ofdImage.Filter = "Image files (*.jpg, *.jpeg, *.jpe, *.jfif, *.png) | *.jpg; *.jpeg; *.jpe; *.jfif; *.png"
-            If ofdImage.ShowDialog = DialogResult.OK Then
-                Dim filepath As String
-                For Each path In ofdImage.FileNames
-                    filepath = path
-                    Exit For
-                Next
-                webTheme.Document.InvokeScript("addimage", New String() {ToAbsPath(filepath)})
-                _cThemeOptions.ChatThemeFile = filepath
-                SaveTheme()
-            End If
+            Using ofdImage As New OpenFileDialog
+                ofdImage.Multiselect = False
+                ofdImage.Filter = "Image files (*.jpg, *.jpeg, *.jpe, *.jfif, *.png) | *.jpg; *.jpeg; *.jpe; *.jfif; *.png"
+                If ofdImage.ShowDialog = DialogResult.OK Then
+                    Dim filepath As String
+                    For Each path In ofdImage.FileNames
+                        filepath = path
+                        Exit For
+                    Next
+                    webTheme.Document.InvokeScript("addimage", New String() {ToAbsPath(filepath)})
+                    _cThemeOptions.ChatThemeFile = filepath
+                    SaveTheme()
+                End If
+            End Using
         Catch ex As Exception
             Call OM.Common.Func.LogData(ex)
         End Try
