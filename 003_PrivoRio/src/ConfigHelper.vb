@@ -81,7 +81,7 @@ Friend NotInheritable Class ConfigHelper
                 ' A bracketed IPv6 entry such as "[fe80::1]:5000" splits into five parts. The last
                 ' part is the port and the rejoined rest, "[fe80::1]", is the host. An unbracketed
                 ' address such as "fe80::1" is kept whole and keeps port 14121.
-                If serverIP_val.Contains("]") Then
+                If lkSplits(0).Contains("]") Then
                     port_val = CInt(serverIPport(serverIPport.Length - 1))
                     server_val = String.Join(":", serverIPport, 0, serverIPport.Length - 1)
                 Else
@@ -145,7 +145,7 @@ Friend NotInheritable Class ConfigHelper
                     config.MinimizeIdle = ReadNode(root, "MinimizeIdle")
                     config.HistoryDefault = ReadNode(root, "HistoryDefault")
                     config.NewChatPopup = ReadNode(root, "NewChatPopup")
-                    config.NewMessagePopup = ReadNode(root, "NewChatPopup")
+                    config.NewMessagePopup = ReadNode(root, "NewMessagePopup")
                     config.AutoCopyText = ReadNode(root, "AutoCopyText")
                     config.ConvertNetworkPath = ReadNode(root, "ConvertNetworkPath")
                     config.LeaveGroupChat = ReadNode(root, "LeaveGroupChat")
