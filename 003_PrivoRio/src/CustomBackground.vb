@@ -383,7 +383,8 @@ Public Class CustomBackground
                 ' <html> literal element.
                 Dim html_text As String = str_body.Value
 
-                webTheme.DocumentText = html_text
+                webTheme.Navigate("about:blank")
+                webTheme.Document.OpenNew(True)
                 webTheme.Document.Write(html_text)
 
             End If
@@ -538,10 +539,11 @@ Public Class CustomBackground
         Try
             If _cThemeOptions.ChatThemeFile IsNot Nothing Then
                 Dim thumbnail As String
-                ' The previous background file is deleted before the new one is copied in.
+                ' The previous background file is deleted before the new one is copied in, unless
+                ' it is the chosen file itself.
                 If Not String.IsNullOrEmpty(Template.TEMPLATE_FILE_NAME) Then
                     thumbnail = Path.Combine(THEME_PATH, Template.TEMPLATE_FILE_NAME)
-                    Func.DeleteFile(thumbnail)
+                    If Not IsSameFile(thumbnail, _cThemeOptions.ChatThemeFile) Then Func.DeleteFile(thumbnail)
                 End If
 
                 Dim new_file_name As String = String.Empty
@@ -553,8 +555,10 @@ Public Class CustomBackground
 
                     ' File.Copy without overwrite throws if the target exists, so any same-named
                     ' file is removed first.
-                    Func.DeleteFile(thumbnail)
-                    IO.File.Copy(_cThemeOptions.ChatThemeFile, thumbnail)
+                    If Not IsSameFile(thumbnail, _cThemeOptions.ChatThemeFile) Then
+                        Func.DeleteFile(thumbnail)
+                        IO.File.Copy(_cThemeOptions.ChatThemeFile, thumbnail)
+                    End If
                 End If
 
                 ' When the image is cleared, the stored name becomes an empty string.
@@ -598,5 +602,10 @@ Public Class CustomBackground
         Catch ex As Exception
             Func.LogData(ex)
         End Try
+    End Function
+
+    Private Shared Function IsSameFile(a As String, b As String) As Boolean
+        If String.IsNullOrEmpty(a) OrElse String.IsNullOrEmpty(b) Then Return False
+        Return String.Equals(Path.GetFullPath(a), Path.GetFullPath(b), StringComparison.OrdinalIgnoreCase)
     End Function
 End Class
