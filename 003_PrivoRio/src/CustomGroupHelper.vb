@@ -96,6 +96,7 @@ Public Class CustomGroupHelper
                     sUsers = Nothing
                     sGroups = Nothing
                     sChatrooms = Nothing
+                    sortorder = 0
                     If rLen > 3 Then
                         If Not String.IsNullOrEmpty(gd(3)) Then
                             sUsers = Split(gd(3), ",")
@@ -138,7 +139,7 @@ Public Class CustomGroupHelper
                     ' Each one must be numeric, or CLng throws.
                     dList = deletedCustomGroups.Select(Function(g) CLng(g)).ToArray
                 Else
-                    dList = New Long(0) {}
+                    dList = New Long() {}
                 End If
                 Modcommon.OMDB.DeleteCustomGroup(dList)
             End If
