@@ -349,7 +349,7 @@ DateHeaderEnd:
             End If
             If filePathUrl IsNot Nothing Then
                 If filePathUrl.Contains("'") OrElse filePathUrl.Contains("%E2%80%99") OrElse filePathUrl.Contains("’") Then
-                    filePathUrl = filePathUrl.Replace("'", "&#39;")
+                    filePathUrl = filePathUrl.Replace("'", "%27")
                     filePathUrl = filePathUrl.Replace("’", "&#8217;")
                     filePathUrl = filePathUrl.Replace("%E2%80%99", "&#8217;")
                 End If
@@ -373,11 +373,9 @@ DateHeaderEnd:
                 Else
                     filePath1 = filePath
                 End If
-                If filePath.Contains("&#8217;") Then
-                    filePath1 = filePath.Replace("&#8217;", "’")
+                If filePath1.Contains("&#8217;") Then
+                    filePath1 = filePath1.Replace("&#8217;", "’")
                     isValidImgExt = False
-                Else
-                    filePath1 = filePath
                 End If
                 If String.IsNullOrEmpty(filePath) Then
                     filePath = fileLabel
