@@ -88,7 +88,7 @@ Public Class DefaultChatViewCSS
               cursor:pointer;
               text-decoration: underline;
               clear:both;
-              width: 70%
+              width: 70%;
               float: left;
             }
             .nickname{
@@ -102,7 +102,7 @@ Public Class DefaultChatViewCSS
             width:70%;
             }
             .msg_time, .msg_timeorange{
-            padding:2px 0p 0px 5px;
+            padding:2px 0px 0px 5px;
             clear:right;
             float:right;
             FONT-FAMILY: Segoe UI;
@@ -116,7 +116,7 @@ Public Class DefaultChatViewCSS
             color:#f98c01
             }
              .msg_timeannounce{
-            padding:2px 0p 0px 5px;
+            padding:2px 0px 0px 5px;
             clear:right;
             float:right;
             FONT-FAMILY: Segoe UI;
@@ -302,7 +302,7 @@ Public Class DefaultChatViewCSS
             color:#ff9104;
             FONT-FAMILY: Segoe UI;
             font-size:11px;
-            font-weight:italic;
+            font-style:italic;
             /*float:left;*/
             display:inline;
             padding-top:5px;
@@ -857,7 +857,7 @@ Public Class DefaultChatViewCSS
             }
             .group-meter-container{
                 float:left;
-                padding:5px 0x 0px 10px;
+                padding:5px 0px 0px 10px;
                 display:none;
             }
             .g_file{
