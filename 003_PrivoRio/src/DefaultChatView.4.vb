@@ -17,7 +17,7 @@ Partial Public Class DefaultChatView
         Dim filePre As String 'filePrename
 
         Dim filename_txt As String
-        Dim destinationURL As String
+        Dim destinationURL As String = String.Empty
         Dim isImage, isAudio As Boolean
 
         Dim isLarger As Boolean
@@ -50,8 +50,10 @@ Partial Public Class DefaultChatView
             End If
 
             If Not String.IsNullOrEmpty(filePath) Then
-                destinationURL = New System.Uri(filePath, True).AbsoluteUri
-                imgURL = New System.Uri(filePath, True).AbsoluteUri
+                If IO.Path.IsPathRooted(filePath) Then
+                    destinationURL = New System.Uri(filePath, True).AbsoluteUri
+                    imgURL = New System.Uri(filePath, True).AbsoluteUri
+                End If
 
                 isImage = ImageHandler.IsValidImageExtension(filePath)
                 If Not isImage Then
@@ -148,7 +150,7 @@ Partial Public Class DefaultChatView
                                 .Append("<div class='audio_file' style='display:inline;'>").Append(HtmlHelper.GetAudioHTML(imgURL))
                                 .Append("</div>")
                             Else
-                                .Append("<div class='file_format'>" & "<img src=""" + imageString + """ onclick=""window.external.OpenOrDownloadFile('" + destinationURL + "','" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + StringHelper.EscapeSingleQuotes(fileName) + "', '" + StringHelper.EscapeSingleQuotes(fromName) + "','','" + messageID + "','" + fileID + "','" + parentKey + "','" + fileMode + "')"" /></div>")
+                                .Append("<div class='file_format'>" & "<img src=""" + imageString + """ onclick=""window.external.OpenOrDownloadFile('" + destinationURL + "','" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fromName)) + "','','" + messageID + "','" + fileID + "','" + parentKey + "','" + fileMode + "')"" /></div>")
                             End If
 
                             If isImage OrElse isAudio Then
@@ -159,7 +161,7 @@ Partial Public Class DefaultChatView
                             If isImage OrElse isAudio Then .Append("</div>")
                             If Not file_exists AndAlso SAVE_FILE_ON_SERVER Then
                                 .AppendFormat("<br /><div class='openfile' style='display:inline;width:auto;'>").Append(vbNewLine)
-                                .Append("<span class='autodownloadfile' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""" + "window.external.DownloadFile('" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + StringHelper.EscapeSingleQuotes(fileName) + "', '" + StringHelper.EscapeSingleQuotes(fromName) + "','','" + messageID + "','" + fileID + "','" + parentKey + "') "">" + ChangeLanguageForText("Download") + "</span>").Append(vbNewLine)
+                                .Append("<span class='autodownloadfile' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""" + "window.external.DownloadFile('" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fromName)) + "','','" + messageID + "','" + fileID + "','" + parentKey + "') "">" + ChangeLanguageForText("Download") + "</span>").Append(vbNewLine)
                                 .Append("<div class='status'></div>")
                                 .Append("</div>").Append(vbNewLine)
                             End If
@@ -171,7 +173,7 @@ Partial Public Class DefaultChatView
                             .AppendFormat("<div id='{0}' class='file_container' {1} {2}>", fileHash, GetUnArg(fromName), GetTmArg(createdTime)).Append(vbNewLine)
 
                             If isImage Then
-                                .Append("<div class='small_file' style='display:inline;'>" & "<img src=""" + imgURL + """  onerror=""javascript:errorimage(this, '" + filePre + "')"" " + " width='" + width_avg.ToString + "' height='" + height_avg.ToString + "' onclick=""window.external.OpenOrDownloadFile('" + destinationURL + "','" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + StringHelper.EscapeSingleQuotes(fileName) + "', '" + StringHelper.EscapeSingleQuotes(fromName) + "','','" + messageID + "','" + fileID + "','" + parentKey + "','" + fileMode + "')"" />").Append("</div>")
+                                .Append("<div class='small_file' style='display:inline;'>" & "<img src=""" + imgURL + """  onerror=""javascript:errorimage(this, '" + filePre + "')"" " + " width='" + width_avg.ToString + "' height='" + height_avg.ToString + "' onclick=""window.external.OpenOrDownloadFile('" + destinationURL + "','" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fromName)) + "','','" + messageID + "','" + fileID + "','" + parentKey + "','" + fileMode + "')"" />").Append("</div>")
                             Else
 
                                 .Append("<div class='file_format'>" & "<img src=""" + imageString + """ onclick=""window.external.OpenReceivedFile('" + destinationURL + "')"" /></div>")
@@ -208,13 +210,13 @@ Partial Public Class DefaultChatView
                             .Append("</div>")
                             If Not file_exists AndAlso SAVE_FILE_ON_SERVER AndAlso Not isLarger Then
                                 .AppendFormat("<br /><div class='openfile' style='display:inline;width:auto;'>").Append(vbNewLine)
-                                .Append("<span class='autodownloadfile' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""" + "window.external.DownloadFile('" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + StringHelper.EscapeSingleQuotes(fileName) + "', '" + StringHelper.EscapeSingleQuotes(fromName) + "','','" + messageID + "','" + fileID + "','" + parentKey + "') "">" + ChangeLanguageForText("Download") + "</span>").Append(vbNewLine)
+                                .Append("<span class='autodownloadfile' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""" + "window.external.DownloadFile('" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fromName)) + "','','" + messageID + "','" + fileID + "','" + parentKey + "') "">" + ChangeLanguageForText("Download") + "</span>").Append(vbNewLine)
                                 .Append("<div class='status'></div>")
                                 .Append("</div>").Append(vbNewLine)
                             Else
                                 If Not isLarger Then
                                     .Append("<div class='retryfile' style='display:inline;'>")
-                                    .Append("<span class='retryfilespan' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick='clickretry(this, """ + frm + """,""" + ToStandardDateString(createdTime) + """, """ + fileHash + """, """ + destinationURL + """) '>" + ChangeLanguageForText("Retry") + "</span>")
+                                    .Append("<span class='retryfilespan' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick='clickretry(this, """ + frm + """,""" + ToStandardDateString(createdTime) + """, """ + fileHash + """, """ + destinationURL.Replace("'", "&#39;") + """) '>" + ChangeLanguageForText("Retry") + "</span>")
 
                                     .Append("</div>")
                                 End If
@@ -258,7 +260,7 @@ Partial Public Class DefaultChatView
                             .Append("</div>")
                             'retry
                             .Append("<div class='retryfile' style='display:none;white-space: nowrap;overflow: visible'>").Append(vbNewLine)
-                            .Append("<span class='retryfilespan' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick='clickretry(this, """ + frm + """,""" + ToStandardDateString(createdTime) + """, """ & ft.SaveHash & """, """ & destinationURL & """) '>" & ChangeLanguageForText("Retry") & "</span>").Append(vbNewLine)
+                            .Append("<span class='retryfilespan' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick='clickretry(this, """ + frm + """,""" + ToStandardDateString(createdTime) + """, """ & ft.SaveHash & """, """ & destinationURL.Replace("'", "&#39;") & """) '>" & ChangeLanguageForText("Retry") & "</span>").Append(vbNewLine)
                             .Append("</div>")
                             .Append("</div>")
                             .Append("</div>").Append(vbNewLine)
@@ -269,13 +271,13 @@ Partial Public Class DefaultChatView
                         With sBuilder
                             .AppendFormat("<div id='{0}' class='file_container {3}' onmouseover='showopenfolder(this)' onmouseout='hideopenfolder(this)' {1} {2}>", fileHash, GetUnArg(fromName), GetTmArg(createdTime), IIf(isImage OrElse isAudio, "r_file_container", "")).Append(vbNewLine)
                             If isImage Then
-                                .Append("<div class='small_file' style='display:inline;'>" & "<img src=""" + imgURL + """  onerror=""javascript:errorimage(this, '" + filePre + "')"" " + " width='" + width_avg.ToString + "' height='" + height_avg.ToString + "' onclick=""window.external.OpenOrDownloadFile('" + destinationURL + "','" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + StringHelper.EscapeSingleQuotes(fileName) + "', '" + StringHelper.EscapeSingleQuotes(fromName) + "','','" + messageID + "','" + fileID + "','" + parentKey + "','" + fileMode + "')"" />").Append("</div>")
+                                .Append("<div class='small_file' style='display:inline;'>" & "<img src=""" + imgURL + """  onerror=""javascript:errorimage(this, '" + filePre + "')"" " + " width='" + width_avg.ToString + "' height='" + height_avg.ToString + "' onclick=""window.external.OpenOrDownloadFile('" + destinationURL + "','" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fromName)) + "','','" + messageID + "','" + fileID + "','" + parentKey + "','" + fileMode + "')"" />").Append("</div>")
                             ElseIf isAudio Then
                                 .Append("<div class='audio_file' style='display:inline;'>").Append(HtmlHelper.GetAudioHTML(imgURL))
                                 .Append("</div>")
                             Else
 
-                                .Append("<div class='file_format'>" & "<img src=""" + imageString + """ onclick=""window.external.OpenOrDownloadFile('" + destinationURL + "','" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + StringHelper.EscapeSingleQuotes(fileName) + "', '" + StringHelper.EscapeSingleQuotes(fromName) + "','','" + messageID + "','" + fileID + "','" + parentKey + "','" + fileMode + "')"" /></div>")
+                                .Append("<div class='file_format'>" & "<img src=""" + imageString + """ onclick=""window.external.OpenOrDownloadFile('" + destinationURL + "','" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fromName)) + "','','" + messageID + "','" + fileID + "','" + parentKey + "','" + fileMode + "')"" /></div>")
                             End If
 
 
@@ -286,7 +288,7 @@ Partial Public Class DefaultChatView
 
                             If file_exists Then
                                 .AppendFormat("<div class='openfile' style='white-space: nowrap;overflow: visible;{0}'>", IIf(isImage OrElse isAudio, "", "display:block;"))
-                                .Append("<span onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.OpenOrDownloadFile('" + destinationURL + "','" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + StringHelper.EscapeSingleQuotes(fileName) + "', '" + StringHelper.EscapeSingleQuotes(fromName) + "','','" + messageID + "','" + fileID + "','" + parentKey + "','" + fileMode + "')"">" + ChangeLanguageForText("Open") + "</span>")
+                                .Append("<span onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.OpenOrDownloadFile('" + destinationURL + "','" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fromName)) + "','','" + messageID + "','" + fileID + "','" + parentKey + "','" + fileMode + "')"">" + ChangeLanguageForText("Open") + "</span>")
                                 .Append("<span class='fsep'>.</span>")
                                 .Append("<span onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.ShowInFolder('" + destinationURL + "')"">" + ChangeLanguageForText("Open Folder") + "</span>")
                                 .Append("<span class='fsep'>.</span>")
@@ -294,7 +296,7 @@ Partial Public Class DefaultChatView
                                 .Append("</div>")
                             Else
                                 .AppendFormat("<div class='openfile' style='display:inline;width:auto;'>").Append(vbNewLine)
-                                .Append("<span class='autodownloadfile' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""" + "window.external.DownloadFile('" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + StringHelper.EscapeSingleQuotes(fileName) + "', '" + StringHelper.EscapeSingleQuotes(fromName) + "','','" + messageID + "','" + fileID + "','" + parentKey + "') "">" + ChangeLanguageForText("Download") + "</span>").Append(vbNewLine)
+                                .Append("<span class='autodownloadfile' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""" + "window.external.DownloadFile('" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fromName)) + "','','" + messageID + "','" + fileID + "','" + parentKey + "') "">" + ChangeLanguageForText("Download") + "</span>").Append(vbNewLine)
                                 .Append("<div class='status'></div>")
                                 .Append("</div>").Append(vbNewLine)
                             End If
@@ -341,7 +343,7 @@ Partial Public Class DefaultChatView
                             .Append("</div>")
                             If Not isLarger Then
                                 .AppendFormat("<div class='openfile' style='display:inline;width:auto;'>")
-                                .Append("<span class='autodownloadfile' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""" + "window.external.DownloadFile('" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + StringHelper.EscapeSingleQuotes(fileName) + "', '" + StringHelper.EscapeSingleQuotes(fromName) + "','','" + messageID + "','" + fileID + "','" + parentKey + "') "">" + ChangeLanguageForText("Download") + "</span>")
+                                .Append("<span class='autodownloadfile' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""" + "window.external.DownloadFile('" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fromName)) + "','','" + messageID + "','" + fileID + "','" + parentKey + "') "">" + ChangeLanguageForText("Download") + "</span>")
                                 .Append("</div>").Append(vbNewLine)
                             End If
 
@@ -355,8 +357,8 @@ Partial Public Class DefaultChatView
                         With sBuilder
                             .AppendFormat("<div id='c_{0}' {1} {2}>", fileHash, GetUnArg(fromName), GetTmArg(createdTime)).Append(vbNewLine)
                             .AppendFormat("<div id='{0}' class='file_container {3}' onmouseover='showopenfolder(this)' onmouseout='hideopenfolder(this)' {1} {2}>", ft.Hash, GetUnArg(fromName), GetTmArg(createdTime), IIf(isImage OrElse isAudio, "r_file_container", "")).Append(vbNewLine)
-                            .Append("<div class='file_format'>" & "<img src=""" + imageString + """ onclick='window.external.OpenReceivedFile(""" + destinationURL + """)' /></div>")
-                            .Append("<div class='small_file'>" & "<img id='s_" & ft.Hash & "' onerror=""javascript:errorimage(this, '" & filePre & "')"" onclick='window.external.OpenReceivedFile(""" & destinationURL & """)' />").Append("</div>")
+                            .Append("<div class='file_format'>" & "<img src=""" + imageString + """ onclick='window.external.OpenReceivedFile(""" + destinationURL.Replace("'", "&#39;") + """)' /></div>")
+                            .Append("<div class='small_file'>" & "<img id='s_" & ft.Hash & "' onerror=""javascript:errorimage(this, '" & filePre & "')"" onclick='window.external.OpenReceivedFile(""" & destinationURL.Replace("'", "&#39;") & """)' />").Append("</div>")
                             .AppendFormat("<div class='single_inline_block {0}'>", IIf(isImage OrElse isAudio, "r_file_block_size", ""))
                             .Append("<div class='filename'>" + filename_html + "</div>").Append(vbNewLine)
                             .Append("<div class='status'>Receiving...</div><br />").Append(vbNewLine)
@@ -392,7 +394,7 @@ Partial Public Class DefaultChatView
                             .Append("<div class='rc_status'>" + ChangeLanguageForText("Cancelled") + "</div>").Append(vbNewLine)
                             .Append("</div>").Append(vbNewLine)
                             .Append("<div class='downloadfile' style='display:none;white-space: nowrap;overflow: visible'>").Append(vbNewLine)
-                            .Append("<span class='downloadfilespan' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.DownloadFile('" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + StringHelper.EscapeSingleQuotes(filename_txt) + "', '" + StringHelper.EscapeSingleQuotes(fromName) + "', '" + StringHelper.EscapeSingleQuotes(ft.SessionID) + "','','','') "">" + ChangeLanguageForText("Download") + "</span>").Append(vbNewLine)
+                            .Append("<span class='downloadfilespan' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.DownloadFile('" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(filename_txt)) + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fromName)) + "', '" + StringHelper.EscapeSingleQuotes(ft.SessionID) + "','','','') "">" + ChangeLanguageForText("Download") + "</span>").Append(vbNewLine)
                             .Append("</div>")
                             .Append("</div>") 'single_inline_block
                             .Append("</div>").Append(vbNewLine)
@@ -403,13 +405,13 @@ Partial Public Class DefaultChatView
                         With sBuilder
                             .AppendFormat("<div id='{0}' class='file_container {3}' onmouseover='showopenfolder(this)' onmouseout='hideopenfolder(this)' {1} {2}>", fileHash, GetUnArg(fromName), GetTmArg(createdTime), IIf(isImage OrElse isAudio, "r_file_container", "")).Append(vbNewLine)
                             If (isImage) Then
-                                .Append("<div class='small_file' style='display:inline;'>" & "<img src=""" + imgURL + """  onerror=""javascript:errorimage(this, '" + filePre + "')"" " + " width='" + width_avg.ToString + "' height='" + height_avg.ToString + "' onclick=""window.external.OpenOrDownloadFile('" + destinationURL + "','" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + StringHelper.EscapeSingleQuotes(fileName) + "', '" + StringHelper.EscapeSingleQuotes(fromName) + "','','" + messageID + "','" + fileID + "','" + parentKey + "','" + fileMode + "')"" />").Append("</div>")
+                                .Append("<div class='small_file' style='display:inline;'>" & "<img src=""" + imgURL + """  onerror=""javascript:errorimage(this, '" + filePre + "')"" " + " width='" + width_avg.ToString + "' height='" + height_avg.ToString + "' onclick=""window.external.OpenOrDownloadFile('" + destinationURL + "','" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fromName)) + "','','" + messageID + "','" + fileID + "','" + parentKey + "','" + fileMode + "')"" />").Append("</div>")
                             ElseIf isAudio Then
                                 .Append("<div class='audio_file' style='display:inline;'>").Append(HtmlHelper.GetAudioHTML(imgURL))
                                 .Append("</div>")
                             Else
 
-                                .Append("<div class='file_format'>" & "<img src=""" + imageString + """ onclick=""window.external.OpenOrDownloadFile('" + destinationURL + "','" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + StringHelper.EscapeSingleQuotes(fileName) + "', '" + StringHelper.EscapeSingleQuotes(fromName) + "','','" + messageID + "','" + fileID + "','" + parentKey + "','" + fileMode + "')"" /></div>")
+                                .Append("<div class='file_format'>" & "<img src=""" + imageString + """ onclick=""window.external.OpenOrDownloadFile('" + destinationURL + "','" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fromName)) + "','','" + messageID + "','" + fileID + "','" + parentKey + "','" + fileMode + "')"" /></div>")
                             End If
 
                             Dim dn_start As String = String.Empty
@@ -418,7 +420,7 @@ Partial Public Class DefaultChatView
 
                             If file_exists Then
                                 .AppendFormat("<div class='openfile' style='white-space: nowrap;overflow: visible;{0}'>", IIf(isImage OrElse isAudio, "", "display:block;"))
-                                .Append("<span onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.OpenOrDownloadFile('" + destinationURL + "','" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + StringHelper.EscapeSingleQuotes(fileName) + "', '" + StringHelper.EscapeSingleQuotes(fromName) + "','','" + messageID + "','" + fileID + "','" + parentKey + "','" + fileMode + "')"">" + ChangeLanguageForText("Open") + "</span>")
+                                .Append("<span onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.OpenOrDownloadFile('" + destinationURL + "','" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fromName)) + "','','" + messageID + "','" + fileID + "','" + parentKey + "','" + fileMode + "')"">" + ChangeLanguageForText("Open") + "</span>")
                                 .Append("<span class='fsep'>.</span>")
                                 .Append("<span onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.ShowInFolder('" + destinationURL + "')"">" + ChangeLanguageForText("Open Folder") + "</span>")
                                 .Append("<span class='fsep'>.</span>")
@@ -426,7 +428,7 @@ Partial Public Class DefaultChatView
                                 .Append("</div>")
                             Else
                                 .AppendFormat("<div class='openfile' style='display:inline;width:auto;'>").Append(vbNewLine)
-                                .Append("<span class='autodownloadfile' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""" + "window.external.DownloadFile('" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + StringHelper.EscapeSingleQuotes(fileName) + "', '" + StringHelper.EscapeSingleQuotes(fromName) + "','','" + messageID + "','" + fileID + "','" + parentKey + "') "">" + ChangeLanguageForText("Download") + "</span>")
+                                .Append("<span class='autodownloadfile' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""" + "window.external.DownloadFile('" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fromName)) + "','','" + messageID + "','" + fileID + "','" + parentKey + "') "">" + ChangeLanguageForText("Download") + "</span>")
                                 .Append("<div class='status'></div>")
                                 .Append("</div>").Append(vbNewLine)
                             End If
