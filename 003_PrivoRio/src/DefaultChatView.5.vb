@@ -55,7 +55,7 @@ Partial Public Class DefaultChatView
             ' consecutive messages group under one name.
             If Not sameUser Then .Append(GetDisplaynameHTML(ExClient.Client().Displayname, sentDate))
             .Append("<div class='bottom_8_sep'></div>").Append(vbNewLine)
-            .Append(GetBulletMessage(hash, readImg, "filebullet", , isChatRoom, sentDate, xArg.Key, , xArg.IsGroupChat))
+            .Append(GetBulletMessage(hash, readImg, "filebullet", , isChatRoom, sentDate, If(xArg IsNot Nothing, xArg.Key, ""), ExClient.Client().Displayname, xArg IsNot Nothing AndAlso xArg.IsGroupChat))
             ' The "c_" prefix on the body id is stripped again by the context-menu code to recover
             ' the message hash.
             .Append("<div id='c_" & hash & "' class=""msg_body"">")
@@ -199,10 +199,10 @@ Partial Public Class DefaultChatView
     End Function
 #Region "Star Forward ,Delete Chat Menu "
     ''' <summary>
-    ''' Returns True only when a message was identified and the menu items were set. Returns False
-    ''' to suppress the menu: no tag name, a removed message (which shows mnuViewLog1 instead), a
-    ''' header icon, an element without an id, an oversized file, or an exception. messageID is an
-    ''' output, with any "c_" prefix stripped.
+    ''' Returns True to show the menu; a click beside any message (greybk, whitebk) leaves messageID
+    ''' empty and sets no message items. Returns False to suppress the menu: no tag name, a removed
+    ''' message (which shows mnuViewLog1 instead), a header icon, an element without an id, an
+    ''' oversized file, or an exception. messageID is an output, with any "c_" prefix stripped.
     ''' </summary>
     Public Function ShowViewLogCURDMenu(vlog As frmViewLog, pEvtObj As mshtml.IHTMLEventObj, ByRef messageID As String) As Boolean Implements IChatView.ShowViewLogCURDMenu
         Try
