@@ -354,7 +354,7 @@ Partial Public Class DefaultChatView
                 ElseIf element.TagName.Equals("A") Then
                     messageContent = element.Parent.Parent.InnerText
                     xArg.EditMsgID = element.Parent.Parent.GetAttribute("id")
-                    element.Parent.SetAttribute("classname", element.Parent.GetAttribute("classname") & " select-message")
+                    element.Parent.Parent.SetAttribute("classname", element.Parent.Parent.GetAttribute("classname") & " select-message")
                     strHtml = messageContent
                 Else
                     strHtml = messageContent
@@ -383,7 +383,7 @@ Partial Public Class DefaultChatView
                 messageContent = StringHelper.ReplaceHtmlEmojiToSymbol(messageContent)
                 messageContent = StringHelper.ReplaceEmojiCodeToUniCode(messageContent)
                 messageContent = StringHelper.ReplaceVblfToVbcrlf(messageContent)
-                messageContent = messageContent.Replace(vbCrLf & "<DIV class=emotion>", "<DsIV class=emotion>")
+                messageContent = messageContent.Replace(vbCrLf & "<DIV class=emotion>", "<DIV class=emotion>")
                 messageContent = StringHelper.ReplacePREToEmpty(messageContent)
                 ' The reply HTML is read from the page by message id. If the script returns
                 ' nothing, it is parsed from strHtml, which still holds the markup from before the
