@@ -728,7 +728,7 @@ Public Class DefaultChatView
 
             Dim sImage As Boolean
             Dim isvideo As Boolean
-            Dim filepath_full As String
+            Dim filepath_full As String = String.Empty
             Dim client_img As String
             Dim filenameOnly As String
             Dim txtsize As SizeF
@@ -736,8 +736,10 @@ Public Class DefaultChatView
             Dim extensionImgFileName As String
 
             If Not String.IsNullOrEmpty(filePath) Then
-                filepath_full = New Uri(filePath, True).AbsoluteUri
-                client_img = New Uri(filePath, True).AbsoluteUri
+                If IO.Path.IsPathRooted(filePath) Then
+                    filepath_full = New Uri(filePath, True).AbsoluteUri
+                    client_img = New Uri(filePath, True).AbsoluteUri
+                End If
                 sImage = ImageHandler.IsValidImageExtension(filePath)
                 If Not sImage Then
                     isvideo = ImageHandler.IsAudioFile(filePath)
@@ -775,11 +777,11 @@ Public Class DefaultChatView
                     originalFilePath = filePath
                 End If
                 If filePath.Contains("&#8217;") Then
-                    originalFilePath = filePath.Replace("&#8217;", "’")
+                    originalFilePath = originalFilePath.Replace("&#8217;", "’")
                     sImage = False
 
                 Else
-                    originalFilePath = filePath
+                    originalFilePath = filePath.Replace("&#39;", "'")
                 End If
                 If String.IsNullOrEmpty(filePath) Then filePath = filenameOnly
 
@@ -828,7 +830,7 @@ Public Class DefaultChatView
                             sbDefault.Append("<div class='audio_file' style='display:inline;'>").Append(HtmlHelper.GetAudioHTML(client_img))
                             sbDefault.Append("</div>")
                         Else
-                            sbDefault.Append("<div class='file_format'><img src=""" & extentionImage & """ onclick=""window.external.OpenOrDownloadFile('" & filepath_full & "','" & chatKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" + StringHelper.EscapeSingleQuotes(fileName) + "', '" + StringHelper.EscapeSingleQuotes(fromName) + "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" /></div>")
+                            sbDefault.Append("<div class='file_format'><img src=""" & extentionImage & """ onclick=""window.external.OpenOrDownloadFile('" & filepath_full & "','" & chatKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fromName)) + "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" /></div>")
                         End If
 
                         If sImage OrElse isvideo Then sbDefault.Append("<div class='s_file_block_size'>")
@@ -837,7 +839,7 @@ Public Class DefaultChatView
                         If sImage OrElse isvideo Then sbDefault.Append("</div>")
                         If Not isOpen AndAlso SAVE_FILE_ON_SERVER Then
                             sbDefault.AppendFormat("<br /><div class='openfile' style='display:inline;width:auto;'>").Append(vbCrLf)
-                            sbDefault.Append("<span class='autodownloadfile' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.DownloadFile('" & chatKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" + StringHelper.EscapeSingleQuotes(fileName) + "', '" + StringHelper.EscapeSingleQuotes(fromName) + "','','" & messageID & "','" & fileID & "','" & parentKey & "') "">" & Func.ChangeLanguageForText("Download") & "</span>").Append(vbCrLf)
+                            sbDefault.Append("<span class='autodownloadfile' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.DownloadFile('" & chatKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fromName)) + "','','" & messageID & "','" & fileID & "','" & parentKey & "') "">" & Func.ChangeLanguageForText("Download") & "</span>").Append(vbCrLf)
                             sbDefault.Append("<div class='status'></div>")
                             sbDefault.Append("</div>").Append(vbCrLf)
                         End If
@@ -847,7 +849,7 @@ Public Class DefaultChatView
                         sbDefault.AppendFormat("<div id='{0}' class='file_container' {1} {2}>", fileHash, GetUnArg(fromName), GetTmArg(createdTime)).Append(vbCrLf)
 
                         If sImage Then
-                            sbDefault.Append("<div class='small_file' style='display:inline;'><img src=""" & client_img & """  onerror=""javascript:errorimage(this, '" & extensionImgFileName & "')""  width='" & maxWidth & "' height='" & maxHeight & "' onclick=""window.external.OpenOrDownloadFile('" & filepath_full & "','" & chatKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" + StringHelper.EscapeSingleQuotes(fileName) + "', '" + StringHelper.EscapeSingleQuotes(fromName) + "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" />").Append("</div>")
+                            sbDefault.Append("<div class='small_file' style='display:inline;'><img src=""" & client_img & """  onerror=""javascript:errorimage(this, '" & extensionImgFileName & "')""  width='" & maxWidth & "' height='" & maxHeight & "' onclick=""window.external.OpenOrDownloadFile('" & filepath_full & "','" & chatKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fromName)) + "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" />").Append("</div>")
                         Else
                             sbDefault.Append("<div class='file_format'><img src=""" & extentionImage & """ onclick=""window.external.OpenReceivedFile('" & filepath_full & "')"" /></div>")
                         End If
@@ -883,12 +885,12 @@ Public Class DefaultChatView
                         sbDefault.Append("</div>")
                         If Not isOpen AndAlso SAVE_FILE_ON_SERVER AndAlso Not isLargerFileSize Then
                             sbDefault.AppendFormat("<br /><div class='openfile' style='display:inline;width:auto;'>").Append(vbCrLf)
-                            sbDefault.Append("<span class='autodownloadfile' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.DownloadFile('" & chatKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" + StringHelper.EscapeSingleQuotes(fileName) + "', '" + StringHelper.EscapeSingleQuotes(fromName) + "','','" & messageID & "','" & fileID & "','" & parentKey & "') "">" & Func.ChangeLanguageForText("Download") & "</span>").Append(vbCrLf)
+                            sbDefault.Append("<span class='autodownloadfile' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.DownloadFile('" & chatKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fromName)) + "','','" & messageID & "','" & fileID & "','" & parentKey & "') "">" & Func.ChangeLanguageForText("Download") & "</span>").Append(vbCrLf)
                             sbDefault.Append("<div class='status'></div>")
                             sbDefault.Append("</div>").Append(vbCrLf)
                         ElseIf Not isLargerFileSize Then
                             sbDefault.Append("<div class='retryfile' style='display:inline;'>")
-                            sbDefault.Append("<span class='retryfilespan' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick='clickretry(this, """ & chatKey & """,""" & ToStandardDateString(createdTime) & """, """ & fileHash & """, """ & filepath_full & """) '>" & Func.ChangeLanguageForText("Retry") & "</span>")
+                            sbDefault.Append("<span class='retryfilespan' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick='clickretry(this, """ & chatKey & """,""" & ToStandardDateString(createdTime) & """, """ & fileHash & """, """ & filepath_full.Replace("'", "&#39;") & """) '>" & Func.ChangeLanguageForText("Retry") & "</span>")
                             sbDefault.Append("</div>")
                         End If
 
@@ -921,7 +923,7 @@ Public Class DefaultChatView
                         sbDefault.Append("</div>").Append(vbCrLf)
                         sbDefault.Append("</div>")
                         sbDefault.Append("<div class='retryfile' style='display:none;white-space: nowrap;overflow: visible'>").Append(vbCrLf)
-                        sbDefault.Append("<span class='retryfilespan' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick='clickretry(this, """ & chatKey & """,""" & ToStandardDateString(createdTime) & """, """ & pendingFile.SaveHash & """, """ & filepath_full & """) '>" & Func.ChangeLanguageForText("Retry") & "</span>").Append(vbCrLf)
+                        sbDefault.Append("<span class='retryfilespan' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick='clickretry(this, """ & chatKey & """,""" & ToStandardDateString(createdTime) & """, """ & pendingFile.SaveHash & """, """ & filepath_full.Replace("'", "&#39;") & """) '>" & Func.ChangeLanguageForText("Retry") & "</span>").Append(vbCrLf)
 
                         sbDefault.Append("</div>")
                         sbDefault.Append("</div>")
@@ -931,13 +933,13 @@ Public Class DefaultChatView
                     Case "file received"
                         sbDefault.AppendFormat("<div id='{0}' class='file_container {3}' onmouseover='showopenfolder(this)' onmouseout='hideopenfolder(this)' {1} {2}>", fileHash, GetUnArg(fromName), GetTmArg(createdTime), IIf(sImage OrElse isvideo, "r_file_container", "")).Append(vbCrLf)
                         If sImage Then
-                            sbDefault.Append("<div class='small_file' style='display:inline;'><img src=""" & client_img & """  onerror=""javascript:errorimage(this, '" & extensionImgFileName & "')""  width='" & maxWidth & "' height='" & maxHeight & "' onclick=""window.external.OpenOrDownloadFile('" & filepath_full & "','" & chatKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" + StringHelper.EscapeSingleQuotes(fileName) + "', '" + StringHelper.EscapeSingleQuotes(fromName) + "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" />").Append("</div>")
+                            sbDefault.Append("<div class='small_file' style='display:inline;'><img src=""" & client_img & """  onerror=""javascript:errorimage(this, '" & extensionImgFileName & "')""  width='" & maxWidth & "' height='" & maxHeight & "' onclick=""window.external.OpenOrDownloadFile('" & filepath_full & "','" & chatKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fromName)) + "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" />").Append("</div>")
 
                         ElseIf isvideo Then
                             sbDefault.Append("<div class='audio_file' style='display:inline;'>").Append(HtmlHelper.GetAudioHTML(client_img))
                             sbDefault.Append("</div>")
                         Else
-                            sbDefault.Append("<div class='file_format'><img src=""" & extentionImage & """ onclick=""window.external.OpenOrDownloadFile('" & filepath_full & "','" & chatKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" + StringHelper.EscapeSingleQuotes(fileName) + "', '" + StringHelper.EscapeSingleQuotes(fromName) + "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" /></div>")
+                            sbDefault.Append("<div class='file_format'><img src=""" & extentionImage & """ onclick=""window.external.OpenOrDownloadFile('" & filepath_full & "','" & chatKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fromName)) + "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" /></div>")
                         End If
                         Dim blockSize As String = String.Empty
 
@@ -950,7 +952,7 @@ Public Class DefaultChatView
 
                             sbDefault.AppendFormat("<div class='openfile' style='white-space: nowrap;overflow: visible;{0}'>", IIf(sImage OrElse isvideo, "", "display:block;"))
 
-                            sbDefault.Append("<span onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.OpenOrDownloadFile('" & filepath_full & "','" & chatKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" + StringHelper.EscapeSingleQuotes(fileName) + "', '" + StringHelper.EscapeSingleQuotes(fromName) + "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"">" & Func.ChangeLanguageForText("Open") & "</span>")
+                            sbDefault.Append("<span onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.OpenOrDownloadFile('" & filepath_full & "','" & chatKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fromName)) + "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"">" & Func.ChangeLanguageForText("Open") & "</span>")
                             sbDefault.Append("<span class='fsep'>.</span>")
                             sbDefault.Append("<span onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.ShowInFolder('" & filepath_full & "')"">" & Func.ChangeLanguageForText("Open Folder") & "</span>")
                             sbDefault.Append("<span class='fsep'>.</span>")
@@ -958,7 +960,7 @@ Public Class DefaultChatView
                             sbDefault.Append("</div>")
                         Else
                             sbDefault.AppendFormat("<div class='openfile' style='display:inline;width:auto;'>").Append(vbCrLf)
-                            sbDefault.Append("<span class='autodownloadfile' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.DownloadFile('" & chatKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" + StringHelper.EscapeSingleQuotes(fileName) + "', '" + StringHelper.EscapeSingleQuotes(fromName) + "','','" & messageID & "','" & fileID & "','" & parentKey & "') "">" & Func.ChangeLanguageForText("Download") & "</span>").Append(vbCrLf)
+                            sbDefault.Append("<span class='autodownloadfile' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.DownloadFile('" & chatKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fromName)) + "','','" & messageID & "','" & fileID & "','" & parentKey & "') "">" & Func.ChangeLanguageForText("Download") & "</span>").Append(vbCrLf)
                             sbDefault.Append("<div class='status'></div>")
                             sbDefault.Append("</div>").Append(vbCrLf)
                         End If
@@ -996,7 +998,7 @@ Public Class DefaultChatView
                         sbDefault.Append("</div>")
                         If Not isLargerFileSize Then
                             sbDefault.AppendFormat("<div class='openfile' style='display:inline;width:auto;'>")
-                            sbDefault.Append("<span class='autodownloadfile' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.DownloadFile('" & chatKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" + StringHelper.EscapeSingleQuotes(fileName) + "', '" + StringHelper.EscapeSingleQuotes(fromName) + "','','" & messageID & "','" & fileID & "','" & parentKey & "') "">" & Func.ChangeLanguageForText("Download") & "</span>")
+                            sbDefault.Append("<span class='autodownloadfile' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.DownloadFile('" & chatKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fromName)) + "','','" & messageID & "','" & fileID & "','" & parentKey & "') "">" & Func.ChangeLanguageForText("Download") & "</span>")
                             sbDefault.Append("</div>").Append(vbCrLf)
                         End If
                         sbDefault.Append("</div>")
@@ -1005,8 +1007,8 @@ Public Class DefaultChatView
                         Dim cancelHTML As String = OM.Common.HtmlHelper.EmbedImageToSourcePath(My.Resources.cancel_new2, "cancel_new2.png")
                         sbDefault.AppendFormat("<div id='c_{0}' {1} {2}>", fileHash, GetUnArg(fromName), GetTmArg(createdTime)).Append(vbCrLf)
                         sbDefault.AppendFormat("<div id='{0}' class='file_container {3}' onmouseover='showopenfolder(this)' onmouseout='hideopenfolder(this)' {1} {2}>", pendingFile.Hash, GetUnArg(fromName), GetTmArg(createdTime), IIf(sImage OrElse isvideo, "r_file_container", "")).Append(vbCrLf)
-                        sbDefault.Append("<div class='file_format'><img src=""" & extentionImage & """ onclick='window.external.OpenReceivedFile(""" + filepath_full + """)' /></div>")
-                        sbDefault.Append("<div class='small_file'><img id='s_" & pendingFile.Hash & "' onerror=""javascript:errorimage(this, '" & extensionImgFileName & "')"" onclick='window.external.OpenReceivedFile(""" + filepath_full + """)' />").Append("</div>")
+                        sbDefault.Append("<div class='file_format'><img src=""" & extentionImage & """ onclick='window.external.OpenReceivedFile(""" + filepath_full.Replace("'", "&#39;") + """)' /></div>")
+                        sbDefault.Append("<div class='small_file'><img id='s_" & pendingFile.Hash & "' onerror=""javascript:errorimage(this, '" & extensionImgFileName & "')"" onclick='window.external.OpenReceivedFile(""" + filepath_full.Replace("'", "&#39;") + """)' />").Append("</div>")
                         sbDefault.AppendFormat("<div class='single_inline_block {0}'>", IIf(sImage OrElse isvideo, "r_file_block_size", ""))
                         sbDefault.Append("<div class='filename'>").Append(filenameHtml & "</div>").Append(vbCrLf)
                         sbDefault.Append("<div class='status'>Receiving...</div><br />").Append(vbCrLf)
@@ -1035,7 +1037,7 @@ Public Class DefaultChatView
                         sbDefault.Append("<div class='rc_status'>" & Func.ChangeLanguageForText("Cancelled") & "</div>").Append(vbCrLf)
                         sbDefault.Append("</div>").Append(vbCrLf)
                         sbDefault.Append("<div class='downloadfile' style='display:none;white-space: nowrap;overflow: visible'>").Append(vbCrLf)
-                        sbDefault.Append("<span class='downloadfilespan' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.DownloadFile('" & chatKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" + StringHelper.EscapeSingleQuotes(filenameOnly) + "', '" + StringHelper.EscapeSingleQuotes(fromName) + "', '" & StringHelper.EscapeSingleQuotes(pendingFile.SessionID) & "','','','') "">" & Func.ChangeLanguageForText("Download") & "</span>").Append(vbCrLf)
+                        sbDefault.Append("<span class='downloadfilespan' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.DownloadFile('" & chatKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(filenameOnly)) + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fromName)) + "', '" & StringHelper.EscapeSingleQuotes(pendingFile.SessionID) & "','','','') "">" & Func.ChangeLanguageForText("Download") & "</span>").Append(vbCrLf)
                         sbDefault.Append("</div>")
                         sbDefault.Append("</div>")
                         sbDefault.Append("</div>").Append(vbCrLf)
@@ -1043,13 +1045,13 @@ Public Class DefaultChatView
                     Case "file received"
                         sbDefault.AppendFormat("<div id='{0}' class='file_container {3}' onmouseover='showopenfolder(this)' onmouseout='hideopenfolder(this)' {1} {2}>", fileHash, GetUnArg(fromName), GetTmArg(createdTime), IIf(sImage OrElse isvideo, "r_file_container", "")).Append(vbCrLf)
                         If sImage Then
-                            sbDefault.Append("<div class='small_file' style='display:inline;'><img src=""" & client_img & """  onerror=""javascript:errorimage(this, '" & extensionImgFileName & "')""  width='" & maxWidth & "' height='" & maxHeight & "' onclick=""window.external.OpenOrDownloadFile('" & filepath_full & "','" & chatKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" + StringHelper.EscapeSingleQuotes(fileName) + "', '" + StringHelper.EscapeSingleQuotes(fromName) + "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" />").Append("</div>")
+                            sbDefault.Append("<div class='small_file' style='display:inline;'><img src=""" & client_img & """  onerror=""javascript:errorimage(this, '" & extensionImgFileName & "')""  width='" & maxWidth & "' height='" & maxHeight & "' onclick=""window.external.OpenOrDownloadFile('" & filepath_full & "','" & chatKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fromName)) + "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" />").Append("</div>")
 
                         ElseIf isvideo Then
                             sbDefault.Append("<div class='audio_file' style='display:inline;'>").Append(HtmlHelper.GetAudioHTML(client_img))
                             sbDefault.Append("</div>")
                         Else
-                            sbDefault.Append("<div class='file_format'><img src=""" & extentionImage & """ onclick=""window.external.OpenOrDownloadFile('" & filepath_full & "','" & chatKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" + StringHelper.EscapeSingleQuotes(fileName) + "', '" + StringHelper.EscapeSingleQuotes(fromName) + "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" /></div>")
+                            sbDefault.Append("<div class='file_format'><img src=""" & extentionImage & """ onclick=""window.external.OpenOrDownloadFile('" & filepath_full & "','" & chatKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fromName)) + "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" /></div>")
                         End If
                         Dim blockSize As String = String.Empty
                         If Not sImage Then
@@ -1059,7 +1061,7 @@ Public Class DefaultChatView
                         If isOpen Then
                             sbDefault.AppendFormat("<div class='openfile' style='white-space: nowrap;overflow: visible;{0}'>", IIf(sImage OrElse isvideo, "", "display:block;"))
 
-                            sbDefault.Append("<span onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.OpenOrDownloadFile('" & filepath_full & "','" & chatKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" + StringHelper.EscapeSingleQuotes(fileName) + "', '" + StringHelper.EscapeSingleQuotes(fromName) + "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"">" & Func.ChangeLanguageForText("Open") & "</span>")
+                            sbDefault.Append("<span onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.OpenOrDownloadFile('" & filepath_full & "','" & chatKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fromName)) + "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"">" & Func.ChangeLanguageForText("Open") & "</span>")
                             sbDefault.Append("<span class='fsep'>.</span>")
                             sbDefault.Append("<span onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.ShowInFolder('" & filepath_full & "')"">" & Func.ChangeLanguageForText("Open Folder") & "</span>")
                             sbDefault.Append("<span class='fsep'>.</span>")
@@ -1068,7 +1070,7 @@ Public Class DefaultChatView
                         Else
                             sbDefault.AppendFormat("<div class='openfile' style='display:inline;width:auto;'>").Append(vbCrLf)
 
-                            sbDefault.Append("<span class='autodownloadfile' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.DownloadFile('" & chatKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" + StringHelper.EscapeSingleQuotes(fileName) + "', '" + StringHelper.EscapeSingleQuotes(fromName) + "','','" & messageID & "','" & fileID & "','" & parentKey & "') "">" & Func.ChangeLanguageForText("Download") & "</span>")
+                            sbDefault.Append("<span class='autodownloadfile' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.DownloadFile('" & chatKey & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fromName)) + "','','" & messageID & "','" & fileID & "','" & parentKey & "') "">" & Func.ChangeLanguageForText("Download") & "</span>")
                             sbDefault.Append("<div class='status'></div>")
                             sbDefault.Append("</div>").Append(vbCrLf)
                         End If
@@ -1141,7 +1143,7 @@ Public Class DefaultChatView
 
             If Not sameUser Then .Append(GetDisplaynameHTML(ExClient.Client.Displayname, sentDate))
             .Append("<div class='bottom_8_sep'></div>").Append(vbCrLf)
-            .Append(GetBulletMessage(hash, readImg, "filebullet", , isChatRoom, sentDate, xArg.Key, , xArg.IsGroupChat))
+            .Append(GetBulletMessage(hash, readImg, "filebullet", , isChatRoom, sentDate, If(xArg IsNot Nothing, xArg.Key, ""), ExClient.Client.Displayname, xArg IsNot Nothing AndAlso xArg.IsGroupChat))
             .Append("<div id='c_" & hash & "' class=""msg_body"">")
             .Append(fileHTML).Append(GetFileDescriptionHtml(fileDescription))
             Select Case replyMessageID
@@ -1708,7 +1710,7 @@ loc2:
                 ElseIf element.TagName.Equals("A") Then
                     innerHTML = element.Parent.Parent.InnerText
                     xArg.EditMsgID = element.Parent.Parent.GetAttribute("id")
-                    element.Parent.SetAttribute("classname", element.Parent.GetAttribute("classname") & " select-message")
+                    element.Parent.Parent.SetAttribute("classname", element.Parent.Parent.GetAttribute("classname") & " select-message")
                     tmpInnerHtml = innerHTML
                 Else
                     tmpInnerHtml = innerHTML
@@ -1733,7 +1735,7 @@ loc2:
                 innerHTML = ReplaceHtmlEmojiToSymbol(innerHTML)
                 innerHTML = ReplaceEmojiCodeToUniCode(innerHTML)
                 innerHTML = ReplaceVblfToVbcrlf(innerHTML)
-                innerHTML = innerHTML.Replace(vbCrLf & "<DIV class=emotion>", "<DsIV class=emotion>")
+                innerHTML = innerHTML.Replace(vbCrLf & "<DIV class=emotion>", "<DIV class=emotion>")
 
                 innerHTML = ReplacePREToEmpty(innerHTML)
                 xArg.ReplyMessage = chatForm.webChat.Document.InvokeScript("getreplyhtml", New String() {xArg.EditMsgID})
@@ -1945,7 +1947,7 @@ loc2:
 
             If String.IsNullOrEmpty(filepath) Then
                 filepath = filename
-            Else
+            ElseIf IO.Path.IsPathRooted(filepath) Then
                 seqPath = New Uri(filepath, True).AbsoluteUri
                 client_img = New Uri(filepath, True).AbsoluteUri
             End If
@@ -1994,7 +1996,7 @@ loc2:
                     If seqLogImg OrElse isVideo Then sbViewFileLog.Append("</div>")
                     If Not isOpen AndAlso SAVE_FILE_ON_SERVER Then
                         sbViewFileLog.AppendFormat("<br /><div class='openfile' style='display:inline;width:auto;'>").Append(vbCrLf)
-                        sbViewFileLog.Append("<span class='autodownloadfile' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.ViewLogDownloadFile('" & chatKey & "','" & ToStandardDateString(createdTime) & "', '" & filehash & "', '" + StringHelper.EscapeSingleQuotes(filename) + "', '" + StringHelper.EscapeSingleQuotes(fromname) + "','','" & messageID & "','" & fileID & "','" & parentKey & "') "">" & Func.ChangeLanguageForText("Download") & "</span>").Append(vbCrLf)
+                        sbViewFileLog.Append("<span class='autodownloadfile' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.ViewLogDownloadFile('" & chatKey & "','" & ToStandardDateString(createdTime) & "', '" & filehash & "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(filename)) + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fromname)) + "','','" & messageID & "','" & fileID & "','" & parentKey & "') "">" & Func.ChangeLanguageForText("Download") & "</span>").Append(vbCrLf)
                         sbViewFileLog.Append("<div class='status'></div>")
                         sbViewFileLog.Append("</div>").Append(vbCrLf)
                     End If
@@ -2040,7 +2042,7 @@ loc2:
                     If fileType = "R" Then
                         If Not isLargerFileSize Then
                             sbViewFileLog.AppendFormat("<div class='openfile' style='display:inline;width:auto;'>")
-                            sbViewFileLog.Append("<span class='autodownloadfile' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.ViewLogDownloadFile('" & chatKey & "','" & ToStandardDateString(createdTime) & "', '" & filehash & "', '" + StringHelper.EscapeSingleQuotes(filename) + "', '" + StringHelper.EscapeSingleQuotes(fromname) + "','','" & messageID & "','" & fileID & "','" & parentKey & "') "">" & Func.ChangeLanguageForText("Download") & "</span>")
+                            sbViewFileLog.Append("<span class='autodownloadfile' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.ViewLogDownloadFile('" & chatKey & "','" & ToStandardDateString(createdTime) & "', '" & filehash & "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(filename)) + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fromname)) + "','','" & messageID & "','" & fileID & "','" & parentKey & "') "">" & Func.ChangeLanguageForText("Download") & "</span>")
                             sbViewFileLog.Append("</div>").Append(vbCrLf)
                         End If
                     End If
@@ -2074,7 +2076,7 @@ loc2:
                         sbViewFileLog.Append("</div>")
                     Else
                         sbViewFileLog.AppendFormat("<div class='openfile' style='display:inline;width:auto;'>").Append(vbCrLf)
-                        sbViewFileLog.Append("<span class='autodownloadfile' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.ViewLogDownloadFile('" & chatKey & "','" & ToStandardDateString(createdTime) & "', '" & filehash & "', '" + StringHelper.EscapeSingleQuotes(filename) + "', '" + StringHelper.EscapeSingleQuotes(fromname) + "','','" & messageID & "','" & fileID & "','" & parentKey & "') "">" & Func.ChangeLanguageForText("Download") & "</span>").Append(vbCrLf)
+                        sbViewFileLog.Append("<span class='autodownloadfile' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.ViewLogDownloadFile('" & chatKey & "','" & ToStandardDateString(createdTime) & "', '" & filehash & "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(filename)) + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fromname)) + "','','" & messageID & "','" & fileID & "','" & parentKey & "') "">" & Func.ChangeLanguageForText("Download") & "</span>").Append(vbCrLf)
                         sbViewFileLog.Append("<div class='status'></div>")
                         sbViewFileLog.Append("</div>").Append(vbCrLf)
                     End If
@@ -2084,6 +2086,7 @@ loc2:
             End Select
             Return sbViewFileLog.ToString()
         Catch ex As Exception
+            Func.LogData(ex)
         End Try
         Return Nothing
     End Function
@@ -2158,7 +2161,7 @@ loc2:
         Dim reactedEmojiHtml As String = String.Empty
         Dim extraMsgHtml As String = String.Empty
         content = HtmlHelper.InjectImportantIcon(content, replyMessageID)
-        Return "<div id='" & bgID & "'>" & CStr(IIf(sameUser = False, "<span class=""nickname"" dt='" & dt.ToString("hh:mm tt", System.Globalization.CultureInfo.InvariantCulture) & "' style='color:" & Gcolor(fromname) & "' >" & fromname & " </span><span class=""msg_time"">" & Modcommon.ToFullDateTimeFormat(dt) & "</span><div class='sep'></div>", "")) & GetBulletMessage(messageID, readImg, editbullet & fileBullet, , isChatRoom, dt, chatKey, fromname) & "<div class='msg_body" & HtmlHelper.GetImportantCss(replyMessageID) & "' id='c_" & messageID & "' " & GetTmArg(dt) & GetUnArg(fromname) & " >" & replyMessage & content & forwardMessage & GetFileDescriptionHtml(fileDescription) & reactedEmojiHtml & "</div>" & starstr & extraMsgHtml & "</div> "
+        Return "<div id='" & bgID & "'>" & CStr(IIf(sameUser = False, "<span class=""nickname"" dt='" & dt.ToString("hh:mm tt", System.Globalization.CultureInfo.InvariantCulture) & "' style='color:" & Gcolor(fromname) & "' >" & EncodeText(fromname) & " </span><span class=""msg_time"">" & Modcommon.ToFullDateTimeFormat(dt) & "</span><div class='sep'></div>", "")) & GetBulletMessage(messageID, readImg, editbullet & fileBullet, , isChatRoom, dt, chatKey, fromname) & "<div class='msg_body" & HtmlHelper.GetImportantCss(replyMessageID) & "' id='c_" & messageID & "' " & GetTmArg(dt) & GetUnArg(fromname) & " >" & replyMessage & content & forwardMessage & GetFileDescriptionHtml(fileDescription) & reactedEmojiHtml & "</div>" & starstr & extraMsgHtml & "</div> "
     End Function
 
     Public Function GetWebTabCSS() As String Implements IChatView.GetWebTabCSS
