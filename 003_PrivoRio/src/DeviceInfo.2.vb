@@ -72,11 +72,11 @@ Public Class DeviceInfo
     End Sub
 
     ''' <summary>
-    ''' Moving onto a child label fires the row's MouseLeave; that label's MouseMove shows the link
-    ''' again.
+    ''' Moving onto a child label or the link fires MouseLeave too, so the link hides only once the
+    ''' pointer is outside the row.
     ''' </summary>
     Private Sub DeviceInfo_MouseLeave(sender As Object, e As EventArgs) Handles MyBase.MouseLeave, lnkSignout.MouseLeave
-        lnkSignout.Visible = False
+        If Not Me.ClientRectangle.Contains(Me.PointToClient(Control.MousePosition)) Then lnkSignout.Visible = False
     End Sub
 
     Private Sub lnkSignout_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs) Handles lnkSignout.LinkClicked
