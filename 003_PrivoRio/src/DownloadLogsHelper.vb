@@ -145,7 +145,7 @@ Public Class DownloadLogsHelper
             ' ResetDownloadLogsValue clears _isCancel, so the flag must be raised after it. In the
             ' other order, cancel would have no effect.
             ResetDownloadLogsValue()
-            ' The flag stays True until ResetDownloadLogsValue runs again. That only happens when
+            ' The flag stays True until a new download is requested, or until
             ' ShowDownloadLogsForm creates a form while no download or import is running.
             _isCancel = True
         Catch ex As Exception
@@ -154,6 +154,7 @@ Public Class DownloadLogsHelper
     End Sub
     Public Shared Sub RequestDownloadLogs(month As Int16, Optional ByVal needActivityLog As Boolean = True, Optional ByVal needChatRoom As Boolean = True, Optional ByVal needStarLog As Boolean = True, Optional centralLog As Boolean = False, Optional toJid As Jid = Nothing, Optional ByVal startDate As Date = #1/1/1900#, Optional ByVal endDate As Date = #1/1/1900#, Optional searchText As String = "")
         Try
+            _isCancel = False
             Func.DeleteDir(IO.Path.Combine(TEMP_PATH, "DownloadLogs"))
             Dim msgXML = New OM.Packet.protocol.client.Message()
             msgXML.Type = OM.Packet.protocol.client.MessageType.chat
