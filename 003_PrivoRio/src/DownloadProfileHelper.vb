@@ -176,7 +176,7 @@ Public Class DownloadProfileHelper
                             LogData(photoPath, ex)
                         End Try
 
-                        photoList.Add(Actions.GetDTOPhoto(user, user.UserId, user.PhotoKey, ""))
+                        photoList.Add(Actions.GetDTOPhoto(user, user.UserId, photoKey, ""))
                         Dim photo As Image = GetUserPhotofromkey(photoKey, profileUserId)
                         EventHandlers.RaiseSetUserPhoto(profileUserId, photo)
                     End If
