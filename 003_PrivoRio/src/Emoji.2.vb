@@ -100,7 +100,8 @@ Public Class Emoji
     Private Sub BrowserControlDocumentWrite()
         Try
             If webEmoji.Document Is Nothing Then
-                webEmoji.DocumentText = "<html><head><meta http-equiv='X-UA-Compatible' content='IE=edge'></head><body><div id='emoji-box'></div></body></html>"
+                webEmoji.Navigate("about:blank")
+                webEmoji.Document.OpenNew(True)
                 webEmoji.Document.Write("<html><head><meta http-equiv='X-UA-Compatible' content='IE=edge'></head><body><div id='emoji-box'></div></body></html>")
             End If
         Catch ex As Exception
@@ -189,8 +190,10 @@ Public Class Emoji
     End Function
 
     Private Sub Panel1_Paint(sender As Object, e As PaintEventArgs) Handles Panel1.Paint
-        GraphicsHelper.DrawRoundedRectangle(e.Graphics, New Pen(Color.LightBlue, 1), Panel1.ClientRectangle, 2)
-        GraphicsHelper.DrawRoundedRectangleByAddArc(e.Graphics, New Pen(Color.LightBlue, 1), GetRectangle(), 5)
+        Using borderPen As New Pen(Color.LightBlue, 1), selectPen As New Pen(Color.LightBlue, 1)
+            GraphicsHelper.DrawRoundedRectangle(e.Graphics, borderPen, Panel1.ClientRectangle, 2)
+            GraphicsHelper.DrawRoundedRectangleByAddArc(e.Graphics, selectPen, GetRectangle(), 5)
+        End Using
     End Sub
 
     Private Sub Panel1_MouseMove(sender As Object, e As MouseEventArgs) Handles Panel1.MouseMove
