@@ -601,8 +601,8 @@ Public Class ExtendsGroupChat
                     If usr.UserStatus = UserStatus.Offline OrElse (Not DISPLAY_MOBILE_STATUS_ONLINE AndAlso usr.UserStatus = UserStatus.M) Then Continue For
                 End If
                 If usr.UserId = ExClient.Client.UserId Then Continue For
-                Dim flg As Integer = FindChatGroupRow(cForm, xArg, usr.Name)
-                If flg > 0 Then
+                Dim flg As Integer = ICHAT_TABS.FindGroupUserIndex(cForm, xArg, usr.Name)
+                If flg > -1 Then
                     ICHAT_TABS.RemoveUser(cForm, xArg, flg)
                 End If
             Next
@@ -622,8 +622,8 @@ Public Class ExtendsGroupChat
                         If Not ADD_OFFLINEUSER_GROUP_CHAT Then
                             If usr.UserStatus = UserStatus.Offline OrElse (Not DISPLAY_MOBILE_STATUS_ONLINE AndAlso usr.UserStatus = UserStatus.M) Then Continue For
                         End If
-                        flg = FindChatGroupRow(cForm, xArg, usr.Name)
-                        If flg > 0 Then
+                        flg = ICHAT_TABS.FindGroupUserIndex(cForm, xArg, usr.Name)
+                        If flg > -1 Then
                             ICHAT_TABS.RemoveUser(cForm, xArg, flg)
                         End If
                     End If
