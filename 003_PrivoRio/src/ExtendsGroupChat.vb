@@ -583,8 +583,8 @@ Public Class ExtendsGroupChat
             For Each uItem In users
                 If (ADD_OFFLINEUSER_GROUP_CHAT OrElse (uItem.UserStatus <> UserStatus.Offline AndAlso (DISPLAY_MOBILE_STATUS_ONLINE OrElse uItem.UserStatus <> UserStatus.Online_Mobile))) Then
                     If (uItem.UserId <> ExClient.Client.UserId) Then
-                        Dim rowindex As Integer = FindChatGroupRow(cForm, xArg, uItem.Name)
-                        If rowindex > 0 Then
+                        Dim rowindex As Integer = ICHAT_TABS.FindGroupUserIndex(cForm, xArg, uItem.Name)
+                        If rowindex > -1 Then
                             ICHAT_TABS.RemoveUser(cForm, xArg, rowindex)
                         End If
                     End If
@@ -604,8 +604,8 @@ Public Class ExtendsGroupChat
                 For Each uItem In users
                     If Array.IndexOf(usersArr, uItem.UserId.ToString) > -1 OrElse Array.IndexOf(usersArr, uItem.Groupname) > -1 Then
                         If ADD_OFFLINEUSER_GROUP_CHAT OrElse (uItem.UserStatus <> UserStatus.Offline AndAlso (DISPLAY_MOBILE_STATUS_ONLINE OrElse uItem.UserStatus <> UserStatus.Online_Mobile)) Then
-                            rowIndex = FindChatGroupRow(cForm, xArg, uItem.Name)
-                            If rowIndex > 0 Then
+                            rowIndex = ICHAT_TABS.FindGroupUserIndex(cForm, xArg, uItem.Name)
+                            If rowIndex > -1 Then
                                 ICHAT_TABS.RemoveUser(cForm, xArg, rowIndex)
                             End If
                         End If
