@@ -208,7 +208,11 @@ NotInheritable Class FileWorker
                     _filechat.CloseFile(True)
                     Return
                 End If
-            Catch : End Try
+            Catch ex As Exception
+                LogData(ex)
+                _filechat.CloseFile(True)
+                Return
+            End Try
 
             'not a downloadable file and server sent an offline file fail packet
             If sType = "R" AndAlso Not isPendingFile AndAlso Not _filechat.UserOfflineFile Then
@@ -591,24 +595,22 @@ NotInheritable Class FileWorker
                               IIf(_isImageFile OrElse _isAudioFile, "s_file_container", "")).Append(ControlChars.NewLine)
 
                 If _isImageFile Then
-                    .AppendFormat(
-                        "<div class='small_file{0}' style='display:inline;'>" &
+                    .Append(
+                        "<div class='small_file" & imageCss & "' style='display:inline;'>" &
                         "<img id='s_" & _filechat.Hash & "' " &
                         "src=""" & iUrl & """ onerror=""javascript:errorimage(this, '" & iImage1 & "')""  " &
                         "alt=""" & fileName & """ align=""absmiddle"" " &
                         "width='" & imageWidth & "' height='" & imageHeight & "' " &
-                        "onclick=""window.external.OpenOrDownloadFile('" & fileUrl & "','" & ChatKey & "','" & ToStandardDateString(createdTime) & "', '" & _filechat.SaveHash & "', '" & StringHelper.EscapeSingleQuotes(fileName) &
-                        "', '{1}','','','','','')"" />",
-                        imageCss,
-                        StringHelper.EscapeSingleQuotes(ExClient.Client().Displayname)
+                        "onclick=""window.external.OpenOrDownloadFile('" & fileUrl & "','" & ChatKey & "','" & ToStandardDateString(createdTime) & "', '" & _filechat.SaveHash & "', '" & EscapeScriptArg(fileName) &
+                        "', '" & EscapeScriptArg(ExClient.Client().Displayname) & "','','','','','')"" />"
                         )
                     .Append(ControlChars.NewLine).Append("</div>")
                 Else
                     .Append("<div class='file_format'>" _
                             & "<img id='s_" & _filechat.Hash & "' src=""" & fileimage & """ alt=""" & fileName & """ align=""absmiddle"" " _
                             & "onclick=""window.external.OpenOrDownloadFile('" & fileUrl & "','" & ChatKey & "','" & ToStandardDateString(createdTime) & "', '" _
-                            & _filechat.SaveHash & "', '" & StringHelper.EscapeSingleQuotes(fileName) & "', '" _
-                            & StringHelper.EscapeSingleQuotes(ExClient.Client().Displayname) & "','','','','','')"" />" _
+                            & _filechat.SaveHash & "', '" & EscapeScriptArg(fileName) & "', '" _
+                            & EscapeScriptArg(ExClient.Client().Displayname) & "','','','','','')"" />" _
                             & "</div>")
 
                     If _isAudioFile Then
@@ -643,7 +645,7 @@ NotInheritable Class FileWorker
                 .Append("</div>").Append(ControlChars.NewLine)
                 .Append("</div>") 'sending Div
                 .Append("<div class='retryfile' style='display:none;white-space: nowrap;overflow: visible'>").Append(ControlChars.NewLine)
-                .Append("<span class='retryfilespan' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick='clickretry(this, """ & ChatKey & """,""" & ToStandardDateString(createdTime) & """, """ & _filechat.SaveHash & """, """ & fileUrl & """) '>" & ChangeLanguageForText("Retry") & "</span>").Append(ControlChars.NewLine)
+                .Append("<span class='retryfilespan' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick='clickretry(this, """ & ChatKey & """,""" & ToStandardDateString(createdTime) & """, """ & _filechat.SaveHash & """, """ & fileUrl.Replace("'", "&#39;") & """) '>" & ChangeLanguageForText("Retry") & "</span>").Append(ControlChars.NewLine)
                 .Append("</div>") 'retryfile Div
                 .Append("</div>") 'Single Block Div
                 .Append("</div>")
@@ -700,7 +702,7 @@ NotInheritable Class FileWorker
             End With
             Return sb.ToString
         Catch ex As Exception
-
+            LogData(ex)
         End Try
     End Function
 
@@ -844,14 +846,14 @@ NotInheritable Class FileWorker
 
             sb.Append("<div class='file_format'>" _
                 & "<img src=""" & fileimage & """ onclick=""window.external.OpenOrDownloadFile('" & iUrl & "','" & ChatKey & "','" & ToStandardDateString(createdTime) & "', '" _
-                & _filechat.SaveHash & "', '" & StringHelper.EscapeSingleQuotes(fileName) & "', '" _
-                & StringHelper.EscapeSingleQuotes(_fromDisplayname) & "', '" & StringHelper.EscapeSingleQuotes(_filechat.SessionID) & "','" & _filechat.MessageID & "','" & _filechat.FileID & "','" & _filechat.ParentKey _
+                & _filechat.SaveHash & "', '" & EscapeScriptArg(fileName) & "', '" _
+                & EscapeScriptArg(_fromDisplayname) & "', '" & StringHelper.EscapeSingleQuotes(_filechat.SessionID) & "','" & EscapeScriptArg(_filechat.MessageID) & "','" & EscapeScriptArg(_filechat.FileID) & "','" & EscapeScriptArg(_filechat.ParentKey) _
                 & "','')"" alt=""" & fileName & """ align=""absmiddle"" /></div>")
 
             If _isImageFile Then
                 sb.Append("<div class='small_file'>" _
                     & "<img id='s_" & _filechat.Hash & "' onerror=""javascript:errorimage(this, '" & iImage1 & "')"" alt=""" & fileName & """ onclick=""openordownloadfile('" & _filechat.Hash & "','" & iUrl & "','" & ChatKey & "','" & ToStandardDateString(createdTime) _
-                    & "', '" & _filechat.SaveHash & "', '" & StringHelper.EscapeSingleQuotes(fileName) & "', '" & StringHelper.EscapeSingleQuotes(_fromDisplayname) & "', '" & StringHelper.EscapeSingleQuotes(_filechat.SessionID) & "','" & _filechat.MessageID & "','" & _filechat.FileID & "','" & _filechat.ParentKey _
+                    & "', '" & _filechat.SaveHash & "', '" & EscapeScriptArg(fileName) & "', '" & EscapeScriptArg(_fromDisplayname) & "', '" & StringHelper.EscapeSingleQuotes(_filechat.SessionID) & "','" & EscapeScriptArg(_filechat.MessageID) & "','" & EscapeScriptArg(_filechat.FileID) & "','" & EscapeScriptArg(_filechat.ParentKey) _
                     & "')"" align=""absmiddle"" />").Append("</div>")
             ElseIf _isAudioFile Then
                 sb.Append("<div class='audio_file'></div>")
@@ -937,7 +939,7 @@ NotInheritable Class FileWorker
                 sb.AppendFormat("<div class='openfile {0}' style='display:none;white-space: nowrap;overflow: visible;'>", IIf(_isAudioFile, "audio-open", "")).Append(ControlChars.NewLine)
 
                 sb.Append("<span onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.OpenOrDownloadFile('" & iUrl & "','" & ChatKey & "','" & ToStandardDateString(createdTime) & "', '" _
-                & _filechat.SaveHash & "', '" & StringHelper.EscapeSingleQuotes(fileName) & "', '" & StringHelper.EscapeSingleQuotes(_fromDisplayname) & "', '" & StringHelper.EscapeSingleQuotes(_filechat.SessionID) & "','" & _filechat.MessageID & "','" & _filechat.FileID & "','" & _filechat.ParentKey _
+                & _filechat.SaveHash & "', '" & EscapeScriptArg(fileName) & "', '" & EscapeScriptArg(_fromDisplayname) & "', '" & StringHelper.EscapeSingleQuotes(_filechat.SessionID) & "','" & EscapeScriptArg(_filechat.MessageID) & "','" & EscapeScriptArg(_filechat.FileID) & "','" & EscapeScriptArg(_filechat.ParentKey) _
                 & "','')"">" & ChangeLanguageForText("Open") & "</span>")
                 sb.Append("<span class='fsep'>.</span>")
 
@@ -956,7 +958,7 @@ NotInheritable Class FileWorker
             sb.AppendFormat("<div class='downloadfile' style='{0}white-space: nowrap;overflow: visible'>", IIf(Not isDownloadFileAutomatically, "display:none;", "display:inline;")).Append(ControlChars.NewLine)
 
             sb.Append("<span class='downloadfilespan' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.DownloadFile('" & ChatKey & "','" & ToStandardDateString(createdTime) _
-                & "', '" & _filechat.SaveHash & "', '" & StringHelper.EscapeSingleQuotes(fileName) & "', '" & StringHelper.EscapeSingleQuotes(_fromDisplayname) & "', '" & StringHelper.EscapeSingleQuotes(_filechat.SessionID) & "','" & _filechat.MessageID & "','" & _filechat.FileID & "','" & _filechat.ParentKey _
+                & "', '" & _filechat.SaveHash & "', '" & EscapeScriptArg(fileName) & "', '" & EscapeScriptArg(_fromDisplayname) & "', '" & StringHelper.EscapeSingleQuotes(_filechat.SessionID) & "','" & EscapeScriptArg(_filechat.MessageID) & "','" & EscapeScriptArg(_filechat.FileID) & "','" & EscapeScriptArg(_filechat.ParentKey) _
                 & "') "">" & ChangeLanguageForText("Download") & "</span>").Append(ControlChars.NewLine)
             sb.Append("</div>")
 
@@ -1005,7 +1007,7 @@ NotInheritable Class FileWorker
             Return sb.ToString
 
         Catch ex As Exception
-
+            LogData(ex)
         End Try
 
     End Function
@@ -1029,7 +1031,11 @@ NotInheritable Class FileWorker
     End Function
 
     Private Function GetUnArg(name As String) As String
-        Return String.Format(" un=""{0}"" ", StringHelper.EscapeSingleQuotes(name))
+        Return String.Format(" un=""{0}"" ", System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(name)))
+    End Function
+
+    Private Function EscapeScriptArg(value As String) As String
+        Return System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(value))
     End Function
 
     Private Function GetOrgHashArg(orgHash As String) As String
