@@ -151,6 +151,9 @@ Friend NotInheritable Class FileWorker
                     Exit Sub
                 End If
             Catch ex As Exception
+                LogData(ex)
+                _filechat.CloseFile(True)
+                Exit Sub
             End Try
 
 
@@ -477,9 +480,9 @@ Friend NotInheritable Class FileWorker
                 End If
                 .AppendFormat("<div id='{0}' class='file {1} {4}' {2} {3} onmouseover='showfilename(this)' onmouseout='hidefilename(this)'>", _filechat.Hash, img_file, GetUnArg(Client.Displayname), GetTmArg(createdTime), IIf(_isImageFile OrElse _isAudioFile, "s_file_container", "")).Append(vbCrLf)
                 If _isImageFile Then
-                    .AppendFormat("<div class='small_file{0}' style='display:inline;'><img id='s_" & _filechat.Hash & "' src=""" & showLink & """ onerror=""javascript:errorimage(this, '" & imgExtArg & "')""  alt=""" & filenameHtml & """ align=""absmiddle"" width='" & width & "' height='" & heigh & "' onclick=""window.external.OpenOrDownloadFile('" & realLink & "','" & ChatKey & "','" & ToStandardDateString(createdTime) & "', '" & _filechat.SaveHash & "', '" & filenameArg & "', '{1}','','','','','')"" />", img_style, StringHelper.EscapeSingleQuotes(Client.Displayname)).Append(vbCrLf).Append("</div>")
+                    .Append("<div class='small_file" & img_style & "' style='display:inline;'><img id='s_" & _filechat.Hash & "' src=""" & showLink & """ onerror=""javascript:errorimage(this, '" & imgExtArg & "')""  alt=""" & filenameHtml & """ align=""absmiddle"" width='" & width & "' height='" & heigh & "' onclick=""window.external.OpenOrDownloadFile('" & realLink & "','" & ChatKey & "','" & ToStandardDateString(createdTime) & "', '" & _filechat.SaveHash & "', '" & filenameArg & "', '" & EscapeScriptArg(Client.Displayname) & "','','','','','')"" />").Append(vbCrLf).Append("</div>")
                 Else
-                    .Append("<div class='file_format'><img id='s_" & _filechat.Hash & "' src=""" & extentionImg & """ alt=""" & filenameHtml & """ align=""absmiddle"" onclick=""window.external.OpenOrDownloadFile('" & realLink & "','" & ChatKey & "','" & ToStandardDateString(createdTime) & "', '" & _filechat.SaveHash & "', '" & filenameArg & "', '" & StringHelper.EscapeSingleQuotes(Client.Displayname) & "','','','','','')"" /></div>")
+                    .Append("<div class='file_format'><img id='s_" & _filechat.Hash & "' src=""" & extentionImg & """ alt=""" & filenameHtml & """ align=""absmiddle"" onclick=""window.external.OpenOrDownloadFile('" & realLink & "','" & ChatKey & "','" & ToStandardDateString(createdTime) & "', '" & _filechat.SaveHash & "', '" & filenameArg & "', '" & EscapeScriptArg(Client.Displayname) & "','','','','','')"" /></div>")
                     If _isAudioFile Then
                         .Append("<div class='audio_file'></div>")
                     End If
@@ -508,7 +511,7 @@ Friend NotInheritable Class FileWorker
                 .Append("</div>").Append(vbCrLf)
                 .Append("</div>")
                 .Append("<div class='retryfile' style='display:none;white-space: nowrap;overflow: visible'>").Append(vbCrLf)
-                .Append("<span class='retryfilespan' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick='clickretry(this, """ & ChatKey & """,""" & ToStandardDateString(createdTime) & """, """ & _filechat.SaveHash & """, """ & realLink & """) '>" & ChangeLanguageForText("Retry") & "</span>").Append(vbCrLf)
+                .Append("<span class='retryfilespan' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick='clickretry(this, """ & ChatKey & """,""" & ToStandardDateString(createdTime) & """, """ & _filechat.SaveHash & """, """ & realLink.Replace("'", "&#39;") & """) '>" & ChangeLanguageForText("Retry") & "</span>").Append(vbCrLf)
                 .Append("</div>")
                 .Append("</div>")
                 .Append("</div>")
@@ -555,6 +558,7 @@ Friend NotInheritable Class FileWorker
             End With
             Return sb.ToString()
         Catch ex As Exception
+            LogData(ex)
         End Try
     End Function
     Private Function FileUploadReceiveHTMLCode(ByVal createdTime As Date, ByRef usernameHtml As String, ByRef profileHtml As String, Optional includeNameHeaderHtml As Boolean = False) As String
@@ -620,8 +624,7 @@ Friend NotInheritable Class FileWorker
             With sb
                 If Not _filechat.IsDownloadFile AndAlso Not _filechat.IsRetryFile AndAlso Not _filechat.UserOfflineFile OrElse includeNameHeaderHtml Then
                     Dim Htmlmultiselection As String = BrowserHelper.GetMultiSelectionMessageHtml(ext, _filechat.SaveHash)
-                    Dim name As String
-                    usernameHtml = name
+                    Dim name As String = String.Empty
                     If Client.Displayname.Equals(_fromDisplayname) Then
                         name = _fchat.GetDisplaynameHtml(ext, _fromDisplayname)
                     Else
@@ -661,9 +664,9 @@ Friend NotInheritable Class FileWorker
                     End If
                 End If
                 .AppendFormat("<div id='{0}' class='single_inline {2}' onmouseover='showopenfolder(this)' onmouseout='hideopenfolder(this)' {1}>", _filechat.Hash, modifiedMessage, IIf(_isImageFile OrElse _isAudioFile, "r_file_container", "")).Append(vbCrLf)
-                .Append("<div class='file_format'><img src=""" & extentionImg & """ onclick=""window.external.OpenOrDownloadFile('" & realLink & "','" & ChatKey & "','" & ToStandardDateString(createdTime) & "', '" & _filechat.SaveHash & "', '" & filenameArg & "', '" & StringHelper.EscapeSingleQuotes(_fromDisplayname) & "', '" & StringHelper.EscapeSingleQuotes(_filechat.SessionID) & "','" & _filechat.MessageID & "','" & _filechat.FileID & "','" & _filechat.ParentKey & "','')"" alt=""" & filenameHtml & """ align=""absmiddle"" /></div>")
+                .Append("<div class='file_format'><img src=""" & extentionImg & """ onclick=""window.external.OpenOrDownloadFile('" & realLink & "','" & ChatKey & "','" & ToStandardDateString(createdTime) & "', '" & _filechat.SaveHash & "', '" & filenameArg & "', '" & EscapeScriptArg(_fromDisplayname) & "', '" & StringHelper.EscapeSingleQuotes(_filechat.SessionID) & "','" & EscapeScriptArg(_filechat.MessageID) & "','" & EscapeScriptArg(_filechat.FileID) & "','" & EscapeScriptArg(_filechat.ParentKey) & "','')"" alt=""" & filenameHtml & """ align=""absmiddle"" /></div>")
                 If _isImageFile Then
-                    .Append("<div class='small_file'><img id='s_" & _filechat.Hash & "' onerror=""javascript:errorimage(this, '" & imageArg & "')"" alt=""" & filenameHtml & """ onclick=""openordownloadfile('" & _filechat.Hash & "','" & realLink & "','" & ChatKey & "','" & ToStandardDateString(createdTime) & "', '" & _filechat.SaveHash & "', '" & filenameArg & "', '" & StringHelper.EscapeSingleQuotes(_fromDisplayname) & "', '" & StringHelper.EscapeSingleQuotes(_filechat.SessionID) & "','" & _filechat.MessageID & "','" & _filechat.FileID & "','" & _filechat.ParentKey & "')"" align=""absmiddle"" />").Append("</div>")
+                    .Append("<div class='small_file'><img id='s_" & _filechat.Hash & "' onerror=""javascript:errorimage(this, '" & imageArg & "')"" alt=""" & filenameHtml & """ onclick=""openordownloadfile('" & _filechat.Hash & "','" & realLink & "','" & ChatKey & "','" & ToStandardDateString(createdTime) & "', '" & _filechat.SaveHash & "', '" & filenameArg & "', '" & EscapeScriptArg(_fromDisplayname) & "', '" & StringHelper.EscapeSingleQuotes(_filechat.SessionID) & "','" & EscapeScriptArg(_filechat.MessageID) & "','" & EscapeScriptArg(_filechat.FileID) & "','" & EscapeScriptArg(_filechat.ParentKey) & "')"" align=""absmiddle"" />").Append("</div>")
                 ElseIf _isAudioFile Then
                     .Append("<div class='audio_file'></div>")
                 End If
@@ -731,7 +734,7 @@ Friend NotInheritable Class FileWorker
 
                 If Not amISender Then
                     .AppendFormat("<div class='openfile {0}' style='display:none;white-space: nowrap;overflow: visible;'>", IIf(_isAudioFile, "audio-open", "")).Append(vbCrLf)
-                    .Append("<span onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.OpenOrDownloadFile('" + realLink + "','" + ChatKey + "','" + ToStandardDateString(createdTime) + "', '" & _filechat.SaveHash & "', '" & filenameArg & "', '" & StringHelper.EscapeSingleQuotes(_fromDisplayname) & "', '" & StringHelper.EscapeSingleQuotes(_filechat.SessionID) & "','" & _filechat.MessageID & "','" & _filechat.FileID & "','" & _filechat.ParentKey & "','')"">" & ChangeLanguageForText("Open") & "</span>")
+                    .Append("<span onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.OpenOrDownloadFile('" + realLink + "','" + ChatKey + "','" + ToStandardDateString(createdTime) + "', '" & _filechat.SaveHash & "', '" & filenameArg & "', '" & EscapeScriptArg(_fromDisplayname) & "', '" & StringHelper.EscapeSingleQuotes(_filechat.SessionID) & "','" & EscapeScriptArg(_filechat.MessageID) & "','" & EscapeScriptArg(_filechat.FileID) & "','" & EscapeScriptArg(_filechat.ParentKey) & "','')"">" & ChangeLanguageForText("Open") & "</span>")
                     .Append("<span class='fsep'>.</span>")
                     .Append("<span onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.ShowInFolder('" & realLink & "')"">" & ChangeLanguageForText("Open Folder") & "</span>")
                     .Append("<span class='fsep'>.</span>")
@@ -743,7 +746,7 @@ Friend NotInheritable Class FileWorker
                 .Append("<div class='rc_status'>" & ChangeLanguageForText("Cancelled") & "</div>").Append(vbCrLf)
                 .Append("</div>").Append(vbCrLf)
                 .AppendFormat("<div class='downloadfile' style='{0}white-space: nowrap;overflow: visible'>", IIf(Not isAutoDownload, "display:none;", "display:inline;")).Append(vbCrLf)
-                .Append("<span class='downloadfilespan' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.DownloadFile('" + ChatKey + "','" + ToStandardDateString(createdTime) + "', '" & _filechat.SaveHash & "', '" & filenameArg & "', '" & StringHelper.EscapeSingleQuotes(_fromDisplayname) & "', '" & StringHelper.EscapeSingleQuotes(_filechat.SessionID) & "','" & _filechat.MessageID & "','" & _filechat.FileID & "','" & _filechat.ParentKey & "') "">" & ChangeLanguageForText("Download") & "</span>").Append(vbCrLf)
+                .Append("<span class='downloadfilespan' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.DownloadFile('" + ChatKey + "','" + ToStandardDateString(createdTime) + "', '" & _filechat.SaveHash & "', '" & filenameArg & "', '" & EscapeScriptArg(_fromDisplayname) & "', '" & StringHelper.EscapeSingleQuotes(_filechat.SessionID) & "','" & EscapeScriptArg(_filechat.MessageID) & "','" & EscapeScriptArg(_filechat.FileID) & "','" & EscapeScriptArg(_filechat.ParentKey) & "') "">" & ChangeLanguageForText("Download") & "</span>").Append(vbCrLf)
                 .Append("</div>")
                 .Append("</div>")
                 .Append("</div>").Append(vbCrLf)
@@ -780,6 +783,7 @@ Friend NotInheritable Class FileWorker
             End With
             Return sb.ToString()
         Catch ex As Exception
+            LogData(ex)
         End Try
     End Function
 
@@ -797,7 +801,11 @@ Friend NotInheritable Class FileWorker
     End Function
 
     Private Function GetUnArg(ByVal name As String) As String
-        Return String.Format(" un=""{0}"" ", StringHelper.EscapeSingleQuotes(name))
+        Return String.Format(" un=""{0}"" ", System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(name)))
+    End Function
+
+    Private Function EscapeScriptArg(ByVal value As String) As String
+        Return System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(value))
     End Function
 
     Private Function GetOrgHashArg(ByVal orgHash As String) As String
