@@ -170,6 +170,12 @@ Public Class ForgotPassword
         RemoveHandler stxtNewPassw.TBox.KeyDown, AddressOf ChangePassword_KeyDown
         RemoveHandler stxtShadowConfirmPassw.TBox.KeyDown, AddressOf ChangePassword_KeyDown
         RemoveHandler stxtConfirmPassw.TBox.KeyDown, AddressOf ChangePassword_KeyDown
+
+        If _testXmppCon IsNot Nothing Then
+            RemoveHandler _testXmppCon.OnFeatures, AddressOf OnFeatures
+            _testXmppCon.CloseConnection()
+            _testXmppCon = Nothing
+        End If
     End Sub
 
     Private Sub lblSendCode_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lblSendCode.Click
@@ -200,7 +206,7 @@ Public Class ForgotPassword
             Else
                 'Send code to email
                 Using client As New HttpClient
-                    Dim url = String.Format("{0}?type=sendcode&arg1={1}&arg2={2}", webapiAddress, stxtEmail.TBox.Text, PRODUCT_FOLDER_NAME)
+                    Dim url = String.Format("{0}?type=sendcode&arg1={1}&arg2={2}", webapiAddress, Uri.EscapeDataString(stxtEmail.TBox.Text), PRODUCT_FOLDER_NAME)
                     ' .Result blocks the UI thread until the server answers. The wait cursor and
                     ' disabled label mark that time.
                     Dim response = client.GetAsync(url).Result
@@ -280,7 +286,7 @@ Public Class ForgotPassword
             Else
                 'Validate the code
                 Using client As New HttpClient
-                    Dim url = String.Format("{0}?type=validatecode&arg1={1}&arg2={2}", webapiAddress, stxtEmail.TBox.Text, stxtCode.TBox.Text)
+                    Dim url = String.Format("{0}?type=validatecode&arg1={1}&arg2={2}", webapiAddress, Uri.EscapeDataString(stxtEmail.TBox.Text), stxtCode.TBox.Text)
                     Dim response = client.GetAsync(url).Result
                     If response.IsSuccessStatusCode Then
                         ' Get the response
