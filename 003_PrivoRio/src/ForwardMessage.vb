@@ -441,7 +441,7 @@ Public Class ForwardMessage
         End Try
         ' The button is re-enabled and the form closes whether sending worked or threw. Errors are
         ' only logged.
-        Cursor = Cursors.WaitCursor
+        Cursor = Cursors.Default
         picSend.Enabled = True
         CloseForm()
     End Sub
@@ -479,7 +479,7 @@ Public Class ForwardMessage
                         detail.FileDescription = StringHelper.ReplaceMessageForSave(detail.FileDescription)
                     End If
                     If isFile AndAlso Not detail.IsDriveFile Then
-                        Dim filePath As String
+                        Dim filePath As String = String.Empty
                         Try
                             filePath = OM.Common.Func.ConvertFileUriToLocalPath(content)
                         Catch ecp As Exception
@@ -492,7 +492,7 @@ Public Class ForwardMessage
                         drivePath = filePath
                     End If
                     displayName = StringHelper.DecodeEscapeSingleQuotes(displayName)
-                    Dim userKey As String
+                    Dim userKey As String = String.Empty
                     ' In a chat room or group chat the parent key is the chat's key. Otherwise it
                     ' is the user ID found by display name, and it stays empty when no user
                     ' matches.
