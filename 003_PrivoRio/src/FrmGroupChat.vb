@@ -50,7 +50,7 @@ Public Class frmGroupChat
             MyBase.ImageKey = "ChatRoom"
             Me.Text = String.Format("{0} - Chat Room", roomTitle)
             Me.Icon = My.Resources.balloons1
-            MyBase.lblTitle.Text = Me.Text.Replace("Chat Rooms", ChangeLanguageForText("Chat Rooms"))
+            MyBase.lblTitle.Text = Me.Text.Replace("Chat Room", ChangeLanguageForText("Chat Room"))
             SetChatRoomNotification()
             GchatInit()
 
@@ -729,6 +729,7 @@ Public Class frmGroupChat
                     Dim g As Graphics
                     Dim szTextp As SizeF
                     g = Me.lblUsers.CreateGraphics
+                    Using g
                     Dim szText As SizeF
                     szTextp = g.MeasureString(" " & ChangeLanguageForText("and") & " " & ChangeLanguageForText("more"), lblUsers.Font)
                     szText = g.MeasureString(lblUsers.Text, lblUsers.Font)
@@ -771,6 +772,7 @@ Public Class frmGroupChat
 
                         Exit For
                     End If
+                    End Using
                 Next
                 If lblUsers.Text.Length > 0 AndAlso lblUsers.Text.Contains(" " & ChangeLanguageForText("more")) = False Then
                     lblUsers.Text = Mid(lblUsers.Text, 1, lblUsers.Text.Length - 2)
@@ -930,7 +932,7 @@ Public Class frmGroupChat
 
                 pnlChatToolContainer.Visible = False
             Else
-                Me.LblAdd.Visible = True
+                Me.LblAdd.Visible = Me._showmanage
                 txtSend.ReadOnly = False
                 pnlNotify.Visible = True
                 txtSend.Enabled = True
@@ -995,6 +997,7 @@ Public Class frmGroupChat
 
             End If
             If Not RD Is Nothing Then
+                msg = New Packet.protocol.client.Message
                 msg.Type = protocol.client.MessageType.notice
                 msg.To = toUserKey
 
@@ -1420,7 +1423,7 @@ Public Class frmGroupChat
         Try
             For Each row As Object In dgvGroupChatUsers.Rows
                 Try
-                    If row.tag.Equals("VC") Then
+                    If row.Cells(0).Tag.Equals("VC") Then
                         CType(dgvGroupChatUsers(0, row.Index), TextAndImageCell).Image = GetStatusImage(UserCollection.GetUserByName(row.Cells(0).Value.Trim.ToString))
 
                     End If
@@ -1701,6 +1704,10 @@ Public Class frmGroupChat
 
                     e.Graphics.DrawString(lblnotify.Text, lblnotify.Font, cBlack2, rect, s)
                 End Using
+                b.Dispose()
+                cBlack2.Dispose()
+                s.Dispose()
+                a.Dispose()
             End If
         Catch ex As Exception
             LogData(ex)
