@@ -214,23 +214,25 @@ Public Class GroupItem
         ' start = ((40 - 8) \ 2) - 1 = 15, so the three rows of 2 px dots sit at y 15, 19 and 23,
         ' in columns x 5 and 9. It is based on ITEM_HEIGHT, not the handle's current height.
         Dim start As Integer = ((GroupItem.ITEM_HEIGHT - 2 * [step]) \ 2) - r
-        For i = 0 To 2
-            e.Graphics.FillEllipse(New SolidBrush(dotColor), 5, start + i * [step], r * 2, r * 2)
-            e.Graphics.FillEllipse(New SolidBrush(dotColor), 9, start + i * [step], r * 2, r * 2)
-        Next
+        Using dotBrush As New SolidBrush(dotColor)
+            For i = 0 To 2
+                e.Graphics.FillEllipse(dotBrush, 5, start + i * [step], r * 2, r * 2)
+                e.Graphics.FillEllipse(dotBrush, 9, start + i * [step], r * 2, r * 2)
+            Next
+        End Using
     End Sub
 
     Private Sub GroupItem_Paint(ByVal sender As Object, ByVal e As PaintEventArgs)
         ' Draw bottom separator line
         If Not _isLast Then
             ' The separator is drawn only when the parent is a ScrollableControl and the item's
-            ' bottom row, Top + Height - 1, is within VerticalScroll.Value up to Value +
-            ' ClientSize.Height.
+            ' bottom row, Top + Height - 1, is within 0 up to ClientSize.Height, since Top is
+            ' already relative to the visible area.
             Dim outerScroll As ScrollableControl = TryCast(Parent, ScrollableControl)
             If outerScroll IsNot Nothing Then
                 Dim itemBottom As Integer = Me.Top + Me.Height - 1
-                If itemBottom >= outerScroll.VerticalScroll.Value AndAlso
-                       itemBottom < outerScroll.VerticalScroll.Value + outerScroll.ClientSize.Height Then
+                If itemBottom >= 0 AndAlso
+                       itemBottom < outerScroll.ClientSize.Height Then
                     Using pen As New Pen(Color.FromArgb(230, 230, 235), 1)
                         e.Graphics.DrawLine(pen, 2, Me.Height - 1, Me.Width - 2, Me.Height - 1)
                     End Using
