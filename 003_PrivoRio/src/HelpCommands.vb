@@ -20,7 +20,7 @@ Public Class HelpCommands
     End Sub
     Private Function webHelp_onkeypress(ByVal pEvtObj As IHTMLEventObj) As Boolean
         If pEvtObj.keyCode = Keys.Escape Then
-            CloseWindow()
+            StartTimer()
             Return False
         End If
     End Function
@@ -60,7 +60,7 @@ Public Class HelpCommands
     ''' </summary>
     Private Sub webHelp_PreviewKeyDown(sender As Object, e As System.Windows.Forms.PreviewKeyDownEventArgs) Handles webHelp.PreviewKeyDown
         If (e.KeyCode = Keys.Escape) Then
-            CloseWindow()
+            StartTimer()
 
         End If
     End Sub
@@ -73,7 +73,7 @@ Public Class HelpCommands
         Dim sweepAngle As Integer = -90
 
         '開始畫, 在這一行之前也需要設置物件的顏色, 寬度
-        Using g
+        With g
             g.DrawArc(pen, x, y, horRadius, verRadius - 1, startAngle, sweepAngle)
 
             x = rect.Width - horRadius
@@ -96,7 +96,7 @@ Public Class HelpCommands
             g.DrawLine(pen, horRadius \ 2 - 1, rect.Bottom - 1, rect.Right - horRadius \ 2, rect.Bottom - 1)
             g.DrawLine(pen, 0, verRadius \ 2, 0, rect.Bottom - verRadius \ 2 - 1)
 
-        End Using
+        End With
 
 
     End Sub
