@@ -76,16 +76,16 @@ Public Class ImageHandler
         Try
             If System.IO.Path.HasExtension(fullPath) = False Then Return ""
 
-            Dim extension As String = System.IO.Path.GetExtension(fullPath).Substring(1)
+            Dim extension As String = System.IO.Path.GetExtension(fullPath).Substring(1).ToLower()
             Dim icoFullPath As String = Path.Combine(TEMP_PATH, String.Format("{0}.png", extension))
             Dim randomIcoFullPath As String = Path.Combine(TEMP_PATH, String.Format("{0}.png", Path.GetFileNameWithoutExtension(fullPath)))
             Try
                 ' Executables are read again on every call, but their PNG is written only once.
                 If File.Exists(icoFullPath) = False OrElse extension.Equals("exe") Then
-                    Dim icon As Icon = IconHelper.GetFileIcon(fullPath, IconHelper.IconSize.Large, False)
+                    Using icon As Icon = IconHelper.GetFileIcon(fullPath, IconHelper.IconSize.Large, False)
 
                     If icon IsNot Nothing Then
-                        Using bmp As New Bitmap(icon.ToBitmap(), New Size(32, 32))
+                        Using srcBmp As Bitmap = icon.ToBitmap(), bmp As New Bitmap(srcBmp, New Size(32, 32))
                             If extension.Equals("exe") Then
                                 If Not File.Exists(randomIcoFullPath) Then
                                     bmp.Save(randomIcoFullPath)
@@ -96,6 +96,7 @@ Public Class ImageHandler
                             End If
                         End Using
                     End If
+                    End Using
                 End If
             Catch ex As Exception
                 ' A failed read or save returns an empty string, so the caller uses the bundled
