@@ -35,7 +35,7 @@ Public Class Information
     Private Sub Information_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ChangeLanguage()
 
-        lblVersion.Text = String.Format("{0} V{1} (x{2})", PRODUCT_NAME, Mid(My.Application.Info.Version.ToString, 1, Len(My.Application.Info.Version.ToString) - 2), IIf(Environment.Is64BitProcess, "64", "32"))
+        lblVersion.Text = String.Format("{0} V{1} (x{2})", PRODUCT_NAME, My.Application.Info.Version.ToString(3), IIf(Environment.Is64BitProcess, "64", "32"))
         lblCompanyName.Text = COMPANY_NAME
 
         If String.IsNullOrEmpty(COMPANY_NAME) Then
