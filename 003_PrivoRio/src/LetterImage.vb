@@ -60,9 +60,9 @@ Public Class LetterImage
 
 	Public Shared Function GetLetterName(name As String) As String
 		Try
-			' The first letter comes from the raw name, before separators and quotes are removed.
-			Dim letter As String = Left(name, 1).ToUpper()
+			' The first letter comes from the name after separators and quotes are removed.
 			Dim userName As String = name.Replace("-", " ").Replace("_", " ").Replace(ControlChars.Quote, "").Replace("'", "").Trim()
+			Dim letter As String = Left(userName, 1).ToUpper()
 			Dim letters() As String = userName.Split(" ")
 			If letters.Length > 1 Then
 				' The second letter is the first character of the second word. If that word is
@@ -169,6 +169,7 @@ Public Class LetterImage
 			stringFormat.Dispose()
 			Return bmp
 		Catch ex As Exception
+			Func.LogData(ex)
 			Return Nothing
 		End Try
 	End Function
@@ -231,7 +232,10 @@ Public Class LetterImage
                 If isBig Then
                     letterPhotoName = GetLetterImageName(userID, user.Name, isBig)
                     userImage = System.IO.Path.Combine(TEMP_LETTER_PROFILE_PATH, letterPhotoName)
-                    If Not System.IO.File.Exists(userImage) Then CreateBigLetterImage(userImage, True)
+                    If Not System.IO.File.Exists(userImage) Then
+                        Using bigBmp As Bitmap = CreateBigLetterImage(userImage, True)
+                        End Using
+                    End If
                 Else
                     userImage = System.IO.Path.Combine(TEMP_LETTER_PROFILE_PATH, letterPhotoName)
                     If Not System.IO.File.Exists(userImage) Then CreateLetterImage(userImage)
@@ -251,9 +255,11 @@ Public Class LetterImage
             Dim userImage As String = System.IO.Path.Combine(TEMP_LETTER_PROFILE_PATH, letterPhotoName)
             If Not System.IO.File.Exists(userImage) Then
                 If isBig Then
-                    CreateBigLetterImage(userImage, True)
+                    Using bigBmp As Bitmap = CreateBigLetterImage(userImage, True)
+                    End Using
                 Else
-                    CreateLetterImage(userImage)
+                    Using smallBmp As Bitmap = CreateLetterImage(userImage)
+                    End Using
                 End If
             End If
             Return userImage
@@ -273,11 +279,13 @@ Public Class LetterImage
             ' The small stored photo fills the small key and the full photo fills the big key, so
             ' lookups by letter key then show the real photo.
             Dim sFile As String = System.IO.Path.Combine(PROFILE_SMALL_PATH, photoKey)
-            Dim img As Image = Common.ImageFromFile(sFile, False, False)
-            img.Save(lFile)
+            Using img As Image = Common.ImageFromFile(sFile, False, False)
+                img.Save(lFile)
+            End Using
             Dim pFile As String = System.IO.Path.Combine(PROFILE_PATH, photoKey)
-            Dim pimg As Image = Common.ImageFromFile(pFile, False, False)
-            pimg.Save(bFile)
+            Using pimg As Image = Common.ImageFromFile(pFile, False, False)
+                pimg.Save(bFile)
+            End Using
 		Catch ex As Exception
 			Func.LogData(ex)
 		End Try
