@@ -67,7 +67,7 @@ Public Class ApiNotification
         End If
         Dim reactionhtml As String = String.Empty
         Dim NICKNAMECOLOR_STYLE As String = String.Empty
-        Dim nickName As String = IIf(String.IsNullOrEmpty(displayName), "", String.Format("<span class='nickname notify-context'{1}>{0} </span>", displayName, dynamicTextColor))
+        Dim nickName As String = IIf(String.IsNullOrEmpty(displayName), "", String.Format("<span class='nickname notify-context'{1}>{0} </span>", System.Net.WebUtility.HtmlEncode(displayName), dynamicTextColor))
         Dim msgtime As String = IIf(displayTime, String.Format("<div class='msg_time'{1}>{0}</div>", ToFullDateTimeFormat(displayDate), dynamicTextColor), "")
         Dim otrclass As String = IIf(isOTR, "otr='1'", "")
         Dim msg = String.Format("<div {0} class='notify_container notify-context' {1} {2} {13} ><div class='notify notify-context' style='{3}'>{4}{5}</div><div id='c_{6}' class='msg_body msg_notify notify-context' style='clear: both'>{7}</div>{11}</div>{8}{9}{10}{12}<div class='sep'></div>",
