@@ -11,8 +11,8 @@ Module ModCommon
     Public TEMP_APPDATA_PATH As String
 
     ''' <summary>
-    ''' Returns the untranslated text when no host is set. If the host call throws, the error is
-    ''' logged and Nothing is returned.
+    ''' Returns the untranslated text when no host is set, or when the host call throws (the error
+    ''' is logged).
     ''' </summary>
     Public Function ChangeLanguageForText(ByVal msg As String) As String
         Try
@@ -20,6 +20,7 @@ Module ModCommon
             Return PLUGIN_HOST.ConvertTextLanguage(msg)
         Catch ex As Exception
             OM.Common.Func.LogData(ex)
+            Return msg
         End Try
     End Function
 
