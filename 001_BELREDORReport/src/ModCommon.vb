@@ -28,6 +28,7 @@ Module ModCommon
             Return PLUGIN_HOST.ConvertTextLanguage(msg)
         Catch ex As Exception
             Func.LogData(ex)
+            Return msg
         End Try
     End Function
 
