@@ -202,6 +202,7 @@ Partial Friend NotInheritable Class Actions
             Dim omClient As XMPPClient = ExClient.Client()
             omClient.Send(nMsg)
         Catch ex As Exception
+            LogData(ex)
         End Try
     End Sub
 
@@ -218,6 +219,7 @@ Partial Friend NotInheritable Class Actions
             Dim omClient As XMPPClient = ExClient.Client()
             omClient.Send(nMsg)
         Catch ex As Exception
+            LogData(ex)
         End Try
     End Sub
 
