@@ -131,6 +131,29 @@ Public Class ReportTests
         Assert.False(File.Exists(source & ".zip"))
     End Sub
 
+    ''' <summary>The same month downloaded again (Refresh): the newer log replaces the one kept under the user, and the report hears of it.</summary>
+    <Fact>
+    Public Sub DownloadingTheLogAgainReplacesTheOldOne()
+        Dim target As String = Path.Combine(_dir, "Temp", "DownloadCentralLogs", "9")
+        Directory.CreateDirectory(target)
+        File.WriteAllText(Path.Combine(target, "202403.csv"), LogLine("2024-03-15 09:00:00", 9, "S", "Bob", "m1", "hi"))
+        Dim source As String = Path.Combine(_dir, "download", "logs")
+        Directory.CreateDirectory(source)
+        File.WriteAllText(Path.Combine(source, "202403.csv"), LogLine("2024-03-16 09:00:00", 9, "S", "Bob", "m2", "again"))
+        Dim received As String = Nothing
+        Dim handler As EventHandlers.ReceivedReportLogEventHandler = Sub(key, root) received = root
+        AddHandler EventHandlers.ReceivedReportLog, handler
+        Try
+            Dim msg As New Message() With {.From = New OM.Packet.Jid("9@chat.local"), .Body = source}
+            msg.SetAttribute("downloadlog", 1)
+            _module.OnReceived(msg)
+        Finally
+            RemoveHandler EventHandlers.ReceivedReportLog, handler
+        End Try
+        Assert.Equal(target, received)
+        Assert.Contains("again", File.ReadAllText(Path.Combine(target, "202403.csv")))
+    End Sub
+
     <Fact>
     Public Sub ChatHistoryHtmlShowsTheConversation()
         Dim file As String = Path.Combine(_dir, "202403.csv")
