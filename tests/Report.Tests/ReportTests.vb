@@ -173,4 +173,16 @@ Public Class ReportTests
         Assert.DoesNotContain("Morning all", filesHtml)
     End Sub
 
+    ''' <summary>A mail in the log whose attached file is on this machine: the file's name opens it.</summary>
+    <Fact>
+    Public Sub MailAttachmentOnThisMachineIsALink()
+        Dim attached As String = Path.Combine(_dir, "minutes.txt")
+        File.WriteAllText(attached, "notes")
+        Dim logFile As String = Path.Combine(_dir, "202403.csv")
+        File.WriteAllLines(logFile, {LogLine("2024-03-15 09:00:00", 9, "R", "Bob", "m1", "See the minutes") & ",1,M,Minutes," & attached})
+        Dim log As New ViewLog(logFile, False)
+        log.AppendLog(New Date(2024, 3, 1), New Date(2024, 3, 31), 7, False)
+        Assert.Contains("window.external.OpenURL('" & New Uri(attached).AbsoluteUri & "')", CStr(log.GetLogList()))
+    End Sub
+
 End Class
