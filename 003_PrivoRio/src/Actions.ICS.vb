@@ -445,6 +445,7 @@ Partial Friend NotInheritable Class Actions
             If Not String.IsNullOrEmpty(orderType) Then msg.SetAttribute("ordertype", orderType)
             If remoteServerID > 0L Then msg.SetAttribute("rsid", remoteServerID)
             OM.User.UserServices.SendMessage(msg)
+            Return msg
         Catch ex As Exception
             LogData(ex)
         End Try
