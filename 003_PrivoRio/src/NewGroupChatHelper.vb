@@ -114,10 +114,14 @@ Public Class NewGroupChatHelper
                     ' in field 3; shorter entries are skipped.
                     Dim parts = [item].Split("|"c)
                     If parts.Length > 3 Then
-                        Dim detail = New RemovedGroupDetails()
-                        detail.Key = parts(3)
-                        detail.CreatedTime = CDate(Common.ConvertFullDate(CDate(parts(1))))
-                        rDetails.Add(detail)
+                        Try
+                            Dim detail = New RemovedGroupDetails()
+                            detail.Key = parts(3)
+                            detail.CreatedTime = CDate(Common.ConvertFullDate(CDate(parts(1))))
+                            rDetails.Add(detail)
+                        Catch ex As Exception
+                            OM.Common.Func.LogData(ex)
+                        End Try
                     End If
                 End If
             Next
