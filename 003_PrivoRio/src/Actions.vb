@@ -60,6 +60,7 @@ Partial Friend NotInheritable Class Actions
             Modcommon.OMDB.AddUser(dbUsers, ExClient.Client().IsFullRefresh)
             ExClient.Client().IsFullRefresh = False
         Catch ex As Exception
+            LogData("AddUsersToDB", ex)
         End Try
     End Sub
 
