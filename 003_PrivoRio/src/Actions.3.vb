@@ -377,19 +377,22 @@ Partial Friend NotInheritable Class Actions
                             End If
                             mChat.StopRinging()
                             mChat.StopVoiceRequestTimer()
-                            ' In this path the handlers are attached before any connect attempt is
-                            ' made.
-                            tag.RDVC = New OM.RD.RemoteDesktop
-                            mChat.ADDRDVChandler(tag)
-                            Dim is_voip_room As Boolean = False
-                            If tag.IsGroupChat OrElse tag.IsChatRoom Then is_voip_room = True
-                            ' Rooms always go through the voice server. One-to-one calls first try
-                            ' P2P as caller and fall back to the server with key K when that
-                            ' returns False.
-                            If is_voip_room OrElse Not mChat.StartP2PVoiceAsCaller(tag, msg, UserCollection.GetUser(UserID(msg.From.Bare)).Name) Then
-                                tag.RDVC.ConnectToServer(IS_SSL_VOIP_SERVER, ExClient.Client.ServerIP, True, ExClient.Client.Displayname, UserCollection.GetUser(UserID(msg.From.Bare)).Name, msg.GetAttribute("K"), False, False, True, Nothing, is_voip_room, 0, False, Is_Above_1_9_22_Server)
+                            ' A second accept finds the call already connected and keeps it.
+                            If tag.RDVC Is Nothing OrElse Not tag.RDVC.Voicechat Then
+                                ' In this path the handlers are attached before any connect attempt is
+                                ' made.
+                                tag.RDVC = New OM.RD.RemoteDesktop
+                                mChat.ADDRDVChandler(tag)
+                                Dim is_voip_room As Boolean = False
+                                If tag.IsGroupChat OrElse tag.IsChatRoom Then is_voip_room = True
+                                ' Rooms always go through the voice server. One-to-one calls first try
+                                ' P2P as caller and fall back to the server with key K when that
+                                ' returns False.
+                                If is_voip_room OrElse Not mChat.StartP2PVoiceAsCaller(tag, msg, UserCollection.GetUser(UserID(msg.From.Bare)).Name) Then
+                                    tag.RDVC.ConnectToServer(IS_SSL_VOIP_SERVER, ExClient.Client.ServerIP, True, ExClient.Client.Displayname, UserCollection.GetUser(UserID(msg.From.Bare)).Name, msg.GetAttribute("K"), False, False, True, Nothing, is_voip_room, 0, False, Is_Above_1_9_22_Server)
+                                End If
+                                mChat.RDPopupInPopupView(tag)
                             End If
-                            mChat.RDPopupInPopupView(tag)
                         End If
                     End If
                     If msg.HasAttribute("C") Then
