@@ -338,9 +338,9 @@ Partial Friend NotInheritable Class Actions
 
     Public Shared Sub RequestVCardPhotoOnly(ByVal key As String)
         Try
-            ' Requests every profile field and the photo key, but not the photo itself. Client
-            ' info is requested too.
-            RequestFilterVCard(key, True, True, True, True, True, False, True, True, True, True, "", "", False, True)
+            ' Requests every profile field, the photo and the photo key. Client info is requested
+            ' too.
+            RequestFilterVCard(key, True, True, True, True, True, True, True, True, True, True, "", "", False, True)
         Catch ex As Exception
             LogData(ex)
         End Try
