@@ -594,7 +594,7 @@ Partial Friend NotInheritable Class Actions
                     OMLOGDB.AddGroupChatUser(New GroupChatUser With {.GroupChatKey = logDetail.GroupChatKey, .DisplayName = logDetail.FromName, .CreatedDate = Now})
                 End If
                 If logDetail.IsEdit Then 'group chat
-                    Dim tName As String
+                    Dim tName As String = logDetail.TableName
                     If chkEditMessageInDb AndAlso Not OMLOGDB.CheckGroupChatMessageLogTable(tName, logDetail.GroupChatKey, logDetail.messageId, logDetail.CreatedTime) AndAlso Not msg.HasAttribute("todotask") Then
                         ToDoTask.Add(ExClient.Client, "EDITEDMESSAGE", msg)
                         ToDoIntervalTask.Add("EDITEDMESSAGE", AddressOf ReSaveEditLog, 3)
