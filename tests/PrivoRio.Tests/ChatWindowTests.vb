@@ -45,6 +45,22 @@ Public Class ChatWindowTests
     End Sub
 
     <Fact>
+    Public Sub AReceiptForAChatThatIsNotOpenIsLogged()
+        Dim dir = Path.Combine(Path.GetTempPath(), "pr-chat-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        SignIn(dir)
+        PrivoRio.Actions.SaveLog(New Message With {.Type = MessageType.chat, .From = New Jid("1@chat.local/pc"), .To = New Jid("2@chat.local"), .Body = "see you at 5", .Id = "s1"})
+        ' bob's client reports it delivered; his chat is not open here
+        Dim receipt As New Message With {.Type = MessageType.chat, .From = New Jid("2@chat.local/pc"), .To = New Jid("1@chat.local")}
+        receipt.XEvent = New OM.Packet.protocol.x.Event With {.Id = "s1", .Delivered = True}
+
+        PrivoRio.ChatMaster.ReceiveMessage(receipt)
+
+        Assert.True(Modcommon.OMLOGDB.GetLogMessage(Modcommon.OMLOGDB.CTableName(Now), 2, "s1").IsDelivered.GetValueOrDefault)
+        Assert.True(receipt.HasAttribute("saveddb"))
+    End Sub
+
+    <Fact>
     Public Sub PlugInMessagesAreNotLoggedAsChat()
         Dim dir = Path.Combine(Path.GetTempPath(), "pr-chat-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(dir)
