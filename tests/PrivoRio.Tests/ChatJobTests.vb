@@ -78,6 +78,31 @@ Public Class ChatJobTests
     End Sub
 
     <Fact>
+    Public Sub MessagesReadWhileSignedOutAreReportedToEachSenderAtTheNextSignIn()
+        Dim bobRow = _sv.Repo.GetUserByLoginName("bob")
+        _sv.Repo.AddUser(New OM.OMLSDB.DTO.User With {.CompanyID = bobRow.CompanyID, .DisplayName = "CARL", .LoginName = "carl", .Password = _sv.Repo.SaltMd5AddSecret("carlpw"),
+                                                      .GroupId = bobRow.GroupId, .Role = "U", .Active = True, .CreatedDate = Now, .LastLoggedIN = Now})
+        Dim carl = _sv.SignIn("carl")
+        Dim atCarl = _sv.Received(carl)
+        Dim carlJid As New Jid(carl.UserId & "@test.local")
+        OM.User.UserCollection.Add(_bob.UserId, New OM.User.LUser With {.UserId = _bob.UserId, .Name = "BOB", .Key = BobJid.Bare, .JKey = BobJid})
+        OM.User.UserCollection.Add(carl.UserId, New OM.User.LUser With {.UserId = carl.UserId, .Name = "CARL", .Key = carlJid.Bare, .JKey = carlJid})
+        ' signed out, ann reads a message of bob's, then one of carl's, of this month
+        Dim table = Modcommon.OMLOGDB.CTableName(Now)
+        ExClient.Init(New XMPPClient With {.UserId = _ann.UserId, .UserKey = _ann.UserKey, .MyJid = _ann.MyJid})
+        PrivoRio.MessageAcknowledgement.SendDisplayedReport(BobJid.Bare, "b1", table)
+        PrivoRio.MessageAcknowledgement.SendDisplayedReport(carlJid.Bare, "c1", table)
+        ExClient.Init(_ann)
+
+        PrivoRio.Actions.SendOfflineMsgFromDB(_ann.UserId)
+
+        Dim toCarl = FirstReceived(Of Message)(atCarl, Function(m) m.XEvent IsNot Nothing AndAlso m.XEvent.Displayed)
+        Assert.Equal("c1", toCarl?.XEvent.Id)
+        Dim toBob = AtBob(Of Message)(Function(m) m.XEvent IsNot Nothing AndAlso m.XEvent.Displayed)
+        Assert.Equal("b1", toBob?.XEvent.Id)
+    End Sub
+
+    <Fact>
     Public Sub AReactionGoesToTheOtherSideAsAChatEvent()
         PrivoRio.ChatMaster.ReceiveMessage(FromBob("m1", "lunch?"))
 
