@@ -236,7 +236,8 @@ Partial Friend NotInheritable Class Actions
                                 Exit Sub
                             End If
                             mGC.SendVoiceVideocallMessage(False, UserCollection.GetUser(UserID(msg.To)).Name, False, msg.From.Bare)
-                            tag.CallRequsers.Remove(UserCollection.GetUser(UserID(msg.From)).Name)
+                            Dim decliner As LUser = UserCollection.GetUser(UserID(msg.From))
+                            If decliner IsNot Nothing Then tag.CallRequsers.Remove(decliner.Name)
                             If tag.RDVC Is Nothing AndAlso mGC.CheckCallRequestUsersCount(tag) = 0 Then
                                 CALLREQUEST = False
                                 mGC.StopRinging()
