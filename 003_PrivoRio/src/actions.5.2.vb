@@ -222,7 +222,8 @@ Partial Class Actions
                             ' three members are called and two reject, so one name is left and
                             ' ringing continues. Only when the count reaches 0, with no media
                             ' session, is the request reset.
-                            pmarg.CallRequsers.Remove(UserCollection.GetUser(CInt(Modcommon.UserID(CType(msg, XElement).From))).Name)
+                            Dim decliner As LUser = UserCollection.GetUser(CInt(Modcommon.UserID(CType(msg, XElement).From)))
+                            If decliner IsNot Nothing Then pmarg.CallRequsers.Remove(decliner.Name)
 
 
                             If pmarg.RDV Is Nothing Then
