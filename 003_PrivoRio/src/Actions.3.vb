@@ -366,6 +366,7 @@ Partial Friend NotInheritable Class Actions
                                 End If
                             End If
                             CALLREQUEST = False
+                            If mChat Is Nothing Then Exit Sub
                             tag.CallStartTime = Now.ToLocalTime
                             VOICECALL = True
                             VOICECALL_KEY = other
