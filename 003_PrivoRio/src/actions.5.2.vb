@@ -16,8 +16,8 @@ Partial Class Actions
     ''' <summary>
     ''' Handles one incoming video-call signal. Branches go by msg.Type and then by attributes:
     ''' "R"="1" shows a request, "A"="0" or "1" handles a reject or accept, and "C" ends the
-    ''' call. The outer Try has an empty Catch, so any failure (unknown user, missing form)
-    ''' silently drops the rest of the signal.
+    ''' call. Any failure (unknown user, missing form) drops the rest of the signal, and the
+    ''' outer Catch logs it.
     ''' </summary>
     Private Shared Sub VideoChat(ByVal msg As Message)
         Try
@@ -336,6 +336,7 @@ Partial Class Actions
                                     pmform1 = ICHAT_TABS.GetChatForm(from)
                                 End If
                                 pmarg = ICHAT_TABS.GetExtendsArg(from)
+                                If pmform1 Is Nothing Then Exit Sub
                                 VIDEOCALL = True
                                 VOICECALL_KEY = from
                                 pmform1.ChangeVideochatImage(pmarg, "G", False, False)
@@ -390,6 +391,7 @@ Partial Class Actions
             End Select
 
         Catch ex As Exception
+            Func.LogData(ex)
         End Try
     End Sub
     ''' <summary>
