@@ -400,7 +400,7 @@ function pollchange(that) {
       cbox.checked = false;
       cbox.removeAttribute('checked');
       lis[i].className = replacepollselclassname(lis[i].className);
-      if (lis[i] == li) optindx = i;
+      if (lis[i] == li) optindx = parseInt(cbox.id.substring(cbox.id.lastIndexOf('_') + 1));
     }
     if(curval) msg = optindx;
   } else {
@@ -408,7 +408,7 @@ function pollchange(that) {
     for (var i = 0; i < lis.length; i++) {
       cbox = getElementsByClassName(lis[i], 'chkpoll')[0];
       if(cbox.checked){
-        msg += i +','
+        msg += cbox.id.substring(cbox.id.lastIndexOf('_') + 1) +','
       }
       if (lis[i] == li) optindx = i;
     }
@@ -453,7 +453,7 @@ function updatepollvote(mid, vcnt, vopt) {
   if(vcnt != ''){
     for (var i = 0; i < aallvcnt.length; i++) {
       avcnt = aallvcnt[i].split("||");
-      li = lis[parseInt(avcnt[0])];
+      li = document.getElementById('chk_' + mid + '_' + parseInt(avcnt[0])).parentElement.parentElement.parentElement;
       li.className += ' poll-opt-sel';
       spancnt = getElementsByClassName(li, 'poll-cnt')[0];
       spancnt.innerHTML = avcnt[1];
@@ -464,7 +464,7 @@ function updatepollvote(mid, vcnt, vopt) {
   }
   if(vopt != ''){
     for (var i = 0; i < avopt.length; i++) {
-      li = lis[parseInt(avopt[i])];
+      li = document.getElementById('chk_' + mid + '_' + parseInt(avopt[i])).parentElement.parentElement.parentElement;
       chkpoll = getElementsByClassName(li, 'chkpoll')[0];
       chkpoll.checked = true;
       chkpoll.setAttribute('checked', 'checked');
