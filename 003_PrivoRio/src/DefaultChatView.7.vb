@@ -40,7 +40,7 @@ Partial Public Class DefaultChatView
             End If
             If String.IsNullOrEmpty(filepath) Then
                 filepath = filename
-            Else
+            ElseIf IO.Path.IsPathRooted(filepath) Then
                 fileLocalUri = New Uri(filepath, True).AbsoluteUri
                 fileLocalUri = fileLocalUri.Replace("&", "&amp;").Replace("""", "&quot;")
                 fileUri = New Uri(filepath, True).AbsoluteUri
@@ -168,6 +168,8 @@ Partial Public Class DefaultChatView
             End Select
             Return sb.ToString
         Catch ex As Exception
+            LogData(ex)
+            Return String.Empty
         End Try
     End Function
 
