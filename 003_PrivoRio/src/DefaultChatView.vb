@@ -163,10 +163,9 @@ Partial Public Class DefaultChatView
             End If
             bulletimg = HtmlHelper.GetBulletImage(, "read")
             Dim acknowledgementClassPostfix As String
-            ' A null isAcknowledged makes Not isAcknowledged null, and If treats that as False, so
-            ' the message takes the acknowledged branch.
+            ' A null isAcknowledged counts as not acknowledged.
             If isAcknowledgement Then
-                If Not isAcknowledged Then
+                If Not isAcknowledged.GetValueOrDefault() Then
                     If type.Equals("S") Then
                         acknowledgementClassPostfix = "s-inactive"
                     Else
@@ -281,10 +280,11 @@ Partial Public Class DefaultChatView
                 End If
             End If
 
+            Dim subjectText As String = msg
             If isPluginFile Then
                 msgstr = HtmlHelper.GetPluginFileHTML(msg)
             Else
-                If Not isVoicecall Then
+                If Not isVoicecall.GetValueOrDefault() Then
                     If String.IsNullOrEmpty(filestr) Then
                         ' Emoji are turned into images before the text is wrapped by ReplaceToPRE.
                         ' API notifications skip the ampersand, currency and plugin replacements.
@@ -334,7 +334,7 @@ Partial Public Class DefaultChatView
                     If isGroupChatSubject Then
                         ' Assigns rather than appends, so a date header built above is not part of
                         ' a subject's output.
-                        tmp = String.Format("<div id='subject_{1}' class='subject'>{0}</div>", OM.Common.Func.HttpHtmlEncode(msgstr), xArg.Key)
+                        tmp = String.Format("<div id='subject_{1}' class='subject'>{0}</div>", OM.Common.Func.HttpHtmlEncode(subjectText), xArg.Key)
                         tmp = StringHelper.ReplaceNewlineToBR(tmp)
                         tmp = Pathing.ConvertUrl(tmp)
                         Dim fpath As String = Path.Combine(Modcommon.TEMP_PATH, fileName)
