@@ -78,7 +78,7 @@ Partial Public Class DefaultChatView
             If isAcknowledgement.GetValueOrDefault() Then
                 Dim bulletType As String
 
-                If Not isAcknowledged Then
+                If Not isAcknowledged.GetValueOrDefault() Then
                     If type.Equals("S") Then
                         bulletType = "s-inactive"
                     Else
@@ -187,9 +187,10 @@ Partial Public Class DefaultChatView
             End If
 
             Dim imessage As String
+            Dim subjectText As String = msg
             If isPluginFile Then
                 imessage = GetPluginFileHTML(msg, False)
-            ElseIf Not isVoicecall Then
+            ElseIf Not isVoicecall.GetValueOrDefault() Then
                 If String.IsNullOrEmpty(filestr) Then
                     'Send Text Message
                     msg = ReplaceEmojiSymbolToImage(msg)
@@ -243,7 +244,7 @@ Partial Public Class DefaultChatView
             ElseIf isRightSideNotify Then
                 builddata += BrowserHelper.GetRightSideHtml(msg, Modcommon.IsTaskMsg(msg), chattime, fromName, "")
             ElseIf isGroupChatSubject Then
-                builddata = String.Format("<div id='subject_{1}' class='subject'>{0}</div>", Common.Func.HttpHtmlEncode(imessage), xArg.Key)
+                builddata = String.Format("<div id='subject_{1}' class='subject'>{0}</div>", Common.Func.HttpHtmlEncode(subjectText), xArg.Key)
                 builddata = StringHelper.ReplaceNewlineToBR(builddata)
                 builddata = Pathing.ConvertUrl(builddata)
 
