@@ -138,4 +138,13 @@ Public Class ChatWindowTests
         Assert.Equal("are you there?", queued(0).Message)
     End Sub
 
+    <Fact>
+    Public Sub AFileBubbleIsBuiltWhenNoChatArgsAreGiven()
+        ExClient.Init(New XMPPClient With {.UserId = 1, .UserKey = "1@chat.local", .Displayname = "Me", .MyJid = New Jid("1@chat.local")})
+        ' the chat args are optional in AppendFile
+        Dim html As String = New PrivoRio.BubbleChatView().AppendFile(Now, "f1", "", "<div class='file_container'>plan.pdf</div>", False, "")
+        Assert.Contains("plan.pdf", html)
+        Assert.Contains("c_f1", html)
+    End Sub
+
 End Class
