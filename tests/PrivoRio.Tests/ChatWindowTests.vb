@@ -147,4 +147,16 @@ Public Class ChatWindowTests
         Assert.Contains("c_f1", html)
     End Sub
 
+    <Fact>
+    Public Sub AGroupSubjectInTheHistoryShowsItsTextNotMarkup()
+        ExClient.Init(New XMPPClient With {.UserId = 1, .UserKey = "1@chat.local", .Displayname = "Me", .MyJid = New Jid("1@chat.local")})
+        Dim view As New PrivoRio.BubbleChatView()
+        Dim xArg As New PrivoRio.ExtendsChatArgs With {.Key = "team@conference.chat.local", .IsChatRoom = True}
+        For Each html In {view.GetHistoryChat(Nothing, xArg, False, Now, 2, "R", "Me", "BOB", msg:="Plans for Q3", msgID:="s1", isGroupChatSubject:=True),
+                          view.GetGalleryHistoryChat(Nothing, xArg, False, Now, 2, "R", "Me", "BOB", msg:="Plans for Q3", msgID:="s2", isGroupChatSubject:=True)}
+            Assert.Contains(">Plans for Q3</div>", html)
+            Assert.DoesNotContain("&lt;", html)
+        Next
+    End Sub
+
 End Class
