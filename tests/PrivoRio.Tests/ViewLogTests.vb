@@ -34,4 +34,20 @@ Public Class ViewLogTests
         Assert.True(html.IndexOf("budget for january") < html.IndexOf("sent it already"))
     End Sub
 
+    <Fact>
+    Public Sub AFileLoggedUnderABareNameStillHasItsEntry()
+        Dim dir = Path.Combine(Path.GetTempPath(), "pr-vl-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        Modcommon.OMLOGDB = New OMLogRepository(Path.Combine(dir, "OMLog.db3"))
+        Modcommon.ICHAT_DESIGN = New PrivoRio.BubbleChatView()
+        ExClient.Init(New XMPPClient With {.UserId = 1, .UserKey = "1@chat.local", .Displayname = "Me", .MyJid = New Jid("1@chat.local")})
+
+        ' a received file whose log row holds no folder and no copy is kept offline
+        Dim html As String = New PrivoRio.ViewLog(1, "Me", Nothing).GetFileLogHtml("2@chat.local", Now, "minutes.docx", "minutes.docx", "file received", "BOB", "h9")
+
+        Assert.NotNull(html)
+        Assert.Contains("minutes.docx", html)
+        Assert.Contains("id='h9'", html)
+    End Sub
+
 End Class
