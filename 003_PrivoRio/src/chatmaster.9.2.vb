@@ -639,7 +639,7 @@ Partial Public Class ChatMaster
                         msg.Body = content
 
                         Select Case replyID
-                            Case 3, "popup"
+                            Case "3", "popup"
                                 'It's leave command and send the current chat html to keep it in history while possible
                                 msg.Body = webChat.Document.InvokeScript("getquickleavedetails", {xArg.Key})
 
