@@ -352,9 +352,9 @@ Public Class ChatLogHelper
                             If isSeenSentMessage AndAlso newLogCount > 0 Then
                                 newLogCount = 0
                                 ' Select changes the shared UserLog objects as it enumerates, and
-                                ' ToList forces that to run. It marks every received log in
-                                ' _userLogs as read, and those logs are then written back.
-                                Dim logs = (From m In _userLogs Where m.Type = "R").Select(Function(m)
+                                ' ToList forces that to run. It marks this user's received logs
+                                ' in _userLogs as read, and those logs are then written back.
+                                Dim logs = (From m In _userLogs Where m.UserID = userID AndAlso m.Type = "R").Select(Function(m)
                                                                                                m.IsUnread = False
                                                                                                Return m
                                                                                            End Function).ToList
