@@ -597,7 +597,7 @@ Partial Public Class frmViewLog
         Try
             webViewLog.Document.InvokeScript("unhighlight")
             Dim findIndex As Short = -1
-            Dim findStr As String
+            Dim findStr As String = "-1"
 
             If Not String.IsNullOrEmpty(text) Then
                 If Not String.IsNullOrEmpty(searchMessageID) Then
