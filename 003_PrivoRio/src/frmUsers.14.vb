@@ -117,10 +117,9 @@ Partial Public Class frmUsers
             ElseIf e.Data.GetDataPresent(DataFormats.Html) Then
                 e.Effect = DragDropEffects.Move
                 Dim ihmtl As String = CStr(e.Data.GetData(DataFormats.Html, True))
+                isfiledrop = False
                 Dim iTmp As Integer = ihmtl.ToString().IndexOf("<html>", StringComparison.InvariantCultureIgnoreCase)
                 If iTmp > 0 Then
-                    ' isfiledrop is set only when the tag is found. Otherwise it keeps its value
-                    ' from an earlier drag, which DragOver then uses.
                     isfiledrop = True
                     Dim sKey As String = ihmtl.ToString().Substring(iTmp)
                     isfiledrop = GetHtmlImages(sKey)
