@@ -160,13 +160,12 @@ Partial Public Class frmUsers
                 Dim html As String = CStr(e.Data.GetData(DataFormats.Html, True))
 
 
+                isfiledrop = False
                 Dim htmlstartidx As Integer = html.ToString().IndexOf(startTag, StringComparison.InvariantCultureIgnoreCase)
                 If (htmlstartidx > 0) Then
                     isfiledrop = True
                     Dim htmlText As String = html.ToString().Substring(htmlstartidx)
-                    ' DragOver uses isfiledrop to decide whether an HTML drag is accepted. It is
-                    ' only recomputed when "<html>" is found past index 0; otherwise it keeps the
-                    ' value from an earlier drag.
+                    ' DragOver uses isfiledrop to decide whether an HTML drag is accepted.
                     isfiledrop = GetHtmlImages(htmlText)
                 End If
 
