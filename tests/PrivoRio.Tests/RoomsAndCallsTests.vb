@@ -8,7 +8,7 @@ Imports OM.Packet.protocol.advanced
 Imports OM.Packet.protocol.client
 Imports Xunit
 
-''' <summary>A file to a signed-out user (with both sides' log rows), a new room, the room form's add-all, a renamed room in the contact list, a member leaving a room, and a declined call, between clients of the chat server stand-in.</summary>
+''' <summary>A file to a signed-out user (with both sides' log rows), a new room, the room form's add-all, a renamed room in the contact list, a member leaving a room, a declined call and the note of a long call, between clients of the chat server stand-in.</summary>
 Public Class RoomsAndCallsTests
     Implements IDisposable
 
@@ -254,6 +254,26 @@ Public Class RoomsAndCallsTests
         Assert.True(WaitFor(Function() answer IsNot Nothing))
         Assert.Equal("0", answer.GetAttribute("A"))
         Assert.Equal(ann.UserId.ToString(), answer.From.User)
+    End Sub
+
+    <Fact>
+    Public Sub ACallOfOverAnHourShowsItsWholeLengthInItsNote()
+        Dim ann = _sv.SignIn("ann"), bob = _sv.SignIn("bob")
+        Dim note As Message = Nothing
+        AddHandler bob.OnMessage, Sub(s, m) If m.HasAttribute("call") Then note = m
+        UseLocalDatabases(ann)
+        Dim bobJid As New Jid(bob.UserId & "@test.local")
+        Dim chat = PrivoRio.Actions.OpenChatWindow(New OM.User.LUser With {.UserId = bob.UserId, .Name = "BOB", .Key = bobJid.Bare, .JKey = bobJid, .UserStatus = OM.User.UserStatus.Online})
+        ExClient.Init(ann)
+        ' a call ann started 1 h 3 min 7 s ago ends (as Actions.ProcessMessage starts and ends it)
+        Dim xArg = Modcommon.ICHAT_TABS.GetExtendsArg(bobJid.Bare)
+        xArg.Vsender = "ANN"
+        xArg.CallStartTime = Now.ToLocalTime().AddSeconds(-3787)
+
+        chat.SendVoiceVideocallMessage(True, "ANN")
+
+        Assert.True(WaitFor(Function() note IsNot Nothing))
+        Assert.StartsWith("Call from ANN (63:0", note.Body)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
