@@ -279,6 +279,7 @@ Partial Public Class ChatMaster
                 End With
 
                 builder.Append(AppendChatLogs(xArg, userlogs, False, False))
+                totalmsgcount = userlogs.Count
             End If
 
             If userlogs IsNot Nothing AndAlso userlogs.Count > 0 Then userlogs.Clear() : userlogs = Nothing
