@@ -350,15 +350,14 @@ Partial Public Class frmViewLog
 
     ''' <summary>
     ''' A click within 600 ms of a double-click, at the same client point, counts as a third click
-    ''' and selects the whole element. The check uses only the seconds and milliseconds parts of the
-    ''' gap. The flag is cleared after every click, so only the first click after a double-click is
-    ''' tested.
+    ''' and selects the whole element. The flag is cleared after every click, so only the first
+    ''' click after a double-click is tested.
     ''' </summary>
     Private Function Webviewlog_mouseclick(ByVal pEvtObj As IHTMLEventObj) As Boolean
         Try
             If _isDoubleClicked Then
                 Dim timeSpan As TimeSpan = Now - _doubleClickTime
-                If timeSpan.Seconds = 0 AndAlso timeSpan.Milliseconds < 600 AndAlso _mousePosition.Equals(New Point(pEvtObj.clientX, pEvtObj.clientY)) Then
+                If timeSpan.TotalMilliseconds < 600 AndAlso _mousePosition.Equals(New Point(pEvtObj.clientX, pEvtObj.clientY)) Then
 
                     SelectElemntText(pEvtObj)
                 End If
