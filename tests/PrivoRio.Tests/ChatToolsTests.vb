@@ -132,6 +132,24 @@ Public Class ChatToolsTests
     End Sub
 
     <Fact>
+    Public Sub AFolderAndAFileDroppedWhileFilesAreBlockedAreTypedOnLinesOfTheirOwn()
+        OpenChat()
+        Dim folder = Path.Combine(_sv.Dir, "minutes")
+        Directory.CreateDirectory(folder)
+        Dim file = Path.Combine(_sv.Dir, "notes.txt")
+        IO.File.WriteAllText(file, "agenda")
+        Modcommon.FILE_BLOCK = True
+        Try
+            Raise(_chat, "OnDragDrop", New DragEventArgs(New DataObject(DataFormats.FileDrop, {folder, file}), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy))
+            Application.DoEvents()
+
+            Assert.Equal(folder & vbCrLf & file, _chat.txtSend.Text)
+        Finally
+            Modcommon.FILE_BLOCK = False
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AWindowMovedOffTheScreenKeepsItsPlaceAndIsBroughtBackWhenShown()
         OpenChat()
         _chat.Left = SystemInformation.VirtualScreen.Width + 100
