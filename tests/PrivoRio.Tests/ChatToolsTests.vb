@@ -150,6 +150,15 @@ Public Class ChatToolsTests
     End Sub
 
     <Fact>
+    Public Sub AnAIReplyThatOnlyAsksNotToAnswerLeavesTheMessageBoxEmpty()
+        OpenChat()
+
+        _chat.OnOboReplyCompleted(BobJid.Bare, """")
+
+        Assert.Equal("", _chat.txtSend.Text)
+    End Sub
+
+    <Fact>
     Public Sub AWindowMovedOffTheScreenKeepsItsPlaceAndIsBroughtBackWhenShown()
         OpenChat()
         _chat.Left = SystemInformation.VirtualScreen.Width + 100
