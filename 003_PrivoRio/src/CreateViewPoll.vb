@@ -94,7 +94,8 @@ Public Class CreateViewPoll
             ' failure returns False, nothing is injected again.
             If Me.webPoll.Document IsNot Nothing Then Return False
             Dim html = String.Format("<html><body>{0}</body></html>", Me.GetCreatePollHtml)
-            Me.webPoll.DocumentText = html
+            Me.webPoll.Navigate("about:blank")
+            Me.webPoll.Document.OpenNew(True)
             Me.webPoll.Document.Write(html)
             ' This links window.external in the page to the script helper, so buttons such as
             ' Cancel can call back into the form.
