@@ -95,9 +95,10 @@ Public Class DriveFilesChooser
         Try
             If webDriveFile.Document Is Nothing Then
                 Dim strHtml As String = String.Format("<html><body>{0}</body></html>", GetHtml())
-                ' Both assignments are made so the document and its head element are available to
+                ' The page is written at once, so the document and its head element are available to
                 ' AssignStyleSheet in the same Load call.
-                webDriveFile.DocumentText = strHtml
+                webDriveFile.Navigate("about:blank")
+                webDriveFile.Document.OpenNew(True)
                 webDriveFile.Document.Write(strHtml)
             End If
             ' Page script calls window.external, for example CloseDriveFiles from the Cancel
