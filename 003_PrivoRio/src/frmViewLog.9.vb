@@ -492,7 +492,8 @@ Partial Public Class frmViewLog
     Private Sub ClearLogWindow()
         Try
             If webViewLog.Document Is Nothing Then
-                webViewLog.DocumentText = "<html><head><meta http-equiv='X-UA-Compatible' content='IE=edge'></head><body></body></html>"
+                webViewLog.Navigate("about:blank")
+                webViewLog.Document.OpenNew(True)
                 webViewLog.Document.Write("<html><head><meta http-equiv='X-UA-Compatible' content='IE=edge'></head><body></body></html>")
                 LoadStyleSheet(webViewLog)
                 Try
