@@ -242,14 +242,16 @@ Partial Public Class frmViewLog
                 ' A browser is only initialised while it has no document yet, so its style sheet
                 ' is loaded at most once here.
                 If (webViewLog.Document Is Nothing) Then
-                    webViewLog.DocumentText = docs
+                    webViewLog.Navigate("about:blank")
+                    webViewLog.Document.OpenNew(True)
                     webViewLog.Document.Write(docs)
 
                     LoadStyleSheet(webViewLog)
                 End If
 
                 If (WebFilterText.Document Is Nothing) Then
-                    WebFilterText.DocumentText = docs
+                    WebFilterText.Navigate("about:blank")
+                    WebFilterText.Document.OpenNew(True)
                     WebFilterText.Document.Write(docs)
                     LoadUserListStyleSheet(WebFilterText)
                 End If
