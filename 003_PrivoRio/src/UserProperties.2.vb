@@ -242,7 +242,8 @@ Partial Public Class UserProperties
                 Dim imgScr As String = HtmlHelper.EmbedImageToSourcePath(My.Resources.load_20, "load_20.GIF")
                 Dim imgDiv As String = String.Format("<div class='loading'><img src='{0}' /></div>", imgScr)
                 Dim body As String = String.Format("<html><body>{0}</body></html>", imgDiv)
-                webDevices.DocumentText = body
+                webDevices.Navigate("about:blank")
+                webDevices.Document.OpenNew(True)
                 webDevices.Document.Write(body)
             End If
 
