@@ -29,7 +29,8 @@ Public Class WallImagePopup
             ' cases.
             If webImage.Document Is Nothing Then
                 data = GetBrowserDocumentText()
-                webImage.DocumentText = data
+                webImage.Navigate("about:blank")
+                webImage.Document.OpenNew(True)
                 webImage.Document.Write(data)
             End If
             _htmlDocument = TryCast(webImage.Document.DomDocument, IHTMLDocument2)
