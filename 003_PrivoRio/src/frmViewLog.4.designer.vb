@@ -211,12 +211,14 @@ Partial Class frmViewLog
             Try
                 Dim blankHtml As String = "<html><head><meta http-equiv='X-UA-Compatible' content='IE=edge'></head><body></body></html>"
                 If webViewLog.Document Is Nothing Then
-                    webViewLog.DocumentText = blankHtml
+                    webViewLog.Navigate("about:blank")
+                    webViewLog.Document.OpenNew(True)
                     webViewLog.Document.Write(blankHtml)
                     LoadStyleSheet(webViewLog)
                 End If
                 If WebFilterText.Document Is Nothing Then
-                    WebFilterText.DocumentText = blankHtml
+                    WebFilterText.Navigate("about:blank")
+                    WebFilterText.Document.OpenNew(True)
                     WebFilterText.Document.Write(blankHtml)
                     LoadUserListStyleSheet(WebFilterText)
                 End If
