@@ -174,7 +174,8 @@ Partial Public Class UserProperties
                 Dim loadIcon = HtmlHelper.EmbedImageToSourcePath(My.Resources.load_20, "load_20.GIF")
                 Dim loder = String.Format("<div class='loading'><img src='{0}' /></div>", loadIcon)
                 Dim html = String.Format("<html><body>{0}</body></html>", loder)
-                Me.webDevices.DocumentText = html
+                Me.webDevices.Navigate("about:blank")
+                Me.webDevices.Document.OpenNew(True)
                 Me.webDevices.Document.Write(html)
             End If
             Me._htmlDocument = TryCast(Me.webDevices.Document.DomDocument, mshtml.IHTMLDocument2)
