@@ -86,7 +86,7 @@ Public Class DeviceInfo
 
     Private Sub DeviceInfo_MouseLeave(ByVal sender As Object, ByVal e As EventArgs
                                      ) Handles Me.MouseLeave, lnkSignout.MouseLeave
-        lnkSignout.Visible = False
+        If Not Me.ClientRectangle.Contains(Me.PointToClient(Control.MousePosition)) Then lnkSignout.Visible = False
     End Sub
 
     Private Sub lnkSignout_LinkClicked(ByVal sender As Object, ByVal e As LinkLabelLinkClickedEventArgs
