@@ -254,7 +254,7 @@ Partial Public Class DefaultChatView
         Dim reactedIcon = String.Empty
 
         content = HtmlHelper.InjectImportantIcon(content, replyMessageID)
-        Return "<div id='" & bgID & "'>" & IIf(sameUser = False, "<span class=""nickname"" dt='" & dt.ToString("hh:mm tt", CultureInfo.InvariantCulture) & "' style='color:" & Gcolor.Item(fromname) & "' >" & fromname & " </span><span class=""msg_time"">" & Modcommon.ToFullDateTimeFormat(dt) & "</span><div class='sep'></div>", "") & GetBulletMessage(messageID, readImg, editbullet & fileBullet, , isChatRoom, dt, chatKey, fromname) & "<div class='msg_body" & HtmlHelper.GetImportantCss(replyMessageID) & "' id='c_" & messageID & "' " & GetTmArg(dt) & GetUnArg(fromname) & " >" & replyMessage & content & forwardMessage & GetFileDescriptionHtml(fileDescription) & reactedMessage & "</div>" & ImportantMsges & reactedIcon & "</div> "
+        Return "<div id='" & bgID & "'>" & IIf(sameUser = False, "<span class=""nickname"" dt='" & dt.ToString("hh:mm tt", CultureInfo.InvariantCulture) & "' style='color:" & Gcolor.Item(fromname) & "' >" & System.Net.WebUtility.HtmlEncode(fromname) & " </span><span class=""msg_time"">" & Modcommon.ToFullDateTimeFormat(dt) & "</span><div class='sep'></div>", "") & GetBulletMessage(messageID, readImg, editbullet & fileBullet, , isChatRoom, dt, chatKey, fromname) & "<div class='msg_body" & HtmlHelper.GetImportantCss(replyMessageID) & "' id='c_" & messageID & "' " & GetTmArg(dt) & GetUnArg(fromname) & " >" & replyMessage & content & forwardMessage & GetFileDescriptionHtml(fileDescription) & reactedMessage & "</div>" & ImportantMsges & reactedIcon & "</div> "
     End Function
 
 
