@@ -29,6 +29,21 @@ Public Class CustomGroupTests
     End Sub
 
     <Fact>
+    Public Sub AGroupSentWithoutASortOrderIsStoredWithZeroNotThePreviousGroupsOrder()
+        Dim dir = Path.Combine(Path.GetTempPath(), "pr-cg-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        Modcommon.OMDB = New OMRepository(Path.Combine(dir, "OM.db3"))
+
+        ' the second record's sort-order field is empty
+        Dim m As New Message With {.Body = "5||Team||0||12||||||2;6||Sales||0||13||||||"}
+        PrivoRio.CustomGroupHelper.ProcessCustomGroups(m)
+
+        Dim groups = Modcommon.OMDB.GetCustomGroups()
+        Assert.Equal(2, groups.Single(Function(g) g.CustomGroupName = "Team").SortOrder)
+        Assert.Equal(0, groups.Single(Function(g) g.CustomGroupName = "Sales").SortOrder)
+    End Sub
+
+    <Fact>
     Public Sub TypedTextInTheAddUsersBoxOffersTheUserJustUnderItAndAClickAddsHim()
         Using sv As New StandIn()
             Dim ann = sv.SignIn("ann"), bob = sv.SignIn("bob")
