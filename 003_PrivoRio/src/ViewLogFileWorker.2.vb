@@ -395,7 +395,7 @@ Friend NotInheritable Class ViewLogFileWorker
                 .Append("</div>").Append(vbCrLf)
                 .Append("</div>")
                 .Append("<div class='retryfile' style='display:none;white-space: nowrap;overflow: visible'>").Append(vbCrLf)
-                .Append("<span class='retryfilespan' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick='clickretry(this, """ & Me.ChatKey & """,""" & ToStandardDateString(createdTime) & """, """ & _filechat.SaveHash & """, """ & filepath.Replace("\'", "&#39;") & """) '>").Append(ChangeLanguageForText("Retry")).Append("</span>").Append(vbCrLf)
+                .Append("<span class='retryfilespan' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick='clickretry(this, """ & Me.ChatKey & """,""" & ToStandardDateString(createdTime) & """, """ & _filechat.SaveHash & """, """ & filepath.Replace("'", "&#39;") & """) '>").Append(ChangeLanguageForText("Retry")).Append("</span>").Append(vbCrLf)
                 .Append("</div>")
                 .Append("</div>")
                 .Append("</div>")
