@@ -66,7 +66,7 @@ Partial Public Class frmChat
         ImageKey = "ChatRoom"
         Me.Text = String.Format("{0} - Chat Room", roomTitle)
         Me.Icon = My.Resources.chat_bubble1
-        lblTitle.Text = Me.Text.Replace("Chat Rooms", ChangeLanguageForText("Chat Rooms"))
+        lblTitle.Text = Me.Text.Replace("Chat Room", ChangeLanguageForText("Chat Room"))
 
         ' Every ExtendsArgs field must be set before GroupChatInit receives it.
         ExtendsGroupChat.GroupChatInit(Me, ExtendsArgs)
