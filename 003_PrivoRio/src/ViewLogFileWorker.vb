@@ -592,7 +592,7 @@ Friend NotInheritable Class ViewLogFileWorker
 	End Function
 
 	Private Function GetUnArg(name As String) As String
-		Return String.Format(" un=""{0}"" ", StringHelper.EscapeSingleQuotes(name))
+		Return String.Format(" un=""{0}"" ", System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(name)))
 	End Function
 
 	Private Function GetOrgHashArg(orgHash As String) As String
