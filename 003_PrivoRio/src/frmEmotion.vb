@@ -101,7 +101,9 @@ Public Class frmEmotion
             DrawRoundedRectangle(e.Graphics, New Pen(Color.LightBlue, 1), picEmotion.ClientRectangle, 2)
             ' GetRectangle must run before GetEmotion, because it is what updates _selectedPos
             ' from the mouse position.
-            GraphicsHelper.DrawRoundedRectangle(e.Graphics, New Pen(Color.LightBlue, 1), GetRectangle, 5)
+            Using selectPen As New Pen(Color.LightBlue, 1)
+                GraphicsHelper.DrawRoundedRectangle(e.Graphics, selectPen, GetRectangle, 5)
+            End Using
 
             Dim symbol As EmotionInfo = GetEmotion()
             If symbol Is Nothing Then Return
