@@ -159,6 +159,19 @@ Public Class ChatToolsTests
     End Sub
 
     <Fact>
+    Public Sub AnImageWithBracesInItsNameDroppedOnTheWindowGoesToTheOtherUser()
+        OpenChat()
+        Dim file = Path.Combine(_sv.Dir, "plan {draft}.png")
+        Using bmp As New Drawing.Bitmap(8, 8)
+            bmp.Save(file, Drawing.Imaging.ImageFormat.Png)
+        End Using
+
+        Raise(_chat, "OnDragDrop", New DragEventArgs(New DataObject(DataFormats.FileDrop, {file}), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy))
+
+        Assert.True(BobGot("plan {draft}.png"))
+    End Sub
+
+    <Fact>
     Public Sub AWindowMovedOffTheScreenKeepsItsPlaceAndIsBroughtBackWhenShown()
         OpenChat()
         _chat.Left = SystemInformation.VirtualScreen.Width + 100
