@@ -7,7 +7,7 @@ Public Class ApiNotification
             dvID = String.Format(" id='{0}' ", dvID)
         End If
 
-        Return "<div " & dvID & " class='notify_container' ><div class='notify' style='" & notificationColor & "'>" & IIf(String.IsNullOrEmpty(displayName), "", "<span class='nickname'>" & displayName & ": </span>") & "<div class='msg_time'>" & _
+        Return "<div " & dvID & " class='notify_container' ><div class='notify' style='" & notificationColor & "'>" & IIf(String.IsNullOrEmpty(displayName), "", "<span class='nickname'>" & System.Net.WebUtility.HtmlEncode(displayName) & ": </span>") & "<div class='msg_time'>" & _
                IIf(displayTime, displayDate.ToString("hh:mm tt"), "") & "</div>" & _
                "<div class='sep'></div>" & _
                "<div class='msg_body'>" & message & "</div></div></div><br />"
