@@ -139,7 +139,7 @@ Public Class CentralLog
             ' Page scripts reach _chatScript through window.external.
             webLog.ObjectForScripting = _chatScript
         Catch thr As Exception
-
+            AppendFile("LoadStyleSheet", thr)
         End Try
     End Sub
 
