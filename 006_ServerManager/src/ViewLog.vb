@@ -458,7 +458,7 @@ Public Class ViewLog
                     End If
                     AppendGroupChatLog(localTime, uName, m.Message, gUName, subjectHtml, iamgefilename, CBoolean(m.IsRightsideNotify), CBoolean(m.IsVoiceCall), CBoolean(m.IsPluginFile), m.MessageID, m.ReplyMessageID)
                     _prevGroupchatKey = m.GroupChatKey
-                    _prevName = m.DisplayName
+                    _prevName = uName
                     _prevDate = localTime
                 End If
             Next
@@ -521,7 +521,7 @@ Public Class ViewLog
             End If
 
             If isRightsideNotify Then
-                AppendChatLog("<div class='sep'></div>" & "<div id=""" & _clrbk & """ class=" & """" & "msg_leftgc" & """" & " >" & msg & "</div><div class='sep'></div>")
+                AppendChatLog("<div class='sep'></div>" & "<div id=""" & _clrbk & """ class=" & """" & "msg_leftgc" & """" & " >" & BImage & "</div><div class='sep'></div>")
             Else
                 If isVoiceCall Then
                     AppendChatLog("<div id=""" & _clrbk & """ class=" & """" & "msg_alertstatus_main" & """" & ">" & "<div class='radius_box'>" + GetCallImage(BImage) + "<span class=""msg_alertstatus"">" & BImage & "</span>" & "</div>" + "<div id=""newmsg""  class=""msg_time"">" & Now.ToShortTimeString & "</div>" & "</div>")
