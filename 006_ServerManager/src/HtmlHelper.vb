@@ -48,7 +48,7 @@ Friend NotInheritable Class HtmlHelper
             width:70%;
             }
             .msg_time, .msg_timeorange{
-            padding:2px 0p 0px 5px;
+            padding:2px 0px 0px 5px;
             clear:right;
             float:right;
             FONT-FAMILY: Segoe UI;
@@ -153,7 +153,7 @@ Friend NotInheritable Class HtmlHelper
             color:#ff9104;
             FONT-FAMILY: Segoe UI;
             font-size:11px;
-            font-weight:italic;
+            font-style:italic;
             float:left;
             padding-top:5px;
             clear:both;
