@@ -92,7 +92,7 @@ Friend Module ModCommon
 
 #Region "Public Methods"
     ''' <summary>
-    ''' Returns Nothing when the host call throws, for example before PLUGIN_HOST is assigned. The
+    ''' Returns str when the host call throws, for example before PLUGIN_HOST is assigned. The
     ''' failure is logged.
     ''' </summary>
     Public Function ChangeLanguageForText(ByVal str As String) As String
@@ -100,6 +100,7 @@ Friend Module ModCommon
             Return PLUGIN_HOST.ConvertTextLanguage(str)
         Catch ex As Exception
             LogData("ChangeLanguageForText", ex)
+            Return str
         End Try
     End Function
 
