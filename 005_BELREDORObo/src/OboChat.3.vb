@@ -664,7 +664,7 @@ Partial Public Class OboChat
 
                 ' A click at the same point within 600 ms of a double-click is treated as a triple
                 ' click and selects the whole element's text.
-                If timeDiff.Seconds = 0 AndAlso timeDiff.Milliseconds < 600 AndAlso _mousePosition.Equals(New Point(pEvtObj.clientX, pEvtObj.clientY)) Then
+                If timeDiff.TotalMilliseconds < 600 AndAlso _mousePosition.Equals(New Point(pEvtObj.clientX, pEvtObj.clientY)) Then
                     SelectElemntText(pEvtObj)
                 End If
             End If
