@@ -515,6 +515,7 @@ Public Class Actions
                 message.SetAttribute("rsid", remoteServerID)
             End If
             OM.User.UserServices.SendMessage(message)
+            Return message
         Catch ex As Exception
             OM.Common.Func.LogData(ex)
         End Try
