@@ -354,7 +354,8 @@ Partial Public Class OboChat
 
         Try
             Dim html = $"<html><body>{GetHtml()}</body></html>"
-            Me.webChat.DocumentText = html
+            Me.webChat.Navigate("about:blank")
+            Me.webChat.Document.OpenNew(True)
             Me.webChat.Document.Write(html)
             ' Scripting calls from the page, such as window.external.SetAgent, ShowSettings and
             ' CloseMe, are routed to _oboScript.
