@@ -140,7 +140,8 @@ Public Class AddWorkflow
       ' page and its state.
       If webWorkflow.Document Is Nothing Then
         Dim sHTML As String = String.Format("<html><body>{0}</body></html>", GetHtml())
-        webWorkflow.DocumentText = sHTML
+        webWorkflow.Navigate("about:blank")
+        webWorkflow.Document.OpenNew(True)
         webWorkflow.Document.Write(sHTML)
       End If
       ' Once set, the page's window.external calls reach _workflowScript.
