@@ -59,7 +59,8 @@ Public Class WorkflowList
             ' kept.
             If webWorkflow.Document Is Nothing Then
                 Dim sHtml As String = String.Format("<html><body>{0}</body></html>", GetHtml)
-                webWorkflow.DocumentText = sHtml
+                webWorkflow.Navigate("about:blank")
+                webWorkflow.Document.OpenNew(True)
                 webWorkflow.Document.Write(sHtml)
             End If
 
