@@ -50,4 +50,21 @@ Public Class ViewLogTests
         Assert.Contains("id='h9'", html)
     End Sub
 
+    <Fact>
+    Public Sub AReceivedImageWithBracesInItsNameHasItsEntry()
+        Dim dir = Path.Combine(Path.GetTempPath(), "pr-vl-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        Modcommon.ICHAT_DESIGN = New PrivoRio.BubbleChatView()
+        ExClient.Init(New XMPPClient With {.UserId = 1, .UserKey = "1@chat.local", .Displayname = "Me", .MyJid = New Jid("1@chat.local")})
+        Dim file = Path.Combine(dir, "plan {draft}.png")
+        Using bmp As New Drawing.Bitmap(8, 8)
+            bmp.Save(file, Drawing.Imaging.ImageFormat.Png)
+        End Using
+
+        Dim html As String = New PrivoRio.ViewLog(1, "Me", Nothing).GetFileLogHtml("2@chat.local", Now, "plan {draft}.png", file, "file received", "BOB", "h7", False, 8, 8)
+
+        Assert.Contains("id='s_h7'", html)
+        Assert.Contains("plan {draft}.png", html)
+    End Sub
+
 End Class
