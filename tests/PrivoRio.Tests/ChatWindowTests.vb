@@ -159,4 +159,15 @@ Public Class ChatWindowTests
         Next
     End Sub
 
+    <Fact>
+    Public Sub AFileLoggedUnderABareNameHasItsEntryInTheClassicView()
+        ExClient.Init(New XMPPClient With {.UserId = 1, .UserKey = "1@chat.local", .Displayname = "Me", .MyJid = New Jid("1@chat.local")})
+        ' a received file whose log row holds no folder and no copy is kept offline
+        Using chat As New PrivoRio.ChatMaster()
+            Dim html As String = New PrivoRio.DefaultChatView().GetFileLogHtml(chat, New PrivoRio.ExtendsChatArgs With {.Key = "2@chat.local"}, Now, "minutes.docx", "minutes.docx", "file received", "BOB", "h9")
+            Assert.NotNull(html)
+            Assert.Contains("minutes.docx", html)
+        End Using
+    End Sub
+
 End Class
