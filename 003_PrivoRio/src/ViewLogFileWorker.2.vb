@@ -575,7 +575,7 @@ Friend NotInheritable Class ViewLogFileWorker
     End Function
 
     Private Function GetUnArg(name As String) As String
-        Return String.Format(" un=""{0}"" ", name.EscapeSingleQuotes)
+        Return String.Format(" un=""{0}"" ", System.Net.WebUtility.HtmlEncode(name.EscapeSingleQuotes))
     End Function
 
     Private Function GetOrgHashArg(orgHash As String) As String
