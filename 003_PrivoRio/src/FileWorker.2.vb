@@ -1031,7 +1031,7 @@ NotInheritable Class FileWorker
     End Function
 
     Private Function GetUnArg(name As String) As String
-        Return String.Format(" un=""{0}"" ", System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(name)))
+        Return String.Format(" un=""{0}"" ", EscapeScriptArg(name))
     End Function
 
     Private Function EscapeScriptArg(value As String) As String

@@ -801,7 +801,7 @@ Friend NotInheritable Class FileWorker
     End Function
 
     Private Function GetUnArg(ByVal name As String) As String
-        Return String.Format(" un=""{0}"" ", System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(name)))
+        Return String.Format(" un=""{0}"" ", EscapeScriptArg(name))
     End Function
 
     Private Function EscapeScriptArg(ByVal value As String) As String
