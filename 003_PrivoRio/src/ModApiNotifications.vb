@@ -85,7 +85,7 @@ Public Class ApiNotification
             Dim sb = New Text.StringBuilder()
             sb.Append("<div class='notify_container'>")
             sb.Append("<div class='notify-detail'>")
-            sb.AppendFormat("<div class='notify-header'>{1}<div class='msg_time'>{2}</div></div>", taskImagePath, apiTitle, ToFullDateTimeFormat(Now))
+            sb.AppendFormat("<div class='notify-header'><img src=""{0}"" />{1}<div class='msg_time'>{2}</div></div>", taskImagePath, apiTitle, ToFullDateTimeFormat(Now))
             sb.AppendFormat("<div class='notify-taskname'>{0}</div>", System.Net.WebUtility.HtmlEncode(objMsg.Body))
             If Not String.IsNullOrEmpty(objMsg.DueDate) Then
                 Dim dueDate As Date = ConvertDateString(objMsg.DueDate).ToLocalTime
