@@ -441,7 +441,7 @@ Public Class NewMessageChatroomHelper
 
                         ' Only the last log can raise a reaction or vote notice, and never for the
                         ' user's own action.
-                        If (lastLog.IsReactMessage OrElse lastLog.IsVoteMessage) AndAlso (lastLog.FromName <> ExClient.Client.Displayname) Then
+                        If Not child Is Nothing AndAlso (lastLog.IsReactMessage OrElse lastLog.IsVoteMessage) AndAlso (lastLog.FromName <> ExClient.Client.Displayname) Then
                             child.ShowReactNotify(args, lastLog.MessageID, lastLog.FromName, lastLog.Message, lastLog.TableName, Nothing, lastLog.IsVoteMessage)
                         End If
                     End If
