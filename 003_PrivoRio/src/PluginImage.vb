@@ -10,6 +10,7 @@ Public Class PluginImage
     Private _selected As Boolean
     Private _totTopCount As Short
     Private _pluginName As String
+    Private _fadedImage As Image
 
     Private Tooltip1 As ToolTip
     Public Title As String
@@ -110,7 +111,7 @@ Public Class PluginImage
     End Function
 
     Private Function GetAlertImage() As Image
-        If OM.Common.Template.IS_DARK_THEME Then
+        If OM.Common.Template.IS_DARK_THEME AndAlso Not _alertDarkImage Is Nothing Then
             Return _alertDarkImage
         End If
         Return _alertImage
@@ -250,7 +251,7 @@ Public Class PluginImage
     End Function
 
     Private Sub PluginImage_MouseMove(sender As Object, e As EventArgs) Handles Me.MouseMove, picPlugin.MouseMove, lblBottomNotification.MouseMove, picTopNotification.MouseMove
-        ' Hovering always shows the selected look, whatever the state.
+        ' Hovering shows the selected look when one exists, otherwise the current state image.
         picPlugin.Image = GetSelectedImage()
     End Sub
 
@@ -266,7 +267,10 @@ Public Class PluginImage
     Private Sub picPlugin_MouseDown(sender As Object, e As MouseEventArgs) Handles picPlugin.MouseDown
         Try
             ' Pressing shows the current state image at 70% opacity; MouseUp restores it.
-            picPlugin.Image = OM.Common.Modcommon.ChangeOpacity(GetImage(), 0.7F)
+            Dim oldFaded As Image = _fadedImage
+            _fadedImage = OM.Common.Modcommon.ChangeOpacity(GetImage(), 0.7F)
+            picPlugin.Image = _fadedImage
+            If Not oldFaded Is Nothing Then oldFaded.Dispose()
         Catch ex As Exception
             OM.Common.Func.LogData(ex)
         End Try
@@ -275,6 +279,10 @@ Public Class PluginImage
     Private Sub picPlugin_MouseUp(sender As Object, e As MouseEventArgs) Handles picPlugin.MouseUp
         Try
             picPlugin.Image = GetImage()
+            If Not _fadedImage Is Nothing Then
+                _fadedImage.Dispose()
+                _fadedImage = Nothing
+            End If
         Catch ex As Exception
             OM.Common.Func.LogData(ex)
         End Try
@@ -298,6 +306,8 @@ Public Class PluginImage
     Private Function GetSelectedImage() As Image
         If IsAlertNotification() AndAlso Not _selectedAlertImage Is Nothing Then
             Return _selectedAlertImage
+        ElseIf _selectedImage Is Nothing Then
+            Return GetImage()
         Else
             Return _selectedImage
         End If
