@@ -61,14 +61,15 @@ Public Class PluginReplaceMessage
                 Return msg
             End If
             ' Patterns run in registration order. Each one runs over the text as already rewritten
-            ' by earlier ones, markup included.
+            ' by earlier ones, skipping the links those produced.
             For Each rAr As PluginReplaceMessageDetail In _regexMessages
                 Dim regex As New System.Text.RegularExpressions.Regex(rAr.Regex, System.Text.RegularExpressions.RegexOptions.IgnoreCase)
                 If (regex.IsMatch(msg)) Then
                     Dim pluginKey As String = rAr.Key
                     ' The plugin gets the HTML-decoded match. The link text keeps the match
                     ' exactly as it appeared.
-                    msg = regex.Replace(msg, Function(m As System.Text.RegularExpressions.Match) "<a class='light-blue-link' onclick='window.external.OpenPluginMessage(" & ToScriptString(pluginKey) & "," & ToScriptString(System.Net.WebUtility.HtmlDecode(m.Value)) & ")'>" & m.Value & "</a>")
+                    Dim links As System.Text.RegularExpressions.MatchCollection = System.Text.RegularExpressions.Regex.Matches(msg, "<a class='light-blue-link' onclick='window\.external\.OpenPluginMessage\([^']*\)'>.*?</a>", System.Text.RegularExpressions.RegexOptions.Singleline)
+                    msg = regex.Replace(msg, Function(m As System.Text.RegularExpressions.Match) If(OverlapsLink(m, links), m.Value, "<a class='light-blue-link' onclick='window.external.OpenPluginMessage(" & ToScriptString(pluginKey) & "," & ToScriptString(System.Net.WebUtility.HtmlDecode(m.Value)) & ")'>" & m.Value & "</a>"))
                 End If
             Next
         Catch ex As Exception
@@ -77,6 +78,15 @@ Public Class PluginReplaceMessage
         ' If a step throws, the message is returned with whatever replacements were done before
         ' the error.
         Return msg
+    End Function
+
+    Private Shared Function OverlapsLink(ByVal m As System.Text.RegularExpressions.Match, ByVal links As System.Text.RegularExpressions.MatchCollection) As Boolean
+        For Each l As System.Text.RegularExpressions.Match In links
+            If m.Index < l.Index + l.Length AndAlso l.Index < m.Index + m.Length Then
+                Return True
+            End If
+        Next
+        Return False
     End Function
 
     Private Shared Function ToScriptString(ByVal value As String) As String
