@@ -266,8 +266,8 @@ NotInheritable Class PluginServices
 
     Public Shared Sub OpenWallStandAlonePlugin(ByVal plugin As String, Optional ByVal needHidden As Boolean = True)
         Try
-            ' If a window is already registered under this name, nothing happens, so repeated
-            ' calls never open a second wall window.
+            ' If a window is already registered under this name, it is only recorded as stand-alone
+            ' again, so repeated calls never open a second wall window.
             Dim fPlugin As OfficeWallApi = GetPlugin(plugin)
             If fPlugin Is Nothing Then
                 fPlugin = New OfficeWallApi
@@ -275,6 +275,8 @@ NotInheritable Class PluginServices
                 AddPlugin(plugin, fPlugin)
                 fPlugin.LoadWall(True, "new_window=1")
                 fPlugin.StandAloneOpenAndHidden(needHidden)
+            Else
+                AddStandAlonePlugin(plugin)
             End If
         Catch ex As Exception
             LogData(ex)
