@@ -561,8 +561,8 @@ Public Class SearchRoundedTextBox
     End Sub
 
     ''' <summary>
-    ''' Arrow keys leave the list as it is, so the highlighted row is kept. Any other key rebuilds
-    ''' the list from the text last seen by TBox_TextChanged.
+    ''' Arrow keys and Backspace leave the list as it is, so the highlighted row is kept. Any other
+    ''' key rebuilds the list from the text last seen by TBox_TextChanged.
     ''' </summary>
     Private Sub TBox_KeyUp(ByVal sender As Object, ByVal e As KeyEventArgs) Handles TBox.KeyUp
         Select Case e.KeyCode
@@ -570,6 +570,9 @@ Public Class SearchRoundedTextBox
             Case Keys.Up
             Case Keys.Right
             Case Keys.Down
+            Case Keys.Back
+                ' TextChanged has already refreshed the list for this Backspace.
+                _isBackSpace = False
             Case Else
 
                 UserTextChanged()
@@ -693,6 +696,8 @@ Public Class SearchRoundedTextBox
                 If firstName.StartsWith(typedText, StringComparison.OrdinalIgnoreCase) Then
                     Dim suggestion As String = firstName.Substring(typedText.Length)
                     If Not String.IsNullOrEmpty(suggestion) Then
+                        ' Names typed before the last ";" are kept in front of the completed one.
+                        Dim prefix As String = RTrim(_typedText).Substring(0, RTrim(_typedText).Length - typedText.Length)
                         _isAutoCompleting = True
                         ' Autocomplete writes to TBox.Text, which would re-enter TBox_TextChanged,
                         ' overwrite _typedText with the completed name and search again. The
@@ -701,10 +706,10 @@ Public Class SearchRoundedTextBox
                         RemoveHandler TBox.TextChanged, AddressOf TBox_TextChanged
                         ' Keeps the typed characters as entered and appends the rest of the match,
                         ' e.g. typed "jo" and match "John Lee" gives "jo" + "hn Lee" = "john Lee".
-                        TBox.Text = typedText & suggestion
+                        TBox.Text = prefix & typedText & suggestion
                         ' Selecting the appended part (start 2, length 6 in the example) lets the
                         ' next keystroke replace it, so typing carries on over the suggestion.
-                        TBox.SelectionStart = typedText.Length
+                        TBox.SelectionStart = prefix.Length + typedText.Length
                         TBox.SelectionLength = suggestion.Length
                         AddHandler TBox.TextChanged, AddressOf TBox_TextChanged
                         _isAutoCompleting = False
@@ -740,7 +745,7 @@ Public Class SearchRoundedTextBox
             ' Text starts 30 pixels in, leaving room for the 18-pixel image drawn at X+2.
             Dim point = New Point(e.CellBounds.X + 30, e.CellBounds.Y + top)
 
-            Dim normalFont As Font = New Font("Segoe UI", 9, FontStyle.Regular)
+            Using normalFont As Font = New Font("Segoe UI", 9, FontStyle.Regular)
             Dim fontSize = TextRenderer.MeasureText(dgv(e.ColumnIndex, e.RowIndex).Value, normalFont)
 
             'Display user image for every
@@ -761,6 +766,7 @@ Public Class SearchRoundedTextBox
                 TextRenderer.DrawText(e.Graphics, dgv(e.ColumnIndex, e.RowIndex).Value.ToString(),
                                       normalFont, point, Color.Black)
             End If
+            End Using
 
         Catch ex As Exception
             LogData(ex)
