@@ -32,6 +32,7 @@ Public Class SearchUsers
     Dim _chattkey As String
     Dim _addofflineuseringc As Boolean = False
     Dim users As List(Of UserInfo)
+    Private Shared ReadOnly RowFont As New Font("Segoe UI", 11, FontStyle.Regular)
     Public Class Person
         Implements IComparable(Of Person)
 
@@ -98,7 +99,9 @@ Public Class SearchUsers
         End Try
     End Sub
     Private Sub pnlSearch_Paint(sender As Object, e As System.Windows.Forms.PaintEventArgs) Handles pnlsearch.Paint
-        OM.Common.GraphicsHelper.DrawRoundedRectangle(e.Graphics, New Pen(Color.LightBlue, 1), pnlsearch.ClientRectangle, 2)
+        Using p As New Pen(Color.LightBlue, 1)
+            OM.Common.GraphicsHelper.DrawRoundedRectangle(e.Graphics, p, pnlsearch.ClientRectangle, 2)
+        End Using
     End Sub
 #Region " Textbox controlevents "
     Private Sub TtextChanged(ByVal txtb As FlatTextBox, Optional load As Boolean = False)
@@ -165,7 +168,7 @@ Public Class SearchUsers
 
                             Dim row2() As String = {CStr(p.Name)}
                             dgvusers.Rows.Add(row2)
-                            Dim fontValue As New Font("Segoe UI", 11, FontStyle.Regular)
+                            Dim fontValue As Font = RowFont
                             dgvusers.Rows(usercount).Height = 30
                             dgvusers(0, usercount).ReadOnly = True
                             dgvusers(0, usercount).Style.ForeColor = Color.FromArgb(64, 108, 191)
@@ -222,7 +225,7 @@ Public Class SearchUsers
 
                         Dim row2() As String = {CStr(person.Name)}
                         dgvusers.Rows.Add(row2)
-                        Dim fontValue As New Font("Segoe UI", 11, FontStyle.Regular)
+                        Dim fontValue As Font = RowFont
                         dgvusers.Rows(usercount).Height = 30
                         dgvusers(0, usercount).ReadOnly = True
                         dgvusers(0, usercount).Style.ForeColor = Color.FromArgb(64, 108, 191)
@@ -284,7 +287,7 @@ Public Class SearchUsers
             ' The name starts 30 px right of the cell edge to clear the 24 px image drawn at X +
             ' 2; user mode moves it 10 px further for the status icon.
             Dim [namePos] = New Point(e.CellBounds.X + 30, e.CellBounds.Y + 2)
-            Dim userFont As New Font("Segoe UI", 10, FontStyle.Regular)
+            Using userFont As New Font("Segoe UI", 10, FontStyle.Regular)
             Dim format = TextFormatFlags.EndEllipsis
             Dim size = TextRenderer.MeasureText(CStr(dgv(0, e.RowIndex).Value), userFont)
             Dim imgc = CType(dgv(e.ColumnIndex, e.RowIndex), TextAndImageCell)
@@ -300,17 +303,17 @@ Public Class SearchUsers
                 namePos.X += 10
 
                 If imgc.status = UserStatus.ONLINE Then
-                    e.Graphics.DrawImageUnscaled(My.Resources.user_online_new, e.CellBounds.X + 22, e.CellBounds.Y + 30)
+                    e.Graphics.DrawImageUnscaled(My.Resources.user_online_new, e.CellBounds.X + 22, e.CellBounds.Y + 10)
 
                 ElseIf imgc.status = UserStatus.OFFLINE Then
 
                     e.Graphics.DrawImageUnscaled(My.Resources.useroffline1, e.CellBounds.X + 30, e.CellBounds.Y + 10)
 
                 ElseIf imgc.status = UserStatus.MOBILE Then
-                    e.Graphics.DrawImageUnscaled(GetMobileStatusImage, e.CellBounds.X + 60, e.CellBounds.Y + 30)
+                    e.Graphics.DrawImageUnscaled(GetMobileStatusImage, e.CellBounds.X + 60, e.CellBounds.Y + 10)
 
                 Else
-                    e.Graphics.DrawImageUnscaled(My.Resources.useridle4, e.CellBounds.X + 60, e.CellBounds.Y + 30)
+                    e.Graphics.DrawImageUnscaled(My.Resources.useridle4, e.CellBounds.X + 60, e.CellBounds.Y + 10)
 
                 End If
 
@@ -331,6 +334,7 @@ Public Class SearchUsers
                 End If
                 TextRenderer.DrawText(e.Graphics, dgv(0, e.RowIndex).Value.ToString, userFont, namePos, Color.FromArgb(148, 148, 147), format)
             End If
+            End Using
 
         Catch ex As Exception
             Func.LogData(ex)
@@ -383,7 +387,9 @@ Public Class SearchUsers
         txtSearchUsers.TBox.Focus()
     End Sub
     Private Sub pnlcenter_Paint(sender As Object, e As System.Windows.Forms.PaintEventArgs) Handles pnlcenter.Paint
-        OM.Common.GraphicsHelper.DrawRoundedRectangle(e.Graphics, New Pen(Color.LightBlue, 1), pnlcenter.ClientRectangle, 2)
+        Using p As New Pen(Color.LightBlue, 1)
+            OM.Common.GraphicsHelper.DrawRoundedRectangle(e.Graphics, p, pnlcenter.ClientRectangle, 2)
+        End Using
     End Sub
     Private Sub txtsearchUsers_KeyDown(sender As Object, e As System.Windows.Forms.KeyEventArgs)
 
@@ -507,9 +513,9 @@ Public Class SearchUsers
 
                             If Actions.CheckHideUser(-1, gru.Groupname) = False Then
                                 ' The shown count comes from UsersCount or UsersListCount
-                                ' depending on ADD_OFFLINEUSER_GROUP_CHAT; a count of zero omits
+                                ' depending on the picker's offline-user option; a count of zero omits
                                 ' the "(n)" suffix.
-                                If ADD_OFFLINEUSER_GROUP_CHAT Then
+                                If _addofflineuseringc Then
                                     gusercout = OM.User.GroupCollection.GetGroup(gru.Groupname).UsersCount
                                 Else
                                     gusercout = OM.User.GroupCollection.GetGroup(gru.Groupname).UsersListCount
@@ -596,11 +602,12 @@ Public Class SearchUsers
     End Sub
     Private Sub pnltop_Paint(sender As Object, e As System.Windows.Forms.PaintEventArgs) Handles pnltop.Paint
 
-        Dim p As New Pen(Color.LightGray, 1)
+        Using p As New Pen(Color.LightGray, 1)
 
         ' The line sits 5 px above the bottom, inside the panel's 5 px bottom padding, and is
         ' inset 9 px on each side.
         e.Graphics.DrawLine(p, 9, pnltop.Height - 5, pnltop.Width - 9, pnltop.Height - 5)
+        End Using
     End Sub
     Private Sub dgvusers_CellMouseDoubleClick(sender As Object, e As System.Windows.Forms.DataGridViewCellMouseEventArgs) Handles dgvusers.CellMouseDoubleClick
         Try
