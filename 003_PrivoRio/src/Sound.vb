@@ -59,18 +59,18 @@ Public Class Sound
             txtLogin.Text = sound.LoginSound
             txtLogout.Text = sound.LogoutSound
             txtMessage.Text = sound.MessageSound
-            ' An empty stored path falls back to the wav file of the same name beside the
-            ' executable.
-            If txtLogin.Text.Equals("") Then txtLogin.Text = Path.GetDirectoryName(Application.ExecutablePath) & "\login.wav"
-            If txtLogout.Text.Equals("") Then txtLogout.Text = Path.GetDirectoryName(Application.ExecutablePath) & "\logout.wav"
-            If txtMessage.Text.Equals("") Then txtMessage.Text = Path.GetDirectoryName(Application.ExecutablePath) & "\message.wav"
-            ' The Tags keep the paths shown at load so Cancel can put them back.
-            txtLogin.Tag = txtLogin.Text
-            txtLogout.Tag = txtLogout.Text
-            txtMessage.Tag = txtMessage.Text
         Catch ex As Exception
-
+            LogData(ex)
         End Try
+        ' An empty stored path falls back to the wav file of the same name beside the
+        ' executable.
+        If txtLogin.Text.Equals("") Then txtLogin.Text = Path.GetDirectoryName(Application.ExecutablePath) & "\login.wav"
+        If txtLogout.Text.Equals("") Then txtLogout.Text = Path.GetDirectoryName(Application.ExecutablePath) & "\logout.wav"
+        If txtMessage.Text.Equals("") Then txtMessage.Text = Path.GetDirectoryName(Application.ExecutablePath) & "\message.wav"
+        ' The Tags keep the paths shown at load so Cancel can put them back.
+        txtLogin.Tag = txtLogin.Text
+        txtLogout.Tag = txtLogout.Text
+        txtMessage.Tag = txtMessage.Text
     End Sub
 
     Private Sub lblOkSound_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lblOkSound.Click
