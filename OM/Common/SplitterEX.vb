@@ -46,7 +46,7 @@ Public Class SplitterEX : Inherits Splitter
             ' Heights use Me.Height rather than the clip height, so each fill covers the full
             ' control height.
             mainRectangle = New Rectangle(clipRectangle.X, clipRectangle.Y, clipRectangle.Width, Me.Height)
-            leftSideRectangle = New Rectangle(clipRectangle.X, clipRectangle.Y + 2, clipRectangle.Width, Me.Height - 4)
+            leftSideRectangle = New Rectangle(0, 2, Me.Width, Me.Height - 4)
 
             Using b = New SolidBrush(OM.Common.Template.CHAT_TOOLBAR_COLOR)
                 e.Graphics.FillRectangle(b, mainRectangle)
@@ -58,8 +58,8 @@ Public Class SplitterEX : Inherits Splitter
         Else
             mainRectangle = New Rectangle(clipRectangle.X, clipRectangle.Y, clipRectangle.Width, Me.Height)
             ' With a template, 5-pixel BackColor strips cover both ends of the MainColor fill.
-            leftSideRectangle = New Rectangle(clipRectangle.X, clipRectangle.Y, 5, Me.Height)
-            rightSideRectangle = New Rectangle(clipRectangle.Width - 5, clipRectangle.Y, 5, Me.Height)
+            leftSideRectangle = New Rectangle(0, 0, 5, Me.Height)
+            rightSideRectangle = New Rectangle(Me.Width - 5, 0, 5, Me.Height)
 
             Using b = New SolidBrush(MainColor)
                 e.Graphics.FillRectangle(b, mainRectangle)
