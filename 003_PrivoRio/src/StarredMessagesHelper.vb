@@ -9,10 +9,14 @@ Public Class StarredMessagesHelper
     ''' incoming stars instead of saving each one.
     ''' </summary>
     Private Shared _elementQueue As Queue(Of OM.Packet.protocol.client.Message)
+    Private Shared ReadOnly _collectionLock As New Object
+    Private Shared ReadOnly _queueLock As New Object
 
     Public Shared Sub Init()
         Try
-            _starredMessageCollection = Modcommon.OMLOGDB.GetLimitedStarredMessages()
+            SyncLock _collectionLock
+                _starredMessageCollection = Modcommon.OMLOGDB.GetLimitedStarredMessages()
+            End SyncLock
         Catch ex As Exception
             OM.Common.Func.LogData(ex)
         End Try
@@ -22,7 +26,9 @@ Public Class StarredMessagesHelper
         Dim result As Boolean
         Try
             ' Stays False if the lookup throws.
-            result = _starredMessageCollection.Where(Function(s) s.MessageID = messageID).Count > 0
+            SyncLock _collectionLock
+                result = _starredMessageCollection.Where(Function(s) s.MessageID = messageID).Count > 0
+            End SyncLock
         Catch ex As Exception
             OM.Common.Func.LogData(ex)
         End Try
@@ -31,7 +37,9 @@ Public Class StarredMessagesHelper
 
     Public Shared Function GetStarredMessage(ByVal messageID As String) As OM.OMDB.DTO.LimitedStarredMessages
         ' Returns Nothing when the ID is not starred.
-        Return _starredMessageCollection.Where(Function(s) s.MessageID = messageID).FirstOrDefault()
+        SyncLock _collectionLock
+            Return _starredMessageCollection.Where(Function(s) s.MessageID = messageID).FirstOrDefault()
+        End SyncLock
     End Function
 
     Public Shared Sub AddMessage(ByVal tableName As String, ByVal userID As Long, _
@@ -75,12 +83,14 @@ Public Class StarredMessagesHelper
         Try
             ' There is no duplicate check. Starring an ID twice keeps two entries, and each
             ' DeleteMessage call removes only one.
-            _starredMessageCollection.Add(New OM.OMDB.DTO.LimitedStarredMessages With {
+            SyncLock _collectionLock
+                _starredMessageCollection.Add(New OM.OMDB.DTO.LimitedStarredMessages With {
                                                     .MessageID = messageID,
                                                     .UserID = userID,
                                                     .GroupChatKey = groupchatKey,
                                                     .CreatedTime = Now
                                                     })
+            End SyncLock
 
             ToggleStarredIcon(userID, groupchatKey, messageID, True, displayName)
         Catch ex As Exception
@@ -90,7 +100,9 @@ Public Class StarredMessagesHelper
     Public Shared Sub DeleteMessage(ByVal userID As Long, ByVal groupchatKey As String, ByVal messageID As String, Optional ByVal viewlog As Boolean = False, Optional ByVal wBrowser As WebBrowser = Nothing)
         Try
             ' If the ID is not held, Remove gets Nothing and the steps below still run.
-            _starredMessageCollection.Remove(GetStarredMessage(messageID))
+            SyncLock _collectionLock
+                _starredMessageCollection.Remove(GetStarredMessage(messageID))
+            End SyncLock
             If(viewlog = True) Then
                 ToggleViewLogStarredIcon(messageID, False,"", wBrowser)
             End If
@@ -279,6 +291,7 @@ Public Class StarredMessagesHelper
             Dim LDate As Date = New Date(599266080000000000)
             Dim sMessage As OM.OMDB.DTO.LimitedStarredMessages
 
+            SyncLock _collectionLock
             If _starredMessageCollection IsNot Nothing AndAlso
                 _starredMessageCollection.Count > 0 Then
                 ' Only this entry's ID and date part are sent, so the server sees the position of
@@ -289,6 +302,7 @@ Public Class StarredMessagesHelper
                     LDate = sMessage.CreatedTime.Date()
                 End If
             End If
+            End SyncLock
 
             M.Type = OM.Packet.protocol.client.MessageType.cIQStanza
             M.From = ExClient.Client.Myjid
@@ -310,19 +324,33 @@ Public Class StarredMessagesHelper
         _elementQueue = Nothing
     End Sub
 
+    Private Shared Function DrainQueue(ByVal clear As Boolean) As List(Of OM.Packet.protocol.client.Message)
+        SyncLock _queueLock
+            Dim items As New List(Of OM.Packet.protocol.client.Message)
+            If _elementQueue IsNot Nothing Then
+                items.AddRange(_elementQueue)
+                _elementQueue.Clear()
+            End If
+            If clear Then ClearQueue()
+            Return items
+        End SyncLock
+    End Function
+
     ''' <summary>
     ''' While a request is pending, packets are buffered. Otherwise each one is parsed and saved at
     ''' once.
     ''' </summary>
     Public Shared Sub AddQueue(ByVal m As OM.Packet.protocol.client.Message)
         Try
-            If _elementQueue Is Nothing Then
-                ' ParseMessage also updates memory and the chat window.
-                Dim sMessage As OM.OMDB.DTO.StarredMessages = ParseMessage(m)
-                If sMessage IsNot Nothing Then Call Modcommon.OMLOGDB.SaveStarredMessage(sMessage)
-            Else
-                _elementQueue.Enqueue(m)
-            End If
+            SyncLock _queueLock
+                If _elementQueue Is Nothing Then
+                    ' ParseMessage also updates memory and the chat window.
+                    Dim sMessage As OM.OMDB.DTO.StarredMessages = ParseMessage(m)
+                    If sMessage IsNot Nothing Then Call Modcommon.OMLOGDB.SaveStarredMessage(sMessage)
+                Else
+                    _elementQueue.Enqueue(m)
+                End If
+            End SyncLock
         Catch ex As Exception
             OM.Common.Func.LogData(ex)
         End Try
@@ -343,22 +371,28 @@ Public Class StarredMessagesHelper
     ''' </summary>
     Public Shared Sub ProcessQueue()
         Try
-            If _elementQueue IsNot Nothing AndAlso _elementQueue.Count > 0 Then
+            Dim queued As List(Of OM.Packet.protocol.client.Message) = DrainQueue(False)
+            Do While queued.Count > 0
                 Dim sMessages As New List(Of OM.OMDB.DTO.StarredMessages)
-                Do While _elementQueue.Count > 0
-                    Dim sMessage As OM.OMDB.DTO.StarredMessages = ParseMessage(_elementQueue.Dequeue())
+                For Each pending As OM.Packet.protocol.client.Message In queued
+                    Dim sMessage As OM.OMDB.DTO.StarredMessages = ParseMessage(pending)
                     If sMessage IsNot Nothing Then sMessages.Add(sMessage)
-                Loop
+                Next
 
                 If sMessages.Count > 0 Then
                     Call Modcommon.OMLOGDB.SaveStarredMessage(sMessages)
                 End If
-            End If
+                queued = DrainQueue(False)
+            Loop
 
             ActivityLogHelper.DeleteStarredMessages()
             SendOfflineStarredMessages()
-            ' Cleared last. From here on, AddQueue saves each packet directly.
-            ClearQueue()
+            ' Cleared last, and packets buffered meanwhile are saved. From here on, AddQueue saves
+            ' each packet directly.
+            For Each pending As OM.Packet.protocol.client.Message In DrainQueue(True)
+                Dim lateMessage As OM.OMDB.DTO.StarredMessages = ParseMessage(pending)
+                If lateMessage IsNot Nothing Then Call Modcommon.OMLOGDB.SaveStarredMessage(lateMessage)
+            Next
         Catch ex As Exception
             OM.Common.Func.LogData(ex)
         End Try
