@@ -82,8 +82,8 @@ Friend NotInheritable Class SystemCommands
     End Sub
 
     ''' <summary>
-    ''' Can run again after Init to follow the task plugin state. When the plugin is disabled, only
-    ''' "/task" is removed here.
+    ''' Can run again after Init to follow the task plugin state. When the plugin is disabled,
+    ''' "/task" and "/stask" are removed here.
     ''' </summary>
     Public Shared Sub AddTaskCmd()
         Try
@@ -95,6 +95,7 @@ Friend NotInheritable Class SystemCommands
                                    New ChatCommandArgs With {.Name = "Task Name", .Type = ChatCommandArgsType.Text})
             Else
                 CommandFactory.Remove("/task")
+                CommandFactory.Remove("/stask")
             End If
         Catch ex As Exception
             LogData(ex)
@@ -503,7 +504,7 @@ Friend NotInheritable Class SystemCommands
             If (message.Count >= 2) Then
 
                 chatUser = Convert.ToString(message(1)).Replace("""", "")
-                chatText = Convert.ToString(message(2)).Replace("""", "")
+                chatText = If(message.Count >= 3, Convert.ToString(message(2)).Replace("""", ""), String.Empty)
                 actualText = chatText
 
                 ' Trailing tokens 3 to 6 are appended only when there are exactly 5, 6 or 7
