@@ -33,6 +33,8 @@ Public Class TabButton
 	Public Chatkey As String
 	Private _mnu As ToolStripMenuItem
 	Private _startpoint As Point
+	Private _tolTip As ToolTip
+	Private Declare Function DestroyIcon Lib "user32.dll" (ByVal hIcon As IntPtr) As Boolean
 
 
 	Public Property ActiveTab() As Boolean
@@ -180,9 +182,11 @@ Public Class TabButton
 
 				' The bitmap only lives long enough to build the drag cursor from its icon
 				' handle; the cursor is disposed after DoDragDrop returns.
+				Dim hIcon As IntPtr
 				Using b As New Bitmap(Me.Width, Me.Height)
 					Me.DrawToBitmap(b, New Rectangle(Point.Empty, Me.Size))
-					frmMain.TabCon.Dragcursor = New Cursor(b.GetHicon)
+					hIcon = b.GetHicon
+					frmMain.TabCon.Dragcursor = New Cursor(hIcon)
 				End Using
 
 				' Hiding the contents leaves an empty slot in the strip while the tab is being
@@ -218,7 +222,7 @@ Public Class TabButton
 							End If
 						End If
 						If AckUnreadMessageCollection.CheckUserExists(frmMain.TabCon._dragkey) Then
-							Me.lblAcknowledgement.Visible = True
+							t.lblAcknowledgement.Visible = True
 						End If
 						t.lblMsg.Visible = True
 						t.SetActiveColor()
@@ -227,9 +231,11 @@ Public Class TabButton
 
 				End If
 
+				' Cleared so further moves without a new mouse-down don't start another drag.
+				_MouseIsDown = False
+				' Last: user32 is missing under Mono, where this call throws.
+				DestroyIcon(hIcon)
 			End If
-			' Cleared so further moves without a new mouse-down don't start another drag.
-			_MouseIsDown = False
 		Catch ex As Exception
 			Func.LogData(ex)
 		End Try
@@ -385,12 +391,14 @@ Public Class TabButton
 							Me.Invalidate()
 							g = CType(frmMain.TabCon.Pnlschat.Item(t.Chatkey), PanelEx)
 							If g IsNot Nothing Then
+								If TypeOf g.Tag Is Pen Then CType(g.Tag, Pen).Dispose()
 								g.Tag = New Pen(ColorTranslator.FromHtml("#dddada"))
 								g.Invalidate()
 							End If
 							Try
 								g = CType(frmMain.TabCon.Pnlschat.Item(Chatkey), PanelEx)
 								If g IsNot Nothing Then
+									If TypeOf g.Tag Is Pen Then CType(g.Tag, Pen).Dispose()
 									g.Tag = New Pen(ColorTranslator.FromHtml("#aacbe8"))
 									g.Invalidate()
 								End If
@@ -521,7 +529,7 @@ Public Class TabButton
 		Try
 			If Chatkey.Contains("conference") = False Then
 				Dim l As LUser = UserCollection.GetUser(UserID(Chatkey))
-				lblPhoto.Image = CropToCircle(GetUserPhoto(l.UserId, l.UserStatus, True, False, True))
+				If l IsNot Nothing Then lblPhoto.Image = CropToCircle(GetUserPhoto(l.UserId, l.UserStatus, True, False, True))
 			End If
 			If lblUserName.ForeColor = ColorTranslator.FromHtml("#6F6F70") Then
 				lblUserName.ForeColor = ColorTranslator.FromHtml("#373738")
@@ -608,7 +616,8 @@ Public Class TabButton
 
 	Private Sub lblChatHistory_MouseHover(sender As Object, e As System.EventArgs) Handles lblChatHistory.MouseHover
 		Try
-			Dim tolTip As ToolTip = New ToolTip(components)
+			If _tolTip Is Nothing Then _tolTip = New ToolTip(components)
+			Dim tolTip As ToolTip = _tolTip
 			tolTip.SetToolTip(lblChatHistory, ChangeLanguageForText("Chat History"))
 		Catch ex As Exception
 			Func.LogData(ex)
@@ -617,7 +626,8 @@ Public Class TabButton
 
 	Private Sub lblAcknowledgement_MouseHover(sender As Object, e As System.EventArgs) Handles lblAcknowledgement.MouseHover
 		Try
-			Dim tolTip As ToolTip = New ToolTip(components)
+			If _tolTip Is Nothing Then _tolTip = New ToolTip(components)
+			Dim tolTip As ToolTip = _tolTip
 			tolTip.SetToolTip(lblAcknowledgement, ChangeLanguageForText("Acknowledge Message"))
 		Catch ex As Exception
 			Func.LogData(ex)
@@ -778,7 +788,9 @@ Public Class TabButton
 
 				' Short segment at the right edge joins the outline to the inactive tabs'
 				' baseline.
-				e.Graphics.DrawLine(New Pen(ColorTranslator.FromHtml(" #6e99c3")), rect.Left + w - 1, rect.Height - 5, rect.Left + w, rect.Height - 5)
+				Using pen As New Pen(ColorTranslator.FromHtml(" #6e99c3"))
+					e.Graphics.DrawLine(pen, rect.Left + w - 1, rect.Height - 5, rect.Left + w, rect.Height - 5)
+				End Using
 			End If
 		Catch ex As Exception
 			Func.LogData(ex)
