@@ -129,7 +129,7 @@ Friend NotInheritable Class ToDoFileTask
             For Each f In taskItems
                 ' Counts ticks, so at the one-second interval this is roughly the number of
                 ' seconds the task has waited.
-                f.ProcessCount += 1
+                If f.ProcessCount < Short.MaxValue Then f.ProcessCount += 1S
                 ProcessFile(f, transferFiles)
             Next
         Catch ex As Exception
@@ -207,6 +207,8 @@ Friend NotInheritable Class ToDoFileTask
                 End If
             End If
         Catch ex As Exception
+            LogData(ex)
+            If tInfo.IsProcessed Then Remove(tInfo)
         End Try
     End Sub
 
