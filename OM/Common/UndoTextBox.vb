@@ -56,7 +56,7 @@ Public Class UndoTextBox : Inherits TextBox
                 ' entry.
                 ignoreChange = True
                 Me.Text = storage(storage.Count - 2)
-                storage.RemoveAt(storage.Count - 2)
+                storage.RemoveAt(storage.Count - 1)
 
                 Me.SelectionStart = Me.Text.Length
                 ignoreChange = False
