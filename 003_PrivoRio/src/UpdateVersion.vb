@@ -36,7 +36,7 @@ Public Class UpdateVersion
     End Sub
 
     Public Sub CheckUpdateVersion()
-        lblTitle.Text = ChangeLanguageForText("Check for Updates - " & PRODUCT_NAME)
+        lblTitle.Text = ChangeLanguageForText("Check for Updates") + " - " + PRODUCT_NAME
 
         ' The timeout starts only when a reply can come; otherwise the failure message is final.
         If ExClient.Client().Authenticated Then
