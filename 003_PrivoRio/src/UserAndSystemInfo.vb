@@ -23,8 +23,12 @@ Public Class UserAndSystemInfo
             usrAndSystemInfo.OSBit = IIf(Environment.Is64BitOperatingSystem, "64-bit", "32-bit")
             Dim myprocessor As ManagementObject
             ' First throws if WMI returns no processor. Processor then stays Nothing.
-            myprocessor = New ManagementObjectSearcher("select * from Win32_Processor").Get().Cast(Of ManagementObject)().First()
-            usrAndSystemInfo.Processor = DirectCast(myprocessor("Name"), String)
+            Using searcher As New ManagementObjectSearcher("select * from Win32_Processor")
+                Using processors As ManagementObjectCollection = searcher.Get()
+                    myprocessor = processors.Cast(Of ManagementObject)().First()
+                    usrAndSystemInfo.Processor = DirectCast(myprocessor("Name"), String)
+                End Using
+            End Using
         Catch ex As Exception
             LogData(ex)
         End Try
