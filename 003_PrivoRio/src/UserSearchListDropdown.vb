@@ -238,14 +238,14 @@ Public Class UserSearchListDropdown
                     If dgvUsers.Rows.Count <= 2 Then Return
 
                     If dgvUsers.CurrentRow.Index - 1 > -1 Then
-                        DirectCast(dgvUsers.Item(0, dgvUsers.CurrentCell.RowIndex - 1), PlainTextAndImageCell).Selected = True
+                        dgvUsers.CurrentCell = dgvUsers.Item(0, dgvUsers.CurrentCell.RowIndex - 1)
                         dgvUsers.Focus()
                     End If
                     e.SuppressKeyPress = True
 
                 Case Keys.Down
                     If dgvUsers.CurrentCell.RowIndex + 1 < dgvUsers.RowCount Then
-                        DirectCast(dgvUsers.Item(0, dgvUsers.CurrentCell.RowIndex + 1), PlainTextAndImageCell).Selected = True
+                        dgvUsers.CurrentCell = dgvUsers.Item(0, dgvUsers.CurrentCell.RowIndex + 1)
                         dgvUsers.Focus()
                     End If
                     e.SuppressKeyPress = True
@@ -292,20 +292,21 @@ Public Class UserSearchListDropdown
             ' Text starts 30px in, which clears the icon drawn at X+2 with a width of up to 24px.
             Dim textLength As Integer = e.FormattedValue.ToString.Length, position As New Point(e.CellBounds.X + 30, e.CellBounds.Y + 9)
 
-            Dim font As New Font("Segoe UI", 9, FontStyle.Regular)
-            Dim size As System.Drawing.Size = TextRenderer.MeasureText(dgv.Item(e.ColumnIndex, e.RowIndex).Value, font)
+            Using font As New Font("Segoe UI", 9, FontStyle.Regular)
+                Dim size As System.Drawing.Size = TextRenderer.MeasureText(dgv.Item(e.ColumnIndex, e.RowIndex).Value, font)
 
-            If dgv.Item(0, e.RowIndex).Tag.contains("conference") Then
-                e.Graphics.DrawImage(DirectCast(dgv.Item(0, e.RowIndex), PlainTextAndImageCell).Image, e.CellBounds.X + 2, e.CellBounds.Y + 8, 18, 18)
-            Else
-                e.Graphics.DrawImage(DirectCast(dgv.Item(0, e.RowIndex), PlainTextAndImageCell).Image, e.CellBounds.X + 2, e.CellBounds.Y + 2, 24, 24)
-            End If
+                If dgv.Item(0, e.RowIndex).Tag.contains("conference") Then
+                    e.Graphics.DrawImage(DirectCast(dgv.Item(0, e.RowIndex), PlainTextAndImageCell).Image, e.CellBounds.X + 2, e.CellBounds.Y + 8, 18, 18)
+                Else
+                    e.Graphics.DrawImage(DirectCast(dgv.Item(0, e.RowIndex), PlainTextAndImageCell).Image, e.CellBounds.X + 2, e.CellBounds.Y + 2, 24, 24)
+                End If
 
-            If dgv.Item(e.ColumnIndex, e.RowIndex).Selected Then
-                TextRenderer.DrawText(e.Graphics, dgv.Item(e.ColumnIndex, e.RowIndex).Value.ToString, font, position, Color.White)
-            Else
-                TextRenderer.DrawText(e.Graphics, dgv.Item(e.ColumnIndex, e.RowIndex).Value.ToString, font, position, Color.Black)
-            End If
+                If dgv.Item(e.ColumnIndex, e.RowIndex).Selected Then
+                    TextRenderer.DrawText(e.Graphics, dgv.Item(e.ColumnIndex, e.RowIndex).Value.ToString, font, position, Color.White)
+                Else
+                    TextRenderer.DrawText(e.Graphics, dgv.Item(e.ColumnIndex, e.RowIndex).Value.ToString, font, position, Color.Black)
+                End If
+            End Using
         Catch ex As Exception
             LogData(ex)
         End Try
@@ -478,7 +479,7 @@ Public Class UserSearchListDropdown
                     If dgvUsers.Rows.Count <= 2 Then Return
 
                     If dgvUsers.CurrentRow.Index - 1 > -1 Then
-                        DirectCast(dgvUsers.Item(0, dgvUsers.CurrentCell.RowIndex - 1), PlainTextAndImageCell).Selected = True
+                        dgvUsers.CurrentCell = dgvUsers.Item(0, dgvUsers.CurrentCell.RowIndex - 1)
                         dgvUsers.Focus()
                     End If
                     e.SuppressKeyPress = True
@@ -486,7 +487,7 @@ Public Class UserSearchListDropdown
 
                 Case Keys.Down
                     If dgvUsers.CurrentCell.RowIndex + 1 < dgvUsers.RowCount Then
-                        DirectCast(dgvUsers.Item(0, dgvUsers.CurrentCell.RowIndex + 1), PlainTextAndImageCell).Selected = True
+                        dgvUsers.CurrentCell = dgvUsers.Item(0, dgvUsers.CurrentCell.RowIndex + 1)
                         dgvUsers.Focus()
                     End If
                     e.SuppressKeyPress = True
