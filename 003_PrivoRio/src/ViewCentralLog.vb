@@ -139,7 +139,8 @@ Public Class ViewCentralLog
         Try
             Dim allMessages As New List(Of UserViewLog)
             For Each f As FileInfo In allFiles
-                allMessages.AddRange(ConvertFileToList(f.FullName, fromName, _isAllSearch, _startDate, _endDate))
+                Dim fileMessages As List(Of UserViewLog) = ConvertFileToList(f.FullName, fromName, _isAllSearch, _startDate, _endDate)
+                If Not fileMessages Is Nothing Then allMessages.AddRange(fileMessages)
             Next
             ' Files are read before this check, so a closed form simply drops the results.
             If _frmViewLog.IsDisposed Then Exit Sub
