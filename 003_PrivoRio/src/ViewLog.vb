@@ -349,9 +349,9 @@ Public Class ViewLog
                     dtcu = ToDateTime(Log.CreatedTime)
 
                     ' ClearPrevData sets _prevDate to year 1900, so the first row always opens a
-                    ' date header. After that, a header opens only when the day of month differs
+                    ' date header. After that, a header opens only when the calendar date differs
                     ' from the previous row.
-                    If _prevDate.Day <> dtcu.Day OrElse _prevDate.Year = 1900 Then
+                    If _prevDate.Date <> dtcu.Date OrElse _prevDate.Year = 1900 Then
                         _prevName = String.Empty '2015.01.16 check 2
                         _startChat = True
 
@@ -589,14 +589,14 @@ Public Class ViewLog
                     If Log.IsGroupchatSubject Is Nothing Then Log.IsGroupchatSubject = False
                     dtcu = ToDateTime(Log.CreatedTime)
                     'headerindicators
-                    If Not _prevGroupchatKey.Equals(Log.GroupChatKey) OrElse Not _prevGroupchatdate.Equals(ToDateTime(gmsgLogLst(0).CreatedTime).ToString("dd", CultureInfo.InvariantCulture)) Then
+                    If Not _prevGroupchatKey.Equals(Log.GroupChatKey) OrElse Not String.Equals(_prevGroupchatdate, ToDateTime(gmsgLogLst(0).CreatedTime).ToString("yyyyMMdd", CultureInfo.InvariantCulture)) Then
                         _startChat = True
                         gchatusers = String.Empty
                         subject = String.Empty
                         gcImagePath = String.Empty
 
                         _prevGroupchatKey = Log.GroupChatKey
-                        _prevGroupchatdate = ToDateTime(gmsgLogLst(0).CreatedTime).ToString("dd", CultureInfo.InvariantCulture)
+                        _prevGroupchatdate = ToDateTime(gmsgLogLst(0).CreatedTime).ToString("yyyyMMdd", CultureInfo.InvariantCulture)
                         If Log.IsChatRoom Then
                             Try
                                 Dim objChatRoom As OM.OMDB.DTO.ChatRoom = OMDB.GetChatRoom(Log.GroupChatKey)
@@ -1098,7 +1098,7 @@ Public Class ViewLog
                     filehtmls = msg
                     ' Voice call text is not PRE-wrapped or styled.
                     If isVoiceCall IsNot Nothing AndAlso isVoiceCall = False Then
-                        filehtmls = StringHelper.ReplaceToPRE(filehtmls, ApplyTextStyle(msgformat, fontSize:="10", isRTLLanguage:=ishtmlfiles), False)
+                        filehtmls = StringHelper.ReplaceToPRE(filehtmls, ApplyTextStyle(msgformat, fontSize:="10", isRTLLanguage:=ishtmlfiles), ishtmlfiles)
                         filehtmls = StringHelper.ReplaceRegisteredSign(filehtmls)
                     End If
                 Else
