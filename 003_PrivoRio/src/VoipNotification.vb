@@ -46,6 +46,11 @@ Public Class VoipNotification
         End Try
     End Sub
 
+    Private Sub webNotification_DocumentCompleted(sender As Object, e As WebBrowserDocumentCompletedEventArgs) Handles webNotification.DocumentCompleted
+        ' The DocumentText load replaces the interim document, so style and script go in again.
+        AssignStyleSheet()
+    End Sub
+
     Private Sub AssignStyleSheet()
         Try
             ' Declared As Object, so cssText is set late-bound.
