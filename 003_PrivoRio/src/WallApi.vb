@@ -354,12 +354,18 @@ Public NotInheritable Class WallApi
             If Not EnsureAuth(errorText) Then Return WallApiResult.Failed(errorText)
 
             If IsV2 Then
-                Return Send("GET", GetCallUrl("users"), String.Empty, _authToken, False)
+                Return DoRequest("GET", "users", String.Empty)
             End If
 
             ' The v1 user list comes from the web API root, not the Wall path, but still carries
             ' the Wall token.
-            Return Send("GET", CStr(GetWebApiUrl() & "/wapi/wall/get_details"), String.Empty, _authToken, False)
+            Dim token As String = _authToken
+            Dim r As WallApiResult = Send("GET", CStr(GetWebApiUrl() & "/wapi/wall/get_details"), String.Empty, token, False)
+            If r.Status = 401 Then
+                DropAuth(token)
+                If EnsureAuth(errorText) Then r = Send("GET", CStr(GetWebApiUrl() & "/wapi/wall/get_details"), String.Empty, _authToken, False)
+            End If
+            Return r
         Catch ex As Exception
             LogData("WallApi.GetUsers", ex)
             Return WallApiResult.Failed(ex.Message)
@@ -433,7 +439,7 @@ Public NotInheritable Class WallApi
                     {
                         {"file_type", ext},
                         {"file_size", New FileInfo(uploadPath).Length.ToString(Globalization.CultureInfo.InvariantCulture)},
-                        {"file_name", Path.GetFileNameWithoutExtension(uploadPath)},
+                        {"file_name", Path.GetFileNameWithoutExtension(filePath)},
                         {"tmp_key", fileName}
                     })
                 Finally
@@ -480,8 +486,18 @@ Public NotInheritable Class WallApi
             ' part.
             WriteBytes(ms, vbCrLf & String.Format("--{0}--", boundary) & vbCrLf)
 
-            Return Send("POST", GetCallUrl("attachment"), ms.ToArray(),
-                        "multipart/form-data; boundary=" & boundary, _authToken, Not IsV2, UPLOAD_TIMEOUT)
+            Dim token As String = _authToken
+            Dim r As WallApiResult = Send("POST", GetCallUrl("attachment"), ms.ToArray(),
+                        "multipart/form-data; boundary=" & boundary, token, Not IsV2, UPLOAD_TIMEOUT)
+            If r.Status = 401 Then
+                DropAuth(token)
+                Dim errorText As String = String.Empty
+                If EnsureAuth(errorText) Then
+                    r = Send("POST", GetCallUrl("attachment"), ms.ToArray(),
+                             "multipart/form-data; boundary=" & boundary, _authToken, Not IsV2, UPLOAD_TIMEOUT)
+                End If
+            End If
+            Return r
         End Using
     End Function
 
