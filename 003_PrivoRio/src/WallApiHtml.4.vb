@@ -1137,7 +1137,7 @@ function previousComments(p, el) {
       sortComments(p.comments);
     }
     /* nothing older came back: the count was ahead of the list, so stop offering more */
-    if (!list || !list.length) p.commentsCount = p.comments.length;
+    if (r.ok && (!list || !list.length)) p.commentsCount = p.comments.length;
     fixCommentCount(p);
     paint(p, { cms: 1, foot: 1 });
     if (!r.ok) toast(r.error, true);
