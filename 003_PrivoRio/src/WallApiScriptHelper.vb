@@ -44,16 +44,22 @@ Public NotInheritable Class WallApiScriptHelper
     Public Sub savepost(ByVal id As String, ByVal postJson As String, ByVal attachIds As String)
         Try
             Dim paths As New List(Of String)
+            Dim usedIds As New List(Of String)
             For Each attachId In (If(attachIds, String.Empty)).Split(","c)
-                If _attachments.ContainsKey(attachId) Then paths.Add(_attachments(attachId))
+                If _attachments.ContainsKey(attachId) Then
+                    paths.Add(_attachments(attachId))
+                    usedIds.Add(attachId)
+                End If
             Next
 
             ThreadPool.QueueUserWorkItem(Sub()
                                              Dim result As WallApiResult = WallApi.SavePost(postJson, paths)
                                              If result.Status >= 200 AndAlso result.Status <= 299 Then
                                                  _wall.BeginInvoke(DirectCast(Sub()
-                                                                                  ' The post was saved; the staged attachments are consumed.
-                                                                                  _attachments.Clear()
+                                                                                  ' The post was saved; the staged attachments it used are consumed.
+                                                                                  For Each usedId In usedIds
+                                                                                      _attachments.Remove(usedId)
+                                                                                  Next
                                                                               End Sub, MethodInvoker))
                                              End If
                                              Reply(id, result)
