@@ -25,8 +25,8 @@ Public Class WaterMarkText
     End Sub
 
     Private Sub TBox_GotFocus(sender As Object, e As EventArgs) Handles TBox.GotFocus
-        ' Hint is detected by exact text match; only then is the box emptied for typing.
-        If Not String.IsNullOrEmpty(Me.WaterMarkText) AndAlso TBox.Text.Equals(Me.WaterMarkText) Then
+        ' Hint is detected by exact text match in the grey hint colour; only then is the box emptied for typing.
+        If Not String.IsNullOrEmpty(Me.WaterMarkText) AndAlso TBox.ForeColor = Color.Gray AndAlso TBox.Text.Equals(Me.WaterMarkText) Then
             TBox.Text = String.Empty
             TBox.ForeColor = Color.Black
         End If
