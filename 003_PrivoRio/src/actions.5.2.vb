@@ -87,6 +87,7 @@ Partial Class Actions
                             pmform = ICHAT_TABS.GetGroupChatForm(from)
                             pmarg = ICHAT_TABS.GetExtendsArg(from)
                             pmform.CloseRD(pmarg, "E", "", False, False)
+                            pmarg.RDV = Nothing
                             pmform.CloseSystemTrayCallalert()
                             pmform.StopRinging()
                         End If
@@ -200,6 +201,7 @@ Partial Class Actions
                                     MessageBox.Show(Modcommon.ChangeLanguageForText("For Video Conference Call, maximum 9 members only"))
                                 Else
                                     pmform.CloseRD(pmarg, "E", "", False, False)
+                                    pmarg.RDV = Nothing
                                     pmform.StopVoiceRequestTimer()
                                     ' Clearing VIDEOCALL and stopping the timer here means a
                                     ' closed request stops ringing even when no session was
@@ -317,6 +319,8 @@ Partial Class Actions
                                 Dim from As String = CType(msg, XElement).From.Bare
                                 If ICHAT_TABS.IsChatFormExsits(from) Then
                                     pmform = ICHAT_TABS.GetChatForm(from)
+                                Else
+                                    Exit Sub
                                 End If
                                 pmarg = ICHAT_TABS.GetExtendsArg(from)
                                 pmform.SendVoiceVideocallMessage(False, UserCollection.GetUser(CInt(Modcommon.UserID(CType(msg, XElement).To.Bare))).Name, False, from)
@@ -334,6 +338,8 @@ Partial Class Actions
                                 Dim pmform1 As ChatMaster = Nothing
                                 If ICHAT_TABS.IsChatFormExsits(from) Then
                                     pmform1 = ICHAT_TABS.GetChatForm(from)
+                                Else
+                                    Exit Sub
                                 End If
                                 pmarg = ICHAT_TABS.GetExtendsArg(from)
                                 If pmform1 Is Nothing Then Exit Sub
