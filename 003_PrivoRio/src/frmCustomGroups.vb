@@ -94,14 +94,14 @@ Public Class frmCustomGroups
     End Sub
 
     ''' <summary>
-    ''' Runs on Load after the constructor, so this title replaces the one the constructor set for
-    ''' each mode. The other captions are translated only when the language is not exactly
-    ''' "English".
+    ''' Runs on Load after the constructor. The Groups title is set only for custom groups, so the
+    ''' title the constructor set for the other modes stays. The other captions are translated only
+    ''' when the language is not exactly "English".
     ''' </summary>
     Private Sub ChangeLanguage()
         Try
 
-            Me.lblTitle.Text = Modcommon.ChangeLanguageForText("Groups") & " - " & PRODUCT_NAME
+            If _cgroups AndAlso Not _chattroom Then Me.lblTitle.Text = Modcommon.ChangeLanguageForText("Groups") & " - " & PRODUCT_NAME
 
             If OM_LANGUAGE.Equals("English") Then Exit Sub
 
@@ -315,7 +315,7 @@ Public Class frmCustomGroups
             dgvGroupusers.CellBorderStyle = DataGridViewCellBorderStyle.None
             dgvGroupusers.ShowCellToolTips = False
 
-            MouseWheelRedirector.Attach(dgvGUsers)
+            MouseWheelRedirector.Attach(dgvGroupusers)
             dgvGroupusers.AllowUserToAddRows = False
 
             Dim col2 = New TextAndImageColumn(TextAndImageType.Groups)
@@ -803,6 +803,7 @@ LabelOutOf404:
 
 
         Catch ex As Exception
+            LogData(ex)
         End Try
 
     End Sub
@@ -834,9 +835,9 @@ LabelOutOf404:
                 Dim newFilePath = System.IO.Path.Combine(CHATROOM_PHOTO_PATH, "ChatroomPhoto.jpg")
 
                 If pctPhoto.Tag = "1" Then
-                    ' Example: user 42 saving on 5 March at 3:07:09 PM gives "C420305030709.jpg".
-                    ' "hh" is the 12-hour clock.
-                    Dim fileName = String.Format("C{0}{1}.jpg", ExClient.Client().UserId, Now.ToString("MMddhhmmss", System.Globalization.CultureInfo.InvariantCulture))
+                    ' Example: user 42 saving on 5 March 2024 at 3:07:09 PM gives "C4220240305150709.jpg".
+                    ' "HH" is the 24-hour clock.
+                    Dim fileName = String.Format("C{0}{1}.jpg", ExClient.Client().UserId, Now.ToString("yyyyMMddHHmmss", System.Globalization.CultureInfo.InvariantCulture))
                     _photoKey = fileName
 
                     ' The big copy is made from the temp file first. The PROFILE_SIZE copy is then
@@ -989,7 +990,7 @@ LabelOutOf404:
                 End If
 
                 _cu = Modcommon.OMDB.GetChatRoomUser(_chatroomid, _currentUser.UserId)
-                sbRoom.AppendFormat("{0}|{1};", _currentUser.UserId, _cu.Role)
+                sbRoom.AppendFormat("{0}|{1};", _currentUser.UserId, If(_cu Is Nothing, "O", _cu.Role))
             End If
 
             adminonlychat = chkAdminOnlyChat.Checked
@@ -1932,7 +1933,7 @@ LabelOutOf404:
 
             Try
 
-                Dim bf As New Font(Me.dgvGUsers.Font, FontStyle.Bold)
+                Using bf As New Font(Me.dgvGUsers.Font, FontStyle.Bold)
 
                 Dim cell = CType(dgv.Item(e.ColumnIndex, e.RowIndex), GroupsTextAndImageCell)
 
@@ -1986,6 +1987,7 @@ LabelOutOf404:
 
                     TextRenderer.DrawText(e.Graphics, strv, Me.dgvGUsers.Font, p, textColor)
                 End If
+                End Using
 
             Catch ex As Exception
                 LogData("RenderCellText1", ex)
@@ -2154,10 +2156,8 @@ LabelOutOf404:
 
             Select Case e.KeyCode
                 Case Keys.Down
-                    If dgv.SelectedRows.Count > 0 AndAlso dgv.SelectedRows(0).Index < dgv.RowCount - 1 Then
-                        _eidx = dgv.SelectedRows(0).Index
-                        dgv.Item(0, _eidx + 1).Selected = True
-                        dgv.Item(0, _eidx).Selected = False
+                    If dgv.SelectedRows.Count > 0 Then
+                        _eidx = dgv.SelectedRows(0).Index - 1
                     End If
 
                     If _eidx > 0 Then
@@ -2169,10 +2169,8 @@ LabelOutOf404:
 
                     e.Handled = True
                 Case Keys.Up
-                    If dgv.SelectedRows.Count > 0 AndAlso dgv.SelectedRows(0).Index > 0 Then
-                        _eidx = dgv.SelectedRows(0).Index
-                        dgv.Item(0, _eidx - 1).Selected = True
-                        dgv.Item(0, _eidx).Selected = False
+                    If dgv.SelectedRows.Count > 0 Then
+                        _eidx = dgv.SelectedRows(0).Index + 1
                     End If
 
                     If _eidx > 0 Then
@@ -2410,7 +2408,7 @@ LabelOutOf404:
     End Sub
 
     ''' <summary>
-    ''' Tag is reset to empty as soon as the dialog closes. A cancel therefore leaves it empty, and
+    ''' A cancel leaves Tag as it was, so an earlier pick or clear still applies, and
     ''' only OK marks it "1".
     ''' </summary>
     Private Sub lblChangePhoto_Click(sender As Object, e As EventArgs) Handles lblChangePhoto.Click
@@ -2423,8 +2421,6 @@ LabelOutOf404:
                 .Title = "Select Photo"
                 .RestoreDirectory = True
                 Dim dr As DialogResult = .ShowDialog()
-
-                pctPhoto.Tag = String.Empty
 
                 If dr = Windows.Forms.DialogResult.OK Then
                     pctPhoto.Tag = "1"
