@@ -122,12 +122,12 @@ Public Class frmCustomGroupsNew
     End Sub
 
     ''' <summary>
-    ''' This runs from Load, after the constructor, so the title set here replaces the one the
-    ''' constructor chose.
+    ''' This runs from Load, after the constructor. The title is set here only for custom groups,
+    ''' so the other modes keep the one the constructor chose.
     ''' </summary>
     Private Sub ChangeLanguage()
         Try
-            lblTitle.Text = ChangeLanguageForText("Groups") & " - " & PRODUCT_NAME
+            If _cgroups = True AndAlso _chattroom = False Then lblTitle.Text = ChangeLanguageForText("Groups") & " - " & PRODUCT_NAME
 
             ' For English the designer texts are kept as they are.
             If OM_LANGUAGE.Equals("English") Then Exit Sub
@@ -309,6 +309,7 @@ Public Class frmCustomGroupsNew
             Me.CreateRoom()
 
         Catch ex As System.Exception
+            LogData(ex)
         End Try
     End Sub
 
@@ -447,9 +448,9 @@ Public Class frmCustomGroupsNew
             Else
                 Dim existingRoom = Modcommon.OMDB.GetChatRoom(_chatroomid)
                 If existingRoom IsNot Nothing Then
-                    notification = existingRoom.ChatRoomNotification.Value
-                    leaveRoom = existingRoom.LeaveRoom.Value
-                    adminOnlyChat = existingRoom.AdminOnlyChat.Value
+                    notification = existingRoom.ChatRoomNotification.GetValueOrDefault(True)
+                    leaveRoom = existingRoom.LeaveRoom.GetValueOrDefault(True)
+                    adminOnlyChat = existingRoom.AdminOnlyChat.GetValueOrDefault(False)
                     photoKey = existingRoom.PhotoKey
                 End If
                 Dim ru As OM.OMDB.DTO.ChatRoomUser = Modcommon.OMDB.GetChatRoomUser(_chatroomid, _currentUser.UserId)
@@ -818,6 +819,10 @@ Public Class frmCustomGroupsNew
 
     Private Sub PresenceCallback(ByVal sender As Object, ByVal pres As OM.Packet.protocol.client.Presence, ByVal data As Object)
         Try
+            If Me.InvokeRequired Then
+                Me.BeginInvoke(New MethodInvoker(Sub() PresenceCallback(sender, pres, data)))
+                Exit Sub
+            End If
             pres.SetAttribute("received", "1")
             ExClient.Client().PresenceGrabber.Remove(pres.Id)
             Dim error_node = pres.SelectSingleElement("error")
@@ -1111,8 +1116,8 @@ Public Class frmCustomGroupsNew
     End Sub
 
     ''' <summary>
-    ''' The tag is reset to "" before the result is checked. Cancelling therefore also drops an
-    ''' earlier "1" or "2".
+    ''' The tag becomes "" only if it was never set. Cancelling therefore keeps an earlier "1" or
+    ''' "2".
     ''' </summary>
     Private Sub lblChangePhoto_Click(sender As Object, e As EventArgs) Handles lblChangePhoto.Click
         Try
@@ -1123,7 +1128,7 @@ Public Class frmCustomGroupsNew
                 .Title = "Select Photo"
                 .RestoreDirectory = True
                 Dim result As DialogResult = .ShowDialog()
-                pctPhoto.Tag = String.Empty
+                If pctPhoto.Tag Is Nothing Then pctPhoto.Tag = String.Empty
                 If result = DialogResult.OK Then
                     pctPhoto.Tag = "1"
                     ' This is the size of the preview box on frmPhoto. The box is then centred in
