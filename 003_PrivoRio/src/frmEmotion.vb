@@ -79,8 +79,9 @@ Public Class frmEmotion
 
     Private Sub MouseHoverLabel(sender As Object, e As EventArgs)
         Dim minimize As Label = CType(sender, Label)
-        Dim g As Graphics = minimize.CreateGraphics()
-        DrawRoundedRectangle(g, New Pen(Color.LightBlue, 1), minimize.ClientRectangle, 3)
+        Using g As Graphics = minimize.CreateGraphics()
+            DrawRoundedRectangle(g, New Pen(Color.LightBlue, 1), minimize.ClientRectangle, 3)
+        End Using
 
     End Sub
     Private Sub MouseLeaveLabel(sender As Object, e As EventArgs)
