@@ -94,8 +94,8 @@ Public Class frmFont
         Try
 
             ' With a drop-down list, a saved size that is not in the list leaves SelectedItem as
-            ' Nothing. This line then throws and the catch skips the whole save.
-            settingsList.Add(New Settings() With {.Type = "ChatFontSize", .Value = Me.cboFontSize.CBox.SelectedItem.ToString()})
+            ' Nothing, so the stored size is saved rather than the selected item.
+            settingsList.Add(New Settings() With {.Type = "ChatFontSize", .Value = CHAT_FONT_SIZE})
             settingsList.Add(New Settings() With {.Type = "ChatFontName", .Value = Me.cboFont.CBox.Text})
             settingsList.Add(New Settings() With {.Type = "ChatFontBold", .Value = CHAT_FONT_BOLD})
             settingsList.Add(New Settings() With {.Type = "ChatFontItalic", .Value = CHAT_FONT_ITALIC})
@@ -259,7 +259,7 @@ Public Class frmFont
         Try
 
             Me._closeform = False
-            Dim choose As New ColorDialog()
+            Using choose As New ColorDialog()
             choose.Color = Me._txtbox.ForeColor
 
             If choose.ShowDialog() = DialogResult.OK Then
@@ -272,6 +272,7 @@ Public Class frmFont
             Else
                 Me._closeform = True
             End If
+            End Using
         Catch ex As Exception
             LogData(ex)
         End Try
