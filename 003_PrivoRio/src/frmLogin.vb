@@ -45,6 +45,7 @@ Public Class frmLogin
     Private Sub frmViewLog_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
         If e.KeyCode = Keys.Escape Then
             e.Handled = True
+            RemoveHandlers()
             Me.Dispose(True)
         End If
     End Sub
@@ -207,7 +208,7 @@ Public Class frmLogin
     Private Function ValideteLogin() As Boolean
         Dim ret As Boolean = True
         If Not ExClient.Client.IsWinAuth Then
-            If stxtUsername.TBox.Text.Trim.Equals("") OrElse stxtUsername.TBox.Text.Equals("User Name") Then
+            If stxtUsername.TBox.Text.Trim.Equals("") OrElse stxtUsername.TBox.Text.Equals("User Name") OrElse stxtUsername.TBox.Text.Equals(stxtUsername.WaterMarkText) Then
                 ChangeStatus(ChangeLanguageForText("User Name is required!"), Template.ALERT_COLOR)
                 stxtUsername.TBox.Focus()
                 ret = False
@@ -557,10 +558,11 @@ Public Class frmLogin
         Process.Start("https://help.vendor.example/client-not-able-to-connect-with-server/")
     End Sub
 
+    Private ReadOnly helpToolTip As New ToolTip
+
     Private Sub picHelp_MouseMove(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles picHelp.MouseMove, picTestHelp.MouseMove, picTestServerHelp.MouseMove
         Try
-            Dim tt As New ToolTip
-            tt.SetToolTip(CType(sender, Control), ChangeLanguageForText("Help"))
+            helpToolTip.SetToolTip(CType(sender, Control), ChangeLanguageForText("Help"))
         Catch ex As Exception
             Func.LogData(ex)
         End Try
