@@ -40,7 +40,7 @@ Partial Public Class frmMain
                                                  ' lblServer.Tag while the connection shuts down
                                                  ' already sees "S".
                                                  lblServer.Tag = "S"
-                                                 _xClient.Close()
+                                                 If _xClient IsNot Nothing Then _xClient.Close()
                                                  Signoff()
                                              End Sub))
         Catch ex As Exception
