@@ -13,6 +13,7 @@ Partial Public Class frmMain
     Implements Plugin.IPluginHost
 
 #Region "Variables"
+    Private _disabledWorkflowModule As Plugin.IModule
 #End Region
 
 #Region "Controls"
@@ -394,13 +395,21 @@ Partial Public Class frmMain
             If plugInfo Is Nothing Then Return
 
             If IS_WORKFLOW_ENABLED Then
-                AddPluginToLeftPanel(plugInfo)
+                If _disabledWorkflowModule IsNot Nothing Then
+                    PLUGIN_MODULES.Add(_disabledWorkflowModule)
+                    _disabledWorkflowModule = Nothing
+                End If
+
+                Dim hasIcon As Boolean = pnlTools.Controls.OfType(Of PluginImage)().Any(Function(p) TypeOf p.Tag Is PluginInfo AndAlso CType(p.Tag, PluginInfo).IModuleClassName = plugInfo.IModuleClassName)
+
+                AddPluginToLeftPanel(plugInfo, , , , hasIcon)
             Else
                 Dim pModule As Plugin.IModule = PLUGIN_MODULES.Where(Function(x) x.GetType.ToString = plugInfo.IModuleClassName).FirstOrDefault()
 
                 If pModule IsNot Nothing Then
                     ' Removing the module keeps SetDBPathToPlugins from initialising it. Its icon
                     ' and message handler are left as they are.
+                    _disabledWorkflowModule = pModule
                     PLUGIN_MODULES.Remove(pModule)
                 End If
             End If
