@@ -245,7 +245,7 @@ Partial Public Class frmMain
             LoadForms(Modcommon.FrmType.User, True, False)
 
         Catch ex As Exception
-
+            LogData(ex)
         End Try
     End Sub
 #End Region
@@ -323,7 +323,8 @@ Partial Public Class frmMain
                         Select Case pluginName
                             Case "Information"
                                 SetDeselectedIcon()
-                                DirectCast(ctl, PluginImage).SetSelectedImage(Nothing)
+                                Dim infoCtl As Control = GetControlFromPluginTools("Information")
+                                If infoCtl IsNot Nothing Then SetSelectedIcon(infoCtl)
                                 LoadForms(Modcommon.FrmType.Information, True, False)
                                 Exit For
                             Case "OutputWall"
@@ -344,7 +345,7 @@ Partial Public Class frmMain
             ' Set on every path that completes without an exception.
             CURRENTMAIN_FORM = frmUsers
         Catch ex As Exception
-
+            LogData(ex)
         End Try
     End Sub
 
