@@ -165,7 +165,7 @@ Partial Public Class frmMain
 
             ' Separate-window plugins return before any selection or right-side change, so the
             ' current screen stays as it is.
-            If IsSeparateWindowPlugin(pInfo) Then
+            If pInfo IsNot Nothing AndAlso IsSeparateWindowPlugin(pInfo) Then
                 LoadPluginAsSeparateWindow(pInfo.ListingClassName)
                 Exit Sub
             End If
@@ -312,7 +312,7 @@ Partial Public Class frmMain
             SetSelectedIcon(sender)
             LoadForms(3, True, False)
         Catch ex As Exception
-
+            LogData(ex)
         End Try
     End Sub
 
@@ -433,7 +433,7 @@ Partial Public Class frmMain
             ' Set even when no icon matched.
             CURRENTMAIN_FORM = frmUsers
         Catch ex As Exception
-
+            LogData(ex)
         End Try
     End Sub
 
