@@ -90,7 +90,7 @@ Partial Public Class frmMain
             SaveRightSidePlugin(pluginName)
             Dim arrName() As String = pInfo.ListingClassName.Split(".")
             Dim currentPlugName As String = String.Empty
-            If CURRENTRIGHT_FORM IsNot Nothing Then currentPlugName = CURRENTRIGHT_FORM.GetType.ToString()
+            If CURRENTRIGHT_FORM IsNot Nothing AndAlso Not CURRENTRIGHT_FORM.IsDisposed Then currentPlugName = CURRENTRIGHT_FORM.GetType.ToString()
             If currentPlugName = pInfo.ListingClassName Then
                 Exit Sub
             End If
@@ -184,7 +184,7 @@ Partial Public Class frmMain
             End If
             ' Only forms shown as popups are checked for an existing copy with this tag. A match
             ' ends the call.
-            If Not DEFAULTVIEW OrElse IsCalMonthView OrElse IsTaskBoardView OrElse frm.IsPopupView Then
+            If Not DEFAULTVIEW OrElse IsCalMonthView OrElse IsTaskBoard_View OrElse frm.IsPopupView Then
                 If CheckFormExists(frm, tag) Then Exit Sub 'Check Detail form already exist
             End If
             Dim isWinActive As Boolean = IsActiveMainWindow()
@@ -598,7 +598,7 @@ Partial Public Class frmMain
             If cm Is Nothing Then
                 Return False
             End If
-            If GetActiveWindowHandle().ToString.Equals(cm.Handle) OrElse cm.txtSend.Focused OrElse cm.Handle.ToString.Equals(cckey) Then
+            If GetActiveWindowHandle().ToString.Equals(cm.Handle.ToString) OrElse cm.txtSend.Focused OrElse cm.Handle.ToString.Equals(cckey) Then
                 Return True
             Else
                 Return False
