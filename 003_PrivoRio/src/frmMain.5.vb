@@ -308,7 +308,7 @@ Partial Public Class frmMain
             End If
             ' In popup modes, a True result from CheckFormExists means nothing new is shown for
             ' this form and tag.
-            If DEFAULTVIEW = False OrElse IsCalMonthView OrElse IsTaskBoardView OrElse frm.IsPopupView Then
+            If DEFAULTVIEW = False OrElse IsCalMonthView OrElse IsTaskBoard_View OrElse frm.IsPopupView Then
                 If CheckFormExists(frm, tag) Then Exit Sub
             End If
             ' Holds WinMod.IsActiveMainWindow as it was before any window is shown. At the end it
@@ -666,7 +666,7 @@ Partial Public Class frmMain
                         WinMod.SetNormalNoFocusWindow(fchat.Handle)
                     Case "In Minimized State".ToUpper
                         ResetWindowSize(fchat)
-                        If extArg.IsReceivedBuzz = False Then
+                        If extArg Is Nothing OrElse extArg.IsReceivedBuzz = False Then
                             WinMod.SetMinimizedNoFocusWindow(fchat.Handle)
                             If (fchat.WindowState <> FormWindowState.Minimized) Then
                                 fchat.WindowState = FormWindowState.Minimized
