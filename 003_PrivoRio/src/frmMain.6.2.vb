@@ -622,6 +622,7 @@ Partial Public Class frmMain
             Return ExClient.Client.Authenticated = False
         Catch ex As Exception
             LogData(ex)
+            Return True
         End Try
     End Function
 
