@@ -427,7 +427,7 @@ Partial Public Class frmMain
 				End If
 			Next
 		Catch ex As Exception
-
+			Common.Func.LogData(ex)
 		End Try
 	End Sub
     Public Function GetNotesListForm(listformFullClassName As String) As Plugin.List Implements OM.Plugin.IPluginHost.GetNotesListForm
@@ -528,7 +528,7 @@ Partial Public Class frmMain
             End If
 
         Catch ex As Exception
-
+            Common.Func.LogData(ex)
         End Try
     End Sub
     Public Sub ShowChatForm(toUserKey As String, message As String) Implements OM.Plugin.IPluginHost.ShowChatForm
