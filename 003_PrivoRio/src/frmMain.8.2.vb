@@ -419,7 +419,7 @@ Partial Public Class frmMain
                             Dim profileImg As String = HtmlHelper.GetUserImagePathOnly(user, "", False, False)
                             ' Argument 1 is the image path and argument 0 is the name, giving
                             ' "<img src="path" /> Name".
-                            refName = String.Format("<img src=""{1}"" /> {0}", user.Name, profileImg)
+                            refName = String.Format("<img src=""{1}"" /> {0}", TextHandler.EscapeHTML(user.Name), profileImg)
                         End If
                     End If
                     ' The browser is called directly, without BeginInvoke, so this runs on the
