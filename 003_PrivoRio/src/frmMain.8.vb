@@ -33,7 +33,7 @@ Partial Public Class frmMain
 #Region "IPluginHost Interface"
   ''' <summary>
   ''' Builds a new group chat with a freshly created room key, one participant per user key, and an
-  ''' opening groupchat message addressed to that room. Any exception is swallowed without logging.
+  ''' opening groupchat message addressed to that room. Any exception is logged.
   ''' </summary>
   Public Sub ShowGroupChatForm(toUserKeys As String(), message As String) Implements IPluginHost.ShowGroupChatForm
     Try
@@ -68,6 +68,7 @@ Partial Public Class frmMain
 
       ICHAT_TABS.OpenGroupChat(groupKey, participants, m, True)
     Catch ex As Exception
+      Func.LogData(ex)
     End Try
   End Sub
 
@@ -250,7 +251,7 @@ Partial Public Class frmMain
 
   Public Function IsActivePluginWindow(hwnd As System.IntPtr) As Boolean Implements IPluginHost.IsActivePluginWindow
     Try
-      Me.BeginInvoke(New MethodInvoker(Sub() PluginServices.IsActivePluginWindow(DirectCast(hwnd, IntPtr))))
+      Return CBool(Me.Invoke(New System.Func(Of Boolean)(Function() PluginServices.IsActivePluginWindow(DirectCast(hwnd, IntPtr)))))
     Catch ex As Exception
       Func.LogData(ex)
     End Try
@@ -480,7 +481,7 @@ Partial Public Class frmMain
 
               ' Argument order is swapped in the format: {1} is the path and {0} the name. The
               ' result looks like <img src="path" /> Name.
-              imgString = String.Format("<img src=""{1}"" /> {0}", user.Name, imgPath)
+              imgString = String.Format("<img src=""{1}"" /> {0}", HttpUtility.HtmlEncode(user.Name), imgPath)
             End If
           End If
 
