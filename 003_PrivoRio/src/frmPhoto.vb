@@ -156,11 +156,14 @@ Public Class frmPhoto
                 Dim mh As Decimal = lblSelector.Height * ImagePictureHeightDifference
                 cropArea = New Rectangle(lblSelector.Location.X, lblSelector.Location.Y, lblSelector.Width, lblSelector.Height)
 
-                Dim img = Bitmap.FromFile(_OriginalFileName)
-                Dim actualCropArea As Rectangle = GetActualCropArea(picSelectPhoto, img, cropArea)
-                m_CroppedBm = CropImage(img, actualCropArea)
-                ' The preview shows the same bitmap that OK hands to the caller.
-                pctPhoto.Image = m_CroppedBm
+                Using img = Bitmap.FromFile(_OriginalFileName)
+                    Dim actualCropArea As Rectangle = GetActualCropArea(picSelectPhoto, img, cropArea)
+                    Dim oldCroppedBm As Bitmap = m_CroppedBm
+                    m_CroppedBm = CropImage(img, actualCropArea)
+                    ' The preview shows the same bitmap that OK hands to the caller.
+                    pctPhoto.Image = m_CroppedBm
+                    If oldCroppedBm IsNot Nothing Then oldCroppedBm.Dispose()
+                End Using
             End Using
 
         Catch ex As Exception
@@ -330,6 +333,8 @@ Public Class frmPhoto
         Try
             ' m_CroppedBm stays Nothing if no crop has succeeded yet.
             RaiseEvent SetImage(m_CroppedBm)
+            ' The caller now shows this bitmap, so a later rebuild must not dispose it.
+            m_CroppedBm = Nothing
             Me.Close()
         Catch ex As Exception
             LogData(ex)
