@@ -361,7 +361,7 @@ Public Class frmReplyMessage
         End Try
         ' The dialog closes whether or not anything was sent, for example when the text is empty.
         ' Send logs its own failures.
-        Me.Cursor = Cursors.WaitCursor
+        Me.Cursor = Cursors.Default
 
         picSend.Enabled = True
         CloseForm()
