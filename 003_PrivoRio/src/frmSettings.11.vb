@@ -364,7 +364,7 @@ Partial Public Class frmSettings
     End Sub
 
     Private Sub lblName_MouseHover(sender As System.Object, e As System.EventArgs) Handles lblName.MouseHover
-        lblName.Image = New Bitmap(My.Resources.Display_Details_blue, New Size(18, 18))
+        ReplaceLabelImage(lblName, My.Resources.Display_Details_blue, New Size(18, 18))
         lblName.ForeColor = Color.FromArgb(20, 99, 158)
     End Sub
 
@@ -372,151 +372,151 @@ Partial Public Class frmSettings
         ' Hover always highlights. On leave, the label of the selected section keeps its
         ' highlighted icon and colour.
         If Not _selectedlabelname.Equals(lblName.Name) Then
-            lblName.Image = New Bitmap(My.Resources.DisplayDetails, New Size(18, 18))
+            ReplaceLabelImage(lblName, My.Resources.DisplayDetails, New Size(18, 18))
             lblName.ForeColor = Color.FromArgb(85, 85, 85)
         End If
     End Sub
 
     Private Sub lblFilter_MouseHover(sender As System.Object, e As System.EventArgs) Handles lblFilter.MouseHover
-        lblFilter.Image = New Bitmap(My.Resources.Filters_blue, New Size(18, 18))
+        ReplaceLabelImage(lblFilter, My.Resources.Filters_blue, New Size(18, 18))
         lblFilter.ForeColor = Color.FromArgb(20, 99, 158)
     End Sub
 
     Private Sub lblFilter_MouseLeave(sender As System.Object, e As System.EventArgs) Handles lblFilter.MouseLeave
         If Not _selectedlabelname.Equals(lblFilter.Name) Then
-            lblFilter.Image = New Bitmap(My.Resources.Filters, New Size(18, 18))
+            ReplaceLabelImage(lblFilter, My.Resources.Filters, New Size(18, 18))
             lblFilter.ForeColor = Color.FromArgb(85, 85, 85)
         End If
     End Sub
 
     Private Sub lblCustomGroup_MouseHover(sender As System.Object, e As System.EventArgs) Handles lblCustomGroup.MouseHover
-        lblCustomGroup.Image = New Bitmap(My.Resources.groups_sel, New Size(18, 18))
+        ReplaceLabelImage(lblCustomGroup, My.Resources.groups_sel, New Size(18, 18))
         lblCustomGroup.ForeColor = Color.FromArgb(20, 99, 158)
     End Sub
 
     Private Sub lblCustomGroup_MouseLeave(sender As System.Object, e As System.EventArgs) Handles lblCustomGroup.MouseLeave
         If Not _selectedlabelname.Equals(lblCustomGroup.Name) Then
-            lblCustomGroup.Image = New Bitmap(My.Resources.groups, New Size(18, 18))
+            ReplaceLabelImage(lblCustomGroup, My.Resources.groups, New Size(18, 18))
             lblCustomGroup.ForeColor = Color.FromArgb(85, 85, 85)
         End If
     End Sub
 
     Private Sub lblChatRooms_MouseHover(sender As System.Object, e As System.EventArgs) Handles lblChatRooms.MouseHover
-        lblChatRooms.Image = New Bitmap(My.Resources.chat_rooms_sel, New Size(18, 18))
+        ReplaceLabelImage(lblChatRooms, My.Resources.chat_rooms_sel, New Size(18, 18))
         lblChatRooms.ForeColor = Color.FromArgb(20, 99, 158)
     End Sub
 
     Private Sub lblChatRooms_MouseLeave(sender As System.Object, e As System.EventArgs) Handles lblChatRooms.MouseLeave
         If Not _selectedlabelname.Equals(lblChatRooms.Name) Then
-            lblChatRooms.Image = New Bitmap(My.Resources.chat_rooms, New Size(18, 18))
+            ReplaceLabelImage(lblChatRooms, My.Resources.chat_rooms, New Size(18, 18))
             lblChatRooms.ForeColor = Color.FromArgb(85, 85, 85)
         End If
     End Sub
 
     Private Sub lblPremsg_MouseHover(sender As System.Object, e As System.EventArgs) Handles lblPremsg.MouseHover
-        lblPremsg.Image = New Bitmap(My.Resources.preset_messages_sel, New Size(18, 18))
+        ReplaceLabelImage(lblPremsg, My.Resources.preset_messages_sel, New Size(18, 18))
         lblPremsg.ForeColor = Color.FromArgb(20, 99, 158)
     End Sub
 
     Private Sub lblPremsg_MouseLeave(sender As System.Object, e As System.EventArgs) Handles lblPremsg.MouseLeave
         If Not _selectedlabelname.Equals(lblPremsg.Name) Then
-            lblPremsg.Image = New Bitmap(My.Resources.preset_messages, New Size(18, 18))
+            ReplaceLabelImage(lblPremsg, My.Resources.preset_messages, New Size(18, 18))
             lblPremsg.ForeColor = Color.FromArgb(85, 85, 85)
         End If
     End Sub
 
     Private Sub lblEscmsg_MouseHover(sender As System.Object, e As System.EventArgs) Handles lblEscmsg.MouseHover
-        lblEscmsg.Image = New Bitmap(My.Resources.escape_messages_sel, New Size(18, 18))
+        ReplaceLabelImage(lblEscmsg, My.Resources.escape_messages_sel, New Size(18, 18))
         lblEscmsg.ForeColor = Color.FromArgb(20, 99, 158)
     End Sub
 
     Private Sub lblEscmsg_MouseLeave(sender As System.Object, e As System.EventArgs) Handles lblEscmsg.MouseLeave
         If Not _selectedlabelname.Equals(lblEscmsg.Name) Then
-            lblEscmsg.Image = New Bitmap(My.Resources.escape_messages, New Size(18, 18))
+            ReplaceLabelImage(lblEscmsg, My.Resources.escape_messages, New Size(18, 18))
             lblEscmsg.ForeColor = Color.FromArgb(85, 85, 85)
         End If
     End Sub
 
     Private Sub lblCustomStatus_MouseHover(sender As System.Object, e As System.EventArgs) Handles lblCustomStatus.MouseHover
-        lblCustomStatus.Image = New Bitmap(My.Resources.custom_status_sel, New Size(18, 18))
+        ReplaceLabelImage(lblCustomStatus, My.Resources.custom_status_sel, New Size(18, 18))
         lblCustomStatus.ForeColor = Color.FromArgb(20, 99, 158)
     End Sub
 
     Private Sub lblCustomStatus_MouseLeave(sender As System.Object, e As System.EventArgs) Handles lblCustomStatus.MouseLeave
         If Not _selectedlabelname.Equals(lblCustomStatus.Name) Then
-            lblCustomStatus.Image = New Bitmap(My.Resources.custom_status, New Size(18, 18))
+            ReplaceLabelImage(lblCustomStatus, My.Resources.custom_status, New Size(18, 18))
             lblCustomStatus.ForeColor = Color.FromArgb(85, 85, 85)
         End If
     End Sub
 
     Private Sub lblGeneral_MouseHover(sender As System.Object, e As System.EventArgs) Handles lblGeneral.MouseHover
-        lblGeneral.Image = New Bitmap(My.Resources.general_sel, New Size(18, 18))
+        ReplaceLabelImage(lblGeneral, My.Resources.general_sel, New Size(18, 18))
         lblGeneral.ForeColor = Color.FromArgb(20, 99, 158)
     End Sub
 
     Private Sub lblGeneral_MouseLeave(sender As System.Object, e As System.EventArgs) Handles lblGeneral.MouseLeave
         If Not _selectedlabelname.Equals(lblGeneral.Name) Then
-            lblGeneral.Image = New Bitmap(My.Resources.General, New Size(18, 18))
+            ReplaceLabelImage(lblGeneral, My.Resources.General, New Size(18, 18))
             lblGeneral.ForeColor = Color.FromArgb(85, 85, 85)
         End If
     End Sub
 
     Private Sub lblChat_MouseHover(sender As System.Object, e As System.EventArgs) Handles lblChat.MouseHover
-        lblChat.Image = New Bitmap(My.Resources.chat_blue, New Size(18, 18))
+        ReplaceLabelImage(lblChat, My.Resources.chat_blue, New Size(18, 18))
         lblChat.ForeColor = Color.FromArgb(20, 99, 158)
     End Sub
 
     Private Sub lblChat_MouseLeave(sender As System.Object, e As System.EventArgs) Handles lblChat.MouseLeave
         If Not _selectedlabelname.Equals(lblChat.Name) Then
-            lblChat.Image = New Bitmap(My.Resources.chat, New Size(18, 18))
+            ReplaceLabelImage(lblChat, My.Resources.chat, New Size(18, 18))
             lblChat.ForeColor = Color.FromArgb(85, 85, 85)
         End If
     End Sub
 
     Private Sub lblRemoteDesktop_MouseHover(sender As System.Object, e As System.EventArgs) Handles lblRemoteDesktop.MouseHover
-        lblRemoteDesktop.Image = New Bitmap(My.Resources.remote_desktop_sel, New Size(18, 18))
+        ReplaceLabelImage(lblRemoteDesktop, My.Resources.remote_desktop_sel, New Size(18, 18))
         lblRemoteDesktop.ForeColor = Color.FromArgb(20, 99, 158)
     End Sub
 
     Private Sub lblRemoteDesktop_MouseLeave(sender As System.Object, e As System.EventArgs) Handles lblRemoteDesktop.MouseLeave
         If Not _selectedlabelname.Equals(lblRemoteDesktop.Name) Then
-            lblRemoteDesktop.Image = New Bitmap(My.Resources.remote_desktop, New Size(18, 18))
+            ReplaceLabelImage(lblRemoteDesktop, My.Resources.remote_desktop, New Size(18, 18))
             lblRemoteDesktop.ForeColor = Color.FromArgb(85, 85, 85)
         End If
     End Sub
 
     Private Sub lblVideochat_MouseHover(sender As System.Object, e As System.EventArgs) Handles lblVideochat.MouseHover
-        lblVideochat.Image = New Bitmap(My.Resources.video_sel, New Size(18, 18))
+        ReplaceLabelImage(lblVideochat, My.Resources.video_sel, New Size(18, 18))
         lblVideochat.ForeColor = Color.FromArgb(20, 99, 158)
     End Sub
 
     Private Sub lblVideochat_MouseLeave(sender As System.Object, e As System.EventArgs) Handles lblVideochat.MouseLeave
         If Not _selectedlabelname.Equals(lblVideochat.Name) Then
-            lblVideochat.Image = New Bitmap(My.Resources.video, New Size(18, 18))
+            ReplaceLabelImage(lblVideochat, My.Resources.video, New Size(18, 18))
             lblVideochat.ForeColor = Color.FromArgb(85, 85, 85)
         End If
     End Sub
 
     Private Sub lblvoicechat_MouseHover(sender As System.Object, e As System.EventArgs) Handles lblvoicechat.MouseHover
-        lblvoicechat.Image = New Bitmap(My.Resources.audio_sel, New Size(18, 18))
+        ReplaceLabelImage(lblvoicechat, My.Resources.audio_sel, New Size(18, 18))
         lblvoicechat.ForeColor = Color.FromArgb(20, 99, 158)
     End Sub
 
     Private Sub lblvoicechat_MouseLeave(sender As System.Object, e As System.EventArgs) Handles lblvoicechat.MouseLeave
         If Not _selectedlabelname.Equals(lblvoicechat.Name) Then
-            lblvoicechat.Image = New Bitmap(My.Resources.audio, New Size(18, 18))
+            ReplaceLabelImage(lblvoicechat, My.Resources.audio, New Size(18, 18))
             lblvoicechat.ForeColor = Color.FromArgb(85, 85, 85)
         End If
     End Sub
 
     Private Sub lblLinkserver_MouseHover(sender As System.Object, e As System.EventArgs) Handles lblLinkserver.MouseHover
-        lblLinkserver.Image = New Bitmap(My.Resources.server_service_sel, New Size(18, 18))
+        ReplaceLabelImage(lblLinkserver, My.Resources.server_service_sel, New Size(18, 18))
         lblLinkserver.ForeColor = Color.FromArgb(20, 99, 158)
     End Sub
 
     Private Sub lblLinkserver_MouseLeave(sender As System.Object, e As System.EventArgs) Handles lblLinkserver.MouseLeave
         If Not _selectedlabelname.Equals(lblLinkserver.Name) Then
-            lblLinkserver.Image = New Bitmap(My.Resources.server_service, New Size(18, 18))
+            ReplaceLabelImage(lblLinkserver, My.Resources.server_service, New Size(18, 18))
             lblLinkserver.ForeColor = Color.FromArgb(85, 85, 85)
         End If
     End Sub
@@ -560,22 +560,22 @@ Partial Public Class frmSettings
     Private Sub lblLoginPlay_MouseHover(sender As System.Object, e As System.EventArgs) Handles lblMessagePlay.MouseHover, lblLogoutPlay.MouseHover, lblLoginPlay.MouseHover, lblRingPlay.MouseHover, lblBuzzPlay.MouseHover
         Dim l = CType(sender, Label)
         ' The icon is scaled to the label's current size.
-        l.Image = New Bitmap(My.Resources.play_outline_18_blue, l.Width, l.Height)
+        ReplaceLabelImage(l, My.Resources.play_outline_18_blue, New Size(l.Width, l.Height))
     End Sub
 
     Private Sub lblLoginPlay_MouseLeave(sender As System.Object, e As System.EventArgs) Handles lblMessagePlay.MouseLeave, lblLogoutPlay.MouseLeave, lblLoginPlay.MouseLeave, lblRingPlay.MouseLeave, lblBuzzPlay.MouseLeave
         Dim l = CType(sender, Label)
-        l.Image = New Bitmap(My.Resources.play_outline_18, l.Width, l.Height)
+        ReplaceLabelImage(l, My.Resources.play_outline_18, New Size(l.Width, l.Height))
     End Sub
 
     Private Sub lblLogoutBrowse_MouseHover(sender As System.Object, e As System.EventArgs) Handles lblMessageBrowse.MouseHover, lblLogoutBrowse.MouseHover, lblLoginBrowse.MouseHover, lblRingBrowse.MouseHover, lblBuzzBrowse.MouseHover
         Dim l = CType(sender, Label)
-        l.Image = New Bitmap(My.Resources.folder_outline_20, l.Width, l.Height)
+        ReplaceLabelImage(l, My.Resources.folder_outline_20, New Size(l.Width, l.Height))
     End Sub
 
     Private Sub lblLogoutBrowse_MouseLeave(sender As System.Object, e As System.EventArgs) Handles lblMessageBrowse.MouseLeave, lblLogoutBrowse.MouseLeave, lblLoginBrowse.MouseLeave, lblRingBrowse.MouseLeave, lblBuzzBrowse.MouseLeave
         Dim l = CType(sender, Label)
-        l.Image = New Bitmap(My.Resources.folder_outline_20, l.Width, l.Height)
+        ReplaceLabelImage(l, My.Resources.folder_outline_20, New Size(l.Width, l.Height))
     End Sub
 
     Private Sub lblPresetAdd_MouseHover(sender As System.Object, e As System.EventArgs) Handles lblPresetAdd.MouseHover
@@ -597,6 +597,12 @@ Partial Public Class frmSettings
 
     Private Sub lblPresetDelete_MouseHover(sender As System.Object, e As System.EventArgs) Handles lblPresetDelete.MouseHover
         lblPresetDelete.Image = My.Resources.delete_20px_hover
+    End Sub
+
+    Private Sub ReplaceLabelImage(ByVal l As Label, ByVal source As Image, ByVal size As Size)
+        Dim old As Image = l.Image
+        l.Image = New Bitmap(source, size)
+        If old IsNot Nothing Then old.Dispose()
     End Sub
 
 End Class
