@@ -219,6 +219,7 @@ Partial Public Class frmSettings
                     _rd.closeVideo()
                 End If
                 ResetTestVideoChat()
+                CloseTestVoiceChat()
                 _rd = Nothing
             End If
         Catch ex As Exception
@@ -267,6 +268,7 @@ Partial Public Class frmSettings
                 lbltestvideo.FillColor = ToColor("#FC4136")
                 ' Each video test start creates a new RemoteDesktop. The SendLocalVideo handler is
                 ' attached only after TestVideo succeeds.
+                CloseTestVoiceChat()
                 _rd = New RemoteDesktop
                 _rd.Init()
                 If _rd.TestVideo() Then
@@ -289,6 +291,7 @@ Partial Public Class frmSettings
                 picvideo.Image = Nothing
                 _rd.closeVideo()
                 ResetTestVideoChat()
+                CloseTestVoiceChat()
                 _rd = Nothing
             Else
                 lbltestvideo.Tag = "T"
@@ -515,7 +518,7 @@ Partial Public Class frmSettings
                 wBrowser.Document.InvokeScript("emojishow", New String() {varargin})
                 wBrowser.Document.InvokeScript("refresh")
                 ' On older engines the picker is replaced by a plain notice.
-                If IE_VERSION < 8 Then
+                If IE_VERSION < 9 Then
                     webEditEmoji.DocumentText =
                         "<html><head><meta http-equiv='X-UA-Compatible' content='IE=edge'></head><body scroll='no'><div style='overflow:hidden;text-align: center;margin-top: 60px; color: #8F8F8F;font-size:14px;font-family:Segoe UI'>Internet Explorer 9 browser is required for Smiley Picker</div></body></html>"
                     webEditEmoji.Document.Write(
