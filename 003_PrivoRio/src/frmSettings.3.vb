@@ -504,7 +504,9 @@ Partial Public Class frmSettings
                                 FLPhidegroup.Controls.Cast(Of System.Windows.Forms.Control).ToList.ForEach(Sub(c) DirectCast(c, CurveUser).UserNameWidth = Me.GetusercontrolWidth)
                                 ' After a removal, widths are recalculated and the last remaining
                                 ' item loses its bottom margin.
-                                DirectCast(FLPhidegroup.Controls(FLPhidegroup.Controls.Count - 1), CurveUser).BottomMargin = 0
+                                If FLPhidegroup.Controls.Count > 0 Then
+                                    DirectCast(FLPhidegroup.Controls(FLPhidegroup.Controls.Count - 1), CurveUser).BottomMargin = 0
+                                End If
                             End Sub
                     FLPhidegroup.Controls.Add(container)
                     ' Groups go into the picker with UserId 0 and key "G", which keeps them apart
@@ -528,7 +530,9 @@ Partial Public Class frmSettings
                                 FLPHideUser.Controls.Remove(container)
                                 Me.txtHideUser.LoadUsers()
                                 FLPHideUser.Controls.Cast(Of System.Windows.Forms.Control).ToList.ForEach(Sub(c) DirectCast(c, CurveUser).UserNameWidth = Me.GetusercontrolWidth)
-                                DirectCast(FLPHideUser.Controls(FLPHideUser.Controls.Count - 1), CurveUser).BottomMargin = 0
+                                If FLPHideUser.Controls.Count > 0 Then
+                                    DirectCast(FLPHideUser.Controls(FLPHideUser.Controls.Count - 1), CurveUser).BottomMargin = 0
+                                End If
                             End Sub
 
                     ' UserKey holds the user id, which links the control back to the user.
@@ -556,7 +560,11 @@ Partial Public Class frmSettings
         Try
 
             ' The list is rebuilt from scratch on each call.
+            Dim oldRoomItems As List(Of System.Windows.Forms.Control) = flpChatRooms.Controls.Cast(Of System.Windows.Forms.Control).ToList
             flpChatRooms.Controls.Clear()
+            For Each oldItem In oldRoomItems
+                oldItem.Dispose()
+            Next
 
             Dim chatrooms As List(Of OM.OMDB.DTO.ChatRoom) = Modcommon.OMDB.GetChatRooms
             For Each room In chatrooms
