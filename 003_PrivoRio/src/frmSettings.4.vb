@@ -488,13 +488,15 @@ Partial Public Class frmSettings
                 Me.cbochatclose.CBox.SelectedIndex = 1
             End If
 
-            ' This writes the same idle combo as LoadGeneralOptions, so whichever loader runs last
-            ' sets its text.
-            If Not String.IsNullOrEmpty(data.ChatIdleMinute) _
-               AndAlso Me.cboIdle.CBox.Items.Contains(data.ChatIdleMinute) Then
-                Me.cboIdle.CBox.Text = data.ChatIdleMinute
-            Else
-                Me.cboIdle.CBox.SelectedIndex = 1
+            ' This writes the same idle combo as LoadGeneralOptions, so it is only set here while
+            ' the general options have not been loaded yet.
+            If Me.lblGeneral.Tag <> "Load" Then
+                If Not String.IsNullOrEmpty(data.ChatIdleMinute) _
+                   AndAlso Me.cboIdle.CBox.Items.Contains(data.ChatIdleMinute) Then
+                    Me.cboIdle.CBox.Text = data.ChatIdleMinute
+                Else
+                    Me.cboIdle.CBox.SelectedIndex = 1
+                End If
             End If
 
             Me.txtReceivedFolderPath.TBox.Text = _
