@@ -530,6 +530,7 @@ Partial Public Class frmSettings
 
             pctPhoto.Tag = String.Empty
         Catch ex As Exception
+            LogData(ex)
         End Try
     End Sub
 
