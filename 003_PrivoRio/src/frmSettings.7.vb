@@ -245,7 +245,7 @@ Partial Public Class frmSettings
 			If Isuccesscreate Then
 				' Only top-level files are copied. Each existing target is deleted first because
 				' CopyTo with overwrite False throws when the file exists. A file that fails is
-				' logged and skipped, and the result is still True.
+				' logged and the copy stops with the result False.
 				Dim files As FileInfo() = dir.GetFiles()
 				For Each file As FileInfo In files
 					Dim temppath As String = Path.Combine(destDirName, file.Name)
@@ -254,6 +254,7 @@ Partial Public Class frmSettings
 						file.CopyTo(temppath, False)
 					Catch ex As Exception
 						LogData(ex)
+						Return False
 					End Try
 				Next
 				Isstorage = True
