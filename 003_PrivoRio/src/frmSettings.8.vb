@@ -64,11 +64,11 @@ Partial Public Class frmSettings
                 Select Case pctPhoto.Tag
                     Case "1"
                         Dim userphotoKey As String
-                        ' Example: user 42 at 14:07:09 on 5 March gives "U420305020709", because
-                        ' "hh" is the 12-hour clock. The timestamp gives each new photo a key of
+                        ' Example: user 42 at 14:07:09 on 5 March gives "U420305140709", because
+                        ' "HH" is the 24-hour clock. The timestamp gives each new photo a key of
                         ' its own, so the old files removed after the Select are normally not the
                         ' new ones.
-                        userphotoKey = String.Format("U{0}{1}", ExClient.Client().UserId, Now.ToString("MMddhhmmss", CultureInfo.InvariantCulture))
+                        userphotoKey = String.Format("U{0}{1}", ExClient.Client().UserId, Now.ToString("MMddHHmmss", CultureInfo.InvariantCulture))
                         Dim photobig As String = GetProfileBigPath(userphotoKey)
                         Dim photopath1 As String = Path.Combine(PROFILE_PATH, userphotoKey)
 
@@ -306,6 +306,7 @@ Partial Public Class frmSettings
             item1.Width = GetChatRoomItemWidth()
             AddHandler item1.EditClicked, AddressOf ChatRoomItem_EditClicked
             AddHandler item1.DeleteClicked, AddressOf ChatRoomItem_DeleteClicked
+            AddHandler item1.DoubleClick, AddressOf ChatRoomItem_DoubleClick
             ' The row is appended at the end, so the last-item flags are recomputed after adding
             ' it.
             flpChatRooms.Controls.Add(item1)
@@ -505,14 +506,10 @@ Partial Public Class frmSettings
                 .RestoreDirectory = True
 
                 Dim photoDialogResult As Windows.Forms.DialogResult = .ShowDialog
-                ' The Tag is cleared before the result is checked, so Cancel also discards an
-                ' earlier "1" or "2" and no photo change is published.
-                pctPhoto.Tag = String.Empty
-
+                ' The Tag keeps an earlier "1" or "2" until a crop is confirmed, when OnSetImage
+                ' sets it to "1".
                 Select Case photoDialogResult
                     Case Windows.Forms.DialogResult.OK
-                        pctPhoto.Tag = "1"
-
                         ' The crop dialog frame is 413 x 423 pixels.
                         Dim defaultwidth As Integer = 413
                         Dim defaultheight As Integer = 423
