@@ -229,6 +229,7 @@ Partial Public Class frmUsers
                             Dim user As LUser
                             user = UserCollection.GetUser(cell.UserId)
                             If user Is Nothing Then
+                                rowPosition = rowPosition + 1
                                 Continue For
                             End If
                             If ExClient.Client().UserId = user.UserId OrElse Actions.CheckHideUser(CInt(user.UserId), user.Groupname) = False Then
@@ -279,6 +280,7 @@ Partial Public Class frmUsers
                             'Ended on 14 Feburary 2019
                         End If
                         If user Is Nothing Then
+                            rowPosition = rowPosition + 1
                             Continue For
                         End If
                         If ExClient.Client().UserId = user.UserId OrElse Actions.CheckHideUser(CInt(user.UserId), user.Groupname) = False Then
