@@ -178,7 +178,7 @@ Partial Public Class frmUsers
         Try
             Dim cuschatgroup As CustomGroupUser
             Dim cuschatgroups As List(Of CustomGroupUser)
-            Dim groupusers As String
+            Dim groupusers As String = ""
             Dim uarr As List(Of OM.User.UserInfo) = OM.User.UserServices.GetUserList
             Dim roomJKey As OM.Packet.Jid = Modcommon.CreateRoomKey()
 
@@ -191,15 +191,15 @@ Partial Public Class frmUsers
             For Each cuschatgroup In cuschatgroups
                 If String.IsNullOrEmpty(cuschatgroup.GroupName) Then
                     ' Members are joined as "id|" or "groupname|". For example, user 12 and group
-                    ' Sales give "12|Sales|", which splits into "12", "Sales" and a trailing empty
-                    ' entry.
+                    ' Sales give "12|Sales|", which splits into "12" and "Sales" once empty entries
+                    ' are dropped.
                     groupusers &= cuschatgroup.ServerUserID & "|"
                 Else
                     groupusers &= cuschatgroup.GroupName & "|"
                 End If
 
             Next
-            Dim cgusers() As String = groupusers.Split(CType("|", Char()))
+            Dim cgusers() As String = groupusers.Split(CType("|", Char()), StringSplitOptions.RemoveEmptyEntries)
             Dim arg As ExtendsChatArgs = Modcommon.ICHAT_TABS.GetExtendsArg(curGroupChat, roomJKey.Bare)
             For Each infuser As OM.User.UserInfo In uarr
                 ' A user matches by id string or by directory group name, so listing a group
