@@ -30,6 +30,7 @@ Partial Public Class frmUsers
             Else
                 If SelIndex <> -1 Then temptext = DirectCast(dgvUsers(0, SelIndex), TextAndImageCell)
             End If
+            If temptext Is Nothing Then Return
             Dim intgroupId As Long
             ' A missing or non-numeric menu Tag leaves the ID at 0, and 0 means the built-in
             ' favourites rather than a custom group.
@@ -151,7 +152,7 @@ Partial Public Class frmUsers
             ' out, so other UI events can run at this point.
             System.Windows.Forms.Application.DoEvents()
             Dim items As List(Of CustomGroupUser) = OMDB.GetCustomGroupUsers(cusgroupid)
-            Dim strIDs As String = Nothing
+            Dim strIDs As String = ""
             For Each item As CustomGroupUser In items
                 If String.IsNullOrEmpty(item.GroupName) Then
                     strIDs = strIDs & CStr(item.ServerUserID) & "|"
@@ -159,14 +160,14 @@ Partial Public Class frmUsers
                     strIDs = strIDs & item.GroupName & "|"
                 End If
             Next
-            Dim customUsers = strIDs.Split("|"c)
+            Dim customUsers = strIDs.Split(New Char() {"|"c}, StringSplitOptions.RemoveEmptyEntries)
 
             Dim argThreads As ExtendsChatArgs = ICHAT_TABS.GetExtendsArg(roomData, roomKey.Bare)
 
             For Each ele As UserInfo In users
                 ' Entries may be user IDs or group names. A group-name match invites every user in
-                ' that group. For example, "12|Sales|" splits into "12", "Sales" and a trailing
-                ' empty entry.
+                ' that group. For example, "12|Sales|" splits into "12" and "Sales"; empty
+                ' entries are dropped.
                 If Array.IndexOf(customUsers, ele.UserId.ToString) > -1 OrElse Array.IndexOf(customUsers, ele.Groupname) > -1 Then
                     ' Checking the name first keeps a user who matches both their ID and their
                     ' group from being invited twice.
