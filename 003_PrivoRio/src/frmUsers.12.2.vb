@@ -192,11 +192,11 @@ Partial Public Class frmUsers
                 If textImageCell.status <> UserStatus.Offline OrElse Modcommon.DISPLAY_MOBILE_STATUS_ONLINE Then
                     iconStartingPoint = iconStartingPoint + 14
                     ' The terminal icon takes X+60 only when that slot is free; a device image or
-                    ' leave icon pushes it to X+75.
+                    ' leave icon pushes it to X+75, plus the leave shift outside the recent tab.
                     If textImageCell.DeviceImage Is Nothing AndAlso isLeaveToday = False AndAlso isLeaveTomorrow = False Then
                         e.Graphics.DrawImage(My.Resources.terminal_client_10, e.CellBounds.X + 60, e.CellBounds.Y + 30, 10, 10)
                     Else
-                        e.Graphics.DrawImage(My.Resources.terminal_client_10, e.CellBounds.X + 75, e.CellBounds.Y + 30, 10, 10)
+                        e.Graphics.DrawImage(My.Resources.terminal_client_10, e.CellBounds.X + 75 + leaveIconStartingPoint, e.CellBounds.Y + 30, 10, 10)
                     End If
                 End If
             End If
@@ -346,7 +346,7 @@ Partial Public Class frmUsers
                     rect2 = New Rectangle(rect2.X, rect2.Y, rect2.Width - 70, 28)
                 End If
                 TextRenderer.DrawText(egraphics, Modcommon.ChangeLanguageForText("Draft:"), subtitleFont, rect2, Color.Red, flags)
-                rect2 = New Rectangle(CInt(rect2.X + sizef2.Width + 2), rect2.Y, rect2.Width - 70, 28)
+                rect2 = New Rectangle(CInt(rect2.X + sizef2.Width + 2), rect2.Y, If(textImageCell.DeviceImage Is Nothing AndAlso chatbullet Is Nothing, rect2.Width, rect2.Width - 70), 28)
                 TextRenderer.DrawText(egraphics, personalMessage, subtitleFont, rect2, personalMessageColor, flags)
             Else
 
