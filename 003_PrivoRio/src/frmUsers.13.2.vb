@@ -327,7 +327,7 @@ Partial Public Class frmUsers
                         End If
 
                         If prevuserLogLst IsNot Nothing AndAlso prevuserLogLst.Count > 0 Then
-                            userLogLst.AddRange(prevuserLogLst)
+                            userLogLst.InsertRange(0, prevuserLogLst)
                             prevuserLogLst.Clear()
                         End If
 
