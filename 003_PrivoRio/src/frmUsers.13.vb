@@ -277,7 +277,7 @@ Partial Public Class frmUsers
                 ElseIf tac.dblclickrow AndAlso Not drawRing Then
                     TextRenderer.DrawText(e.Graphics, text1, fontName, tmpRect, Template.ROW_SEL_FORE_COLOR, flags)
                 Else
-                    If drawRing OrElse str.Equals("Offline") Then
+                    If drawRing OrElse str.Equals(ChangeLanguageForText("Offline")) Then
                         userStatus = tac.status.ToString
 
                         If userStatus.ToLower.Equals("mobile") AndAlso Not search Then
@@ -349,7 +349,7 @@ draw:
                         End If
                     End If
 
-                    If drawRing OrElse str.Equals("Offline") Then
+                    If drawRing OrElse str.Equals(ChangeLanguageForText("Offline")) Then
 
                         If Not isLeaves AndAlso HIDE_PHOTO AndAlso tac.DeviceImage Is Nothing AndAlso bubbleImage Is Nothing AndAlso RECENT_TAB_SELECTED AndAlso Not search Then
                             tmpRect = New Rectangle(loc.X - 8, loc.Y, dgv.Width - 70, 28)
@@ -533,8 +533,8 @@ drawPersonalAndChatroomMessages:
 
                         TextRenderer.DrawText(e.Graphics, "(" & str & ")", fontSubTitle, loc2, color)
 
-                        Dim statusSize As Size = TextRenderer.MeasureText(str, fontSubTitle)
-                        loc2 = New Point(loc.X + textSize.Width + statusSize.Width + 2, loc.Y + 4)
+                        Dim statusSize As Size = TextRenderer.MeasureText("(" & str & ")", fontSubTitle)
+                        loc2 = New Point(loc2.X + statusSize.Width, loc2.Y)
                     End If
 
                     If tac.Tag.Equals("CU") AndAlso Not RECENT_TAB_SELECTED Then
@@ -1150,7 +1150,7 @@ drawImage:
                                         ChangePersonalMessageColorInRecentTab(tac.IsTyping, tac.IsDraft, e.Graphics, str2, fontSubTitle, smallRect, color2TypingText, flags, isTerminalClient, tac, bubbleImage, isLeaves)
                                     ElseIf Not bubbleImage Is Nothing Then
                                         e.Graphics.DrawImageUnscaled(bubbleImage, e.CellBounds.X + 50, e.CellBounds.Y + 27)
-                                        ChangePersonalMessageColorInRecentTab(tac.IsTyping, tac.IsDraft, e.Graphics, str2, fontSubTitle, New Rectangle(loc2.X, loc2.Y, smallRect.Width, smallRect.Height), selectionTextColor, flags, isTerminalClient, tac, bubbleImage, isLeaves)
+                                        ChangePersonalMessageColorInRecentTab(tac.IsTyping, tac.IsDraft, e.Graphics, str2, fontSubTitle, New Rectangle(loc2.X, loc2.Y, dgv.Width - 70, 28), selectionTextColor, flags, isTerminalClient, tac, bubbleImage, isLeaves)
                                     Else
                                         loc2 = New Point(loc.X, loc.Y + 20)
                                         smallRect = New Rectangle(loc2.X, loc2.Y, dgv.Width - 70, 28)
@@ -1430,17 +1430,25 @@ drawImage:
 
                 If tac.Tag = "C" AndAlso ENABLED_CREATE_CHATROOM Then
                     If Me.tip.Active Then
-                        e.Graphics.DrawImageUnscaled(OM.Common.Modcommon.ChangeOpacity(My.Resources.add3_blue, CDbl(opacityvalue)), e.CellBounds.Left + e.CellBounds.Width - 30, e.CellBounds.Top, 19, 19)
+                        Using faded As Image = OM.Common.Modcommon.ChangeOpacity(My.Resources.add3_blue, CDbl(opacityvalue))
+                            e.Graphics.DrawImageUnscaled(faded, e.CellBounds.Left + e.CellBounds.Width - 30, e.CellBounds.Top, 19, 19)
+                        End Using
                     Else
-                        e.Graphics.DrawImageUnscaled(OM.Common.Modcommon.ChangeOpacity(My.Resources.add3, CDbl(opacityvalue)), e.CellBounds.Left + e.CellBounds.Width - 30, e.CellBounds.Top, 19, 19)
+                        Using faded As Image = OM.Common.Modcommon.ChangeOpacity(My.Resources.add3, CDbl(opacityvalue))
+                            e.Graphics.DrawImageUnscaled(faded, e.CellBounds.Left + e.CellBounds.Width - 30, e.CellBounds.Top, 19, 19)
+                        End Using
                     End If
                 End If
 
                 If tac.Tag = "AI" AndAlso ALLOW_AI_ASSISTANTS Then
                     If Me.tip.Active Then
-                        e.Graphics.DrawImageUnscaled(OM.Common.Modcommon.ChangeOpacity(My.Resources.add3_blue, CDbl(opacityvalue)), e.CellBounds.Left + e.CellBounds.Width - 30, e.CellBounds.Top, 19, 19)
+                        Using faded As Image = OM.Common.Modcommon.ChangeOpacity(My.Resources.add3_blue, CDbl(opacityvalue))
+                            e.Graphics.DrawImageUnscaled(faded, e.CellBounds.Left + e.CellBounds.Width - 30, e.CellBounds.Top, 19, 19)
+                        End Using
                     Else
-                        e.Graphics.DrawImageUnscaled(OM.Common.Modcommon.ChangeOpacity(My.Resources.add3, CDbl(opacityvalue)), e.CellBounds.Left + e.CellBounds.Width - 30, e.CellBounds.Top, 19, 19)
+                        Using faded As Image = OM.Common.Modcommon.ChangeOpacity(My.Resources.add3, CDbl(opacityvalue))
+                            e.Graphics.DrawImageUnscaled(faded, e.CellBounds.Left + e.CellBounds.Width - 30, e.CellBounds.Top, 19, 19)
+                        End Using
                     End If
                 End If
 
