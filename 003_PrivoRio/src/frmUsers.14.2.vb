@@ -88,7 +88,7 @@ Partial Public Class frmUsers
                 ' Opens the context menu for the grid's current row.
                 Case Keys.Apps
                     'Shortcut key event fired
-                    ShowMenuInUserlist(sender, lst.CurrentRow.Index, 0, 0)
+                    If lst.CurrentRow IsNot Nothing Then ShowMenuInUserlist(sender, lst.CurrentRow.Index, 0, 0)
                 Case Keys.Escape
                     ' Only the filter list closes the search on Escape, but both lists suppress
                     ' the key.
@@ -108,7 +108,7 @@ Partial Public Class frmUsers
                     ' goes to the search box.
                     If valid AndAlso Not USER_LOG_SELECTED AndAlso dgvFilterUsers.Rows.Count > 0 Then
 
-                        Dim index As Int16 = 1
+                        Dim index As Int16 = If(dgvFilterUsers.Rows.Count > 1, 1, 0)
 
                         If Not dgvFilterUsers.CurrentRow Is Nothing Then
                             index = dgvFilterUsers.CurrentRow.Index
@@ -161,7 +161,7 @@ Partial Public Class frmUsers
                         ' Only the filter list forwards Backspace. It drops the last character of
                         ' the search text, then gives focus back to the search box with the cursor
                         ' at the end.
-                        frmMain.txtSearch.Text = frmMain.txtSearch.Text.Substring(0, frmMain.txtSearch.Text.Length - 1)
+                        If frmMain.txtSearch.Text.Length > 0 Then frmMain.txtSearch.Text = frmMain.txtSearch.Text.Substring(0, frmMain.txtSearch.Text.Length - 1)
                         frmMain.txtSearch.Focus()
                         frmMain.MoveCursorToEnd()
                     End If
@@ -169,7 +169,7 @@ Partial Public Class frmUsers
                 Case Keys.Up
 
                     'TO select previous the item from the userlist on pressing the up key
-                    If sender.Rows.Count < 0 Then Return
+                    If sender.Rows.Count <= 0 Then Return
                     ' True means the highlight moves up inside this list. False leaves the
                     ' selection unchanged, and the key is still suppressed.
                     Dim bUserTab As Boolean
