@@ -72,7 +72,7 @@ Partial Public Class frmUsers
                 DropFileInChatRoom(CType(sender.Item(0, rowindex), TextAndImageCell).chatroomid, e, "")
             Else
                 Dim ru As LUser = UserCollection.GetUser(CType(sender.Item(0, rowindex), TextAndImageCell).UserId)
-                If ru Is Nothing Then Return
+                If ru Is Nothing OrElse ru.UserId = ExClient.Client().UserId Then Return
                 If FILE_BLOCK Then Return
                 Dim arr As String() = CType(e.Data.GetData(DataFormats.FileDrop), String())
                 For Each filename As String In arr
@@ -250,8 +250,9 @@ Partial Public Class frmUsers
                 If totalRecords >= 15 Then
                     If USER_LOG_SELECTED = False Then dgvFilterUsers.Rows.Clear()
                     If prevuserLogLst IsNot Nothing AndAlso prevuserLogLst.Count > 0 Then
-                        ' Here the carried rows are added after this month's rows.
-                        resultusr.AddRange(prevuserLogLst)
+                        ' Here the carried rows come from newer months, so they go in front of
+                        ' this month's rows.
+                        resultusr.InsertRange(0, prevuserLogLst)
                         prevuserLogLst.Clear()
                     End If
 
