@@ -94,8 +94,9 @@ Partial Public Class frmUsers
                     Dim blSearchvalidated = frmMain.IsValidAtCommand()
                     'If user selects from filter users and hits ENTER - set the space?
                     If blSearchvalidated AndAlso Not USER_LOG_SELECTED AndAlso dgvFilterUsers.Rows.Count > 0 Then 'do nothing
-                        ' Without a current row in the filter grid, row 1 is used.
-                        Dim intRowIndex As Short = 1
+                        ' Without a current row in the filter grid, row 1 (the first row under the
+                        ' heading) is used, or row 0 when it is the only row.
+                        Dim intRowIndex As Short = If(dgvFilterUsers.Rows.Count > 1, 1, 0)
                         If dgvFilterUsers.CurrentRow IsNot Nothing Then
                             intRowIndex = CShort(dgvFilterUsers.CurrentRow.Index)
                         End If
@@ -134,7 +135,7 @@ Partial Public Class frmUsers
                     If Not dgvList.Name = dgvUsers.Name Then frmMain.txtSearch.Text = frmMain.txtSearch.Text.Substring(0, frmMain.txtSearch.Text.Length - 1) : frmMain.txtSearch.Focus() : frmMain.MoveCursorToEnd()
                     ''Column Index inc and show next row
                 Case Keys.Up
-                    If sender.Rows.Count < 0 Then Exit Select
+                    If sender.Rows.Count <= 0 Then Exit Select
                     If sender.CurrentRow.Index > 0 OrElse ((Modcommon.SHOW_FAVOURITE_USERS AndAlso Not Modcommon.ALL_USERS_TAB_SELECTED) AndAlso (sender.CurrentRow.Index - 1) >= 0 AndAlso dgvUsers.Visible) Then
                         If sender.Item(0, sender.CurrentRow.Index - 1).Visible = False Then Exit Select
                         ' SelIndex holds the row carrying the mrow highlight, or -1 for none;
