@@ -505,9 +505,10 @@ Partial Public Class frmUsers
             ' follows the row even if the grid changed in the meantime.
             Dim dgRow = GetDataGridViewRow(_delayOpenChatTimer.Tag)
             ShowChat(GetVisibleGrid(), GetVisibleGrid()(0, dgRow.Index))
-            EndDelayOpenChatTimer()
         Catch ex As Exception
             Func.LogData(ex)
+        Finally
+            EndDelayOpenChatTimer()
         End Try
     End Sub
 #End Region
