@@ -132,12 +132,12 @@ Partial Public Class frmUsers
 
                 Dim extendsargs As ExtendsChatArgs = ICHAT_TABS.GetExtendsArg(xEmail)
                 Dim extendsargsy As ExtendsChatArgs = ICHAT_TABS.GetExtendsArg(yEmail)
-                ' A pinned x wins before y is checked, so two pinned entries always return -1 and
-                ' never tie.
-                If rInfo.istop Then
+                ' A pinned entry sorts before an unpinned one. Two pinned entries fall through to
+                ' the time order.
+                If rInfo IsNot Nothing AndAlso rInfo.istop AndAlso Not (rInfoy IsNot Nothing AndAlso rInfoy.istop) Then
                     Return -1
                 End If
-                If rInfoy.istop Then
+                If rInfoy IsNot Nothing AndAlso rInfoy.istop AndAlso Not (rInfo IsNot Nothing AndAlso rInfo.istop) Then
                     Return 1
                 End If
 
@@ -219,7 +219,7 @@ Partial Public Class frmUsers
                 ' failing the compare.
                 If rInfo IsNot Nothing Then
 
-                    If rInfo.istop Then
+                    If rInfo.istop AndAlso Not (rInfoy IsNot Nothing AndAlso rInfoy.istop) Then
                         Return -1
 
                     End If
@@ -227,7 +227,7 @@ Partial Public Class frmUsers
                 End If
                 If rInfoy IsNot Nothing Then
 
-                    If rInfoy.istop Then
+                    If rInfoy.istop AndAlso Not (rInfo IsNot Nothing AndAlso rInfo.istop) Then
 
                         Return 1
                     End If
