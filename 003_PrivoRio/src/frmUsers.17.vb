@@ -203,11 +203,12 @@ Partial Public Class frmUsers
 
                 Dim objargs As ExtendsChatArgs = ICHAT_TABS.GetExtendsArg(Name1)
                 Dim objargs1 As ExtendsChatArgs = ICHAT_TABS.GetExtendsArg(Name2)
-                ' A pinned (istop) entry sorts ahead of the other. x is checked before y.
-                If recent1.istop Then
+                ' A pinned (istop) entry sorts ahead of an unpinned one. Two pinned entries fall
+                ' through to the ordering below.
+                If recent1.istop AndAlso (recent2 Is Nothing OrElse Not recent2.istop) Then
                     Return -1
                 End If
-                If recent2.istop Then
+                If recent2.istop AndAlso Not recent1.istop Then
                     Return 1
                 End If
 
@@ -288,10 +289,10 @@ Partial Public Class frmUsers
 
                 ' Unlike the opened-chat comparer, a missing recent entry is tolerated and chat
                 ' times are never consulted. Only pin state and table order decide.
-                If recent1 IsNot Nothing AndAlso recent1.istop Then
+                If recent1 IsNot Nothing AndAlso recent1.istop AndAlso Not (recent2 IsNot Nothing AndAlso recent2.istop) Then
                     Return -1
                 End If
-                If recent2 IsNot Nothing AndAlso recent2.istop Then
+                If recent2 IsNot Nothing AndAlso recent2.istop AndAlso Not (recent1 IsNot Nothing AndAlso recent1.istop) Then
                     Return 1
                 End If
 
