@@ -1956,7 +1956,7 @@ Partial Public Class frmUsers
                         Return 1
                     End If
                 ElseIf itemType1 = "C" AndAlso itemType2 = "G" Then
-                    If isFavouriteGroup1 = True Then
+                    If isFavouriteGroup2 = True Then
                         Return 1
                     Else
                         Return -1
@@ -2113,6 +2113,12 @@ Partial Public Class frmUsers
                     If isSearchUser1 = True Then
                         Return -1
                     Else
+                        Return 1
+                    End If
+                ElseIf itemType1 = "CGU" AndAlso itemType2 = "OU" Then
+                    If isSearchUser2 = True Then
+                        Return 1
+                    Else
                         Return -1
                     End If
                 ElseIf itemType1 = "C" AndAlso itemType2 = "CGU" Then
@@ -2194,7 +2200,11 @@ Partial Public Class frmUsers
                         Return 1
                     End If
                 ElseIf itemType1 = "G" AndAlso itemType2 = "AIU" Then
-                    Return 1
+                    If isFavouriteGroup1 = True Then
+                        Return -1
+                    Else
+                        Return 1
+                    End If
                 ElseIf itemType1 = "AIU" AndAlso itemType2 = "G" Then
                     If isFavouriteGroup2 = True Then
                         Return 1
@@ -2267,9 +2277,9 @@ Partial Public Class frmUsers
 
                     End If
 
-                ElseIf (OFFLINEUSER_SEPARATEGROUP OrElse filter OrElse SORT_VIEW = SortType.Recent) AndAlso itemType1 = "G" AndAlso itemType2 = "OU" Then
+                ElseIf (OFFLINEUSER_SEPARATEGROUP OrElse filter OrElse SORT_VIEW = SortType.Recent OrElse SHOW_FAVOURITE_USERS) AndAlso itemType1 = "G" AndAlso itemType2 = "OU" Then
                     ' Offline row against a header when offline users form their own group, a
-                    ' filter is on, or the view is Recent. A flagged header leads, then a
+                    ' filter is on, the view is Recent, or favourites are shown. A flagged header leads, then a
                     ' search-matched offline user. A header stays above its own group's rows.
                     If isFavouriteGroup1 = True Then
                         Return -1
