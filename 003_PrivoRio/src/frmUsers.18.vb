@@ -1439,7 +1439,7 @@ Partial Public Class frmUsers
                         If IsDefault2 Then
                             Return 1
                         Else
-                            Return 1
+                            Return -1
                         End If
                     End If
                 ElseIf mode1 = "C" AndAlso mode2 = "G" Then
@@ -1483,7 +1483,11 @@ Partial Public Class frmUsers
                 ElseIf mode1 = "G" AndAlso mode2 = "CGU" Then
                     Return -1
                 ElseIf mode1 = "CU" AndAlso mode2 = "G" Then
-                    Return 1
+                    If IsDefault2 Then
+                        Return 1
+                    Else
+                        Return -1
+                    End If
                 ElseIf mode1 = "CGU" AndAlso mode2 = "G" Then
                     Return 1
                 ElseIf mode1 = "CG" AndAlso mode2 = "CG" Then
@@ -1585,6 +1589,12 @@ Partial Public Class frmUsers
                 ElseIf mode1 = "OU" AndAlso mode2 = "CGU" Then
                     If IsUsersSearch1 Then
                         Return -1
+                    Else
+                        Return 1
+                    End If
+                ElseIf mode1 = "CGU" AndAlso mode2 = "OU" Then
+                    If IsUsersSearch2 Then
+                        Return 1
                     Else
                         Return -1
                     End If
