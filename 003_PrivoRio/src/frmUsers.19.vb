@@ -40,8 +40,8 @@ Partial Public Class frmUsers
                     xIndex = arrX.ElementAt(9)
                     yIndex = arrY.ElementAt(9)
                 End If
-                ' Group-like kinds take their name, user key and group from field 0; field 5 holds
-                ' the role and field 7 the flag.
+                ' Group-like kinds take their name and user key from field 0 and, as for y, their
+                ' group from field 6 (field 4 with a role); field 5 holds the role and field 7 the flag.
                 If xParsed = "G" OrElse xParsed = "CG" OrElse xParsed = "O" OrElse xParsed = "C" OrElse xParsed = "AI" Then
                     'Group
                     strDisplayNameX = arrX.ElementAt(0)
@@ -52,9 +52,9 @@ Partial Public Class frmUsers
                         xParsed = "G"
                     End If
                     strRoleX = arrX.ElementAt(5)
-                    strGroupX = arrX.ElementAt(0)
+                    strGroupX = arrX.ElementAt(6)
                     If xParsed = "G" AndAlso Not strRoleX.Equals("") Then
-                        strGroupX = arrX.ElementAt(0)
+                        strGroupX = arrX.ElementAt(4)
                     End If
                     xIsInsideGroup = CBoolean(arrX.ElementAt(7))
                 Else
@@ -201,10 +201,12 @@ Partial Public Class frmUsers
                                     If Not IsFavouriteGroup(xDisplayName) AndAlso IsFavouriteGroup(yDisplayName) Then
                                         Return 1
                                     Else
-                                        ' A group flagged in field 7 comes before any other group,
+                                        ' A group flagged in field 7 comes before any unflagged group,
                                         ' ahead of both index and name order.
-                                        If xIsInsideGroup Then
+                                        If xIsInsideGroup AndAlso Not yIsInsideGroup Then
                                             Return -1
+                                        ElseIf yIsInsideGroup AndAlso Not xIsInsideGroup Then
+                                            Return 1
                                         End If
                                         ' Index order applies only when both indexes are positive
                                         ' and differ; otherwise names decide.
@@ -446,8 +448,10 @@ Partial Public Class frmUsers
                                                     Return 1
                                                 End If
                                             End If
-                                            xIndex = arrX.ElementAt(9)
-                                            yIndex = arrY.ElementAt(9)
+                                            If arrX.Length > 9 AndAlso arrY.Length > 9 Then
+                                                xIndex = arrX.ElementAt(9)
+                                                yIndex = arrY.ElementAt(9)
+                                            End If
                                             If xIndex > 0 AndAlso yIndex > 0 AndAlso xIndex <> yIndex Then
                                                 Return Int32.Parse(xIndex).CompareTo(Int32.Parse(yIndex))
                                             Else
@@ -488,8 +492,10 @@ Partial Public Class frmUsers
                                             If yIsInsideGroup Then
                                                 Return 1
                                             End If
-                                            xIndex = arrX.ElementAt(9)
-                                            yIndex = arrY.ElementAt(9)
+                                            If arrX.Length > 9 AndAlso arrY.Length > 9 Then
+                                                xIndex = arrX.ElementAt(9)
+                                                yIndex = arrY.ElementAt(9)
+                                            End If
                                             If xIndex > 0 AndAlso yIndex > 0 AndAlso xIndex <> yIndex Then
                                                 Return Int32.Parse(xIndex).CompareTo(Int32.Parse(yIndex))
                                             Else
