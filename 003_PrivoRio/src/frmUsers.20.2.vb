@@ -30,11 +30,13 @@ Partial Public Class frmUsers
             ' column 9, is logged by the catch below and the pair compares as equal.
             Try
                 If value1Columns.Length > 9 Then
-                    ' Column 9 holds a custom sort order and is read only when the left row
-                    ' has more than nine columns. Otherwise both orders stay 0 and every
+                    ' Column 9 holds a custom sort order and is read for each row that
+                    ' has more than nine columns. Otherwise that order stays 0 and every
                     ' sort-order test below falls back to names or Fav values. CType throws on
                     ' non-numeric text, which ends in the outer catch.
                     value1SortOrder = CType(value1Columns(9), Integer)
+                End If
+                If value2Columns.Length > 9 Then
                     value2SortOrder = CType(value2Columns(9), Integer)
                 End If
                 Dim value1GroupId As String = ""
@@ -58,10 +60,10 @@ Partial Public Class frmUsers
                         value1Type = "G"
                     End If
                     value1Key = value1Columns(5)
-                    value1Fav = value1Columns(0)
+                    value1Fav = value1Columns(6)
                     If value1Type = "G" Then
                         If Not value1Key.Equals("") Then
-                            value1Fav = value1Columns(0)
+                            value1Fav = value1Columns(4)
                         End If
                     End If
                     value1DefaultGroup = CBoolean(value1Columns(7))
@@ -175,14 +177,15 @@ Partial Public Class frmUsers
                             Case "G"
                                 ' Favourite groups are decided before anything else, so a
                                 ' favourite group precedes the default group. Only after that
-                                ' do a default group on the left, the custom order and the
+                                ' do the default group, the custom order and the
                                 ' display text decide.
                                 If frmUsers.IsFavouriteGroup(value1DisplayText) AndAlso Not frmUsers.IsFavouriteGroup(value2DisplayText) Then
                                     Return -1
                                 ElseIf Not frmUsers.IsFavouriteGroup(value1DisplayText) AndAlso frmUsers.IsFavouriteGroup(value2DisplayText) Then
                                     Return 1
                                 End If
-                                If value1DefaultGroup Then Return -1
+                                If value1DefaultGroup AndAlso Not value2DefaultGroup Then Return -1
+                                If value2DefaultGroup AndAlso Not value1DefaultGroup Then Return 1
                                 ' The custom order decides only when both values are positive
                                 ' and differ. For example, 3 against 5 gives -1, while 0
                                 ' against 5 or 4 against 4 falls back to the display text.
@@ -556,6 +559,8 @@ Partial Public Class frmUsers
                         Select Case value2Type
                             Case "CGU"
                                 Return String.Compare(value1DisplayText, value2DisplayText)
+                            Case "C", "U", "OU"
+                                Return 1
                             Case "G"
                                 Return 1
                             Case "O"
