@@ -281,7 +281,8 @@ Partial Public Class frmUsers
             'Execute in the current GUI thread
             Me.BeginInvoke(New MethodInvoker(Sub() PreviousMessageTimerElapsed()))
         Catch ex As Exception
-
+            LogData(ex)
+            _tmrPrevMsg = Nothing
         End Try
     End Sub
 
@@ -635,7 +636,7 @@ Partial Public Class frmUsers
                 Dim index As Short = GetRowIndex(_selectionRowKey)
                 ' Returns True only when a row was selected. The grid scrolls to rindex only
                 ' when that is in range and not already the first shown row.
-                If index > 0 AndAlso index < dgvUsers.RowCount Then
+                If index >= 0 AndAlso index < dgvUsers.RowCount Then
                     dgvUsers.Rows(index).Selected = True
                     If rindex > 0 AndAlso rindex < dgvUsers.Rows.Count AndAlso rindex <> dgvUsers.FirstDisplayedScrollingRowIndex Then
                         dgvUsers.FirstDisplayedScrollingRowIndex = rindex
