@@ -493,9 +493,8 @@ Partial Public Class frmUsers
 
             Dim group1 As UserGroup
             group1 = GroupCollection.GetGroup(groupname)
-            ' The header count is taken before hidden users are skipped. For example, with 3 users
-            ' in the group and 1 hidden, the header reads "(3)" but only 2 user rows follow.
-            dgvFilterUsers.Rows.Add(New String() {groupname & " (" & uType.Count & ")"})
+            ' The header count leaves out hidden users, so it matches the user rows that follow.
+            dgvFilterUsers.Rows.Add(New String() {groupname & " (" & uType.Where(Function(c) Actions.CheckHideUser(CType(c, User).UserId, CType(c, User).Groupname) = False).Count & ")"})
             Dim font As Font
             font = OM.Common.Template.USER_GROUP_FONT
 
@@ -614,6 +613,9 @@ Partial Public Class frmUsers
             ' Unlike AddChatRoomsToGrid, this method has no tab checks and does not increase the
             ' "Chat Rooms" counter. The row is added with status Online.
             AddUserToDataTable(chatroomname, "CU", CInt(UserStatus.Online), chatroomKey, "Chat Rooms", cid, customgroupname, True, False, False, 0)
+            If doSort = True Then
+                SortGrid()
+            End If
 
         Catch ex As Exception
             LogData("AddFavoriteChatRoomsToGrid", ex)
