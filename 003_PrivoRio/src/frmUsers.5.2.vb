@@ -250,7 +250,7 @@ Partial Public Class frmUsers
                     ElseIf SHOW_FAVOURITE_USERS AndAlso Not RECENT_TAB_SELECTED AndAlso Not ALL_USERS_TAB_SELECTED Then
                         ' In favourites, the custom group decides visibility. Members of a hidden
                         ' custom group go to Hideuserstable and are kept there, not dropped.
-                        If HideGroupHelper.CheckGroupExists(customgroupname) Then
+                        If HideGroupHelper.CheckGroupExists(customgroupname) OrElse HideGroupHelper.CheckGroupExists(" " & customgroupname) Then
                             If Not Hideuserstable.Rows.Contains(newRowToAdd) Then
                                 Hideuserstable.Rows.Add(newRowToAdd)
                             End If
