@@ -235,6 +235,9 @@ Partial Public Class frmUsers
                 If userLog.IsFile = True Then
                     text = userLog.FileName
                 End If
+                If text Is Nothing Then
+                    text = String.Empty
+                End If
             End If
             If Not IS_WINDOWS_10 Then
                 text = ReplaceEmojiToCode(text)
