@@ -186,7 +186,7 @@ Partial Public Class frmUsers
 
             'check various forms of key representation
             Dim query1 = From users In userstable Where users.Item("key") = key
-            If query.Count > 0 Then
+            If query1.Count > 0 Then
                 Return True
             End If
 
@@ -215,7 +215,8 @@ Partial Public Class frmUsers
                     If GroupCollection.GetGroup("Offline Users").UsersListCount > 0 Then
                         GroupCollection.GetGroup("Offline Users").UsersListCount -= 1
                         UpdateCellValue("Offline Users")
-                    Else
+                    End If
+                    If GroupCollection.GetGroup("Offline Users").UsersListCount <= 0 Then
                         RemoveUserFromDataTable("Offline Users", "O")
                     End If
                 End If
