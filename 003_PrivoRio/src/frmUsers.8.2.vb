@@ -82,7 +82,7 @@ Partial Public Class frmUsers
                 Else
                     ' Collapsed while reloading, or when offline users are hidden and this is the
                     ' "O" header. The Offline Users header uses its own pair of arrow images.
-                    If Reload OrElse (Not ExClient.Client.ReceivedPresense AndAlso strsp(0).ToLower.Equals("offline users") AndAlso strsp(0).ToLower.Equals("online users") AndAlso Not frmMain.lblServer.Tag.Equals("D")) OrElse (_hideofflineusers AndAlso strsp(1).Equals("O")) Then
+                    If Reload OrElse (Not ExClient.Client.ReceivedPresense AndAlso (strsp(0).ToLower.Equals("offline users") OrElse strsp(0).ToLower.Equals("online users")) AndAlso Not frmMain.lblServer.Tag.Equals("D")) OrElse (_hideofflineusers AndAlso strsp(1).Equals("O")) Then
                         cellgroup.Expand = False
                         If strsp(0).ToLower.Equals("offline users") Then
                             cellgroup.Image = My.Resources.arrow_right_g
