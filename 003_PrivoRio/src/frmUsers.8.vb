@@ -76,8 +76,8 @@ Partial Public Class frmUsers
                 ' their arrow is decided by the offline-hiding rule below.
                 If HideGroupHelper.CheckGroupExists(parts(0).Trim()) AndAlso Not parts(1).Equals("O") Then
                     txtcell.Image = My.Resources.arrow_right1
-                ElseIf Reload OrElse ((Not Client.ReceivedPresense AndAlso parts(0).ToLower.Equals("offline users") AndAlso
-                        parts(0).ToLower.Equals("online users") AndAlso Not frmMain.lblServer.Tag.Equals("D")) OrElse (_hideofflineusers AndAlso parts(1).Equals("O"))) Then
+                ElseIf Reload OrElse ((Not Client.ReceivedPresense AndAlso (parts(0).ToLower.Equals("offline users") OrElse
+                        parts(0).ToLower.Equals("online users")) AndAlso Not frmMain.lblServer.Tag.Equals("D")) OrElse (_hideofflineusers AndAlso parts(1).Equals("O"))) Then
                     ' The Offline Users header uses the grey arrow set and every other header uses
                     ' the default set.
                     txtcell.Expand = False
