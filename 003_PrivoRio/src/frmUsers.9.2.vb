@@ -340,7 +340,7 @@ Partial Public Class frmUsers
                     Next
                 End If
                 HideGroupHelper.AddGroup("AI Assistants")
-                MoveUserRowsBulk(userstable, Hideuserstable, Function(cellgrid) cellgrid.Contains(TXTSEPARATOR & "OU" & TXTSEPARATOR) OrElse cellgrid.Contains(TXTSEPARATOR & "U" & TXTSEPARATOR) OrElse cellgrid.Contains(TXTSEPARATOR & "CU" & TXTSEPARATOR) OrElse cellgrid.Contains(TXTSEPARATOR & "AIU" & TXTSEPARATOR))
+                MoveUserRowsBulk(userstable, Hideuserstable, Function(cellgrid) cellgrid.Contains(TXTSEPARATOR & "OU" & TXTSEPARATOR) OrElse cellgrid.Contains(TXTSEPARATOR & "U" & TXTSEPARATOR) OrElse cellgrid.Contains(TXTSEPARATOR & "CU" & TXTSEPARATOR) OrElse cellgrid.Contains(TXTSEPARATOR & "AIU" & TXTSEPARATOR) OrElse cellgrid.Contains(TXTSEPARATOR & "FU" & TXTSEPARATOR))
             Else
                 ' In the All Users and Recent tabs, Offline Users is skipped by name here and
                 ' hidden through _hideofflineusers instead.
