@@ -40,7 +40,7 @@ Partial Public Class frmViewLog
             ' Each pass renders one date range. When auto-loading, the pass moves startDate and
             ' endDate one day further back and repeats with isAppendMessage set, so later passes
             ' add to the page instead of replacing it.
-            Do While endDate > firstTableDate
+            Do While endDate >= firstTableDate
                 beginDate = endDate
 
                 If CanAutoLoad() Then
@@ -119,8 +119,8 @@ Partial Public Class frmViewLog
                             If DateTime.Compare(newEndDate, firstTableDate) < 0 Then
                                 isContinueLoader = False
                             ElseIf firstTableName = newTableName Then
-                                firstTableDate = ToDateTime(OMLOGDB.GetFirstMessageCreatedDate(firstTableName))
-                                If DateTime.Compare(newEndDate, firstTableDate) < 0 OrElse firstTableDate.Year <= 1900 Then isContinueLoader = False
+                                Dim firstMessageDate As Date = ToDateTime(OMLOGDB.GetFirstMessageCreatedDate(firstTableName))
+                                If DateTime.Compare(newEndDate, firstMessageDate.Date) < 0 OrElse firstMessageDate.Year <= 1900 Then isContinueLoader = False
                             End If
 
                             If isContinueLoader Then
@@ -165,9 +165,9 @@ Partial Public Class frmViewLog
             Dim searchText As String = SearchMsg.Trim()
             Dim moreSearchMsg As String = String.Empty
             Dim excludeSearchMsg As String = String.Empty
-            ' Pushes endDate to 23:59 of its own day: 5 Mar 14:00 becomes 5 Mar 23:59. startDate
+            ' Pushes endDate to the last instant of its own day: 5 Mar 14:00 becomes 5 Mar 23:59:59.9999999. startDate
             ' keeps its time.
-            endDate = DateAdd(DateInterval.Minute, -1, DateAdd(DateInterval.Day, 1, endDate.Date))
+            endDate = DateAdd(DateInterval.Day, 1, endDate.Date).AddTicks(-1)
 
             filterLogs = logs.Where(Function(log As UserViewLog) log.CreatedDate >= startDate AndAlso log.CreatedDate <= endDate)
             ' String.Contains is ordinal and case-sensitive, so "Hello" does not match "hello".
@@ -281,8 +281,8 @@ Partial Public Class frmViewLog
 
             If isInsertMessage Then
                 InsertHtml(log.GetLogList())
-                ' Returning here skips the Dispose, the cursor reset and ToggleLoadingLabel
-                ' further down, since those sit outside Finally.
+                ' Returning here skips the no-history display further down; Finally still
+                ' disposes the log, resets the cursor and runs ToggleLoadingLabel.
                 Return
             Else
                 _htmlDocument.title = "OuputMessenger Log"
@@ -311,11 +311,15 @@ Partial Public Class frmViewLog
         Catch ex As System.Exception
             LogData(ex)
         Finally
-        End Try
+            If log IsNot Nothing Then
+                log.Dispose()
+                log = Nothing
+            End If
 
-        ' Reached only when no Return was taken above, after errors as well as after success.
-        Cursor.Current = Cursors.Default
-        ToggleLoadingLabel(False)
+            ' Runs on every exit, including the Returns above, after errors as well as after success.
+            Cursor.Current = Cursors.Default
+            ToggleLoadingLabel(False)
+        End Try
     End Sub
 
 End Class
