@@ -233,6 +233,7 @@ Partial Public Class frmViewLog
                         ' handling.
                         enddate = messagedate.AddMonths(1).AddDays(-1)
                         ShowPrevMessageLoader(firstMessageID)
+                        If Not IsNothing(tmpMessage) Then tmpMessage.Dispose() : tmpMessage = Nothing
                         tmpMessage = ShowLogforDays(startdate, enddate, userid, False, chatroomkey, True, True, 0, "")
                         HideLoadMoreLoader(firstMessageID)
                     End If
@@ -495,6 +496,7 @@ Partial Public Class frmViewLog
                     ' fetched at once. With the central tab selected, ShowLogforAllDays routes
                     ' back through ShowAllCentralLog, so this repeats month by month until the
                     ' threshold is met or no files remain.
+                    If Not IsNothing(logViewer) Then logViewer.Dispose() : logViewer = Nothing
                     ShowLogforAllDays(userID, chatRoomKey, monthCnt, firstMessageID)
                     Exit Sub
                 End If
