@@ -185,10 +185,10 @@ Partial Public Class frmViewLog
 
             Dim filterText As String = SearchMsg.Trim
 
-            ' Extends endDate to 23:59:00 of its day. For example, 5 Mar becomes 5 Mar 23:59, so
-            ' the whole end day is included up to that minute. startDate is compared with its time
+            ' Extends endDate to the last moment of its day. For example, 5 Mar becomes the end of
+            ' 5 Mar, so the whole end day is included. startDate is compared with its time
             ' part as passed.
-            endDate = DateAdd(DateInterval.Minute, -1, DateAdd(DateInterval.Day, 1, endDate.Date))
+            endDate = endDate.Date.AddDays(1).AddTicks(-1)
             filteredLogs = logs.Where(Function(log)
                                           Return log.LogTime >= startDate AndAlso log.LogTime <= endDate
                                       End Function)
@@ -321,8 +321,8 @@ Partial Public Class frmViewLog
             AppendBodyClassName("", "centrallog")
 
             If isTextSearch AndAlso Not WebFilterText.IsDisposed Then
-                ' Appending search results returns here. The cursor reset, loading label and
-                ' no-history handling at the end do not run on this path.
+                ' Appending search results returns here. The no-history handling at the end does
+                ' not run on this path.
                 If isAppendMessage Then
                     AppendHtml(chatLogList.GetSearchLogList())
                     Return
@@ -359,12 +359,15 @@ Partial Public Class frmViewLog
 
         Catch ex As Exception
             LogData(ex)
+        Finally
+            ' Placed in the Finally block, so this also runs after a caught exception and after
+            ' the early returns above.
+            Windows.Forms.Cursor.Current = Cursors.Default
+            ToggleLoadingLabel(False)
+            If Not chatLogList Is Nothing Then
+                chatLogList.Dispose()
+            End If
         End Try
-
-        ' Placed after the Try block, so this also runs after a caught exception, but not after
-        ' the early returns above.
-        Windows.Forms.Cursor.Current = Cursors.Default
-        ToggleLoadingLabel(False)
     End Sub
 
 End Class
