@@ -70,9 +70,8 @@ Partial Public Class frmViewLog
             End If
             If isStarredMessage Then
                 If String.IsNullOrEmpty(searchText) Then
-                    ' A starred search with no keyword is limited to the last 30 days. This format
-                    ' string has no placeholders, so it is appended as written.
-                    importSearch.AppendFormat(" days:30", Nothing)
+                    ' A starred search with no keyword is limited to the last 30 days.
+                    importSearch.Append(" days:30")
                 End If
                 importSearch.AppendFormat(" is:{0}", "Starred")
             End If
@@ -217,7 +216,8 @@ Partial Public Class frmViewLog
             End Select
 
             Cursor = Cursors.Default
-            ' The central log tab skips the "no history" fallback.
+            ' The central log tab skips the "no history" fallback and leaves the loading label
+            ' on until ShowCentralLogforDays shows the downloaded log.
             If _isCentralLogTabSelected Then Exit Sub
             DisplayNoMessageHistory()
         Catch ex As Exception
