@@ -188,7 +188,7 @@ Partial Class frmViewLog
     End Sub
 
     Public Sub ChangeIsTodayLogLoad(st As Boolean)
-        IsTodayLog = False
+        IsTodayLog = st
     End Sub
 
     Private Sub HideFooter()
