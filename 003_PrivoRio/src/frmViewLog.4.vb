@@ -359,6 +359,9 @@ Partial Public Class frmViewLog : Inherits frmBorder
                     toDate = tabelCreateDate.AddMonths(1).AddDays(-1)
 
                     ShowPrevMessageLoader(firstMessageID)
+                    If vl IsNot Nothing Then
+                        vl.Dispose()
+                    End If
                     vl = ShowLogforDays(fromDate, toDate, userID, False, chatRoomKey, True, False, 0, "")
                     HidePrevMessageLoader(firstMessageID)
 
@@ -471,6 +474,8 @@ Partial Public Class frmViewLog : Inherits frmBorder
                 Else
                     ' This month was empty, so it moves on to the next month. With the central tab
                     ' selected, this call goes on into ShowAllCentralLog, one month per round.
+                    showForAllDays.Dispose()
+                    showForAllDays = Nothing
                     ShowLogforAllDaysWithoutSearchValue(userID, monthCnt, firstMessageID, chatRoomKey)
                     Return
                 End If
