@@ -278,12 +278,12 @@ Partial Public Class frmViewLog
                 selectMsgArg.MessageDate = messageDate
                 selectMsgArg.IsFile = isFile
                 ' IsValid is set only here, so any exception before this point leaves the result
-                ' invalid without logging.
+                ' invalid after logging.
                 selectMsgArg.IsValid = True
                 selectMsgArg.FileDescription = fileDescription
             End If
         Catch ex As Exception
-
+            LogData(ex)
         End Try
         Return selectMsgArg
     End Function
