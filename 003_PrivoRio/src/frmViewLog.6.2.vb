@@ -65,6 +65,7 @@ Partial Public Class frmViewLog
                     Try
                         localPath = Func.ConvertFileUriToLocalPath(message)
                     Catch ex As Exception
+                        LogData(ex)
                     End Try
                     If Not System.IO.File.Exists(localPath) Then Return
                     message = localPath
@@ -175,11 +176,14 @@ Partial Public Class frmViewLog
             mnuLinks.Checked = False
             mnuStarred.Checked = False
             mnuPolls.Checked = False
+            mnuOthers.Checked = False
             IsImagesOnly = False
             IsVideoOnly = False
             IsWordExcelPDFOnly = False
             IsOthersOnly = False
             IsLinkOnly = False
+            IsPollOnly = False
+            IsStarSearch = False
             If clearSearchValue Then txtFilterSearch.TBox.Text = String.Empty
         Catch ex As Exception
             LogData(ex)
