@@ -494,7 +494,7 @@ Partial Public Class frmViewLog
             If Not smg.IsValid Then Return
             ' The log table is chosen from the message date. A forwarded message is starred under
             ' its outer message id.
-            Dim tableName As String = OMLOGDB.CTableName(ToDateTime(smg.MessageDate))
+            Dim tableName As String = OMLOGDB.CTableName(ToDateTime(If(smg.IsDriveFile, smg.OrgMessageDate, smg.MessageDate)))
             Dim msgId = smg.OrgMessageID
             If Not String.IsNullOrEmpty(smg.ParentID) Then
                 msgId = smg.ParentID
