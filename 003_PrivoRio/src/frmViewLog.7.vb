@@ -317,6 +317,7 @@ Partial Public Class frmViewLog
             mnuLinks.Checked = False
             mnuStarred.Checked = False
             mnuPolls.Checked = False
+            mnuOthers.Checked = False
 
             IsImagesOnly = False
             IsVideoOnly = False
