@@ -108,6 +108,10 @@ Partial Public Class frmViewLog
                     GraphicsHelper.FillRoundedRectangle(e.Graphics, New Rectangle(lblnotifyRemind.ClientRectangle.X, lblnotifyRemind.ClientRectangle.Y, lblnotifyRemind.ClientRectangle.Width, lblnotifyRemind.ClientRectangle.Height), bodybrush, 10)
                     e.Graphics.DrawString(lblnotifyRemind.Text, lblnotifyRemind.Font, SolidBodyBrush, stringRectangleBody, stringFormatBody)
                 End Using
+                bodybrush.Dispose()
+                SolidBodyBrush.Dispose()
+                stringFormatBody.Dispose()
+                drawFontBody.Dispose()
             End If
         Catch ex As Exception
             LogData(ex)
@@ -230,7 +234,7 @@ Partial Public Class frmViewLog
             al_webv.Document.Write(html)
             al_webv.Refresh()
             doc = TryCast(al_webv.Document.DomDocument, IHTMLDocument2)
-            descIID = doc.GetElementsByTagName("div")(0).GetAttribute("id")
+            descIID = al_webv.Document.GetElementsByTagName("div")(0).GetAttribute("id")
             ' If the first div has no id, or has a wrapper id, the first other div with a
             ' non-wrapper id is used. If none exists, descIID keeps the original value.
             If descIID.ToString().Equals("") OrElse descIID.Equals("greybk") OrElse descIID.Equals("whitebk") Then
@@ -242,7 +246,7 @@ Partial Public Class frmViewLog
                     Exit For
                 Next
             End If
-            Return doc.GetElementById(descIID)
+            Return DirectCast(al_webv.Document.GetElementById(descIID.ToString()).DomElement, IHTMLElement)
         Catch ex As Exception
         End Try
 
