@@ -75,12 +75,12 @@ Public NotInheritable Class RdProSettings
                         settings.Add(SettingKey, "True")
                         added.Add("RDProEnabled added")
                     End If
-                    ' Once these keys are written as "True", RDProVoiceEnabled no longer
-                    ' follows RDProEnabled. For example, setting RDProEnabled=false later
-                    ' leaves voice on until RDProVoiceEnabled is changed too.
+                    ' RDProVoiceEnabled is written with the current RDProEnabled value, but once
+                    ' written it no longer follows RDProEnabled. For example, setting
+                    ' RDProEnabled=false later leaves voice on until RDProVoiceEnabled is changed too.
                     For Each key In {FallbackKey, "RDProVoiceEnabled"}
                         If settings(key) Is Nothing Then
-                            settings.Add(key, "True")
+                            settings.Add(key, If(key = FallbackKey, "True", Enabled.ToString()))
                             added.Add(key & " added")
                         End If
                     Next
