@@ -95,7 +95,9 @@ Public NotInheritable Class RdProVideo
     Private Shared Function Quote(ByVal s As String) As String
         ' Embedded quotes are dropped, not escaped, so a value cannot close the argument early:
         ' ab"c becomes "abc".
-        Return ControlChars.Quote + s.Replace(ControlChars.Quote, "") + ControlChars.Quote
+        Dim t As String = s.Replace(ControlChars.Quote, "")
+        Dim n As Integer = t.Length - t.TrimEnd("\"c).Length
+        Return ControlChars.Quote + t + New String("\"c, n) + ControlChars.Quote
     End Function
 
     Private Shared Function ArgsFor(ByVal mode As String, ByVal callPin As String,
@@ -230,14 +232,19 @@ Public NotInheritable Class RdProVideo
     ''' Fire-and-forget, non-blocking. Idempotent.
     ''' </summary>
     Public Sub HangUp()
+        Dim already As Boolean
         SyncLock _lock
-            ' Also returns when vcall.ended or Dispose already ended the call. Then no hangup is
-            ' sent and this does not dispose.
-            If _ended Then Return
+            ' When vcall.ended or Dispose already ended the call, no hangup is sent and this
+            ' only disposes, also off the caller's thread.
+            already = _ended
             _ended = True
             ' A reason already recorded is kept. "hangup" is only the fallback.
-            If String.IsNullOrEmpty(EndReason) Then EndReason = "hangup"
+            If Not already AndAlso String.IsNullOrEmpty(EndReason) Then EndReason = "hangup"
         End SyncLock
+        If already Then
+            Threading.ThreadPool.QueueUserWorkItem(Sub() Dispose())
+            Return
+        End If
         RdProLog.Write("VIDEO P2P hangup key=" + Key)
         Threading.ThreadPool.QueueUserWorkItem(Sub()
                                                    Try
@@ -319,7 +326,7 @@ Public NotInheritable Class RdProVideo
                     SyncLock _lock
                         ' keep the reason of the first end; a later end does not
                         ' overwrite it
-                        If String.IsNullOrEmpty(Me.EndReason) OrElse Not _ended Then Me.EndReason = RdProVoice.Text(params("reason"))
+                        If String.IsNullOrEmpty(Me.EndReason) OrElse Not _ended Then Me.EndReason = RdProVoice.Text(If(params Is Nothing, Nothing, params("reason")))
                         _ended = True
                     End SyncLock
                     ' A starter still waiting wakes and fails, since the call has ended.
