@@ -78,6 +78,13 @@ Public NotInheritable Class RdProVideoRoom
         SyncLock _lock
             If _closed Then Throw New InvalidOperationException("the room video session is closed")
             If (_agent Is Nothing) OrElse (Not _agent.IsAlive()) Then
+                If _agent IsNot Nothing Then
+                    Try
+                        RemoveHandler _agent.CallEvent, AddressOf OnCallEvent
+                        _agent.Dispose()
+                    Catch ex As Exception
+                    End Try
+                End If
                 ' The options are turned into arguments at each agent start. Edits to the
                 ' options object apply only when an agent is next (re)started.
                 _agent = RdAgentClient.StartDedicated(ArgsFor(_opt))
