@@ -53,6 +53,13 @@ Public NotInheritable Class RdProVoiceRoom
             ' A dead agent is replaced, not reused. Track is keyed by this room, so registering
             ' again after a restart replaces the earlier hook instead of adding a second one.
             If (Me._agent Is Nothing) OrElse (Not Me._agent.IsAlive()) Then
+                If Me._agent IsNot Nothing Then
+                    RemoveHandler Me._agent.CallEvent, AddressOf Me.OnCallEvent
+                    Try
+                        Me._agent.Dispose()
+                    Catch ex As Exception
+                    End Try
+                End If
                 Me._agent = RdAgentClient.StartDedicated()
                 AddHandler Me._agent.CallEvent, AddressOf Me.OnCallEvent
                 '! 오디오 설정 적용 대상으로 이 방을 등록한다.
