@@ -179,8 +179,10 @@ Public Class frmRDProOption
 
     Private Sub frmRDProOption_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
         If e.KeyCode = Keys.Escape Then
+            ' Hiding the active form raises Deactivate, which already reports the dismissal.
+            Dim wasActive As Boolean = Form.ActiveForm Is Me
             Me.Hide()
-            If Not _optionChosen Then
+            If Not wasActive AndAlso Not _optionChosen Then
                 RaiseEvent OnClose()
             End If
         End If
