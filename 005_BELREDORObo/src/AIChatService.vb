@@ -244,6 +244,7 @@ Public NotInheritable Class AIChatService
         RaiseEvent ProcessingStarted(Me, EventArgs.Empty)
 
         ' Create cancellation token
+        If _currentCts IsNot Nothing Then _currentCts.Dispose()
         _currentCts = New CancellationTokenSource()
         Dim token = _currentCts.Token
 
