@@ -58,7 +58,7 @@ Public Class AIChatSettings
             If webSettings.Document IsNot Nothing Then
                 Dim element = webSettings.Document.GetElementById(fieldId)
                 If element IsNot Nothing Then
-                    Return element.GetAttribute("value").Trim()
+                    Return If(CStr(webSettings.Document.InvokeScript("getvalue", New Object() {fieldId})), String.Empty).Trim()
                 End If
             End If
         Catch ex As Exception
@@ -943,9 +943,9 @@ function focusfield(id) {
                 AIChat.MaxHistoryMessages = MaxHistory
 
                 ' The provider name comes from OnUrlChanged when already set. It is looked up
-                ' again when still empty or when the URL differs from the loaded one, and the
-                ' provider image is fetched into the temporary folder at that time.
-                If String.IsNullOrEmpty(_providerName) OrElse urlChanged Then
+                ' again for a new assistant, when still empty, or when the URL differs from the
+                ' loaded one, and the provider image is fetched into the temporary folder at that time.
+                If String.IsNullOrEmpty(_providerName) OrElse urlChanged OrElse _aichatId = 0 Then
                     _providerName = ProviderImageHelper.GetProviderName(AIChat.ServerUrl)
                     ProviderImageHelper.GetProviderImage(ModCommon.TEMP_AI_CHAT_PATH, AIChat.ServerUrl, _providerName)
                 End If
@@ -996,9 +996,11 @@ function focusfield(id) {
         Dim uiScheduler As TaskScheduler = TaskScheduler.FromCurrentSynchronizationContext()
         Task.Factory.StartNew(Function()
                                   Dim client As New AIChatClient With {.ServerUrl = url, .ApiKey = key}
-                                  Dim models = client.GetAvailableModels()
-                                  client.Dispose()
-                                  Return models
+                                  Try
+                                      Return client.GetAvailableModels()
+                                  Finally
+                                      client.Dispose()
+                                  End Try
                               End Function).ContinueWith(Sub(t)
                                                              Try
                                                                  ' t.Exception wraps what the client threw, and its
@@ -1073,9 +1075,11 @@ function focusfield(id) {
             Dim uiScheduler As TaskScheduler = TaskScheduler.FromCurrentSynchronizationContext()
             Task.Factory.StartNew(Function()
                                       Dim client As New AIChatClient With {.ServerUrl = url, .ApiKey = key, .ModelName = model}
-                                      Dim result = client.TestConnection()
-                                      client.Dispose()
-                                      Return result
+                                      Try
+                                          Return client.TestConnection()
+                                      Finally
+                                          client.Dispose()
+                                      End Try
                                   End Function).ContinueWith(Sub(t)
                                                                  Try
                                                                      ' Re-enabled first, whatever the outcome of the
