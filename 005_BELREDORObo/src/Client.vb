@@ -177,7 +177,7 @@ Public Class OboClient
     Protected Sub ServerConnected(sender As ClientSocket)
         Try
             ConnectionStatus = ConnectionState.Authenticating
-            RaiseEvent ServerStatusChange(Me, sender, ConnectionState.Socket_Resolve_Url, String.Format("Connected to {0}...", CurrentServerIP))
+            RaiseEvent ServerStatusChange(Me, sender, ConnectionState.Authenticating, String.Format("Connected to {0}...", CurrentServerIP))
             OboReconnectTimer.EndTimer()
             ' Remembers the address that worked so later reconnects try it first. Sign-in is sent
             ' right after the socket connects.
