@@ -28,7 +28,7 @@ Public Class DBHelper
 	Public Shared Function SaveMyMessage(ByVal groupChatKey As String, ByVal providerName As String, ByVal message As String, Optional ByVal messageID As String = "") As Boolean
 		Try
 			' Sent entry, type S: from the current user to the provider.
-			SaveLogMessage(groupChatKey, GetCurrentUserDisplayName(), providerName, "S", message, "", messageID)
+			Return SaveLogMessage(groupChatKey, GetCurrentUserDisplayName(), providerName, "S", message, "", messageID)
 		Catch ex As Exception
 			LogData(ex)
 		End Try
@@ -39,7 +39,7 @@ Public Class DBHelper
 
 			' Received entry, type R: from the provider to the current user, optionally linked to
 			' the message it answers.
-			SaveLogMessage(groupChatKey, providerName, GetCurrentUserDisplayName(), "R", message, replyMessageID, messageID)
+			Return SaveLogMessage(groupChatKey, providerName, GetCurrentUserDisplayName(), "R", message, replyMessageID, messageID)
 		Catch ex As Exception
 			LogData(ex)
 		End Try
