@@ -193,14 +193,16 @@ Public Class DefaultChatView
 
                 .AppendFormat("<div id='c_{2}' class='msg_body match-log {0}{1}'>", IIf(hasError, " error", ""), css, messageID)
 
-                For Each row As OboMatchLogArgs In matchLogs.r
-                    .Append("<div class='msg-row'>")
-                    .AppendFormat("<div class='msg_content'>{0}</div>", row.m)
-                    .Append(chatForm.GetViewHtml(row.i, row.d))
-                    Dim date_local As Date = Plugin.Func.ConvertDateString(row.d).ToLocalTime()
-                    .AppendFormat("<span class='msg-time'>{0}</span>", Plugin.Func.ToShortDateTimeFormat(date_local))
-                    .Append("</div>")
-                Next
+                If matchLogs IsNot Nothing Then
+                    For Each row As OboMatchLogArgs In matchLogs.r
+                        .Append("<div class='msg-row'>")
+                        .AppendFormat("<div class='msg_content'>{0}</div>", row.m)
+                        .Append(chatForm.GetViewHtml(row.i, row.d))
+                        Dim date_local As Date = Plugin.Func.ConvertDateString(row.d).ToLocalTime()
+                        .AppendFormat("<span class='msg-time'>{0}</span>", Plugin.Func.ToShortDateTimeFormat(date_local))
+                        .Append("</div>")
+                    Next
+                End If
 
                 If more Then
                     'show slider "show more"
