@@ -45,7 +45,11 @@ Public Class JsonParser
             ' part is a partial message or empty.
             For i = 0 To numParts - 2
                 If Not String.IsNullOrWhiteSpace(arrData(i)) Then
-                    RaiseEvent PMessage(ModCommon.ToClassObject(Of OboDataDetails)(arrData(i)))
+                    Try
+                        RaiseEvent PMessage(ModCommon.ToClassObject(Of OboDataDetails)(arrData(i)))
+                    Catch ex As Exception
+                        LogData(ex)
+                    End Try
                 End If
                 ' With no delimiter the loop does not run, so the whole buffer is carried over.
                 _remainingData = String.Empty
