@@ -106,7 +106,7 @@ Partial Public Class OboChat
 
             chatName = If(chatName = "", _chatName, chatName)
             ' On an exception the error is logged and the function returns Nothing.
-            Return ICHAT_DESIGN.GetMessageHTML(Me, message, isMyHtml, _chatName, css, isTemp, dataMsg, messageID, messageDate, isMyMessage)
+            Return ICHAT_DESIGN.GetMessageHTML(Me, message, isMyHtml, chatName, css, isTemp, dataMsg, messageID, messageDate, isMyMessage)
         Catch ex As Exception
             Common.Func.LogData(ex)
         End Try
