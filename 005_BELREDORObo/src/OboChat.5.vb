@@ -114,7 +114,12 @@ Partial Public Class OboChat
 
             ' Errors in the setup above are only logged and the query still runs. Any error from
             ' here on returns False through the outer handler.
-            userLogLst = DBHelper.OMLOGDB.GetEarlierChatLog(Me.Key, fromDate, lastMessageID, noOfMessage, False, New Date(1900, 1, 1), "", False, ModCommon.GetDevelopmentDate)
+            Try
+                userLogLst = DBHelper.OMLOGDB.GetEarlierChatLog(Me.Key, fromDate, lastMessageID, noOfMessage, False, New Date(1900, 1, 1), "", False, ModCommon.GetDevelopmentDate)
+            Catch
+                HidePrevMessageLoader(lastMessageID)
+                Throw
+            End Try
 
             ' Hidden before the empty check, so the loader also disappears when nothing more is
             ' found.
