@@ -378,6 +378,7 @@ Partial Public Class OboChat
 
             Me.lblFileName.Text = fileName
 
+            Dim oldImage As Image = Me.picPreview.Image
             If isImage Then
                 Try
                     ' Image.FromFile keeps the file locked until the image is disposed. A file
@@ -389,6 +390,7 @@ Partial Public Class OboChat
             Else
                 Me.picPreview.Image = Nothing
             End If
+            If oldImage IsNot Nothing Then oldImage.Dispose()
 
             Me.pnlItems.Visible = True
 
