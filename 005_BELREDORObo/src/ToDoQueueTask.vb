@@ -34,8 +34,10 @@ Friend NotInheritable Class ToDoQueueTask
 
     Public Shared Sub Remove(ByVal key As String)
         Try
-            If _taskList Is Nothing Then Return
-            _taskList.Remove(GetTask(key))
+            SyncLock _lock
+                If _taskList Is Nothing Then Return
+                _taskList.Remove(GetTask(key))
+            End SyncLock
         Catch ex As Exception
             LogData(ex)
         End Try
@@ -109,8 +111,13 @@ Friend NotInheritable Class ToDoQueueTask
                     DoTask(t.Key)
                 End If
             Next
-            ' Clears every entry afterwards, including any added after the copy was taken.
-            Dispose()
+            ' Removes afterwards the copied entries whose queues are empty; entries added after the
+            ' copy was taken stay queued.
+            SyncLock _lock
+                For Each c As TaskQueueInfo In tasks
+                    If c.ElementQueue.Count = 0 Then _taskList.Remove(c)
+                Next
+            End SyncLock
         Catch ex As Exception
             LogData(ex)
         End Try
@@ -118,9 +125,11 @@ Friend NotInheritable Class ToDoQueueTask
 
     Public Shared Sub Dispose()
         Try
-            If Not _taskList Is Nothing Then
-                _taskList.Clear()
-            End If
+            SyncLock _lock
+                If Not _taskList Is Nothing Then
+                    _taskList.Clear()
+                End If
+            End SyncLock
         Catch ex As Exception
             LogData(ex)
         End Try
