@@ -113,7 +113,9 @@ Public Class CSClient
         RaiseEvent ContactServer_StatusChange(ConnectionStatus.CONNECTING, "")
         If Not MyBase.Connect() Then
             RaiseEvent ContactServer_StatusChange(ConnectionStatus.CONNECTION_FAILED, "")
+            Return False
         End If
+        Return True
     End Function
 
     Protected Sub RaiseContactServerStatusChange(ByVal s As ConnectionStatus, ByVal details As String)
