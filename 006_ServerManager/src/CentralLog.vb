@@ -186,9 +186,11 @@ Public Class CentralLog
                 ' injects.
                 webLog.Document.InvokeScript("ellipsizetext", {"reply_message"})
             End If
-            lblCLLoading.Visible = False
         Catch thr As Exception
             AppendFile("ShowLog", thr)
+            ToggleLog(False)
+        Finally
+            lblCLLoading.Visible = False
         End Try
     End Sub
 
