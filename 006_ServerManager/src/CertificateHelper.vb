@@ -20,7 +20,8 @@ Public Class CertificateHelper
                 store.Close()
             End Try
         Catch ex As Exception
-
+            Func.AppendFile("FindCertificate", ex)
+            Return Nothing
         End Try
     End Function
     Public Shared Function CheckCertificate(ByVal fileName As String, ByVal password As String) As Boolean
@@ -34,7 +35,7 @@ Public Class CertificateHelper
     End Function
     Public Shared Sub ImportCert(ByVal location As StoreLocation, name As StoreName, ByVal fileName As String, ByVal password As String)
         Try
-            Dim certificate As New X509Certificate2(fileName, password)
+            Dim certificate As New X509Certificate2(fileName, password, X509KeyStorageFlags.PersistKeySet Or If(location = StoreLocation.LocalMachine, X509KeyStorageFlags.MachineKeySet, X509KeyStorageFlags.UserKeySet))
             Dim store As X509Store = New X509Store(name, location)
             Try
                 store.Open(OpenFlags.ReadWrite)
