@@ -66,6 +66,7 @@ Partial Public Class Main
                         mnuServiceStop_Click(Nothing, Nothing)
                     Next
                     Me.Close()
+                    Return
                 ElseIf arg.Equals("cu") Then
                     pnlClientManualUpdate.Tag = "cu"
                 End If
@@ -206,6 +207,7 @@ Partial Public Class Main
                 Next
             End If
         Catch ex As Exception
+            Func.AppendFile("LoadVOIPServerPortNo", ex)
 
         End Try
 
