@@ -596,6 +596,7 @@ Partial Public Class Main
             MsgBox(ex.Message)
         End Try
         Me.Cursor = Cursors.Default
+        frm.Dispose()
         frm = Nothing
     End Sub
 
@@ -625,6 +626,7 @@ Partial Public Class Main
             MsgBox(ex.Message)
         End Try
         Me.Cursor = Cursors.Default
+        frm.Dispose()
         frm = Nothing
     End Sub
 
