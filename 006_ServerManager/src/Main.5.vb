@@ -154,7 +154,7 @@ Partial Public Class Main
         End Try
         Cursor = Cursors.Default
 
-        AddAPI = Nothing
+        AddAPI.Dispose()
     End Sub
 
     Private Sub mnuEditApi_Click(sender As Object, e As EventArgs) Handles mnuAPIEdit.Click
@@ -180,7 +180,7 @@ Partial Public Class Main
             MsgBox(exp.Message)
         End Try
         Cursor = Cursors.Default
-        EditAPI = Nothing
+        EditAPI.Dispose()
     End Sub
 
     Private Sub mnuAPIDelete_Click(sender As Object, e As EventArgs) Handles mnuAPIDelete.Click
@@ -287,7 +287,7 @@ Partial Public Class Main
             MsgBox(exp.Message)
         End Try
         Cursor = Cursors.Default
-        AddGroup = Nothing
+        AddGroup.Dispose()
     End Sub
 
     Private Sub mnuGroupEdit_Click(sender As Object, e As EventArgs) Handles mnuGroupEdit.Click
@@ -316,7 +316,7 @@ Partial Public Class Main
             MsgBox(exp.Message)
         End Try
         Cursor = Cursors.Default
-        EditGroup = Nothing
+        EditGroup.Dispose()
     End Sub
 
     Private Sub mnuGroupDelete_Click(sender As Object, e As EventArgs) Handles mnuGroupDelete.Click
@@ -443,8 +443,8 @@ Partial Public Class Main
     Private Sub SetPagingLinks(totalRows As Integer, pageSize As Integer)
         ' Page count is rounded up. For example, 45 rows at 20 per page gives 45 \ 20 = 2, and the
         ' remainder of 5 adds a page, making 3.
-        _UsersTotalPages = CInt(totalRows \ pageSize)
-        If totalRows Mod pageSize > 0 Then _UsersTotalPages = _UsersTotalPages + 1
+        If pageSize > 0 Then _UsersTotalPages = CInt(totalRows \ pageSize) Else _UsersTotalPages = 0
+        If pageSize > 0 AndAlso totalRows Mod pageSize > 0 Then _UsersTotalPages = _UsersTotalPages + 1
         ' All four arrows are reset to their disabled images first, and each branch below swaps in
         ' the enabled image only for the arrows it enables.
         picNext.Image = My.Resources.disable_next
@@ -549,7 +549,7 @@ Partial Public Class Main
             MsgBox(exp.Message)
         End Try
         Cursor = Cursors.Default
-        AddUser = Nothing
+        AddUser.Dispose()
     End Sub
 
     Private Sub mnuUserEdit_Click(sender As Object, e As EventArgs) Handles mnuUserEdit.Click
@@ -585,7 +585,7 @@ Partial Public Class Main
             MsgBox(exp.Message)
         End Try
         Cursor = Cursors.Default
-        EditUser = Nothing
+        EditUser.Dispose()
     End Sub
 
 #End Region
