@@ -147,7 +147,9 @@ Partial Public Class Main
     Private Sub DisposeExtensionControls()
         Try
             If pnlExtension.Controls.Count > 0 Then
-                For Each ctrl As Control In pnlExtension.Controls
+                Dim ctrls(pnlExtension.Controls.Count - 1) As Control
+                pnlExtension.Controls.CopyTo(ctrls, 0)
+                For Each ctrl As Control In ctrls
                     Select Case ctrl.GetType
                         ' Only these three hosted form types are closed and disposed. Other
                         ' controls in the panel stay, and errors are swallowed.
@@ -509,6 +511,7 @@ Partial Public Class Main
     End Sub
     Private Sub txtUserDisplayName_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txtUserDisplayName.KeyDown
         If e.KeyCode = Keys.Enter Then
+            _UsersPageIndex = 1
             LoadUsers()
         End If
     End Sub
