@@ -139,8 +139,9 @@ Partial Public Class Main
             If File.Exists(destPath) Then
                 File.Delete(destPath)
             End If
-            Dim Client As New WebClient()
-            Client.DownloadFile(btnDownloadServer.Tag, destPath)
+            Using Client As New WebClient()
+                Client.DownloadFile(btnDownloadServer.Tag, destPath)
+            End Using
             If File.Exists(destPath) Then
                 Dim extractFolderPath As String = Path.GetDirectoryName(destPath)
                 Dim fileNameOnly As String = Path.GetFileNameWithoutExtension(Path.GetFileName(destPath))
@@ -169,8 +170,9 @@ Partial Public Class Main
             Dim destPath As String = Path.Combine(_clientUpdatesPath, Path.GetFileName(btnDownloadClient.Tag))
             If Not File.Exists(destPath) Then
                 DeletePrevUpdateFile(Path.GetFileName(destPath), False)
-                Dim Client As New WebClient()
-                Client.DownloadFile(btnDownloadClient.Tag, destPath)
+                Using Client As New WebClient()
+                    Client.DownloadFile(btnDownloadClient.Tag, destPath)
+                End Using
             End If
 
             If File.Exists(destPath) Then
@@ -345,6 +347,7 @@ Partial Public Class Main
             Return New Version(versionValue)
         Catch ex As Exception
             Func.AppendFile("GetClientVersion", ex)
+            Return New Version(ToVersionString(My.Application.Info.Version))
         End Try
     End Function
 
