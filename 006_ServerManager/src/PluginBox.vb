@@ -90,7 +90,13 @@ Public Class PluginBox
     End Sub
 
     Private Sub lnkURL_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs) Handles lnkURL.LinkClicked
-        Process.Start(Me.PluginInfo.URL)
+        Try
+            If PluginInfo IsNot Nothing Then
+                Process.Start(Me.PluginInfo.URL)
+            End If
+        Catch ex As Exception
+            AppendFile("lnkURL_LinkClicked", ex)
+        End Try
     End Sub
 
 End Class
