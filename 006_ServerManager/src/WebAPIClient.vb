@@ -181,14 +181,15 @@ Public Class WebAPIClient
             If String.IsNullOrEmpty(Token) Then
                 Init()
             End If
-            If String.IsNullOrEmpty(Token) Then Return ""
+            Dim currentToken As String = Token
+            If String.IsNullOrEmpty(currentToken) Then Return ""
             Using http As HttpClient = New HttpClient()
                 http.BaseAddress = New Uri(GetWebApiURL())
                 http.DefaultRequestHeaders.Accept.Clear()
                 http.DefaultRequestHeaders.Accept.Add(New MediaTypeWithQualityHeaderValue("application/json"))
-                http.DefaultRequestHeaders.Add("X-Token", Token)
+                http.DefaultRequestHeaders.Add("X-Token", currentToken)
                 Dim serializerb = New JavaScriptSerializer()
-                Dim getUrl As String = String.Format("mtapi/admin/getmanagerrequesttype?type={0}&arg1={1}&arg2={2}&arg3={3}", apiArgs.Type, apiArgs.Arg1, apiArgs.Arg2, apiArgs.Arg3)
+                Dim getUrl As String = String.Format("mtapi/admin/getmanagerrequesttype?type={0}&arg1={1}&arg2={2}&arg3={3}", apiArgs.Type, Uri.EscapeDataString(If(apiArgs.Arg1, "")), Uri.EscapeDataString(If(apiArgs.Arg2, "")), Uri.EscapeDataString(If(apiArgs.Arg3, "")))
                 Dim result = http.GetAsync(getUrl).Result
                 If result.IsSuccessStatusCode Then
                     response = result.Content.ReadAsStringAsync().Result
