@@ -18,11 +18,11 @@ Public Class frmAPI
         Using rng As RandomNumberGenerator = RandomNumberGenerator.Create()
             For I As Integer = 0 To length - 1
                 If SecureNext(rng, 2) = 0 Then
-                    ' SecureNext(rng, 9) gives 0 to 8, so this adds '0' to '8'.
-                    arr(I) = ChrW(SecureNext(rng, 9) + NumAscIICode)
+                    ' SecureNext(rng, 10) gives 0 to 9, so this adds '0' to '9'.
+                    arr(I) = ChrW(SecureNext(rng, 10) + NumAscIICode)
                 Else
-                    ' SecureNext(rng, 25) gives 0 to 24, so this adds 'A' to 'Y'.
-                    arr(I) = ChrW(SecureNext(rng, 25) + UCaseAscIICode)
+                    ' SecureNext(rng, 26) gives 0 to 25, so this adds 'A' to 'Z'.
+                    arr(I) = ChrW(SecureNext(rng, 26) + UCaseAscIICode)
                 End If
             Next
         End Using
@@ -111,7 +111,9 @@ Public Class frmAPI
                 Next
             End If
         Catch ex As Exception
-
+            AppendFile("LoadAPI", ex)
+            MsgBox(ex.Message)
+            Me.DialogResult = DialogResult.Cancel
         End Try
     End Sub
 
