@@ -218,6 +218,7 @@ Public Class frmDatabaseSettings
 
     Private Sub btnSave_Click(sender As Object, e As EventArgs) Handles btnSave.Click
         Dim isSaveSuceeded As Boolean
+        Dim isSqlChanged As Boolean
 
         Try
             btnSave.Enabled = False
@@ -236,7 +237,6 @@ Public Class frmDatabaseSettings
                     ' still False.
                     If Not ValidateDBConfig() Then Exit Sub
 
-                    Dim isSqlChanged As Boolean
                     If currentDbType <> dbType Then isSqlChanged = True
                     If Not isSqlChanged AndAlso txtSQLConn.Text <> txtSQLConn.Tag Then isSqlChanged = True
                     If Not isSqlChanged AndAlso txtDatabase.Text <> txtDatabase.Tag Then isSqlChanged = True
@@ -259,7 +259,6 @@ Public Class frmDatabaseSettings
                 Case "M"
                     If Not ValidateMySQLDBConfig() Then Exit Sub
 
-                    Dim isSqlChanged As Boolean
                     If currentDbType <> dbType Then isSqlChanged = True
                     If Not isSqlChanged AndAlso txtMySQLServer.Text <> txtMySQLServer.Tag Then isSqlChanged = True
                     If Not isSqlChanged AndAlso txtMySQLDatabase.Text <> txtMySQLDatabase.Tag Then isSqlChanged = True
@@ -288,9 +287,9 @@ Public Class frmDatabaseSettings
             ConfigOpt.SetOption("DatabaseType", dbType)
             ConfigOpt.Store()
 
-            ' Only a change of database type clears the cache, reconnects and asks for a restart.
-            ' New credentials for the same type do not.
-            If currentDbType <> dbType Then
+            ' A change of database type, or of the chosen provider's connection settings, clears
+            ' the cache, reconnects and asks for a restart.
+            If currentDbType <> dbType OrElse isSqlChanged Then
                 ClearDbCompiledModelCache()
                 OpenDBConnection()
                 ShowRestartMessage()
