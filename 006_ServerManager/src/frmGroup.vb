@@ -73,7 +73,7 @@ Public Class frmGroup
 
         For Each g In gs
             Dim lst As ListViewItem
-            lst = lstUsers.Items.Add(String.Format(g.GroupName), IMAGE.GROUP)
+            lst = lstUsers.Items.Add(g.GroupName, IMAGE.GROUP)
             lst.Tag = g.GroupID
             If gr IsNot Nothing AndAlso gr.Where(Function(r) r.RestrictionGroupID = g.GroupID).Count > 0 Then
                 lst.Checked = True
