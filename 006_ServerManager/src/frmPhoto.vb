@@ -35,8 +35,8 @@ Public Class frmPhoto
     End Sub
 
     Private Sub frmPhoto_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        ' Any failure, such as a missing or unreadable file, is swallowed and the form still
-        ' opens.
+        ' Any failure, such as a missing or unreadable file, is reported and the form closes
+        ' with a Cancel result.
         Try
             ' Both branches leave the same target, so every image is scaled, up or down, to fit a
             ' 305 x 329 box.
@@ -54,6 +54,7 @@ Public Class frmPhoto
             ' A 1000 x 500 image scales by min(0.305, 0.658) to 305 x 152, since CInt rounds 152.5
             ' to even. A 200 x 200 image grows by 1.525 to 305 x 305.
             Dim _timage As Image = ResizeImage(File_Name, _image, New System.Drawing.Size(width, height))
+            _image.Dispose()
 
             picSelectPhoto.Width = width
             picSelectPhoto.Height = height
@@ -80,7 +81,8 @@ Public Class frmPhoto
 
             adjustResizePos(lblSelector.Location.X, lblSelector.Location.Y)
         Catch ex As Exception
-
+            MessageBox.Show(ex.Message)
+            Me.DialogResult = System.Windows.Forms.DialogResult.Cancel
         End Try
     End Sub
 
@@ -128,6 +130,7 @@ Public Class frmPhoto
             Dim recsource As Rectangle
             Dim RecDest As Rectangle
             SetResizeLocation()
+            If bm_source IsNot Nothing Then bm_source.Dispose()
             bm_source = New Bitmap(picSelectPhoto.Image)
 
             'Make a bitmap for the result.
@@ -136,6 +139,7 @@ Public Class frmPhoto
             RecDest = New Rectangle(0, 0, pctPhoto.Width, pctPhoto.Height)
 
             ' m_CroppedBm is the result handed back, always the size of pctPhoto (120 x 120).
+            Dim oldCroppedBm As Bitmap = m_CroppedBm
             m_CroppedBm = New Bitmap(pctPhoto.Width, pctPhoto.Height)
 
             'Make a Graphics object for the result Bitmap.
@@ -149,6 +153,7 @@ Public Class frmPhoto
 
             End Using
             pctPhoto.Image = m_CroppedBm
+            If oldCroppedBm IsNot Nothing Then oldCroppedBm.Dispose()
         Catch ex As Exception
 
         End Try
@@ -231,8 +236,8 @@ Public Class frmPhoto
 
                 lblSelector.Cursor = Cursors.SizeAll
                 Dim c As Control = CType(sender, Control)
-                wid = c.Left + e.X - curX - lblSelector.Left
-                ht = c.Top + e.Y - curY - lblSelector.Top
+                wid = lblSelector.Width + e.X - curX
+                ht = lblSelector.Height + e.Y - curY
 
 
                 'Stop sizing before panel boundaries are reached.
@@ -243,7 +248,7 @@ Public Class frmPhoto
                         If (lblSelector.Width + lblSelector.Left > picSelectPhoto.Width) And (wid > lblSelector.Width) Then
                         Else
                             'Otherwise, allow the resize.
-                            lblSelector.Width = c.Left + e.X - curX - lblSelector.Left
+                            lblSelector.Width = wid
                             ' Width follows the mouse and height copies it.
                             lblSelector.Height = lblSelector.Width 'ensure the selector stays square.
 
@@ -252,10 +257,12 @@ Public Class frmPhoto
                             If (lblSelector.Height + lblSelector.Top > picSelectPhoto.Height) Then
                                 ' Trims the side so it ends at the picture's edge.
                                 lblSelector.Height = lblSelector.Height - ((lblSelector.Height + lblSelector.Top) - picSelectPhoto.Height)
+                                lblSelector.Width = lblSelector.Height
                             End If
 
                             If (lblSelector.Width + lblSelector.Left > picSelectPhoto.Width) Then
                                 lblSelector.Width = lblSelector.Width - ((lblSelector.Width + lblSelector.Left) - picSelectPhoto.Width)
+                                lblSelector.Height = lblSelector.Width
                             End If
 
 
