@@ -1,7 +1,7 @@
 Imports System.Security.Cryptography.X509Certificates
 
 Public Class frmSSLSetting
-    Private _IsCancel As Boolean
+    Private _IsCancel As Boolean = True
     Private _IsCustomCertificate As Boolean
     Private _CustomCertificateFile As String
     Private _CustomCertificatePassw As String
@@ -56,16 +56,20 @@ Public Class frmSSLSetting
 
         Dim objSSL As X509Certificate2 = Nothing
 
-        If String.IsNullOrEmpty(sPassword) = False Then
-            objSSL = New X509Certificate2(sCertificate, sPassword)
-        Else
-            objSSL = New X509Certificate2(sCertificate)
-        End If
+        Try
+            If String.IsNullOrEmpty(sPassword) = False Then
+                objSSL = New X509Certificate2(sCertificate, sPassword)
+            Else
+                objSSL = New X509Certificate2(sCertificate)
+            End If
+        Catch ex As Exception
+            objSSL = Nothing
+        End Try
 
         Dim objStore = New X509Store(StoreName.My, StoreLocation.LocalMachine)
 
         Try
-            objStore.Open(OpenFlags.ReadWrite)
+            objStore.Open(OpenFlags.ReadOnly)
             Dim certCollection As X509Certificate2Collection = objStore.Certificates
 
             Dim friendlyname As String = String.Empty
@@ -161,6 +165,7 @@ Public Class frmSSLSetting
         Finally
             ' Runs even after an error, so the store is closed on every path.
             objStore.Close()
+            If objSSL IsNot Nothing Then objSSL.Reset()
         End Try
     End Sub
 
