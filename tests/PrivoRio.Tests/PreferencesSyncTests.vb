@@ -32,7 +32,7 @@ Public Class PreferencesSyncTests
                 Modcommon.OMDB = secondDB
                 PrivoRio.SyncClientSettings.RequestClientSettings()
 
-                Assert.True(WaitFor(Function() secondDB.GetPresetMessages().Count = 1))
+                Assert.True(WaitFor(Function() secondDB.GetPresetMessages().Count = 1 AndAlso secondDB.GetSettingsValue("ClientSettingsSyncDate", "", True) <> ""))
                 Dim preset = secondDB.GetPresetMessages()(0)
                 Assert.Equal("On my way", preset.PresetMsg)
                 Assert.Equal("Yes", preset.InstantSend)
