@@ -329,7 +329,7 @@ Public Class NewMessageChatroomHelper
                     ' Only the newest log is checked. A reaction or vote notice is shown only when
                     ' it came from someone else.
                     Dim _log As UserLog = ulogs.Item(ulogs.Count - 1)
-                    If (_log.IsReactMessage OrElse _log.IsVoteMessage) AndAlso _log.FromName <> ExClient.Client().Displayname Then
+                    If Not IsNothing(c) AndAlso (_log.IsReactMessage OrElse _log.IsVoteMessage) AndAlso _log.FromName <> ExClient.Client().Displayname Then
                         c.ShowReactNotify(cArg, _log.MessageID, _log.FromName, _log.Message, _log.TableName, Nothing, _log.IsVoteMessage)
                     End If
                 End If
