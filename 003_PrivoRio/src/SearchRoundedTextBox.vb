@@ -117,6 +117,7 @@ Public Class SearchRoundedTextBox
     Private _isAutoCompleting As Boolean = False
     Private _typedText As String = ""
     Private _isBackSpace As Boolean = False
+    Private Shared ReadOnly RowFont As New Font("Segoe UI", 9, FontStyle.Regular)
     Private _IsGroupSearch As Boolean
 
     <Category("Appearance")>
@@ -648,7 +649,7 @@ Public Class SearchRoundedTextBox
                 dgvUsers.Rows.Add(user.Name)
                 dgvUsers.Rows(i).Height = height
                 dgvUsers(0, i).ReadOnly = True
-                dgvUsers(0, i).Style.Font = New Font("Segoe UI", 9, FontStyle.Regular)
+                dgvUsers(0, i).Style.Font = RowFont
                 dgvUsers(0, i).Style.Padding = New Padding(2, 0, 0, 0)
 
                 Dim col As PlainTextAndImageCell = CType(dgvUsers(0, i), PlainTextAndImageCell)
