@@ -42,4 +42,36 @@ Public Class RoomSyncTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub AReactionInARoomNotKnownHereDoesNotKeepTheNextRoomOfTheSyncShut()
+        Using sv As New StandIn()
+            sv.UseAsProgramUser(sv.SignIn("ann"))
+            Modcommon.ICHAT_TABS = New PrivoRio.BrowserChatTabs()
+            Modcommon.CHATLOG_SAVE = True
+            Dim unknownKey = "r0@conference.test.local", roomKey = "r1@conference.test.local"
+            Modcommon.OMDB.AddChatRoom(New OM.OMDB.DTO.ChatRoom With {.ChatRoomKey = roomKey, .ChatRoomName = "Room1", .NewChatRoomKey = roomKey, .NewChatRoomName = "Room1", .UpdatedDate = Now,
+                                                                      .ChatRoomNotification = True, .LeaveRoom = True, .AdminOnlyChat = False, .PhotoKey = ""})
+            ' the sync's room entries: bob's reaction in a room this client has no record of (so no window can open for it), then his message in Room1
+            Dim reaction As New Message With {.Type = MessageType.groupchat, .From = New Jid(unknownKey & "/BOB"), .Id = "x1"}
+            reaction.XEvent = New OM.Packet.protocol.x.Event With {.Id = "m0", .Reacted = True}
+            reaction.SetAttribute("rm", "1F44D")
+            Dim text As New Message With {.Type = MessageType.groupchat, .From = New Jid(roomKey & "/BOB"), .Id = "m1", .Body = "while you were away"}
+            For Each m In {reaction, text}
+                m.SetAttribute("chatroom", "1")
+                m.SetAttribute("dt", PrivoRio.StringHelper.UTCFormatDate(Now.AddMinutes(-1)))
+            Next
+            PrivoRio.NewMessageChatroomHelper.InitQueue()
+            PrivoRio.NewMessageChatroomHelper.AddChatroom(unknownKey)
+            PrivoRio.NewMessageChatroomHelper.AddChatroom(roomKey)
+            PrivoRio.NewMessageChatroomHelper.AddQueue(reaction)
+            PrivoRio.NewMessageChatroomHelper.AddQueue(text)
+
+            PrivoRio.NewMessageChatroomHelper.TreadProcessQueue()
+            ' with a 1.4.3 or later server the rooms open on its answer to the read-receipts request (ChatRoom)
+            PrivoRio.NewMessageChatroomHelper.OpenChatroom()
+
+            Assert.True(Modcommon.ICHAT_TABS.IsGroupChatFormExsits(roomKey))
+        End Using
+    End Sub
+
 End Class
