@@ -31,13 +31,15 @@ Partial Public Class frmUsers
             Dim xIsInsideGroup As Boolean = False
             Dim yIsInsideGroup As Boolean = False
             Try
-                ' Index ordering needs field 9. With 9 or fewer fields both indexes stay 0 and
+                ' Index ordering needs field 9. A row with 9 or fewer fields keeps index 0, so
                 ' every index test below is skipped.
                 If arrX.Length > 9 Then
                     ' Field 9 is converted to Integer implicitly, and non-numeric text throws and
                     ' ends the comparison in the outer Catch. A value of 0 means no index and
                     ' turns index ordering off.
                     xIndex = arrX.ElementAt(9)
+                End If
+                If arrY.Length > 9 Then
                     yIndex = arrY.ElementAt(9)
                 End If
                 ' Group-like kinds take their name and user key from field 0 and, as for y, their
@@ -808,6 +810,8 @@ Partial Public Class frmUsers
                         Select Case yParsed
                             Case "CGU"
                                 Return String.Compare(xDisplayName, yDisplayName)
+                            Case "C", "U", "OU"
+                                Return 1
                             Case "G"
                                 Return 1
                             Case "O"
