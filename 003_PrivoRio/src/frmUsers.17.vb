@@ -203,12 +203,12 @@ Partial Public Class frmUsers
 
                 Dim objargs As ExtendsChatArgs = ICHAT_TABS.GetExtendsArg(Name1)
                 Dim objargs1 As ExtendsChatArgs = ICHAT_TABS.GetExtendsArg(Name2)
-                ' A pinned (istop) entry sorts ahead of an unpinned one. Two pinned entries fall
-                ' through to the ordering below.
-                If recent1.istop AndAlso (recent2 Is Nothing OrElse Not recent2.istop) Then
+                ' A pinned (istop) entry sorts ahead of an unpinned one, and a missing recent
+                ' entry counts as unpinned. Two pinned entries fall through to the ordering below.
+                If recent1 IsNot Nothing AndAlso recent1.istop AndAlso Not (recent2 IsNot Nothing AndAlso recent2.istop) Then
                     Return -1
                 End If
-                If recent2.istop AndAlso Not recent1.istop Then
+                If recent2 IsNot Nothing AndAlso recent2.istop AndAlso Not (recent1 IsNot Nothing AndAlso recent1.istop) Then
                     Return 1
                 End If
 
@@ -287,8 +287,8 @@ Partial Public Class frmUsers
                 Dim recent2 As RecentInfo = RecentCollection.GetRecent(Name2)
 
 
-                ' Unlike the opened-chat comparer, a missing recent entry is tolerated and chat
-                ' times are never consulted. Only pin state and table order decide.
+                ' Unlike the opened-chat comparer, chat times are never consulted. Only pin state
+                ' and table order decide.
                 If recent1 IsNot Nothing AndAlso recent1.istop AndAlso Not (recent2 IsNot Nothing AndAlso recent2.istop) Then
                     Return -1
                 End If
