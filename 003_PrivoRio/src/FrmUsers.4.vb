@@ -521,9 +521,9 @@ Partial Public Class frmUsers
             If u IsNot Nothing Then u = u.Where(Function(i) i.Groupname = groupname).ToList
 
             GroupCollection.GetGroup(groupname)
-            ' The header shows the department's full member count, e.g. "Sales (3)". Hidden users
-            ' are still counted even though the loop below skips them.
-            dgvFilterUsers.Rows.Add(New String() {groupname + " " + "(" & u.Count & ")"})
+            ' The header shows the department's member count, e.g. "Sales (3)". Hidden users are
+            ' left out, as the loop below skips them.
+            dgvFilterUsers.Rows.Add(New String() {groupname + " " + "(" & u.Where(Function(i) CheckHideUser(i.UserId, i.Groupname) = False).Count & ")"})
 
             Dim usgroupFont As Font = OM.Common.Template.USER_GROUP_FONT
             ' Department headers are 20 pixels high, unlike the 54-pixel entry rows.
@@ -635,6 +635,7 @@ Partial Public Class frmUsers
             ' favourite checks in AddChatRoomsToGrid do not apply here, and the "Chat Rooms" count
             ' is not raised.
             AddUserToDataTable(chatroomname, "CU", OM.User.UserStatus.Available, chatroomKey, "Chat Rooms", cid, customgroupname, True, False, False, 0)
+            If doSort Then SortGrid()
 
         Catch ex As Exception
             OM.Common.Func.LogData("AddFavoriteChatRoomsToGrid", ex)
