@@ -212,7 +212,7 @@ Partial Public Class frmUsers
                             End If
                         End If
                     ElseIf SHOW_FAVOURITE_USERS = True AndAlso RECENT_TAB_SELECTED = False AndAlso ALL_USERS_TAB_SELECTED = False Then
-                        If HideGroupHelper.CheckGroupExists(customgroupname) Then
+                        If HideGroupHelper.CheckGroupExists(customgroupname) OrElse HideGroupHelper.CheckGroupExists(" " & customgroupname) Then
                             If Hideuserstable.Rows.Contains(row) = False Then
                                 Hideuserstable.Rows.Add(row)
                             End If
