@@ -192,12 +192,13 @@ Partial Public Class frmUsers
                 RemoveUserFromDataTable(ruser.Key, "OU")
                 If CheckHideUser(ruser.UserId, ruser.Groupname) = False Then
                     ' The offline group count only drops while positive. At zero the group's "O"
-                    ' row is removed instead.
+                    ' row is removed.
                     If GroupCollection.GetGroup("Offline Users").UsersListCount > 0 Then
                         Dim group = GroupCollection.GetGroup("Offline Users")
                         group.UsersListCount = group.UsersListCount - 1
                         UpdateCellValue("Offline Users")
-                    Else
+                    End If
+                    If GroupCollection.GetGroup("Offline Users").UsersListCount <= 0 Then
                         RemoveUserFromDataTable("Offline Users", "O")
                     End If
                 End If
