@@ -282,6 +282,9 @@ Partial Public Class frmUsers
                 If userLog.IsFile = True Then
                     txt = userLog.FileName
                 End If
+                If txt Is Nothing Then
+                    txt = String.Empty
+                End If
             End If
 
             ' Before Windows 10, emoji are replaced by codes.
