@@ -246,6 +246,8 @@ Partial Public Class frmUsers
             If Not Created OrElse IsDisposed Then Return
             BeginInvoke(New MethodInvoker(Sub() PreviousMessageTimerElapsed()))
         Catch ex As Exception
+            Func.LogData(ex)
+            _tmrPrevMsg = Nothing
         End Try
     End Sub
     Private Sub PreviousMessageTimerElapsed()
