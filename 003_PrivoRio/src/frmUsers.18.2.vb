@@ -1953,7 +1953,7 @@ Partial Public Class frmUsers
                     ElseIf isFavouriteGroup2 = True Then
                         Return 1
                     Else
-                        Return 1
+                        Return -1
                     End If
                 ElseIf itemType1 = "C" AndAlso itemType2 = "G" Then
                     If isFavouriteGroup2 = True Then
@@ -1998,7 +1998,11 @@ Partial Public Class frmUsers
                 ElseIf itemType1 = "G" AndAlso itemType2 = "CGU" Then
                     Return -1
                 ElseIf itemType1 = "CU" AndAlso itemType2 = "G" Then
-                    Return 1
+                    If isFavouriteGroup2 = True Then
+                        Return 1
+                    Else
+                        Return -1
+                    End If
                 ElseIf itemType1 = "CGU" AndAlso itemType2 = "G" Then
                     Return 1
                 ElseIf itemType1 = "CG" AndAlso itemType2 = "CG" Then
