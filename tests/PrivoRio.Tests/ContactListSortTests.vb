@@ -25,6 +25,39 @@ Public Class ContactListSortTests
     End Sub
 
     <Fact>
+    Public Sub TheDefaultDepartmentLeadsWhicheverPlaceItHasInTheList()
+        Modcommon.SORT_VIEW = Modcommon.SortType.Groups
+        Modcommon.ALL_USERS_TAB_SELECTED = True
+        Modcommon.RECENT_TAB_SELECTED = False
+        Dim sales = String.Join("|^|", {"Sales", "G", "Online", "Sales", "Sales", "", "", "True", "False", "0"})
+        Dim rows As New List(Of String) From {Row("Admin", "G", "Admin", "Admin"), sales}
+        rows.Sort(New PrivoRio.frmUsers.CDataGridViewComparer(False))
+        Assert.Equal({"Sales", "Admin"}, rows.Select(Function(r) r.Split({"|^|"}, StringSplitOptions.None)(0)).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub TheOfflineHeaderGoesWhenItsLastContactComesOnline()
+        Dim dir = Path.Combine(Path.GetTempPath(), "pr-offline-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        Modcommon.OMDB = New OMRepository(Path.Combine(dir, "OM.db3"))
+        ExClient.Init(New XMPPClient With {.UserId = 9380, .Displayname = "ANN", .Groupname = "Audit", .UserKey = "9380@test.local", .Authenticated = True, .ReceivedPresense = True, .IsRosterEnd = True})
+        Dim carl As New OM.User.LUser With {.UserId = 9381, .Name = "CARL", .Groupname = "Audit", .Key = "9381@test.local", .UserStatus = OM.User.UserStatus.Offline}
+        OM.User.UserCollection.Add(9381L, carl)
+        Modcommon.SORT_VIEW = Modcommon.SortType.Groups
+        Modcommon.ALL_USERS_TAB_SELECTED = True
+        Modcommon.RECENT_TAB_SELECTED = False
+        Dim list = PrivoRio.My.MyProject.Forms.frmUsers
+        list.Show()
+        list.ShowAllUsers()
+        Dim offlineHeader = Function() list.userstable.Rows.Cast(Of DataRow)().Any(Function(r) CStr(r(0)).Split({"|^|"}, StringSplitOptions.None)(1) = "O")
+        Assert.True(offlineHeader())
+        ' carl signs in: the list moves him from Offline Users to his department
+        carl.UserStatus = OM.User.UserStatus.Online
+        list.AddUserOnline(carl)
+        Assert.False(offlineHeader())
+    End Sub
+
+    <Fact>
     Public Sub AHeaderClickOpensAndClosesItsDepartmentAndChatRoomsKeepsItsHeader()
         Dim dir = Path.Combine(Path.GetTempPath(), "pr-hide-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(dir)
