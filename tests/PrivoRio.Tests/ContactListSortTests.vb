@@ -46,15 +46,22 @@ Public Class ContactListSortTests
         Modcommon.SORT_VIEW = Modcommon.SortType.Groups
         Modcommon.ALL_USERS_TAB_SELECTED = True
         Modcommon.RECENT_TAB_SELECTED = False
-        Dim list = PrivoRio.My.MyProject.Forms.frmUsers
-        list.Show()
-        list.ShowAllUsers()
-        Dim offlineHeader = Function() list.userstable.Rows.Cast(Of DataRow)().Any(Function(r) CStr(r(0)).Split({"|^|"}, StringSplitOptions.None)(1) = "O")
-        Assert.True(offlineHeader())
-        ' carl signs in: the list moves him from Offline Users to his department
-        carl.UserStatus = OM.User.UserStatus.Online
-        list.AddUserOnline(carl)
-        Assert.False(offlineHeader())
+        ' carl is the only offline contact the list shows
+        Dim others = OM.User.UserCollection.GetOfflineUsers().Where(Function(u) u IsNot carl AndAlso Not u.IsHidden).ToList()
+        others.ForEach(Sub(u) u.IsHidden = True)
+        Try
+            Dim list = PrivoRio.My.MyProject.Forms.frmUsers
+            list.Show()
+            list.ShowAllUsers()
+            Dim offlineHeader = Function() list.userstable.Rows.Cast(Of DataRow)().Any(Function(r) CStr(r(0)).Split({"|^|"}, StringSplitOptions.None)(1) = "O")
+            Assert.True(offlineHeader())
+            ' carl signs in: the list moves him from Offline Users to his department
+            carl.UserStatus = OM.User.UserStatus.Online
+            list.AddUserOnline(carl)
+            Assert.False(offlineHeader())
+        Finally
+            others.ForEach(Sub(u) u.IsHidden = False)
+        End Try
     End Sub
 
     <Fact>
