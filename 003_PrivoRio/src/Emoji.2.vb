@@ -133,7 +133,7 @@ Public Class Emoji
                 wBrowser.Document.InvokeScript("refresh")
 
                 ' On old IE versions, the picker is replaced by a notice page.
-                If IE_VERSION < 8 Then
+                If IE_VERSION < 9 Then
                     webEmoji.DocumentText = "<html><head><meta http-equiv='X-UA-Compatible' content='IE=edge'></head><body scroll='no'><div style='overflow:hidden;text-align: center;margin-top: 60px; color: #8F8F8F;font-size:14px;font-family:Segoe UI'>Internet Explorer 9 browser is required for Smiley Picker</div></body></html>"
                     webEmoji.Document.Write("<html><head><meta http-equiv='X-UA-Compatible' content='IE=edge'></head><body scroll='no'><div style='overflow:hidden;text-align: center;margin-top: 60px; color: #8F8F8F;font-size:14px;font-family:Segoe UI'>Internet Explorer 9 browser is required for Smiley Picker</div></body></html>")
                 End If
