@@ -153,10 +153,10 @@ Partial Public Class frmUsers
           If textImageCell.status <> UserStatus.Mobile OrElse DISPLAY_MOBILE_STATUS_ONLINE Then
             networkiconincrement += 14
             ' The terminal icon uses X+60 only when there is no device image and no leave.
-            ' Otherwise it uses X+75.
+            ' Otherwise it uses X+75, plus the leave shift outside the recent tab.
             If textImageCell.DeviceImage Is Nothing AndAlso Not isLeaveToday AndAlso Not isLeaveTomorrow Then
               e.Graphics.DrawImage(My.Resources.terminal_client_10, e.CellBounds.X + 60, e.CellBounds.Y + 30, 10, 10)
-            Else : e.Graphics.DrawImage(My.Resources.terminal_client_10, e.CellBounds.X + 75, e.CellBounds.Y + 30, 10, 10)
+            Else : e.Graphics.DrawImage(My.Resources.terminal_client_10, e.CellBounds.X + 75 + leaveincrement, e.CellBounds.Y + 30, 10, 10)
             End If
           End If
         End If
@@ -268,9 +268,9 @@ Partial Public Class frmUsers
           rect2 = New Rectangle(rect2.X, rect2.Y, rect2.Width - 70, 28)
         End If
         TextRenderer.DrawText(egraphics, ChangeLanguageForText("Draft:"), subtitleFont, rect2, Color.Red, flags)
-        ' The draft text starts 2 px after the measured "Draft:" label. If the width was already
-        ' cut by 70 above, it is cut again. For example, 300 becomes 230, then 160.
-        rect2 = New Rectangle(CInt(rect2.X + stringsize.Width + 2), rect2.Y, rect2.Width - 70, 28)
+        ' The draft text starts 2 px after the measured "Draft:" label. Its width is cut by 70
+        ' once: here, unless it was already cut above.
+        rect2 = New Rectangle(CInt(rect2.X + stringsize.Width + 2), rect2.Y, If(textImageCell.DeviceImage Is Nothing AndAlso chatbullet Is Nothing, rect2.Width, rect2.Width - 70), 28)
         TextRenderer.DrawText(egraphics, personalMessage, subtitleFont, rect2, personalMessageColor, flags)
       Else
         If (textImageCell.Tag = "CU" OrElse textImageCell.Tag = "AIU") AndAlso textImageCell.NewMessage Then
