@@ -38,6 +38,7 @@ Partial Public Class frmUsers
                     c = dgvUsers(0, SelIndex)
                 End If
             End If
+            If c Is Nothing Then Exit Sub
             Dim groupId As Long
             Long.TryParse(menuItem.Tag, groupId)
             ' The refresh callback is stored under this new id before the helper calls receive the
