@@ -89,7 +89,7 @@ Partial Public Class frmUsers
                     'primary user
                     Dim luser = UserCollection.GetUser(CType(sender.Item(0, index), TextAndImageCell).UserId)
 
-                    If luser Is Nothing Then Exit Sub
+                    If luser Is Nothing OrElse luser.UserId = Client().UserId Then Exit Sub
 
                     If FILE_BLOCK Then Exit Sub
 
