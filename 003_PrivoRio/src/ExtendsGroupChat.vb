@@ -367,7 +367,7 @@ Public Class ExtendsGroupChat
             Dim xArg As ExtendsChatArgs = ICHAT_TABS.GetExtendsArg(cForm, key)
             If mnuItem.Text = "None" Then Return
             Dim users As List(Of UserInfo) = UserCollection.GetUsers().ToList()
-            Dim usersArr As String() = mnuItem.Name.ToString.Split("|"c)
+            Dim usersArr As String() = mnuItem.Name.ToString.Split(New Char() {"|"c}, StringSplitOptions.RemoveEmptyEntries)
             For Each uItem In users
                 If (usersArr.Contains(CStr(uItem.UserId)) OrElse usersArr.Contains(uItem.Groupname)) Then
                     If ICHAT_TABS.FindGroupUserIndex(cForm, xArg, uItem.Name) < 0 Then
@@ -387,7 +387,7 @@ Public Class ExtendsGroupChat
     Public Shared Function FindChatGroupRow(cForm As ChatMaster, xArg As ExtendsChatArgs, group As String) As Integer
         Dim rowid As Integer
         Try
-            Dim usersArr As String() = group.ToString.Split("|"c)
+            Dim usersArr As String() = group.ToString.Split(New Char() {"|"c}, StringSplitOptions.RemoveEmptyEntries)
             Dim arr As List(Of UserInfo) = UserServices.GetUserList()
             For Each uItem In arr
                 If Array.IndexOf(usersArr, uItem.UserId.ToString) > -1 OrElse Array.IndexOf(usersArr, uItem.Groupname) > -1 Then
@@ -600,7 +600,7 @@ Public Class ExtendsGroupChat
             Try
                 Dim rowIndex As Integer = -1
                 Dim users As List(Of UserInfo) = UserCollection.GetUsers().ToList()
-                Dim usersArr As String() = gname.ToString.Split("|"c)
+                Dim usersArr As String() = gname.ToString.Split(New Char() {"|"c}, StringSplitOptions.RemoveEmptyEntries)
                 For Each uItem In users
                     If Array.IndexOf(usersArr, uItem.UserId.ToString) > -1 OrElse Array.IndexOf(usersArr, uItem.Groupname) > -1 Then
                         If ADD_OFFLINEUSER_GROUP_CHAT OrElse (uItem.UserStatus <> UserStatus.Offline AndAlso (DISPLAY_MOBILE_STATUS_ONLINE OrElse uItem.UserStatus <> UserStatus.Online_Mobile)) Then
@@ -625,7 +625,7 @@ Public Class ExtendsGroupChat
     Public Shared Sub InviteCustomGroupName(cForm As ChatMaster, xArg As ExtendsChatArgs, gkey As String)
         Try
             Dim users As List(Of UserInfo) = UserCollection.GetUsers().ToList()
-            Dim usersArr As String() = gkey.ToString.Split("|"c)
+            Dim usersArr As String() = gkey.ToString.Split(New Char() {"|"c}, StringSplitOptions.RemoveEmptyEntries)
             For Each uItem In users
                 If Array.IndexOf(usersArr, uItem.UserId.ToString) > -1 OrElse Array.IndexOf(usersArr, uItem.Groupname) > -1 Then
                     If (ADD_OFFLINEUSER_GROUP_CHAT OrElse (uItem.UserStatus <> UserStatus.Offline AndAlso (DISPLAY_MOBILE_STATUS_ONLINE OrElse uItem.UserStatus <> UserStatus.Online_Mobile))) Then
