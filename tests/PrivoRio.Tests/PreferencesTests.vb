@@ -93,6 +93,25 @@ Public Class PreferencesTests
     End Sub
 
     <Fact>
+    Public Sub TheIdleMinutesOfTheGeneralPageStayWhenTheChatPageIsOpened()
+        Using sv As New StandIn()
+            SignIn(sv, "ann")
+            ' no idle time forced by the server
+            Modcommon.IDLE_MIN = ""
+            Dim general = PrivoRio.UserSettings.GetGeneralOptions()
+            general.IdleMinute = "15"
+            PrivoRio.UserSettings.SetGeneralOptions(general)
+            Dim f As New PrivoRio.frmSettings()
+            f.Show()
+            Click(f.lblChat)
+            Click(f.chkGenexit)
+            Click(f.lblSaveSettings)
+            Assert.True(PumpUntil(Function() f.IsDisposed))
+            Assert.Equal("15", PrivoRio.UserSettings.GetGeneralOptions().IdleMinute)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub EnterInTheLogsSearchBoxRunsTheSearch()
         Using sv As New StandIn()
             SignIn(sv, "ann")
