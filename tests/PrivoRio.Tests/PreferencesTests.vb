@@ -112,6 +112,24 @@ Public Class PreferencesTests
     End Sub
 
     <Fact>
+    Public Sub RemovingTheOnlyHiddenGroupEmptiesItsList()
+        Using sv As New StandIn()
+            SignIn(sv, "ann")
+            Modcommon.OMDB.AddHideUserGroup(New OM.OMDB.DTO.HideUserGroup With {.UserId = 0, .GroupName = "Sales"})
+            Modcommon.HIDE_USER_GROUPS = Nothing
+            Dim f As New PrivoRio.frmSettings()
+            f.Show()
+            Dim chip = Assert.Single(f.FLPhidegroup.Controls.OfType(Of CurveUser)())
+            ' the x beside the group's name
+            Click(chip.Controls.OfType(Of Label)().Single(Function(l) l IsNot chip.lblDisplayname))
+            Assert.Empty(f.FLPhidegroup.Controls)
+            Assert.Empty(Modcommon.OMDB.GetHideUserGroup())
+            f.Close()
+            Modcommon.HIDE_USER_GROUPS = Nothing
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub EnterInTheLogsSearchBoxRunsTheSearch()
         Using sv As New StandIn()
             SignIn(sv, "ann")
