@@ -421,7 +421,7 @@ Friend NotInheritable Class ViewLogFileWorker
             End With
             Return fstr.ToString
         Catch ex As Exception
-
+            LogData(ex)
         End Try
     End Function
 
@@ -474,7 +474,7 @@ Friend NotInheritable Class ViewLogFileWorker
                 If _filechat.Hash <> _filechat.SaveHash AndAlso Not String.IsNullOrEmpty(_filechat.SaveHash) Then
                     sender &= GetOrgHashArg(_filechat.SaveHash)
                 End If
-                .AppendFormat("<div id='{0}' class='single_inline {1}' onmouseover='showopenfolder(this)' onmouseout='hideopenfolder(this)' {1}>", _filechat.Hash, sender, IIf(_isImageFile OrElse _isAudioFile, "r_file_container", "")).Append(vbCrLf)
+                .AppendFormat("<div id='{0}' class='single_inline {2}' onmouseover='showopenfolder(this)' onmouseout='hideopenfolder(this)' {1}>", _filechat.Hash, sender, IIf(_isImageFile OrElse _isAudioFile, "r_file_container", "")).Append(vbCrLf)
                 .Append("<div class='file_format'><img src=""" & bim & """ onclick='openreceivedfile(""" & _filechat.Hash & """,""" & fOpen & """)' alt=""" & fextHtml & """ align=""absmiddle"" /></div>")
                 If _isImageFile Then
                     .Append("<div class='small_file'><img id='s_" & _filechat.Hash & "' onerror=""javascript:errorimage(this, '" & filename & "')"" alt=""" & fextHtml & """ onclick='openreceivedfile(""" & _filechat.Hash & """,""" & fOpen & """)' align=""absmiddle"" />")
@@ -565,7 +565,7 @@ Friend NotInheritable Class ViewLogFileWorker
             End With
             Return fstr.ToString
         Catch ex As Exception
-
+            LogData(ex)
         End Try
     End Function
 
