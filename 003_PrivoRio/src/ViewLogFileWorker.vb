@@ -291,6 +291,7 @@ Friend NotInheritable Class ViewLogFileWorker
 
 		Catch ex As Exception
 			LogData(ex)
+			RemoveFileHandler()
 		End Try
 	End Sub
 
@@ -445,6 +446,7 @@ Friend NotInheritable Class ViewLogFileWorker
 			End If
 			Return htmlStr.ToString
 		Catch ex As Exception
+			LogData(ex)
 		End Try
 	End Function
 
@@ -584,6 +586,7 @@ Friend NotInheritable Class ViewLogFileWorker
 
 			Return htmlStr.ToString
 		Catch ex As Exception
+			LogData(ex)
 		End Try
 	End Function
 
