@@ -258,6 +258,7 @@ Friend NotInheritable Class ViewLogFileWorker
             End If
         Catch ex As Exception
             LogData(ex)
+            RemoveFileHandler()
         End Try
     End Sub
 
