@@ -255,6 +255,7 @@ if (totImages > 1) { document.body.appendChild(next); }
             srcPath = GetImageSrc()
             If String.IsNullOrEmpty(srcPath) Then Exit Sub
             Dim download As String = DownloadImage(srcPath)
+            If String.IsNullOrEmpty(download) Then Exit Sub
             Clipboard.SetImage(ImageFromFile(download, False, False))
         Catch ex As Exception
             LogData(ex)
@@ -271,9 +272,10 @@ if (totImages > 1) { document.body.appendChild(next); }
             srcPath = GetImageSrc()
             If String.IsNullOrEmpty(srcPath) Then Exit Sub
             Dim download As String = DownloadImage(srcPath)
+            If String.IsNullOrEmpty(download) Then Exit Sub
             saveImageDialog.Filter = "PNG Files|*.png"
             saveImageDialog.FilterIndex = 2
-            saveImageDialog.DefaultExt = "*.png"
+            saveImageDialog.DefaultExt = "png"
             saveImageDialog.RestoreDirectory = True
             If saveImageDialog.ShowDialog() = DialogResult.OK Then
                 Using img = ImageFromFile(download, False, False)
