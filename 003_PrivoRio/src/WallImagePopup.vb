@@ -166,7 +166,7 @@ Public Class WallImagePopup
 
             saveImageDialog.Filter = "PNG Files|*.png"
             saveImageDialog.FilterIndex = 2
-            saveImageDialog.DefaultExt = "*.png"
+            saveImageDialog.DefaultExt = "png"
             saveImageDialog.RestoreDirectory = True
             saveImageDialog.FileName = String.Empty
             ' Whatever the source format, the picture is re-encoded as PNG.
