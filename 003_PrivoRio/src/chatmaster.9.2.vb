@@ -566,7 +566,7 @@ Partial Public Class ChatMaster
 
                 iqPhot = msg.SelectSingleElement(GetType(protocol.iq.Photo))
 
-                filePath = Path.Combine(TEMP_PATH, pImage)
+                filePath = Path.Combine(TEMP_PATH, Path.GetFileName(pImage))
 
                 DeleteFile(filePath)
 
