@@ -512,7 +512,7 @@ Partial Public Class ChatMaster
 
                 ' The photo is stored as "<pluginid>.png" in the temp folder. The old file is
                 ' deleted first so Save writes the new image.
-                imageFull = System.IO.Path.Combine(TEMP_PATH, imgName)
+                imageFull = System.IO.Path.Combine(TEMP_PATH, System.IO.Path.GetFileName(imgName))
                 Func.DeleteFile(imageFull)
                 photoElement.Image.Save(imageFull, System.Drawing.Imaging.ImageFormat.Png)
 
