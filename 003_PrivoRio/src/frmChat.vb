@@ -66,7 +66,7 @@ Partial Public Class frmChat
         ImageKey = "ChatRoom"
         Me.Text = String.Format("{0} - Chat Room", roomTitle)
         Me.Icon = My.Resources.chat_bubble1
-        lblTitle.Text = Me.Text.Replace("Chat Room", ChangeLanguageForText("Chat Room"))
+        lblTitle.Text = String.Format("{0} - {1}", roomTitle, ChangeLanguageForText("Chat Room"))
 
         ' Every ExtendsArgs field must be set before GroupChatInit receives it.
         ExtendsGroupChat.GroupChatInit(Me, ExtendsArgs)
@@ -156,9 +156,10 @@ Partial Public Class frmChat
         Try
              MyBase.ChangeChatLanguage()
 
-            ' String.Replace swaps every "Chat" in the title, including any inside the user or
-            ' room name, as in "Chat Team - Chat".
-            lblTitle.Text = lblTitle.Text.Replace("Chat", ChangeLanguageForText("Chat"))
+            ' Only the part after the last " - " is translated, so a "Chat" inside the user or
+            ' room name, as in "Chat Team - Chat", stays as it is.
+            Dim sep As Integer = lblTitle.Text.LastIndexOf(" - ") + 1
+            lblTitle.Text = lblTitle.Text.Substring(0, sep) & lblTitle.Text.Substring(sep).Replace("Chat", ChangeLanguageForText("Chat"))
         Catch ex As Exception
             LogData(ex)
         End Try
