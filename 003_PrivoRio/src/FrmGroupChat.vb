@@ -50,7 +50,7 @@ Public Class frmGroupChat
             MyBase.ImageKey = "ChatRoom"
             Me.Text = String.Format("{0} - Chat Room", roomTitle)
             Me.Icon = My.Resources.balloons1
-            MyBase.lblTitle.Text = Me.Text.Replace("Chat Room", ChangeLanguageForText("Chat Room"))
+            MyBase.lblTitle.Text = String.Format("{0} - {1}", roomTitle, ChangeLanguageForText("Chat Room"))
             SetChatRoomNotification()
             GchatInit()
 
@@ -122,7 +122,8 @@ Public Class frmGroupChat
                 End If
                 Me.pnlNotify.Size = New Size(20, 40)
             End If
-            MyBase.lblTitle.Text = MyBase.lblTitle.Text.Replace("Group Chat", ChangeLanguageForText("Group Chat"))
+            Dim sep As Integer = MyBase.lblTitle.Text.LastIndexOf(" - ") + 1
+            MyBase.lblTitle.Text = MyBase.lblTitle.Text.Substring(0, sep) & MyBase.lblTitle.Text.Substring(sep).Replace("Group Chat", ChangeLanguageForText("Group Chat"))
         Catch ex As Exception
             LogData(ex)
         End Try
