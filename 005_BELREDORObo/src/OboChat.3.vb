@@ -431,6 +431,7 @@ Partial Public Class OboChat
                     ' An error ends the request, so sending is re-enabled and the stop button
                     ' hidden, just as a completed reply does.
                     ShowMessageAsError(response.message)
+                    _message = String.Empty
                     ToggleCanSend(True)
                     ToggleStopButton(False)
                 Case 12
