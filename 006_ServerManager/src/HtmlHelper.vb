@@ -685,7 +685,7 @@ Friend NotInheritable Class HtmlHelper
         If Not IO.File.Exists(bulletfile) Then
             img.Save(bulletfile)
         End If
-        Return EmbedImageToHtmlImage(bulletfile, cssclass, title)
+        Return EmbedImageToHtmlImage(bulletfile, title, cssclass)
     End Function
 
     Public Shared Function EmbedImageToHtmlImage(fileFullPath As String, Optional title As String = "", Optional cssclass As String = "", Optional width As Int16 = 0, Optional height As Int16 = 0)
@@ -749,14 +749,14 @@ Friend NotInheritable Class HtmlHelper
             End If
             Dim isImage As Boolean = ImageHandler.IsValidImageExtension(filename)
             Dim fileUrl As String = url
-            If Not fileUrl.ToLower.StartsWith("http:") Then
+            If Not fileUrl.ToLower.StartsWith("http:") AndAlso Not fileUrl.ToLower.StartsWith("https:") Then
                 fileUrl = String.Format("http:{0}", fileUrl)
             End If
             If (isImage) Then
-                img = String.Format("<img class='plugin_file' src='{0}' onclick='javascript:openinnewtab(""{1}"")' />", fileUrl, url)
+                img = String.Format("<img class='plugin_file' src='{0}' onclick='javascript:openinnewtab(""{1}"")' />", System.Net.WebUtility.HtmlEncode(fileUrl), StringHelper.ToScriptString(url))
             Else
                 Dim imgsrc As String = ImageHandler.GetExtensionImgString(filename)
-                img = String.Format("<img class='plugin_file' src='{0}' onclick='javascript:openinnewtab(""{1}"")' /> {2}", imgsrc, url, System.Net.WebUtility.HtmlEncode(filename))
+                img = String.Format("<img class='plugin_file' src='{0}' onclick='javascript:openinnewtab(""{1}"")' /> {2}", imgsrc, StringHelper.ToScriptString(url), System.Net.WebUtility.HtmlEncode(filename))
             End If
         Catch ex As Exception
             Func.AppendFile("GetPluginFileHTML", ex)
@@ -809,7 +809,7 @@ Friend NotInheritable Class HtmlHelper
                 End If
                 sb.AppendFormat("<div class='reply_file' style='display:inline;width:{0}px;'>", filewidth)
                 If isImage Then
-                    sb.AppendFormat("<img src='{0}' width='{1}' height='{2}' />", filePath, filewidth, fileheight)
+                    sb.AppendFormat("<img src='{0}' width='{1}' height='{2}' />", System.Net.WebUtility.HtmlEncode(filePath), filewidth, fileheight)
                 Else
                     sb.AppendFormat("<img src='{0}' />", imgsrc)
                 End If
