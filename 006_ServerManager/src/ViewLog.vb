@@ -70,7 +70,7 @@ Public Class ViewLog
 "<div class=""datebox"">" & " " & "<span class=""datefont"">" + localTime.ToString("dd") & "<br></span>" & "<span class=""monthfont"">" + localTime.ToString("MMM") & "</span>" + "</div><br><br>")
                         _prevName = String.Empty
                         _prevDate = New DateTime(1900, 1, 1)
-                        Dim filteredGroups = grpLogs.Where(Function(g) System.DateTime.Compare(CDate(g.CreatedTime).Date, CDate(m.CreatedTime).Date) = 0).ToList()
+                        Dim filteredGroups = grpLogs.Where(Function(g) System.DateTime.Compare(CDate(g.CreatedTime).ToLocalTime().Date, localTime.Date) = 0).ToList()
                         AppendGroupChatLog(uName, filteredGroups)
 
                     End If
@@ -137,7 +137,7 @@ Public Class ViewLog
                             uImgKey = photo.PhotoKey
                         End If
                     End If
-                    If CBoolean(m.IsFile) Then
+                    If CBoolean(m.IsFile) AndAlso Not CBoolean(m.IsDelete) Then
                         msg = GetFileLogHtml(CStr(userLogID), localTime, m.MessageID, m.Message)
                     End If
                     AppendChatLog(localTime, uName, fromName, logToName, msg, uImgKey,
@@ -284,7 +284,7 @@ Public Class ViewLog
                         AppendChatLog(tempLogs)
                     Else
                         If isVoiceCall Then
-                            AppendChatLog("<div class=" & """" & "msg_alertstatus_main" & """" & ">" & "<div class='radius_box'>" + GetCallImage(msg) + "<span class=""msg_alertstatus"">" & msg & "</span>" & "</div>" + "<div id=""newmsg""  class=""msg_time"">" & Now.ToShortTimeString & "</div>" & "</div>")
+                            AppendChatLog("<div class=" & """" & "msg_alertstatus_main" & """" & ">" & "<div class='radius_box'>" + GetCallImage(msg) + "<span class=""msg_alertstatus"">" & msg & "</span>" & "</div>" + "<div id=""newmsg""  class=""msg_time"">" & chattime.ToShortTimeString & "</div>" & "</div>")
                         Else
                             AppendChatLog("<div id=""" & _clrbk & """>" & IIf(lastUser = True, "", "<span class=""nickname"">" & fromName & " Says: </span>" & "<div class=""msg_time"">" & chattime.ToString("hh:mm tt") & "</div>" & "<br />") &
                                           "<div  class=""bullet"">" & BulletImage &
@@ -524,7 +524,7 @@ Public Class ViewLog
                 AppendChatLog("<div class='sep'></div>" & "<div id=""" & _clrbk & """ class=" & """" & "msg_leftgc" & """" & " >" & BImage & "</div><div class='sep'></div>")
             Else
                 If isVoiceCall Then
-                    AppendChatLog("<div id=""" & _clrbk & """ class=" & """" & "msg_alertstatus_main" & """" & ">" & "<div class='radius_box'>" + GetCallImage(BImage) + "<span class=""msg_alertstatus"">" & BImage & "</span>" & "</div>" + "<div id=""newmsg""  class=""msg_time"">" & Now.ToShortTimeString & "</div>" & "</div>")
+                    AppendChatLog("<div id=""" & _clrbk & """ class=" & """" & "msg_alertstatus_main" & """" & ">" & "<div class='radius_box'>" + GetCallImage(BImage) + "<span class=""msg_alertstatus"">" & BImage & "</span>" & "</div>" + "<div id=""newmsg""  class=""msg_time"">" & chatTime.ToShortTimeString & "</div>" & "</div>")
                 Else
                     AppendChatLog("<div id=""" & _clrbk & """>" & IIf(LastUser = True, "", "<span class=""nickname"" >" & FromName & " Says: </span>" & "<div class=""msg_time"">" & chatTime.ToString("hh:mm tt") & "</div>" & "<br />") & "<div  class=""bullet" & GUserName & """" & ">" & bulletImg &
                                                                "</div>" & "<div id='c_" & messageID & "' class=""msg_body"" " & IIf(isMsgRtl, "dir='rtl'", "") & ">" & replyMessagedContent & BImage & "</div>" & "<br />" & "</div>")
@@ -573,6 +573,8 @@ Public Class ViewLog
                 imgUrl = imgUrl.Replace("’", "&#8217;")
                 imgUrl = imgUrl.Replace("%E2%80%99", "&#8217;")
             End If
+            linkUrl = System.Net.WebUtility.HtmlEncode(linkUrl.Replace("'", "%27"))
+            Dim safeName As String = System.Net.WebUtility.HtmlEncode(filename)
 
             With strBuilder
                 .Append("<div class='single_inline'>").Append(vbCrLf)
@@ -581,13 +583,13 @@ Public Class ViewLog
                 ElseIf isUrlRelative Then
                     .Append("<div class='file_format'><img style='cursor: pointer;' src=" & """" & fpath & """" & " onclick=""window.external.OpenURL('" & linkUrl & "')""  /></div>")
                 Else
-                    .Append("<div class='file_format'><img src=" & """" & fpath & """" & " alt=""" & filename & """" & " /></div>")
+                    .Append("<div class='file_format'><img src=" & """" & fpath & """" & " alt=""" & safeName & """" & " /></div>")
                 End If
                 .Append("<div class='filename s_file_block_size'>")
                 If isUrlRelative Then
-                    .Append("<span class='file_link' onclick=""window.external.OpenURL('" & linkUrl & "')""  >" & filename & "</span>").Append(vbCrLf)
+                    .Append("<span class='file_link' onclick=""window.external.OpenURL('" & linkUrl & "')""  >" & safeName & "</span>").Append(vbCrLf)
                 Else
-                    .Append(filename).Append(vbCrLf)
+                    .Append(safeName).Append(vbCrLf)
                 End If
 
                 .Append("</div>").Append(vbCrLf)
@@ -596,7 +598,8 @@ Public Class ViewLog
             End With
             Return strBuilder.ToString
         Catch ex As Exception
-
+            Func.AppendFile("GetFileLogHtml", ex)
+            Return System.Net.WebUtility.HtmlEncode(filename)
         End Try
     End Function
 
