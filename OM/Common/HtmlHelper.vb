@@ -273,9 +273,9 @@ Namespace Common
                 Dim dash As Integer = fileName.IndexOf("-"c)
                 If dash >= 0 Then fileName = fileName.Substring(dash + 1)
                 Dim fileUrl As String = If(url.StartsWith("//"), "http:" & url, url)
-                Dim onclick As String = If(isLink, String.Format(" onclick='javascript:openinnewtab(""{0}"")'", fileUrl), "")
+                Dim onclick As String = If(isLink, String.Format(" onclick='javascript:openinnewtab(""{0}"")'", HttpHtmlEncode(EscapeSingleQuotes(fileUrl))), "")
                 If _imageExtensions.Contains(Path.GetExtension(fileName).ToLower()) Then
-                    Return String.Format("<img class='plugin_file' src='{0}'{1} />", fileUrl, onclick)
+                    Return String.Format("<img class='plugin_file' src='{0}'{1} />", HttpHtmlEncode(fileUrl), onclick)
                 End If
                 Return String.Format("<img class='plugin_file' src='{0}'{1} /> {2}", GetExtensionImgString(fileName), onclick, HttpHtmlEncode(fileName))
             Catch ex As Exception
