@@ -213,9 +213,9 @@ function openurl(url) {
             Dim fileUrl As String = url
             If Not fileUrl.ToLower.StartsWith("http") Then fileUrl = String.Format("http:{0}", fileUrl)
             If ImageHandler.IsValidImageExtension(filename) Then
-                img = String.Format("<img class='plugin_file' src='{0}' onclick='javascript:openinnewtab(""{1}"")' />", fileUrl, url)
+                img = String.Format("<img class='plugin_file' src='{0}' onclick='javascript:openinnewtab(""{1}"")' />", WebUtility.HtmlEncode(fileUrl), StringHelper.ToScriptString(url))
             Else
-                img = String.Format("<img class='plugin_file' src='{0}' onclick='javascript:openinnewtab(""{1}"")' /> {2}", ImageHandler.GetExtensionImgString(filename), url, WebUtility.HtmlEncode(filename))
+                img = String.Format("<img class='plugin_file' src='{0}' onclick='javascript:openinnewtab(""{1}"")' /> {2}", ImageHandler.GetExtensionImgString(filename), StringHelper.ToScriptString(url), WebUtility.HtmlEncode(filename))
             End If
         Catch ex As Exception
             LogData("GetPluginFileHTML", ex)

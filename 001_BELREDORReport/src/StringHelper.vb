@@ -111,7 +111,7 @@ Public Class StringHelper
 
         Return msg
     End Function
-    Private Shared Function ToScriptString(ByVal value As String) As String
+    Friend Shared Function ToScriptString(ByVal value As String) As String
         Dim sb As New System.Text.StringBuilder()
         For Each ch As Char In value
             If Char.IsLetterOrDigit(ch) OrElse ":/.?=#%-_~+,;@!*()[]$".IndexOf(ch) >= 0 Then
