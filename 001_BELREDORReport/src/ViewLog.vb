@@ -179,7 +179,7 @@ Public Class ViewLog
                         _prevName = String.Empty
                         _prevDate = New Date(Long.Parse("599266080000000000"))
 
-                        Dim dateGrpChats As List(Of CsvLogDetails) = groupChats.Where(Function(m) ConvertDateString(m.CreatedTime).Date = CDate(displayChat.CreatedTime).Date).ToList
+                        Dim dateGrpChats As List(Of CsvLogDetails) = groupChats.Where(Function(m) ConvertDateString(m.CreatedTime).ToLocalTime().Date = chatTime.Date).ToList
                         AppendGroupChatLog(u, dateGrpChats)
                         _startChat = True
                     End If
@@ -887,7 +887,8 @@ Public Class ViewLog
             End With
             Return fileHtml.ToString
         Catch ex As Exception
-
+            LogData("GetFileLogHtml", ex)
+            Return WebUtility.HtmlEncode(attachment)
         End Try
     End Function
 
