@@ -60,6 +60,14 @@ Public Class ChatHistoryTests
         Assert.Contains("class=""msg_time"">" & Date.Parse(stamp).ToLocalTime().ToShortTimeString() & "</div>", html)
     End Sub
 
+    <Fact>
+    Public Sub AppendLog_ShowsAPluginImageFromAnHttpsAddress()
+        ' a group chat row (7, 8) whose plug-in file (29) is the picture "7-chart.png", its name in Base64 in the address
+        Dim html As String = ShowLog({Date.UtcNow.ToString("yyyy-MM-dd HH:mm:ss") & ",99,R,Bot,m4,https://files.example/plugins/Ny1jaGFydC5wbmc.png,0,grp1,1,0" & New String(","c, 20) & "1"})
+
+        Assert.Contains("src='https://files.example/plugins/Ny1jaGFydC5wbmc.png'", html)
+    End Sub
+
     ''' <summary>Ann's log with the given month CSV rows, shown as AppendLog_ShowsTheUsersMessagesFromTheLogPath shows it.</summary>
     Private Shared Function ShowLog(rows As String()) As String
         Dim dir As String = Path.Combine(Path.GetTempPath(), "smtest-" & Guid.NewGuid().ToString("N"))
