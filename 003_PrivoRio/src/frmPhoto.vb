@@ -264,10 +264,10 @@ Public Class frmPhoto
                 Dim selectedHeight As Integer = lblSelector.Height
 
                 Dim ctl As Control = CType(sender, Control)
-                ' Pointer position relative to the selector's top-left, i.e. the requested width
-                ' and height.
-                Dim mx As Integer = ctl.Left + e.X - curX - lblSelector.Left
-                Dim my As Integer = ctl.Top + e.Y - curY - lblSelector.Top
+                ' The selector's size plus the pointer's move on the handle, i.e. the requested
+                ' width and height.
+                Dim mx As Integer = lblSelector.Width + e.X - curX
+                Dim my As Integer = lblSelector.Height + e.Y - curY
 
                 If mx < 0 OrElse my < 0 Then
                     Return
@@ -280,7 +280,7 @@ Public Class frmPhoto
                 If (lblSelector.Width + lblSelector.Left) > picSelectPhoto.Width AndAlso mx > lblSelector.Width Then
                     Return
                 End If
-                lblSelector.Width = (ctl.Left + e.X - curX) - lblSelector.Left
+                lblSelector.Width = mx
 
                 ' Clamp the selector to the picture's bottom and right edges before squaring it.
                 If (lblSelector.Height + lblSelector.Top) > picSelectPhoto.Height Then
