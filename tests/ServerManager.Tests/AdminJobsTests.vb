@@ -138,6 +138,61 @@ Public Class AdminJobsTests
         Assert.Equal("UC,UG,", api.Permissions)
     End Sub
 
+    <Fact>
+    Public Sub AGroupWhoseNameHoldsABraceIsListedInTheGroupDialog()
+        gLS.AddGroup(New Group With {.CompanyID = COMPANY_ID, .GroupName = "Ops {EU}"})
+        Dim frm As New frmGroup With {.Tag = 0}
+        frm.LoadData()
+
+        Assert.Contains("Ops {EU}", frm.lstUsers.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text))
+    End Sub
+
+    ''' <summary>Grabs the photo form's resize handle at (5, 5), moves it to (at, at) and lets go, as the mouse does.</summary>
+    Private Shared Sub DragResizeHandle(frm As Form, at As Integer)
+        Dim handle = frm.Controls.Find("lblResize", True)(0)
+        For Each [step] In {("lblResize_MouseDown", 5), ("lblResize_MouseMove", at), ("lblResize_MouseUp", at)}
+            frm.GetType().GetMethod([step].Item1, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(frm, {handle, New MouseEventArgs(MouseButtons.Left, 1, [step].Item2, [step].Item2, 0)})
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub TheUsersPhotoSelectorFollowsItsResizeHandleAndStaysSquare()
+        Directory.CreateDirectory(_dir)
+        Dim photo = Path.Combine(_dir, "ann.png")
+        Using bmp As New Drawing.Bitmap(400, 400)
+            bmp.Save(photo, Drawing.Imaging.ImageFormat.Png)
+        End Using
+        ' the New User dialog's photo: shown 305 x 305, the selector 120 x 120 at (76, 69)
+        Dim frm As New frmPhoto With {.File_Name = photo}
+        frm.Show()
+        Dim selector = frm.Controls.Find("lblSelector", True)(0)
+
+        DragResizeHandle(frm, 15)
+        Assert.Equal(New Drawing.Size(130, 130), selector.Size)
+        ' dragged past the picture's bottom right corner, it stops at the picture's edges
+        DragResizeHandle(frm, 205)
+        Assert.Equal(New Drawing.Size(229, 229), selector.Size)
+        frm.Close()
+    End Sub
+
+    <Fact>
+    Public Sub ANameSearchedFromTheLastPageOfUsersIsListed()
+        For i = 1 To 12
+            gLS.AddUser(New User With {.CompanyID = COMPANY_ID, .DisplayName = "User " & i.ToString("00"), .LoginName = "u" & i, .GroupId = _salesID, .Role = "U", .Active = True})
+        Next
+        gLS.AddUser(New User With {.CompanyID = COMPANY_ID, .DisplayName = "Ann", .LoginName = "ann", .GroupId = _salesID, .Role = "U", .Active = True})
+        Dim m As New Main()
+        m.UsersToolStripMenuItem.PerformClick()
+        m.cboUserRows.Text = "10"
+        ' the last page's arrow, then "Ann" typed in the name box and Enter
+        GetType(Main).GetMethod("picLast_Click", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(m, {m.picLast, EventArgs.Empty})
+        Assert.Equal("Page 2 of 2", m.lblUsersPage.Text)
+        m.txtUserDisplayName.Text = "Ann"
+        GetType(Main).GetMethod("txtUserDisplayName_KeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(m, {m.txtUserDisplayName, New KeyEventArgs(Keys.Enter)})
+
+        Assert.Equal({"Ann"}, m.lstView.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text).ToArray())
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         gLS.Close()
         gLS = Nothing
