@@ -213,8 +213,8 @@ Partial Public Class frmViewLog
         Dispose(True)
     End Sub
     Public Sub ChangeIsTodayLogLoad(Optional st As Boolean = False)
-        ' The argument is not read. Any call turns off the initial log load in frmViewLog_Load.
-        IsTodayLog = False
+        ' Sets whether frmViewLog_Load shows the initial log; a call without an argument turns it off.
+        IsTodayLog = st
     End Sub
     Private Sub HideFooter()
         Try
@@ -262,7 +262,7 @@ Partial Public Class frmViewLog
                 Func.LogData("frmViewLog_Load1", ex)
             End Try
 
-            ' The initial log is shown only if ChangeIsTodayLogLoad was not called before Load.
+            ' The initial log is shown unless ChangeIsTodayLogLoad turned it off before Load.
             If IsTodayLog Then ShowLog()
             MouseWheelRedirector.Attach("VLog", webViewLog)
 
