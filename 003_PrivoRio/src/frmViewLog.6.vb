@@ -244,8 +244,8 @@ Partial Public Class frmViewLog
     ''' <summary>
     ''' Reads the message under _activeElement from the log HTML and returns its sender, id, date,
     ''' content and file or forward details. The result has IsValid False when nothing is selected,
-    ''' the message was removed, the class is not a message class, or any step throws, since the
-    ''' Catch is empty. Callers must check IsValid first.
+    ''' the message was removed, the class is not a message class, or any step throws (the error
+    ''' is logged). Callers must check IsValid first.
     ''' </summary>
     Private Function GetSelectMessageDetails(Optional ByVal iscopy As Boolean = False) As SelectMessageArg
 
@@ -483,7 +483,8 @@ Partial Public Class frmViewLog
                 returnValue.IsValid = True
                 returnValue.FileDescription = fileDescription
             End If
-        Catch
+        Catch ex As Exception
+            Func.LogData(ex)
         End Try
         Return returnValue
     End Function
