@@ -293,9 +293,9 @@ Partial Public Class frmViewLog
         Try
             Dim selectMsgArg = GetSelectMessageDetails()
             If Not selectMsgArg.IsValid Then Exit Sub
-            ' The log table is chosen from the message date, so a message with an unparsable date
-            ' cannot be starred.
-            Dim tbName As String = OMLOGDB.CTableName(ToDateTime(selectMsgArg.MessageDate))
+            ' The log table is chosen from the message date (OrgMessageDate for a drive file), so
+            ' a message with an unparsable date cannot be starred.
+            Dim tbName As String = OMLOGDB.CTableName(ToDateTime(If(selectMsgArg.IsDriveFile, selectMsgArg.OrgMessageDate, selectMsgArg.MessageDate)))
             Dim messageID = selectMsgArg.OrgMessageID
             ' For a forwarded message the star goes to the containing message, not the forwarded
             ' fragment.
