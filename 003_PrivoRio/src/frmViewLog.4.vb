@@ -276,6 +276,9 @@ Partial Public Class frmViewLog : Inherits frmBorder
                         toDate = tabelCreateDate.AddMonths(1).AddDays(-1)
 
                         ShowPrevMessageLoader(firstMessageID)
+                        If vl IsNot Nothing Then
+                            vl.Dispose()
+                        End If
                         vl = ShowLogforDays(fromDate, toDate, userid, False, chatroomkey, True, True, 0, "")
 
                         HideLoadMoreLoader(firstMessageID)
@@ -567,6 +570,8 @@ Partial Public Class frmViewLog : Inherits frmBorder
                         OpenFirstMessage()
                     End If
                 Else
+                    showForAllDays.Dispose()
+                    showForAllDays = Nothing
                     Me.ShowLogforAllDays(userid:=userID, chatroomkey:=chatRoomKey, monthCnt:=monthCnt, firstMessageID:=firstMessageID)
                     Return
                 End If
