@@ -12,7 +12,8 @@ Imports System.Threading
 '''
 ''' The key is missing day one; the first call that resolves the
 ''' setting also writes "RDProEnabled" plus the fallback and voice keys
-''' into the config on a threadpool thread, with value "True", so the
+''' into the config on a threadpool thread, with value "True" (the voice
+''' key with the value RDProEnabled resolved to), so the
 ''' switches are visible and editable rather than invisible built-in
 ''' defaults. If the file cannot be written, nothing changes except the
 ''' line of explanation in the log, because every one of these keys
@@ -67,8 +68,9 @@ Public NotInheritable Class RdProSettings
 
     ''' <summary>
     ''' Idempotently ensures RDProEnabled, RDProFallbackToTeamTalk and
-    ''' RDProVoiceEnabled exist in app.config, written with value "True" -
-    ''' exactly what a first resolution of each will find anyway. The
+    ''' RDProVoiceEnabled exist in app.config, written with value "True"
+    ''' (RDProVoiceEnabled with the value of Enabled) - exactly what a
+    ''' first resolution of each will find anyway. The
     ''' first call marks the check done and does the work on a threadpool
     ''' thread; nothing is saved when every key is already present.
     ''' Best-effort all the way down - every item already defaults to on
@@ -90,11 +92,11 @@ Public NotInheritable Class RdProSettings
                     added.Add("RDProEnabled added")
                 End If
 
-                ' Once this key is written, RdProVoice.Enabled reads "True" from it instead of
-                ' following RDProEnabled.
+                ' Once this key is written, RdProVoice.Enabled reads it instead of following
+                ' RDProEnabled.
                 For Each key As String In New String() {FallbackKey, "RDProVoiceEnabled"}
                     If settings(key) Is Nothing Then
-                        settings.Add(key, "True")
+                        settings.Add(key, If(key = FallbackKey, "True", Enabled.ToString()))
                         added.Add(key & " added")
                     End If
                 Next
