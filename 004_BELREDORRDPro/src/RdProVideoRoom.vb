@@ -113,8 +113,10 @@ Public NotInheritable Class RdProVideoRoom
 
     Private Shared Function Quote(s As String) As String
         ' Embedded double quotes are removed, not escaped, so a value cannot end the argument
-        ' early. For example, My "Room" becomes "My Room".
-        Return """" & s.Replace("""", "") & """"
+        ' early. For example, My "Room" becomes "My Room". Trailing backslashes are doubled, so
+        ' they do not escape the closing quote.
+        Dim t As String = s.Replace("""", "")
+        Return """" & t & New String("\"c, t.Length - t.TrimEnd("\"c).Length) & """"
     End Function
 
     ' -------------------------------------------------------------------------
