@@ -47,9 +47,16 @@ Public NotInheritable Class RdProVoiceRoom
     Private Function Agent() As RdAgentClient
         SyncLock _lock
             If _closed Then Throw New InvalidOperationException("the room voice session is closed")
-            ' A dead agent is replaced on the next use. The new one gets its own event handler
-            ' and a new audio tracking entry.
+            ' A dead agent is unhooked, disposed and replaced on the next use. The new one gets
+            ' its own event handler and a new audio tracking entry.
             If (_agent Is Nothing) OrElse (Not _agent.IsAlive()) Then
+                If _agent IsNot Nothing Then
+                    Try
+                        RemoveHandler _agent.CallEvent, AddressOf OnCallEvent
+                        _agent.Dispose()
+                    Catch ex As Exception
+                    End Try
+                End If
                 _agent = RdAgentClient.StartDedicated()
                 AddHandler _agent.CallEvent, AddressOf OnCallEvent
                 ' Registered under Me, which is the key Close passes to Untrack.
