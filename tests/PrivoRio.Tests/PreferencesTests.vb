@@ -144,6 +144,21 @@ Public Class PreferencesTests
     End Sub
 
     <Fact>
+    Public Sub TheLogsOthersFilterCanBeChosenAgainAfterAnotherFilter()
+        Using sv As New StandIn()
+            SignIn(sv, "ann")
+            Modcommon.OMLOGDB = New OMLogRepository(Path.Combine(sv.Dir, "OMLog.db3"))
+            Dim f As New PrivoRio.frmViewLog()
+            f.Show()
+            f.mnuOthers.PerformClick()
+            f.mnuImage.PerformClick()
+            f.mnuOthers.PerformClick()
+            Assert.Equal("days:all is:others", f.txtFilterSearch.TBox.Text)
+            f.Close()
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub TheStatusHistoryNamesSteppedOut()
         Using sv As New StandIn()
             Dim bob = sv.Client("bob")
