@@ -100,6 +100,16 @@ Public Class RdProTests
     End Sub
 
     <Fact>
+    Public Sub VideoCall_TitleEndingInABackslash_Starts()
+        Dim caller = RdProVideo.StartCaller("v-carol", New RdProVideoOptions() With {.Title = "Carol\"})
+        Try
+            Assert.NotNull(caller)
+        Finally
+            If caller IsNot Nothing Then caller.Dispose()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub VoiceRoom_MemberDialsListener_RoomEventsCarryPeer()
         Dim seen As New List(Of String)
         Dim handler As RdProVoiceRoom.RoomEventEventHandler = Sub(s, n, peer, p) AddLocked(seen, s.Key & ":" & n & ":" & peer)
