@@ -76,7 +76,7 @@ Partial Public Class frmUsers
 
             Select Case e.KeyCode 'application context menu
                 Case Keys.Apps
-                    Call ShowMenuInUserlist(DirectCast(sender, DataGridView), dgvList.CurrentRow.Index, 0, 0)
+                    If dgvList.CurrentRow IsNot Nothing Then Call ShowMenuInUserlist(DirectCast(sender, DataGridView), dgvList.CurrentRow.Index, 0, 0)
 
                 Case Keys.Escape
                     ' Only the filter grid closes the search; Escape is swallowed in both grids.
@@ -132,7 +132,7 @@ Partial Public Class frmUsers
                 Case Keys.Back
                     ' Applies only to the filter grid: drop the last search character and return
                     ' focus to the search box.
-                    If Not dgvList.Name = dgvUsers.Name Then frmMain.txtSearch.Text = frmMain.txtSearch.Text.Substring(0, frmMain.txtSearch.Text.Length - 1) : frmMain.txtSearch.Focus() : frmMain.MoveCursorToEnd()
+                    If Not dgvList.Name = dgvUsers.Name Then frmMain.txtSearch.Text = frmMain.txtSearch.Text.Substring(0, Math.Max(0, frmMain.txtSearch.Text.Length - 1)) : frmMain.txtSearch.Focus() : frmMain.MoveCursorToEnd()
                     ''Column Index inc and show next row
                 Case Keys.Up
                     If sender.Rows.Count <= 0 Then Exit Select
