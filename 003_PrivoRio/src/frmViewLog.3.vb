@@ -27,7 +27,7 @@ Partial Public Class frmViewLog
             Windows.Forms.Cursor.Current = Cursors.WaitCursor
             Dim firstMonthTableName As String = Modcommon.OMLOGDB.GetFirstMonthTableName
             ' The earliest month table sets the lower bound: the outer loop only runs while
-            ' endDate is after this date.
+            ' endDate is on or after this date.
             Dim minLoadDate As Date = OM.Common.Modcommon.CTableNameToDate(firstMonthTableName)
 
             Try
@@ -40,7 +40,7 @@ Partial Public Class frmViewLog
                 viewLogHTML.IsUnlimited = isUnlimitSearch
 
                 'Load longest message history
-                While endDate > minLoadDate
+                While endDate >= minLoadDate
                     monthEndDate = endDate
                     If CanAutoLoad() Then
                         ShowPrevMessageLoader(firstMessageID)
@@ -132,7 +132,7 @@ Partial Public Class frmViewLog
                                     'check current chat log exist or not, if not exist then exit loadmore
                                     canLoadMore = False
                                 ElseIf firstMonthTableName = logPrefix Then
-                                    minLoadDate = OM.Common.Modcommon.ToDateTime(Modcommon.OMLOGDB.GetFirstMessageCreatedDate(firstMonthTableName))
+                                    minLoadDate = OM.Common.Modcommon.ToDateTime(Modcommon.OMLOGDB.GetFirstMessageCreatedDate(firstMonthTableName)).Date
 
                                     If tstartDate < minLoadDate OrElse minLoadDate.Year <= 1900 Then
                                         canLoadMore = False
