@@ -31,7 +31,7 @@ Public Class ChangePassword
 
     Private Sub ChangeLanguage()
         Try
-            lblTitle.Text = ChangeLanguageForText("Change Password" & " - " & PRODUCT_NAME)
+            lblTitle.Text = ChangeLanguageForText("Change Password") & " - " & PRODUCT_NAME
             ' The designer text is already English, so only the title is translated for English.
             If OM_LANGUAGE.Equals("English") Then Return
 
