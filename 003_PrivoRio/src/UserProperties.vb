@@ -69,10 +69,8 @@ Partial Public Class UserProperties
     Private Sub ChangeLanguage()
         Try
 
-            ' The title is set before the English check so every language gets it. The product
-            ' name is joined in first, so the whole combined string is what gets passed for
-            ' translation.
-            lblTitle.Text = ChangeLanguageForText("User Profile - " & PRODUCT_NAME)
+            ' The title is set before the English check so every language gets it.
+            lblTitle.Text = ChangeLanguageForText("User Profile") & " - " & PRODUCT_NAME
 
             ' In English the caption and column headers keep the text they already have.
             If (OM_LANGUAGE.Equals("English")) Then Exit Sub
