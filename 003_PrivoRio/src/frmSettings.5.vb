@@ -320,8 +320,7 @@ Partial Public Class frmSettings
             ' GENERAL
             lblResetFolder.Text = ChangeLanguageForText("Reset")
             ToolTip1.SetToolTip(lblRefreshCusGroup, ChangeLanguageForText("Sync"))
-            ' The product name is joined in before translation, so the lookup key includes it.
-            lblTitle.Text = ChangeLanguageForText(PRODUCT_NAME & " - Preferences")
+            lblTitle.Text = PRODUCT_NAME & " - " & ChangeLanguageForText("Preferences")
             chkGenexit.Text = ChangeLanguageForText("Always ask me confirmation, when exit out of Messenger.")
             chkGenpopup.Text = ChangeLanguageForText("Show popup message when a user enters or exits.")
             chkSignOut.Text = ChangeLanguageForText("Sign out of all devices")
