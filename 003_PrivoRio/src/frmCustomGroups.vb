@@ -61,7 +61,7 @@ Public Class frmCustomGroups
         ' Choose-users mode hides the name panel and Save. The relabelled Cancel ("Ok") is then
         ' the only way to apply changes.
         If _cgroups = False AndAlso _chattroom = False Then
-            lblTitle.Text = ChangeLanguageForText("Choose Users - " & PRODUCT_NAME)
+            lblTitle.Text = ChangeLanguageForText("Choose Users") & " - " & PRODUCT_NAME
             pnlTop.Visible = False
             lblSaveSettings.Visible = False
             lblCancelSettings.Text = ChangeLanguageForText("Ok")
@@ -78,7 +78,7 @@ Public Class frmCustomGroups
 
         If _chattroom = True Then
             lblOMicon.Image = My.Resources.hash_dark_18
-            lblTitle.Text = ChangeLanguageForText("Chat Room - " & PRODUCT_NAME)
+            lblTitle.Text = ChangeLanguageForText("Chat Room") & " - " & PRODUCT_NAME
             lblGroupName.Text = ChangeLanguageForText("Chat Room:") & " "
             lblTitle.Size = New Size(90, 26)
             txtCusGroup.Size = New Size(292, 25)
