@@ -35,6 +35,31 @@ Public Class ViewLogTests
     End Sub
 
     <Fact>
+    Public Sub ADayOfAnotherMonthWithTheSameDayNumberHasItsOwnHeaderAndItsGroupChats()
+        Dim dir = Path.Combine(Path.GetTempPath(), "pr-vl-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        Modcommon.OMLOGDB = New OMLogRepository(Path.Combine(dir, "OMLog.db3"))
+        Modcommon.ICHAT_DESIGN = New PrivoRio.DefaultChatView()
+        ExClient.Init(New XMPPClient With {.UserId = 1, .UserKey = "1@chat.local", .Displayname = "Me", .MyJid = New Jid("1@chat.local")})
+        Dim dec As New Date(2026, 12, 5, 9, 15, 0)
+        Dim nov As New Date(2026, 11, 5, 16, 0, 0)
+        Dim row = Function(id As String, d As Date, text As String, gkey As String) New UserViewLog With {.MessageID = id, .UserID = 2, .Type = "R", .FromName = "BOB", .ToName = "Me", .Message = text,
+                                                                                                          .CreatedTime = ToStandardDateString(d), .CreatedDateOnly = d.ToString("yyyy-MM-dd"), .IsGroupChat = gkey IsNot Nothing, .GroupChatKey = gkey}
+
+        ' a log of two months, its rows filled as the log database gives them
+        Dim rows As New List(Of UserViewLog) From {row("d1", dec, "budget for january", Nothing), row("n1", nov, "old november note", Nothing),
+                                                   row("g1", nov.AddMinutes(5), "november team talk", "g1@chat.local")}
+        rows.ForEach(Sub(r) Modcommon.OMLOGDB.ReplaceUserLogNullValues(r))
+        Dim view As New PrivoRio.ViewLog(1, "Me", Nothing)
+        view.ChatLogList(rows)
+        Dim html As String = view.GetLogList()
+
+        Assert.Contains(nov.ToString("dd/MM/yyyy"), html)
+        Assert.Contains("old november note", html)
+        Assert.Contains("november team talk", html)
+    End Sub
+
+    <Fact>
     Public Sub AFileLoggedUnderABareNameStillHasItsEntry()
         Dim dir = Path.Combine(Path.GetTempPath(), "pr-vl-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(dir)
