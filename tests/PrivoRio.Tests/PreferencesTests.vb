@@ -159,6 +159,35 @@ Public Class PreferencesTests
     End Sub
 
     <Fact>
+    Public Sub EnterInTheLogsSearchListPicksTheUserDownHighlighted()
+        Using sv As New StandIn()
+            SignIn(sv, "ann")
+            Modcommon.OMLOGDB = New OMLogRepository(Path.Combine(sv.Dir, "OMLog.db3"))
+            For Each u In {(9801L, "QUILLA"), (9802L, "QUILLB"), (9803L, "QUILLC")}
+                OM.User.UserCollection.Add(u.Item1, New OM.User.LUser With {.UserId = u.Item1, .Name = u.Item2, .Key = u.Item1 & "@test.local", .UserStatus = OM.User.UserStatus.Online})
+            Next
+            Dim f As New PrivoRio.frmViewLog()
+            f.Show()
+            Dim picked As String = Nothing
+            AddHandler f.cboSearchUser.DropDownSelectedValue, Sub(name) picked = name
+            Dim press = Sub(c As Control, k As Keys) GetType(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(c, {New KeyEventArgs(k)})
+            f.txtFilterSearch.TBox.Focus()
+            f.txtFilterSearch.TBox.Text = "quill"
+            Dim grid = f.cboSearchUser.dgvUsers
+            Assert.Equal(3, grid.RowCount)
+            Dim second = CStr(grid.Rows(1).Cells(0).Value)
+
+            ' Down in the box highlights the second name and takes the focus to the list; Enter there
+            press(f.txtFilterSearch.TBox, Keys.Down)
+            Assert.True(grid.Item(0, 1).Selected)
+            press(grid, Keys.Enter)
+
+            Assert.Equal(second, picked)
+            f.Close()
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub TheStatusHistoryNamesSteppedOut()
         Using sv As New StandIn()
             Dim bob = sv.Client("bob")
