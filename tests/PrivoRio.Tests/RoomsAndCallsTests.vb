@@ -238,6 +238,32 @@ Public Class RoomsAndCallsTests
     End Sub
 
     <Fact>
+    Public Sub ARoomEditedByAUserWithoutAStoredRoleIsSavedAndTheFormCloses()
+        Dim key = "r9@conference.test.local"
+        Dim ann = _sv.SignIn("ann"), bob = _sv.SignIn("bob")
+        Dim room = _sv.Repo.AddChatRoom(New OM.OMLSDB.DTO.ChatRoom With {.CompanyID = 1, .RoomKey = key, .RoomName = "Budget", .UpdatedDate = Now})
+        _sv.Repo.AddChatRoomUser(room.ChatRoomID, ann.UserId & "|" & ann.UserId & "@test.local|O;" & bob.UserId & "|" & bob.UserId & "@test.local|M")
+        UseLocalDatabases(ann)
+        ' ann's copy of the room holds bob's row only
+        Dim localID = Modcommon.OMDB.AddChatRoom(New OM.OMDB.DTO.ChatRoom With {.ChatRoomName = "Budget", .ChatRoomKey = key, .NewChatRoomName = "Budget", .NewChatRoomKey = key, .UpdatedDate = Now,
+                                                                              .ChatRoomNotification = True, .LeaveRoom = True, .AdminOnlyChat = False, .PhotoKey = ""})
+        Modcommon.OMDB.AddChatRoomUsers(localID, bob.UserId & "|M", False)
+        Dim host As New PrivoRio.UserHost()
+        For Each c In {ann, bob}
+            OM.User.UserCollection.Add(c.UserId, New OM.User.LUser With {.UserId = c.UserId, .Name = c.Username.ToUpper(), .Key = c.UserId & "@test.local", .JKey = New Jid(c.UserId & "@test.local"), .UserStatus = OM.User.UserStatus.Online})
+        Next
+
+        ' ann's Edit Chat Room: the name changed, then Save
+        Dim f As New PrivoRio.frmCustomGroups(False, True, "", "Budget", localID)
+        f.Show()
+        f.txtCusGroup.TBox.Text = "Budget 2027"
+        Click(f.lblSaveSettings)
+
+        Assert.True(PumpUntil(Function() f.IsDisposed))
+        Assert.NotNull(Modcommon.OMDB.GetChatRoomUser(localID, bob.UserId))
+    End Sub
+
+    <Fact>
     Public Sub ADeclinedCallIsAnsweredToTheCaller()
         Dim ann = _sv.SignIn("ann"), bob = _sv.SignIn("bob")
         Dim answer As Message = Nothing
