@@ -221,7 +221,7 @@ Partial Public Class frmMain
 
             Dim arrClass As String() = pInfo.ListingClassName.Split(".")
             Dim tempstr As String = String.Empty
-            If CURRENTRIGHT_FORM IsNot Nothing Then
+            If CURRENTRIGHT_FORM IsNot Nothing AndAlso Not CURRENTRIGHT_FORM.IsDisposed Then
                 tempstr = CURRENTRIGHT_FORM.GetType().ToString
             End If
             If tempstr = pInfo.ListingClassName Then Exit Sub
