@@ -405,13 +405,14 @@ Partial Public Class frmMain
                     Dim _pluginImage As PluginImage = TryCast(con, PluginImage)
 
                     If _pluginImage IsNot Nothing Then
-                        ' "Information" and "OutputWall" act on the first PluginImage reached,
-                        ' whichever it is. Other names wait for the icon whose PluginName matches.
-                        ' A plugin actually named "Information" is caught by the first case.
+                        ' "Information" selects its own icon and "OutputWall" acts on the first
+                        ' PluginImage reached. Other names wait for the icon whose PluginName
+                        ' matches. A plugin actually named "Information" is caught by the first case.
                         Select Case pluginName
                             Case "Information"
                                 SetDeselectedIcon()
-                                DirectCast(con, PluginImage).SetSelectedImage(Nothing)
+                                Dim infoImage = TryCast(GetControlFromPluginTools("Information"), PluginImage)
+                                If infoImage IsNot Nothing Then infoImage.SetSelectedImage(Nothing)
 
                                 LoadForms(7, True, False)
                                 Exit For
