@@ -136,7 +136,7 @@ Partial Public Class frmMain
             ' The clicked picture sits inside a PluginImage whose Tag holds the PluginInfo.
             Dim plgInfo As PluginInfo = TryCast(pic.Parent.Tag, PluginInfo)
 
-            Select Case plgInfo.ListingClassName
+            Select Case plgInfo?.ListingClassName
                 Case "OM.Reminders.frmReminder", "OM.Task.TaskList"
                     Dim key As String
                     If plgInfo.ListingClassName = "OM.Reminders.frmReminder" Then
