@@ -142,8 +142,7 @@ Partial Public Class frmMain
     End Function
 
     ''' <summary>
-    ''' If the client check throws, rslt keeps its default False, so the host reports itself as
-    ''' connected.
+    ''' If the client check throws, the host reports itself as disconnected.
     ''' </summary>
     Public Function GetServerDisconnect() As Boolean Implements IPluginHost.GetServerDisconnect
         Dim rslt As Boolean
@@ -151,6 +150,7 @@ Partial Public Class frmMain
             rslt = Not ExClient.Client().Authenticated
         Catch ex As Exception
             LogData(ex)
+            rslt = True
         End Try
         Return rslt
     End Function
