@@ -545,7 +545,7 @@ Partial Public Class frmMain
         ' Shows the main window first if it is not active, then acts on the first tool whose
         ' PluginInfo has this ListingClassName. When the centre's right panel is collapsed, the
         ' list opens in the centre; BELREDOR.Report.TempList opens in its own window instead. When the
-        ' panel is open, the list opens on the right side. Exceptions are swallowed.
+        ' panel is open, the list opens on the right side. Exceptions are logged.
         Dim p As PluginInfo
         Try
             If Not WinMod.IsActiveMainWindow Then
@@ -587,6 +587,7 @@ Partial Public Class frmMain
                 End If
             Next
         Catch ex As Exception
+            LogData(ex)
         End Try
     End Sub
 
@@ -681,6 +682,7 @@ Partial Public Class frmMain
 
             End If
         Catch ex As Exception
+            LogData(ex)
         End Try
     End Sub
 
