@@ -235,7 +235,7 @@ Partial Public Class frmMain
             RegistryHelper.SetValue(RegistrySection.Security, RegistryKeyword.LinkserverPassword, String.Empty)
             UserServices.RaiseEvent_OnSignOff(UserServices.GetCurrentUser())
             If _xClient IsNot Nothing AndAlso _xClient.HasConnection() Then _xClient.Close()
-            _xClient.Displayname = String.Empty
+            If _xClient IsNot Nothing Then _xClient.Displayname = String.Empty
             ShowRetryIcon(False)
             lblUsername.Text = String.Empty
             ' The next sign-in's roster fills the list again, and its presences tell who is online.
