@@ -109,6 +109,23 @@ Public Class ChatToolsTests
     End Sub
 
     <Fact>
+    Public Sub BoldPickedOnTheFontIconIsKeptWhenTheStoredSizeIsNotInItsList()
+        OpenChat()
+        Modcommon.CHAT_FONT_SIZE = "13"
+        Modcommon.CHAT_FONT_BOLD = "Normal"
+        Dim f As New PrivoRio.frmFont(_chat)
+        f.Show()
+        Application.DoEvents()
+
+        f.tsbBold.PerformClick()
+        ' the popup loses the focus: it saves and closes
+        Raise(f, "OnDeactivate", EventArgs.Empty)
+
+        Assert.Equal("Bold", Modcommon.OMDB.GetSettingsValue("ChatFontBold", "", True))
+        Assert.Equal("13", Modcommon.OMDB.GetSettingsValue("ChatFontSize", "", True))
+    End Sub
+
+    <Fact>
     Public Sub ShowToolbarOnTheToolBarsMenuTogglesAndKeepsTheSetting()
         OpenChat()
         Modcommon.SHOW_TOOLBAR = False
