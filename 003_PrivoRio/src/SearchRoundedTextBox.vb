@@ -441,8 +441,8 @@ Public Class SearchRoundedTextBox
 
         If Not String.IsNullOrEmpty(WaterMarkText) Then
             ' The watermark is plain text in the box, so focus clears it only while the text still
-            ' equals it. Gray text turns black for typing.
-            If TBox.Text.Equals(WaterMarkText) Then
+            ' equals it in gray. Gray text turns black for typing.
+            If TBox.ForeColor = Color.Gray AndAlso TBox.Text.Equals(WaterMarkText) Then
                 TBox.Text = String.Empty
                 TBox.ForeColor = Color.Black
 
