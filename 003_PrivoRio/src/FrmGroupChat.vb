@@ -1072,7 +1072,7 @@ Public Class frmGroupChat
             ' Splits the Tag stored by LoadCustomGroupsMenu. A user matches either by user id or
             ' by group name, and is invited only if not already in the grid. The disabled "None"
             ' placeholder does nothing.
-            Dim x() As String = item.Tag.ToString.Split(CChar("|"))
+            Dim x() As String = item.Tag.ToString.Split(New Char() {CChar("|")}, StringSplitOptions.RemoveEmptyEntries)
             For Each usr As UserInfo In UserList
                 If Array.IndexOf(x, usr.UserId.ToString) > -1 OrElse Array.IndexOf(x, usr.Groupname) > -1 Then
                     If FindRow(usr.Name) < 0 Then
