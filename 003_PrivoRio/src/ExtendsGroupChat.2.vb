@@ -385,7 +385,7 @@ Public Class ExtendsGroupChat
             Dim xArg = ICHAT_TABS.GetExtendsArg(cForm, key)
             If mnu.Text = "None" Then Return
             Dim lstUsers = UserCollection.GetUsers.ToList()
-            Dim users As String() = mnu.Name.ToString.Split("|")
+            Dim users As String() = mnu.Name.ToString.Split(New Char() {"|"c}, StringSplitOptions.RemoveEmptyEntries)
             For Each luser In lstUsers
                 If users.Contains(luser.UserId) OrElse users.Contains(luser.Groupname) Then
                     If ICHAT_TABS.FindGroupUserIndex(cForm, xArg, luser.Name) < 0 Then
@@ -404,7 +404,7 @@ Public Class ExtendsGroupChat
     ''' </summary>
     Public Shared Function FindChatGroupRow(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs, ByVal group As String) As Integer
         Try
-            Dim users As String() = group.ToString.Split("|")
+            Dim users As String() = group.ToString.Split(New Char() {"|"c}, StringSplitOptions.RemoveEmptyEntries)
             Dim ulst = UserServices.GetUserList()
             For Each usr In ulst
                 If Array.IndexOf(users, usr.UserId.ToString) > -1 OrElse Array.IndexOf(users, usr.Groupname) > -1 Then
@@ -616,7 +616,7 @@ Public Class ExtendsGroupChat
             Try
                 Dim flg As Integer = -1
                 Dim ulst = UserCollection.GetUsers.ToList()
-                Dim users As String() = gname.ToString.Split("|")
+                Dim users As String() = gname.ToString.Split(New Char() {"|"c}, StringSplitOptions.RemoveEmptyEntries)
                 For Each usr In ulst
                     If Array.IndexOf(users, usr.UserId.ToString) > -1 OrElse Array.IndexOf(users, usr.Groupname) > -1 Then
                         If Not ADD_OFFLINEUSER_GROUP_CHAT Then
@@ -639,7 +639,7 @@ Public Class ExtendsGroupChat
     Public Shared Sub InviteCustomGroupName(ByVal cForm As ChatMaster, ByVal xArg As ExtendsChatArgs, ByVal gkey As String)
         Try
             Dim ulst = UserCollection.GetUsers.ToList()
-            Dim users As String() = gkey.ToString.Split("|")
+            Dim users As String() = gkey.ToString.Split(New Char() {"|"c}, StringSplitOptions.RemoveEmptyEntries)
             For Each usr In ulst
                 If Array.IndexOf(users, usr.UserId.ToString) > -1 OrElse Array.IndexOf(users, usr.Groupname) > -1 Then
                     If Not ADD_OFFLINEUSER_GROUP_CHAT Then
