@@ -100,7 +100,7 @@ Public Class frmCustomGroupsNew
         ' value set above.
         Dim formHeight As Short = Me.Height
         If _cgroups = False AndAlso _chattroom = False Then
-            lblTitle.Text = ChangeLanguageForText(String.Concat("Choose Users - ", PRODUCT_NAME))
+            lblTitle.Text = ChangeLanguageForText("Choose Users") & " - " & PRODUCT_NAME
             pnlTop.Visible = False
             lblSaveSettings.Visible = False
             lblCancelSettings.Text = ChangeLanguageForText("Ok")
@@ -111,7 +111,7 @@ Public Class frmCustomGroupsNew
 
         If _chattroom = True Then
             lblOMicon.Image = My.Resources.hash_dark_18
-            lblTitle.Text = ChangeLanguageForText(String.Concat("Chat Room - ", PRODUCT_NAME))
+            lblTitle.Text = ChangeLanguageForText("Chat Room") & " - " & PRODUCT_NAME
             lblGroupName.Text = ChangeLanguageForText("Chat Room") & " "
             Me.ShowInTaskbar = True
             Me.Icon = My.Resources.hash_16
