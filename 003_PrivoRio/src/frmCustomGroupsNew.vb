@@ -333,9 +333,9 @@ Public Class frmCustomGroupsNew
                 Dim photoLocation = Path.Combine(Modcommon.CHATROOM_PHOTO_PATH, "ChatroomPhoto.jpg")
 
                 If pctPhoto.Tag = "1" Then 'copy from new selected file
-                    ' MMddhhmmss adds ten digits to "C" plus the user id, so user 42 gets "C42"
-                    ' followed by ten digits and ".jpg". hh is the 12-hour clock.
-                    Dim fileName = String.Format("C{0}{1}.jpg", ExClient.Client().UserId, Now.ToString("MMddhhmmss", System.Globalization.CultureInfo.InvariantCulture))
+                    ' yyyyMMddHHmmss adds fourteen digits to "C" plus the user id, so user 42 gets
+                    ' "C42" followed by fourteen digits and ".jpg". HH is the 24-hour clock.
+                    Dim fileName = String.Format("C{0}{1}.jpg", ExClient.Client().UserId, Now.ToString("yyyyMMddHHmmss", System.Globalization.CultureInfo.InvariantCulture))
                     _photoKey = fileName
 
                     Dim photoLocationBig = Path.Combine(Modcommon.CHATROOM_PHOTO_BIG_PATH, fileName)
