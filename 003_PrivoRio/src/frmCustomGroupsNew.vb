@@ -454,7 +454,7 @@ Public Class frmCustomGroupsNew
                     photoKey = existingRoom.PhotoKey
                 End If
                 Dim ru As OM.OMDB.DTO.ChatRoomUser = Modcommon.OMDB.GetChatRoomUser(_chatroomid, _currentUser.UserId)
-                sbUsers.AppendFormat("{0}|{1};", _currentUser.UserId, ru.Role)
+                sbUsers.AppendFormat("{0}|{1};", _currentUser.UserId, If(ru Is Nothing, "O", ru.Role))
             End If
 
             ' Notification and photo key carry over from the stored room, but these two flags
