@@ -28,7 +28,7 @@ Public Class frmPhoto
         Try
             ' The designer texts are English, so no translation is needed.
             If OM_LANGUAGE.Equals("English") Then Exit Sub
-            Me.lblTitle.Text = ChangeLanguageForText("Photo" & " - " & PRODUCT_NAME)
+            Me.lblTitle.Text = ChangeLanguageForText("Photo") & " - " & PRODUCT_NAME
             Me.lblPreView.Text = ChangeLanguageForText("Preview")
             Me.lblOkPhoto.Text = ChangeLanguageForText("Ok")
             Me.lblCancelPhoto.Text = ChangeLanguageForText("Cancel")
