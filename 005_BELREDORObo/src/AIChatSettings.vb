@@ -720,7 +720,7 @@ function focusfield(id) {
 
     Private Sub AIChatSettings_Load(sender As Object, e As EventArgs) Handles Me.Load
         Try
-            lblTitle.Text = ChangeLanguageForText("Assistant Settings - " & OM.Common.Modcommon.PRODUCT_NAME)
+            lblTitle.Text = ChangeLanguageForText("Assistant Settings") & " - " & OM.Common.Modcommon.PRODUCT_NAME
             HideMinMaxButton()
             Me.ClientSize = New Size(Me.ClientSize.Width, FORM_HEIGHT_COLLAPSED)
             ' Created before the page is loaded so DocumentCompleted can attach it as the
