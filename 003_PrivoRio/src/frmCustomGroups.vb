@@ -1648,6 +1648,10 @@ LabelOutOf404:
 
         Try
 
+            If Me.InvokeRequired Then
+                Me.BeginInvoke(New MethodInvoker(Sub() PresenceCallback(sender, pres, data)))
+                Exit Sub
+            End If
             pres.SetAttribute("received", "1")
             ExClient.Client().PresenceGrabber.Remove(pres.Id)
 
