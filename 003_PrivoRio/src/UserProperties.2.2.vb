@@ -10,9 +10,9 @@ Partial Public Class UserProperties
     Private Sub ChangeLanguage()
         Try
 
-            ' This runs before the English check, so the title, which carries the product name, is
-            ' set in every language, English included.
-            CType(lblTitle, Label).Text = ChangeLanguageForText("User Profile - " & PRODUCT_NAME)
+            ' This runs before the English check, so the title is set in every language, English
+            ' included.
+            CType(lblTitle, Label).Text = ChangeLanguageForText("User Profile") & " - " & PRODUCT_NAME
 
 
             ' String.Equals here is an ordinal, case-sensitive match, so only the exact value
