@@ -8,7 +8,7 @@ Imports OM.Packet.protocol.advanced
 Imports OM.Packet.protocol.client
 Imports Xunit
 
-''' <summary>A file to a signed-out user (with both sides' log rows), a new room, the room form's add-all, a renamed room in the contact list, a member leaving a room, a declined call and the note of a long call, between clients of the chat server stand-in.</summary>
+''' <summary>A file to a signed-out user (with both sides' log rows), a new room, the room form's add-all, a renamed room in the contact list, a room with empty settings saved from the room form, a member leaving a room, a declined call and the note of a long call, between clients of the chat server stand-in.</summary>
 Public Class RoomsAndCallsTests
     Implements IDisposable
 
@@ -260,6 +260,36 @@ Public Class RoomsAndCallsTests
         Click(f.lblSaveSettings)
 
         Assert.True(PumpUntil(Function() f.IsDisposed))
+        Assert.NotNull(Modcommon.OMDB.GetChatRoomUser(localID, bob.UserId))
+    End Sub
+
+    <Fact>
+    Public Sub ARoomStoredWithoutItsSettingsOrTheEditorsRoleIsSavedFromTheNewRoomForm()
+        Dim key = "r8@conference.test.local"
+        Dim ann = _sv.SignIn("ann"), bob = _sv.SignIn("bob")
+        Dim room = _sv.Repo.AddChatRoom(New OM.OMLSDB.DTO.ChatRoom With {.CompanyID = 1, .RoomKey = key, .RoomName = "Budget", .UpdatedDate = Now})
+        _sv.Repo.AddChatRoomUser(room.ChatRoomID, ann.UserId & "|" & ann.UserId & "@test.local|O;" & bob.UserId & "|" & bob.UserId & "@test.local|M")
+        UseLocalDatabases(ann)
+        ' ann's copy of the room has empty notification, leave-room and admin-only settings, and holds bob's row only
+        Dim localID = Modcommon.OMDB.AddChatRoom(New OM.OMDB.DTO.ChatRoom With {.ChatRoomName = "Budget", .ChatRoomKey = key, .NewChatRoomName = "Budget", .NewChatRoomKey = key, .UpdatedDate = Now, .PhotoKey = ""})
+        Modcommon.OMDB.AddChatRoomUsers(localID, bob.UserId & "|M", False)
+        Dim host As New PrivoRio.UserHost()
+        For Each c In {ann, bob}
+            OM.User.UserCollection.Add(c.UserId, New OM.User.LUser With {.UserId = c.UserId, .Name = c.Username.ToUpper(), .Key = c.UserId & "@test.local", .JKey = New Jid(c.UserId & "@test.local"), .UserStatus = OM.User.UserStatus.Online})
+        Next
+
+        ' ann's Edit Chat Room (frmCustomGroupsNew): the name changed, then Save
+        Dim f As New PrivoRio.frmCustomGroupsNew(False, True, "", "Budget", localID)
+        f.Show()
+        f.txtCusGroup.TBox.Text = "Budget 2027"
+        Click(f.lblSaveSettings)
+        Assert.True(PumpUntil(Function() f.IsDisposed))
+
+        Dim saved = Modcommon.OMDB.GetChatRoom(key)
+        Assert.Equal("Budget 2027", saved.ChatRoomName)
+        Assert.True(saved.ChatRoomNotification)
+        Assert.True(saved.LeaveRoom)
+        Assert.False(saved.AdminOnlyChat)
         Assert.NotNull(Modcommon.OMDB.GetChatRoomUser(localID, bob.UserId))
     End Sub
 
