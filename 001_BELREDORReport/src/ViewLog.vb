@@ -939,8 +939,7 @@ Public Class ViewLog
         Try
 
             ClearLog()
-            _displayedUsers = New List(Of Long)
-            _displayedRooms = New List(Of String)
+            ClearUsersAndRooms()
             _chatLogs = Nothing
             _reactVoteLogs.Clear()
             _aUsers = Nothing

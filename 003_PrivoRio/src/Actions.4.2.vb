@@ -131,7 +131,6 @@ Partial Friend NotInheritable Class Actions
                                     P.RD = New OM.RD.RemoteDesktop
                                     GW.ADDRDhandler(P)
                                     P.RD.ConnectToServer(IS_SSL_VOIP_SERVER, ExClient.Client.ServerIP, True, ExClient.Client.Displayname, "Group Chat", msg.GetAttribute("K"), True, False, False, IntPtr.Zero, True, 0, False, Is_Above_1_9_22_Server)
-                                    Exit Sub
                                 End If
                                 Exit Sub
                             End If

@@ -108,6 +108,10 @@ Partial Public Class BubbleChatView : Implements IChatView
                 End If
 
             End If
+            ' The names as the page's script arguments take them, and the path as the retry links take it.
+            Dim jsFileName As String = System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fileName))
+            Dim jsFromName As String = System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fromName))
+            Dim retryPath As String = If(filePathForImage, "").Replace("\'", "&#39;")
 
             If Not String.IsNullOrEmpty(fileName) Then
                 imgFileName = IO.Path.GetFileName(fileName)
@@ -202,14 +206,14 @@ Partial Public Class BubbleChatView : Implements IChatView
 
                         If isImageExtension Then
 
-                            sb.Append("<div class='small_file" & Actions.GetBigImageCss(width, height) & "' style='display:inline;'><img src=""" & filePath_ & """ onerror=""javascript:errorimage(this, '" & imageAlertText & "')"" width='" & width & "' height='" & height & "' onclick=""window.external.OpenOrDownloadFile('" + filePathForImage + "','" + keyy + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fromName)) + "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" />")
+                            sb.Append("<div class='small_file" & Actions.GetBigImageCss(width, height) & "' style='display:inline;'><img src=""" & filePath_ & """ onerror=""javascript:errorimage(this, '" & imageAlertText & "')"" width='" & width & "' height='" & height & "' onclick=""window.external.OpenOrDownloadFile('" + filePathForImage + "','" + keyy + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + jsFileName + "', '" + jsFromName + "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" />")
                             sb.Append("</div>")
 
                         ElseIf isAudioFile Then
                             sb.Append("<div class='audio_file' style='display:inline;'>").Append(HtmlHelper.GetAudioHTML(filePath_))
                             sb.Append("</div>")
                         Else
-                            sb.Append("<div class='file_format'><img src=""" & extensionImg & """ onclick=""window.external.OpenOrDownloadFile('" + filePathForImage + "','" + keyy + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fromName)) + "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" /></div>")
+                            sb.Append("<div class='file_format'><img src=""" & extensionImg & """ onclick=""window.external.OpenOrDownloadFile('" + filePathForImage + "','" + keyy + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + jsFileName + "', '" + jsFromName + "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" /></div>")
                         End If
 
                         If isImageExtension OrElse isAudioFile Then
@@ -243,7 +247,7 @@ Partial Public Class BubbleChatView : Implements IChatView
                             sb.Append("<span class='autodownloadfile' " &
                                       "onmouseover=""this.style.textDecoration='underline'"" " &
                                       "onmouseout=""this.style.textDecoration='none'"" " &
-                                      "onclick=""window.external.DownloadFile('" & keyy & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fileName)) & "', '" & System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fromName)) & "','','" & messageID & "','" & fileID & "','" & parentKey & "') "">" & ChangeLanguageForText("Download") & "</span>").Append(vbNewLine)
+                                      "onclick=""window.external.DownloadFile('" & keyy & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & jsFileName & "', '" & jsFromName & "','','" & messageID & "','" & fileID & "','" & parentKey & "') "">" & ChangeLanguageForText("Download") & "</span>").Append(vbNewLine)
                             sb.Append("<div class='status'></div>")
                             sb.Append("</div>").Append(vbNewLine)
 
@@ -257,10 +261,10 @@ Partial Public Class BubbleChatView : Implements IChatView
                         sb.AppendFormat("<div id='{0}' class='file_container' {1} {2}>", fileHash, GetUnArg(fromName), GetTmArg(createdTime)).Append(vbNewLine)
 
                         If isImageExtension Then
-                            sb.Append("<div class='small_file" & Actions.GetBigImageCss(width, height) & "' style='display:inline;'><img id='s_" & fileHash & "' src=""" & filePath_ & """  onerror=""javascript:errorimage(this, '" & imageAlertText & "')""  width='" & width & "' height='" & height & "' onclick=""window.external.OpenOrDownloadFile('" + filePathForImage + "','" + keyy + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fromName)) + "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" />")
+                            sb.Append("<div class='small_file" & Actions.GetBigImageCss(width, height) & "' style='display:inline;'><img id='s_" & fileHash & "' src=""" & filePath_ & """  onerror=""javascript:errorimage(this, '" & imageAlertText & "')""  width='" & width & "' height='" & height & "' onclick=""window.external.OpenOrDownloadFile('" + filePathForImage + "','" + keyy + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + jsFileName + "', '" + jsFromName + "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" />")
                             sb.Append("</div>")
                         Else
-                            sb.Append("<div class='file_format'><img id='s_" & fileHash & "' src=""" & extensionImg & """ onclick=""window.external.OpenOrDownloadFile('" + filePathForImage + "','" + keyy + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fromName)) + "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" /></div>")
+                            sb.Append("<div class='file_format'><img id='s_" & fileHash & "' src=""" & extensionImg & """ onclick=""window.external.OpenOrDownloadFile('" + filePathForImage + "','" + keyy + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + jsFileName + "', '" + jsFromName + "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" /></div>")
                         End If
 
                         Dim extCss = String.Empty
@@ -301,7 +305,7 @@ Partial Public Class BubbleChatView : Implements IChatView
                             sb.Append("<span class='autodownloadfile' " &
                                       "onmouseover=""this.style.textDecoration='underline'"" " &
                                       "onmouseout=""this.style.textDecoration='none'"" " &
-                                      "onclick=""window.external.DownloadFile('" & keyy & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fileName)) & "', '" & System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fromName)) & "','','" & messageID & "','" & fileID & "','" & parentKey & "') "">" & ChangeLanguageForText("Download") & "</span>").Append(vbNewLine)
+                                      "onclick=""window.external.DownloadFile('" & keyy & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & jsFileName & "', '" & jsFromName & "','','" & messageID & "','" & fileID & "','" & parentKey & "') "">" & ChangeLanguageForText("Download") & "</span>").Append(vbNewLine)
                             sb.Append("<div class='status'></div>")
                             sb.Append("</div>").Append(vbNewLine)
 
@@ -312,7 +316,7 @@ Partial Public Class BubbleChatView : Implements IChatView
                             sb.Append("<span class='retryfilespan' " &
                                       "onmouseover=""this.style.textDecoration='underline'"" " &
                                       "onmouseout=""this.style.textDecoration='none'"" " &
-                                      "onclick='clickretry(this, """ & keyy & """,""" & ToStandardDateString(createdTime) & """, """ & fileHash & """, """ & If(filePathForImage, "").Replace("\'", "&#39;") & """) '>" & ChangeLanguageForText("Retry") & "</span>")
+                                      "onclick='clickretry(this, """ & keyy & """,""" & ToStandardDateString(createdTime) & """, """ & fileHash & """, """ & retryPath & """) '>" & ChangeLanguageForText("Retry") & "</span>")
 
                             sb.Append("</div>")
 
@@ -366,7 +370,7 @@ Partial Public Class BubbleChatView : Implements IChatView
                             .Append("<span class='retryfilespan' " &
                                     "onmouseover=""this.style.textDecoration='underline'"" " &
                                     "onmouseout=""this.style.textDecoration='none'"" " &
-                                    "onclick='clickretry(this, """ & keyy & """,""" & ToStandardDateString(createdTime) & """, """ & fileform_.SaveHash & """, """ & If(filePathForImage, "").Replace("\'", "&#39;") & """) '>" & ChangeLanguageForText("Retry") & "</span>").Append(vbNewLine)
+                                    "onclick='clickretry(this, """ & keyy & """,""" & ToStandardDateString(createdTime) & """, """ & fileform_.SaveHash & """, """ & retryPath & """) '>" & ChangeLanguageForText("Retry") & "</span>").Append(vbNewLine)
                             .Append("</div>")
 
                             .Append("</div>")
@@ -379,13 +383,13 @@ Partial Public Class BubbleChatView : Implements IChatView
                         sb.AppendFormat("<div id='{0}' class='file_container' onmouseover='showopenfolder(this)' onmouseout='hideopenfolder(this)' {1} {2}>", fileHash, GetUnArg(fromName), GetTmArg(createdTime)).Append(vbNewLine)
 
                         If isImageExtension Then
-                            sb.Append("<div class='small_file" & Actions.GetBigImageCss(width, height) & "' style='display:inline;'><img id='s_" & fileHash & "' src=""" & filePath_ & """  onerror=""javascript:errorimage(this, '" & imageAlertText & "')""  width='" & width & "' height='" & height & "' onclick=""window.external.OpenOrDownloadFile('" + filePathForImage + "','" + keyy + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fromName)) + "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" />")
+                            sb.Append("<div class='small_file" & Actions.GetBigImageCss(width, height) & "' style='display:inline;'><img id='s_" & fileHash & "' src=""" & filePath_ & """  onerror=""javascript:errorimage(this, '" & imageAlertText & "')""  width='" & width & "' height='" & height & "' onclick=""window.external.OpenOrDownloadFile('" + filePathForImage + "','" + keyy + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + jsFileName + "', '" + jsFromName + "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" />")
                             sb.Append("</div>")
                         ElseIf isAudioFile Then
                             sb.Append("<div class='audio_file' style='display:inline;'>").Append(HtmlHelper.GetAudioHTML(filePath_))
                             sb.Append("</div>")
                         Else
-                            sb.Append("<div class='file_format'><img id='s_" & fileHash & "' src=""" & extensionImg & """ onclick=""window.external.OpenOrDownloadFile('" + filePathForImage + "','" + keyy + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fromName)) + "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" /></div>")
+                            sb.Append("<div class='file_format'><img id='s_" & fileHash & "' src=""" & extensionImg & """ onclick=""window.external.OpenOrDownloadFile('" + filePathForImage + "','" + keyy + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + jsFileName + "', '" + jsFromName + "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" /></div>")
                         End If
 
                         Dim style1 = ""
@@ -402,7 +406,7 @@ Partial Public Class BubbleChatView : Implements IChatView
                         If show_ Then
 
                             sb.AppendFormat("<div class='openfile' style='white-space: nowrap;overflow: visible;{0};'>", IIf(isImageExtension OrElse isAudioFile, "", "display:block;"))
-                            sb.Append("<span onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.OpenOrDownloadFile('" + filePathForImage + "','" + keyy + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fromName)) + "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"">" & ChangeLanguageForText("Open") & "</span>")
+                            sb.Append("<span onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.OpenOrDownloadFile('" + filePathForImage + "','" + keyy + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + jsFileName + "', '" + jsFromName + "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"">" & ChangeLanguageForText("Open") & "</span>")
 
                             sb.Append("<span class='fsep'>.</span>")
                             sb.Append("<span onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.ShowInFolder('" + filePathForImage + "')"">" & ChangeLanguageForText("Open Folder") & "</span>")
@@ -418,7 +422,7 @@ Partial Public Class BubbleChatView : Implements IChatView
                             sb.Append("<span class='autodownloadfile' " &
                                       "onmouseover=""this.style.textDecoration='underline'"" " &
                                       "onmouseout=""this.style.textDecoration='none'"" " &
-                                      "onclick=""window.external.DownloadFile('" & keyy & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fileName)) & "', '" & System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fromName)) & "','','" & messageID & "','" & fileID & "','" & parentKey & "') "">" & ChangeLanguageForText("Download") & "</span>").Append(vbNewLine)
+                                      "onclick=""window.external.DownloadFile('" & keyy & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & jsFileName & "', '" & jsFromName & "','','" & messageID & "','" & fileID & "','" & parentKey & "') "">" & ChangeLanguageForText("Download") & "</span>").Append(vbNewLine)
                             sb.Append("<div class='status'></div>")
                             sb.Append("</div>").Append(vbNewLine)
                         End If
@@ -464,7 +468,7 @@ Partial Public Class BubbleChatView : Implements IChatView
                                 .Append("<span class='autodownloadfile' " &
                                           "onmouseover=""this.style.textDecoration='underline'"" " &
                                           "onmouseout=""this.style.textDecoration='none'"" " &
-                                          "onclick=""window.external.DownloadFile('" & keyy & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fileName)) & "', '" & System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fromName)) & "','','" & messageID & "','" & fileID & "','" & parentKey & "') "">" & ChangeLanguageForText("Download") & "</span>")
+                                          "onclick=""window.external.DownloadFile('" & keyy & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & jsFileName & "', '" & jsFromName & "','','" & messageID & "','" & fileID & "','" & parentKey & "') "">" & ChangeLanguageForText("Download") & "</span>")
                                 .Append("</div>").Append(vbNewLine)
                             End If
 
@@ -480,9 +484,9 @@ Partial Public Class BubbleChatView : Implements IChatView
 
                             .AppendFormat("<div id='{0}' class='file_container' onmouseover='showopenfolder(this)' onmouseout='hideopenfolder(this)' {1} {2}>", fileform_.Hash, GetUnArg(fromName), GetTmArg(createdTime)).Append(vbNewLine)
 
-                            .Append("<div class='file_format'><img src=""" & extensionImg & """ onclick='window.external.OpenReceivedFile(""" & If(filePathForImage, "").Replace("\'", "&#39;") & """)' /></div>")
+                            .Append("<div class='file_format'><img src=""" & extensionImg & """ onclick='window.external.OpenReceivedFile(""" & retryPath & """)' /></div>")
 
-                            .Append("<div class='small_file'><img id='s_" & fileform_.Hash & "' onerror=""javascript:errorimage(this, '" & imageAlertText & "')"" onclick='window.external.OpenReceivedFile(""" & If(filePathForImage, "").Replace("\'", "&#39;") & """)' />").Append("</div>")
+                            .Append("<div class='small_file'><img id='s_" & fileform_.Hash & "' onerror=""javascript:errorimage(this, '" & imageAlertText & "')"" onclick='window.external.OpenReceivedFile(""" & retryPath & """)' />").Append("</div>")
 
                             .AppendFormat("<div class='single_inline_block {0}'>", IIf(isImageExtension, "r_file_block_size", ""))
 
@@ -526,7 +530,7 @@ Partial Public Class BubbleChatView : Implements IChatView
                             .Append("<span class='downloadfilespan' " &
                                     "onmouseover=""this.style.textDecoration='underline'"" " &
                                     "onmouseout=""this.style.textDecoration='none'"" " &
-                                    "onclick=""window.external.DownloadFile('" & keyy & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(imgFileName)) & "', '" & System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fromName)) & "', '" & HttpUtility.JavaScriptStringEncode(fileform_.SessionID) & "','','','') "">" & ChangeLanguageForText("Download") & "</span>").Append(vbNewLine)
+                                    "onclick=""window.external.DownloadFile('" & keyy & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(imgFileName)) & "', '" & jsFromName & "', '" & HttpUtility.JavaScriptStringEncode(fileform_.SessionID) & "','','','') "">" & ChangeLanguageForText("Download") & "</span>").Append(vbNewLine)
                             .Append("</div>")
 
                             .Append("</div>")
@@ -540,13 +544,13 @@ Partial Public Class BubbleChatView : Implements IChatView
                             .AppendFormat("<div id='{0}' class='file_container' onmouseover='showopenfolder(this)' onmouseout='hideopenfolder(this)' {1} {2}>", fileHash, GetUnArg(fromName), GetTmArg(createdTime)).Append(vbNewLine)
 
                             If isImageExtension Then
-                                .Append("<div class='small_file" & Actions.GetBigImageCss(width, height) & "' style='display:inline;'><img id='s_" & fileHash & "' src=""" & filePath_ & """  onerror=""javascript:errorimage(this, '" & imageAlertText & "')""  width='" & width & "' height='" & height & "' onclick=""window.external.OpenOrDownloadFile('" + filePathForImage + "','" + keyy + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fromName)) + "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" />")
+                                .Append("<div class='small_file" & Actions.GetBigImageCss(width, height) & "' style='display:inline;'><img id='s_" & fileHash & "' src=""" & filePath_ & """  onerror=""javascript:errorimage(this, '" & imageAlertText & "')""  width='" & width & "' height='" & height & "' onclick=""window.external.OpenOrDownloadFile('" + filePathForImage + "','" + keyy + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + jsFileName + "', '" + jsFromName + "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"" />")
                                 .Append("</div>")
                             ElseIf isAudioFile Then
                                 .Append("<div class='audio_file' style='display:inline;'>").Append(HtmlHelper.GetAudioHTML(filePath_))
                                 .Append("</div>")
                             Else
-                                .Append("<div class='file_format'><img id='s_" & fileHash & "' src=""" & extensionImg & """ onclick=""window.external.OpenOrDownloadFile('" + filePathForImage + "','" + keyy + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fromName)) + "','','" & System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(messageID)) & "','" & System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fileID)) & "','" & System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(parentKey)) & "','" & fileMode & "')"" /></div>")
+                                .Append("<div class='file_format'><img id='s_" & fileHash & "' src=""" & extensionImg & """ onclick=""window.external.OpenOrDownloadFile('" + filePathForImage + "','" + keyy + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + jsFileName + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fromName)) + "','','" & System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(messageID)) & "','" & System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fileID)) & "','" & System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(parentKey)) & "','" & fileMode & "')"" /></div>")
                             End If
 
                             Dim n As String = String.Empty
@@ -558,7 +562,7 @@ Partial Public Class BubbleChatView : Implements IChatView
                             If show_ Then
 
                                 .AppendFormat("<div class='openfile {2}' style='white-space: nowrap;overflow: visible;{0};{1}'>", IIf(isImageExtension OrElse isAudioFile, "", "display:block;"), BrowserHelper.GetOpenFileLeftTopStyle(width, height), IIf(isAudioFile, "audio-open", ""))
-                                .Append("<span onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.OpenOrDownloadFile('" + filePathForImage + "','" + keyy + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fromName)) + "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"">" & ChangeLanguageForText("Open") & "</span>")
+                                .Append("<span onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.OpenOrDownloadFile('" + filePathForImage + "','" + keyy + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + jsFileName + "', '" + jsFromName + "','','" & messageID & "','" & fileID & "','" & parentKey & "','" & fileMode & "')"">" & ChangeLanguageForText("Open") & "</span>")
 
                                 .Append("<span class='fsep'>.</span>")
                                 .Append("<span onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.ShowInFolder('" + filePathForImage + "')"">" & ChangeLanguageForText("Open Folder") & "</span>")
@@ -574,7 +578,7 @@ Partial Public Class BubbleChatView : Implements IChatView
                                 .Append("<span class='autodownloadfile' " &
                                           "onmouseover=""this.style.textDecoration='underline'"" " &
                                           "onmouseout=""this.style.textDecoration='none'"" " &
-                                          "onclick=""window.external.DownloadFile('" & keyy & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fileName)) & "', '" & System.Net.WebUtility.HtmlEncode(HttpUtility.JavaScriptStringEncode(fromName)) & "','','" & messageID & "','" & fileID & "','" & parentKey & "') "">" & ChangeLanguageForText("Download") & "</span>")
+                                          "onclick=""window.external.DownloadFile('" & keyy & "','" & ToStandardDateString(createdTime) & "', '" & fileHash & "', '" & jsFileName & "', '" & jsFromName & "','','" & messageID & "','" & fileID & "','" & parentKey & "') "">" & ChangeLanguageForText("Download") & "</span>")
                                 .Append("<div class='status'></div>")
                                 .Append("</div>").Append(vbNewLine)
                             End If

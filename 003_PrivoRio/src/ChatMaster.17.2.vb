@@ -517,9 +517,6 @@ Partial Public Class ChatMaster
             ' Remove tab spaces
             HTMLCode = HTMLCode.Replace(vbTab, " ")
 
-            ' Any carriage returns and line feeds still left are removed.
-            HTMLCode = HTMLCode.Replace(vbCr, "").Replace(vbLf, "")
-
             HTMLCode = Regex.Replace(HTMLCode, "\s+", " ")
 
             'Remove HEAD tag

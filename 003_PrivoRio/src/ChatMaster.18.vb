@@ -613,7 +613,6 @@ Partial Public Class ChatMaster
             HTMLCode = HTMLCode.Replace(vbTab, " ")
 
             ' Remove multiple white spaces from HTML
-            HTMLCode = HTMLCode.Replace(vbCr, "").Replace(vbLf, "")
             HTMLCode = Regex.Replace(HTMLCode, "\s+", " ")
 
             ' Remove HEAD tag

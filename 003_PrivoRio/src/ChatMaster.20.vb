@@ -327,15 +327,14 @@ Partial Public Class ChatMaster
             Dim presenter As Action = Nothing
             RunRDProInBackground("host.start (share my screen)", _
                 Sub()
-                    ' With no session yet, the viewer tag is set to R for the start and the old
-                    ' value is saved. The second delegate writes it back, even when it is Nothing.
-                    ' With a session running, the existing view is hidden instead.
+                    ' The old viewer tag is saved; the second delegate writes it back, even when it is
+                    ' Nothing. With no session yet, the tag is set to R for the start. With a session
+                    ' running, the existing view is hidden instead.
+                    oldTagShareScreen = RDProDirTag(key, BELREDOR.RDPro.RdProRole.Viewer)
                     If Not BELREDOR.RDPro.RdProSessions.IsActive(key) Then
-                        oldTagShareScreen = RDProDirTag(key, BELREDOR.RDPro.RdProRole.Viewer)
                         SetRDProDirTag(key, BELREDOR.RDPro.RdProRole.Viewer, "R")
                         presenter = PresentRDProView(xArg)
                     Else
-                        oldTagShareScreen = RDProDirTag(key, BELREDOR.RDPro.RdProRole.Viewer)
                         hider = HideRDProView(key, True)
                     End If
                     SendRDProOffer(xArg, BELREDOR.RDPro.RdProSessions.StartHost(key, allowControl), allowControl)

@@ -276,7 +276,7 @@ Partial Public Class ChatMaster
             RdProSessions.AddPeerCandidates(chatKey, viewerCandidates)
         Catch ex As Exception
             LogData("PunchWithHostCandidates", ex)
-            RunRDProOnUi(New MethodInvoker(Sub() OnRDProP2PFailed(chatKey, ex.Message)))
+            RunRDProOnUi(New MethodInvoker(Sub() OnRDProP2PFailed(chatKey, ex.Message, RdProRole.Host)))
         End Try
     End Sub
 
@@ -367,10 +367,6 @@ Partial Public Class ChatMaster
     ''' <summary>
     ''' Called (UI thread) when the direct connection of a chat key fails.
     ''' </summary>
-    Private Sub OnRDProP2PFailed(chatKey As String, reason As String)
-        OnRDProP2PFailed(chatKey, reason, RdProRole.Host)
-    End Sub
-
     Private Sub OnRDProP2PFailed(chatKey As String, reason As String, role As RdProRole)
         Try
             Dim xArg As ExtendsChatArgs = GetRDProArg(chatKey)

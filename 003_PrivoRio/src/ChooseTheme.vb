@@ -126,11 +126,6 @@ Public Class ChooseTheme
         End Try
     End Sub
 
-    Private Shared Function IsSameFile(ByVal a As String, ByVal b As String) As Boolean
-        If String.IsNullOrEmpty(a) OrElse String.IsNullOrEmpty(b) Then Return False
-        Return String.Equals(IO.Path.GetFullPath(a), IO.Path.GetFullPath(b), StringComparison.OrdinalIgnoreCase)
-    End Function
-
     ''' <summary>
     ''' The current image is deleted first unless it is the chosen file, then the new one is copied
     ''' into THEME_PATH under its own name. For example, C:\pics\a.png becomes THEME_PATH\a.png,
@@ -142,7 +137,7 @@ Public Class ChooseTheme
                 Dim file As String
                 If Not String.IsNullOrEmpty(Template.TEMPLATE_FILE_NAME) Then
                     file = IO.Path.Combine(THEME_PATH, Template.TEMPLATE_FILE_NAME)
-                    If Not IsSameFile(file, _cThemeOptions.ChatThemeFile) Then Call Func.DeleteFile(file)
+                    If Not CustomBackground.IsSameFile(file, _cThemeOptions.ChatThemeFile) Then Call Func.DeleteFile(file)
                 End If
                 Dim filename As String = String.Empty
                 If Not String.IsNullOrEmpty(_cThemeOptions.ChatThemeFile) Then
@@ -150,7 +145,7 @@ Public Class ChooseTheme
                     file = IO.Path.Combine(Modcommon.THEME_PATH, filename)
                     ' A file with that name is deleted first because File.Copy here does not
                     ' overwrite.
-                    If Not IsSameFile(_cThemeOptions.ChatThemeFile, file) Then
+                    If Not CustomBackground.IsSameFile(_cThemeOptions.ChatThemeFile, file) Then
                         Call Func.DeleteFile(file)
                         IO.File.Copy(_cThemeOptions.ChatThemeFile, file)
                     End If

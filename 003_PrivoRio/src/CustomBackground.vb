@@ -604,7 +604,7 @@ Public Class CustomBackground
         End Try
     End Function
 
-    Private Shared Function IsSameFile(a As String, b As String) As Boolean
+    Friend Shared Function IsSameFile(a As String, b As String) As Boolean
         If String.IsNullOrEmpty(a) OrElse String.IsNullOrEmpty(b) Then Return False
         Return String.Equals(Path.GetFullPath(a), Path.GetFullPath(b), StringComparison.OrdinalIgnoreCase)
     End Function

@@ -79,6 +79,9 @@ Partial Public Class DefaultChatView
 
             Dim textSize As SizeF = GetTextSize(filename_txt)
             Dim filename_html As String = System.Net.WebUtility.HtmlEncode(filename_txt)
+            ' The names as the page's script arguments take them.
+            Dim jsFileName As String = System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fileName))
+            Dim jsFromName As String = System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fromName))
             If isImage Then
 
                 If imageWidth > 0 AndAlso imageHeight > 0 Then
@@ -150,7 +153,7 @@ Partial Public Class DefaultChatView
                                 .Append("<div class='audio_file' style='display:inline;'>").Append(HtmlHelper.GetAudioHTML(imgURL))
                                 .Append("</div>")
                             Else
-                                .Append("<div class='file_format'>" & "<img src=""" + imageString + """ onclick=""window.external.OpenOrDownloadFile('" + destinationURL + "','" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fromName)) + "','','" + messageID + "','" + fileID + "','" + parentKey + "','" + fileMode + "')"" /></div>")
+                                .Append("<div class='file_format'>" & "<img src=""" + imageString + """ onclick=""window.external.OpenOrDownloadFile('" + destinationURL + "','" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + jsFileName + "', '" + jsFromName + "','','" + messageID + "','" + fileID + "','" + parentKey + "','" + fileMode + "')"" /></div>")
                             End If
 
                             If isImage OrElse isAudio Then
@@ -161,7 +164,7 @@ Partial Public Class DefaultChatView
                             If isImage OrElse isAudio Then .Append("</div>")
                             If Not file_exists AndAlso SAVE_FILE_ON_SERVER Then
                                 .AppendFormat("<br /><div class='openfile' style='display:inline;width:auto;'>").Append(vbNewLine)
-                                .Append("<span class='autodownloadfile' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""" + "window.external.DownloadFile('" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fromName)) + "','','" + messageID + "','" + fileID + "','" + parentKey + "') "">" + ChangeLanguageForText("Download") + "</span>").Append(vbNewLine)
+                                .Append("<span class='autodownloadfile' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""" + "window.external.DownloadFile('" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + jsFileName + "', '" + jsFromName + "','','" + messageID + "','" + fileID + "','" + parentKey + "') "">" + ChangeLanguageForText("Download") + "</span>").Append(vbNewLine)
                                 .Append("<div class='status'></div>")
                                 .Append("</div>").Append(vbNewLine)
                             End If
@@ -173,7 +176,7 @@ Partial Public Class DefaultChatView
                             .AppendFormat("<div id='{0}' class='file_container' {1} {2}>", fileHash, GetUnArg(fromName), GetTmArg(createdTime)).Append(vbNewLine)
 
                             If isImage Then
-                                .Append("<div class='small_file' style='display:inline;'>" & "<img src=""" + imgURL + """  onerror=""javascript:errorimage(this, '" + filePre + "')"" " + " width='" + width_avg.ToString + "' height='" + height_avg.ToString + "' onclick=""window.external.OpenOrDownloadFile('" + destinationURL + "','" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fromName)) + "','','" + messageID + "','" + fileID + "','" + parentKey + "','" + fileMode + "')"" />").Append("</div>")
+                                .Append("<div class='small_file' style='display:inline;'>" & "<img src=""" + imgURL + """  onerror=""javascript:errorimage(this, '" + filePre + "')"" " + " width='" + width_avg.ToString + "' height='" + height_avg.ToString + "' onclick=""window.external.OpenOrDownloadFile('" + destinationURL + "','" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + jsFileName + "', '" + jsFromName + "','','" + messageID + "','" + fileID + "','" + parentKey + "','" + fileMode + "')"" />").Append("</div>")
                             Else
 
                                 .Append("<div class='file_format'>" & "<img src=""" + imageString + """ onclick=""window.external.OpenReceivedFile('" + destinationURL + "')"" /></div>")
@@ -210,7 +213,7 @@ Partial Public Class DefaultChatView
                             .Append("</div>")
                             If Not file_exists AndAlso SAVE_FILE_ON_SERVER AndAlso Not isLarger Then
                                 .AppendFormat("<br /><div class='openfile' style='display:inline;width:auto;'>").Append(vbNewLine)
-                                .Append("<span class='autodownloadfile' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""" + "window.external.DownloadFile('" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fromName)) + "','','" + messageID + "','" + fileID + "','" + parentKey + "') "">" + ChangeLanguageForText("Download") + "</span>").Append(vbNewLine)
+                                .Append("<span class='autodownloadfile' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""" + "window.external.DownloadFile('" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + jsFileName + "', '" + jsFromName + "','','" + messageID + "','" + fileID + "','" + parentKey + "') "">" + ChangeLanguageForText("Download") + "</span>").Append(vbNewLine)
                                 .Append("<div class='status'></div>")
                                 .Append("</div>").Append(vbNewLine)
                             Else
@@ -271,13 +274,13 @@ Partial Public Class DefaultChatView
                         With sBuilder
                             .AppendFormat("<div id='{0}' class='file_container {3}' onmouseover='showopenfolder(this)' onmouseout='hideopenfolder(this)' {1} {2}>", fileHash, GetUnArg(fromName), GetTmArg(createdTime), IIf(isImage OrElse isAudio, "r_file_container", "")).Append(vbNewLine)
                             If isImage Then
-                                .Append("<div class='small_file' style='display:inline;'>" & "<img src=""" + imgURL + """  onerror=""javascript:errorimage(this, '" + filePre + "')"" " + " width='" + width_avg.ToString + "' height='" + height_avg.ToString + "' onclick=""window.external.OpenOrDownloadFile('" + destinationURL + "','" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fromName)) + "','','" + messageID + "','" + fileID + "','" + parentKey + "','" + fileMode + "')"" />").Append("</div>")
+                                .Append("<div class='small_file' style='display:inline;'>" & "<img src=""" + imgURL + """  onerror=""javascript:errorimage(this, '" + filePre + "')"" " + " width='" + width_avg.ToString + "' height='" + height_avg.ToString + "' onclick=""window.external.OpenOrDownloadFile('" + destinationURL + "','" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + jsFileName + "', '" + jsFromName + "','','" + messageID + "','" + fileID + "','" + parentKey + "','" + fileMode + "')"" />").Append("</div>")
                             ElseIf isAudio Then
                                 .Append("<div class='audio_file' style='display:inline;'>").Append(HtmlHelper.GetAudioHTML(imgURL))
                                 .Append("</div>")
                             Else
 
-                                .Append("<div class='file_format'>" & "<img src=""" + imageString + """ onclick=""window.external.OpenOrDownloadFile('" + destinationURL + "','" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fromName)) + "','','" + messageID + "','" + fileID + "','" + parentKey + "','" + fileMode + "')"" /></div>")
+                                .Append("<div class='file_format'>" & "<img src=""" + imageString + """ onclick=""window.external.OpenOrDownloadFile('" + destinationURL + "','" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + jsFileName + "', '" + jsFromName + "','','" + messageID + "','" + fileID + "','" + parentKey + "','" + fileMode + "')"" /></div>")
                             End If
 
 
@@ -288,7 +291,7 @@ Partial Public Class DefaultChatView
 
                             If file_exists Then
                                 .AppendFormat("<div class='openfile' style='white-space: nowrap;overflow: visible;{0}'>", IIf(isImage OrElse isAudio, "", "display:block;"))
-                                .Append("<span onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.OpenOrDownloadFile('" + destinationURL + "','" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fromName)) + "','','" + messageID + "','" + fileID + "','" + parentKey + "','" + fileMode + "')"">" + ChangeLanguageForText("Open") + "</span>")
+                                .Append("<span onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.OpenOrDownloadFile('" + destinationURL + "','" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + jsFileName + "', '" + jsFromName + "','','" + messageID + "','" + fileID + "','" + parentKey + "','" + fileMode + "')"">" + ChangeLanguageForText("Open") + "</span>")
                                 .Append("<span class='fsep'>.</span>")
                                 .Append("<span onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.ShowInFolder('" + destinationURL + "')"">" + ChangeLanguageForText("Open Folder") + "</span>")
                                 .Append("<span class='fsep'>.</span>")
@@ -296,7 +299,7 @@ Partial Public Class DefaultChatView
                                 .Append("</div>")
                             Else
                                 .AppendFormat("<div class='openfile' style='display:inline;width:auto;'>").Append(vbNewLine)
-                                .Append("<span class='autodownloadfile' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""" + "window.external.DownloadFile('" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fromName)) + "','','" + messageID + "','" + fileID + "','" + parentKey + "') "">" + ChangeLanguageForText("Download") + "</span>").Append(vbNewLine)
+                                .Append("<span class='autodownloadfile' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""" + "window.external.DownloadFile('" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + jsFileName + "', '" + jsFromName + "','','" + messageID + "','" + fileID + "','" + parentKey + "') "">" + ChangeLanguageForText("Download") + "</span>").Append(vbNewLine)
                                 .Append("<div class='status'></div>")
                                 .Append("</div>").Append(vbNewLine)
                             End If
@@ -343,7 +346,7 @@ Partial Public Class DefaultChatView
                             .Append("</div>")
                             If Not isLarger Then
                                 .AppendFormat("<div class='openfile' style='display:inline;width:auto;'>")
-                                .Append("<span class='autodownloadfile' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""" + "window.external.DownloadFile('" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fromName)) + "','','" + messageID + "','" + fileID + "','" + parentKey + "') "">" + ChangeLanguageForText("Download") + "</span>")
+                                .Append("<span class='autodownloadfile' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""" + "window.external.DownloadFile('" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + jsFileName + "', '" + jsFromName + "','','" + messageID + "','" + fileID + "','" + parentKey + "') "">" + ChangeLanguageForText("Download") + "</span>")
                                 .Append("</div>").Append(vbNewLine)
                             End If
 
@@ -394,7 +397,7 @@ Partial Public Class DefaultChatView
                             .Append("<div class='rc_status'>" + ChangeLanguageForText("Cancelled") + "</div>").Append(vbNewLine)
                             .Append("</div>").Append(vbNewLine)
                             .Append("<div class='downloadfile' style='display:none;white-space: nowrap;overflow: visible'>").Append(vbNewLine)
-                            .Append("<span class='downloadfilespan' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.DownloadFile('" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(filename_txt)) + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fromName)) + "', '" + StringHelper.EscapeSingleQuotes(ft.SessionID) + "','','','') "">" + ChangeLanguageForText("Download") + "</span>").Append(vbNewLine)
+                            .Append("<span class='downloadfilespan' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.DownloadFile('" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(filename_txt)) + "', '" + jsFromName + "', '" + StringHelper.EscapeSingleQuotes(ft.SessionID) + "','','','') "">" + ChangeLanguageForText("Download") + "</span>").Append(vbNewLine)
                             .Append("</div>")
                             .Append("</div>") 'single_inline_block
                             .Append("</div>").Append(vbNewLine)
@@ -405,13 +408,13 @@ Partial Public Class DefaultChatView
                         With sBuilder
                             .AppendFormat("<div id='{0}' class='file_container {3}' onmouseover='showopenfolder(this)' onmouseout='hideopenfolder(this)' {1} {2}>", fileHash, GetUnArg(fromName), GetTmArg(createdTime), IIf(isImage OrElse isAudio, "r_file_container", "")).Append(vbNewLine)
                             If (isImage) Then
-                                .Append("<div class='small_file' style='display:inline;'>" & "<img src=""" + imgURL + """  onerror=""javascript:errorimage(this, '" + filePre + "')"" " + " width='" + width_avg.ToString + "' height='" + height_avg.ToString + "' onclick=""window.external.OpenOrDownloadFile('" + destinationURL + "','" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fromName)) + "','','" + messageID + "','" + fileID + "','" + parentKey + "','" + fileMode + "')"" />").Append("</div>")
+                                .Append("<div class='small_file' style='display:inline;'>" & "<img src=""" + imgURL + """  onerror=""javascript:errorimage(this, '" + filePre + "')"" " + " width='" + width_avg.ToString + "' height='" + height_avg.ToString + "' onclick=""window.external.OpenOrDownloadFile('" + destinationURL + "','" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + jsFileName + "', '" + jsFromName + "','','" + messageID + "','" + fileID + "','" + parentKey + "','" + fileMode + "')"" />").Append("</div>")
                             ElseIf isAudio Then
                                 .Append("<div class='audio_file' style='display:inline;'>").Append(HtmlHelper.GetAudioHTML(imgURL))
                                 .Append("</div>")
                             Else
 
-                                .Append("<div class='file_format'>" & "<img src=""" + imageString + """ onclick=""window.external.OpenOrDownloadFile('" + destinationURL + "','" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fromName)) + "','','" + messageID + "','" + fileID + "','" + parentKey + "','" + fileMode + "')"" /></div>")
+                                .Append("<div class='file_format'>" & "<img src=""" + imageString + """ onclick=""window.external.OpenOrDownloadFile('" + destinationURL + "','" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + jsFileName + "', '" + jsFromName + "','','" + messageID + "','" + fileID + "','" + parentKey + "','" + fileMode + "')"" /></div>")
                             End If
 
                             Dim dn_start As String = String.Empty
@@ -420,7 +423,7 @@ Partial Public Class DefaultChatView
 
                             If file_exists Then
                                 .AppendFormat("<div class='openfile' style='white-space: nowrap;overflow: visible;{0}'>", IIf(isImage OrElse isAudio, "", "display:block;"))
-                                .Append("<span onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.OpenOrDownloadFile('" + destinationURL + "','" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fromName)) + "','','" + messageID + "','" + fileID + "','" + parentKey + "','" + fileMode + "')"">" + ChangeLanguageForText("Open") + "</span>")
+                                .Append("<span onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.OpenOrDownloadFile('" + destinationURL + "','" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + jsFileName + "', '" + jsFromName + "','','" + messageID + "','" + fileID + "','" + parentKey + "','" + fileMode + "')"">" + ChangeLanguageForText("Open") + "</span>")
                                 .Append("<span class='fsep'>.</span>")
                                 .Append("<span onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""window.external.ShowInFolder('" + destinationURL + "')"">" + ChangeLanguageForText("Open Folder") + "</span>")
                                 .Append("<span class='fsep'>.</span>")
@@ -428,7 +431,7 @@ Partial Public Class DefaultChatView
                                 .Append("</div>")
                             Else
                                 .AppendFormat("<div class='openfile' style='display:inline;width:auto;'>").Append(vbNewLine)
-                                .Append("<span class='autodownloadfile' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""" + "window.external.DownloadFile('" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fileName)) + "', '" + System.Net.WebUtility.HtmlEncode(StringHelper.EscapeSingleQuotes(fromName)) + "','','" + messageID + "','" + fileID + "','" + parentKey + "') "">" + ChangeLanguageForText("Download") + "</span>")
+                                .Append("<span class='autodownloadfile' onmouseover=""this.style.textDecoration='underline'"" onmouseout=""this.style.textDecoration='none'"" onclick=""" + "window.external.DownloadFile('" + frm + "','" + ToStandardDateString(createdTime) + "', '" + fileHash + "', '" + jsFileName + "', '" + jsFromName + "','','" + messageID + "','" + fileID + "','" + parentKey + "') "">" + ChangeLanguageForText("Download") + "</span>")
                                 .Append("<div class='status'></div>")
                                 .Append("</div>").Append(vbNewLine)
                             End If

@@ -190,9 +190,9 @@ Public Class Emoji
     End Function
 
     Private Sub Panel1_Paint(sender As Object, e As PaintEventArgs) Handles Panel1.Paint
-        Using borderPen As New Pen(Color.LightBlue, 1), selectPen As New Pen(Color.LightBlue, 1)
+        Using borderPen As New Pen(Color.LightBlue, 1)
             GraphicsHelper.DrawRoundedRectangle(e.Graphics, borderPen, Panel1.ClientRectangle, 2)
-            GraphicsHelper.DrawRoundedRectangleByAddArc(e.Graphics, selectPen, GetRectangle(), 5)
+            GraphicsHelper.DrawRoundedRectangleByAddArc(e.Graphics, borderPen, GetRectangle(), 5)
         End Using
     End Sub
 

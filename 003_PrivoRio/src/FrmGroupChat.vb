@@ -1697,7 +1697,6 @@ Public Class frmGroupChat
                 s = New StringFormat
                 s.Alignment = StringAlignment.Near
 
-                Dim a As New Font(lblnotify.Font.Name, lblnotify.Font.Size, FontStyle.Regular)
 
                 Using p1 As Pen = New Pen(Color.LightYellow, 1)
 
@@ -1708,7 +1707,6 @@ Public Class frmGroupChat
                 b.Dispose()
                 cBlack2.Dispose()
                 s.Dispose()
-                a.Dispose()
             End If
         Catch ex As Exception
             LogData(ex)

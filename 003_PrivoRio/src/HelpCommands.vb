@@ -73,7 +73,6 @@ Public Class HelpCommands
         Dim sweepAngle As Integer = -90
 
         '開始畫, 在這一行之前也需要設置物件的顏色, 寬度
-        With g
             g.DrawArc(pen, x, y, horRadius, verRadius - 1, startAngle, sweepAngle)
 
             x = rect.Width - horRadius
@@ -96,7 +95,6 @@ Public Class HelpCommands
             g.DrawLine(pen, horRadius \ 2 - 1, rect.Bottom - 1, rect.Right - horRadius \ 2, rect.Bottom - 1)
             g.DrawLine(pen, 0, verRadius \ 2, 0, rect.Bottom - verRadius \ 2 - 1)
 
-        End With
 
 
     End Sub

@@ -746,7 +746,7 @@ Public Class SearchRoundedTextBox
             ' Text starts 30 pixels in, leaving room for the 18-pixel image drawn at X+2.
             Dim point = New Point(e.CellBounds.X + 30, e.CellBounds.Y + top)
 
-            Using normalFont As Font = New Font("Segoe UI", 9, FontStyle.Regular)
+            Dim normalFont As Font = RowFont
             Dim fontSize = TextRenderer.MeasureText(dgv(e.ColumnIndex, e.RowIndex).Value, normalFont)
 
             'Display user image for every
@@ -767,7 +767,6 @@ Public Class SearchRoundedTextBox
                 TextRenderer.DrawText(e.Graphics, dgv(e.ColumnIndex, e.RowIndex).Value.ToString(),
                                       normalFont, point, Color.Black)
             End If
-            End Using
 
         Catch ex As Exception
             LogData(ex)

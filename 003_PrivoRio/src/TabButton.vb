@@ -617,8 +617,7 @@ Public Class TabButton
 	Private Sub lblChatHistory_MouseHover(sender As Object, e As System.EventArgs) Handles lblChatHistory.MouseHover
 		Try
 			If _tolTip Is Nothing Then _tolTip = New ToolTip(components)
-			Dim tolTip As ToolTip = _tolTip
-			tolTip.SetToolTip(lblChatHistory, ChangeLanguageForText("Chat History"))
+			_tolTip.SetToolTip(lblChatHistory, ChangeLanguageForText("Chat History"))
 		Catch ex As Exception
 			Func.LogData(ex)
 		End Try
@@ -627,8 +626,7 @@ Public Class TabButton
 	Private Sub lblAcknowledgement_MouseHover(sender As Object, e As System.EventArgs) Handles lblAcknowledgement.MouseHover
 		Try
 			If _tolTip Is Nothing Then _tolTip = New ToolTip(components)
-			Dim tolTip As ToolTip = _tolTip
-			tolTip.SetToolTip(lblAcknowledgement, ChangeLanguageForText("Acknowledge Message"))
+			_tolTip.SetToolTip(lblAcknowledgement, ChangeLanguageForText("Acknowledge Message"))
 		Catch ex As Exception
 			Func.LogData(ex)
 		End Try

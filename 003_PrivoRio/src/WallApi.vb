@@ -329,17 +329,26 @@ Public NotInheritable Class WallApi
         If Not EnsureAuth(errorText) Then Return WallApiResult.Failed(errorText)
 
         Dim url As String = GetCallUrl(path)
+        ' v1 calls carry the wall_type header and v2 calls do not.
+        Return SendWithTokenRetry(Function(token) Send(method, url, jsonBody, token, Not IsV2))
+    End Function
+
+    ''' <summary>
+    ''' Sends with the current token. On a 401 that token is dropped, a new one is fetched and the
+    ''' call is made once more.
+    ''' </summary>
+    Private Shared Function SendWithTokenRetry(request As System.Func(Of String, WallApiResult)) As WallApiResult
         ' The token is copied before sending so that the 401 path drops exactly the token the Wall
         ' rejected, not one a parallel call may have set in the meantime.
         Dim token As String = _authToken
-        ' v1 calls carry the wall_type header and v2 calls do not.
-        Dim r As WallApiResult = Send(method, url, jsonBody, token, Not IsV2)
+        Dim r As WallApiResult = request(token)
 
         ' Only one retry is made. A second 401, or a failed second swap, goes back to the caller
         ' as it stands.
         If (r.Status = 401) Then
             DropAuth(token)
-            If EnsureAuth(errorText) Then r = Send(method, url, jsonBody, _authToken, Not IsV2)
+            Dim errorText As String = String.Empty
+            If EnsureAuth(errorText) Then r = request(_authToken)
         End If
 
         Return r
@@ -350,22 +359,16 @@ Public NotInheritable Class WallApi
     ''' </summary>
     Public Shared Function GetUsers() As WallApiResult
         Try
-            Dim errorText As String = String.Empty
-            If Not EnsureAuth(errorText) Then Return WallApiResult.Failed(errorText)
-
             If IsV2 Then
                 Return DoRequest("GET", "users", String.Empty)
             End If
 
+            Dim errorText As String = String.Empty
+            If Not EnsureAuth(errorText) Then Return WallApiResult.Failed(errorText)
+
             ' The v1 user list comes from the web API root, not the Wall path, but still carries
             ' the Wall token.
-            Dim token As String = _authToken
-            Dim r As WallApiResult = Send("GET", CStr(GetWebApiUrl() & "/wapi/wall/get_details"), String.Empty, token, False)
-            If r.Status = 401 Then
-                DropAuth(token)
-                If EnsureAuth(errorText) Then r = Send("GET", CStr(GetWebApiUrl() & "/wapi/wall/get_details"), String.Empty, _authToken, False)
-            End If
-            Return r
+            Return SendWithTokenRetry(Function(token) Send("GET", CStr(GetWebApiUrl() & "/wapi/wall/get_details"), String.Empty, token, False))
         Catch ex As Exception
             LogData("WallApi.GetUsers", ex)
             Return WallApiResult.Failed(ex.Message)
@@ -486,18 +489,8 @@ Public NotInheritable Class WallApi
             ' part.
             WriteBytes(ms, vbCrLf & String.Format("--{0}--", boundary) & vbCrLf)
 
-            Dim token As String = _authToken
-            Dim r As WallApiResult = Send("POST", GetCallUrl("attachment"), ms.ToArray(),
-                        "multipart/form-data; boundary=" & boundary, token, Not IsV2, UPLOAD_TIMEOUT)
-            If r.Status = 401 Then
-                DropAuth(token)
-                Dim errorText As String = String.Empty
-                If EnsureAuth(errorText) Then
-                    r = Send("POST", GetCallUrl("attachment"), ms.ToArray(),
-                             "multipart/form-data; boundary=" & boundary, _authToken, Not IsV2, UPLOAD_TIMEOUT)
-                End If
-            End If
-            Return r
+            Return SendWithTokenRetry(Function(token) Send("POST", GetCallUrl("attachment"), ms.ToArray(),
+                        "multipart/form-data; boundary=" & boundary, token, Not IsV2, UPLOAD_TIMEOUT))
         End Using
     End Function
 

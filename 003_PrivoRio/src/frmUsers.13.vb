@@ -1428,28 +1428,10 @@ drawImage:
                 e.Graphics.EndContainer(state)
                 e.Graphics.DrawImage(tac.Image, e.CellBounds.X + 15, e.CellBounds.Y + 4, 12, 12)
 
-                If tac.Tag = "C" AndAlso ENABLED_CREATE_CHATROOM Then
-                    If Me.tip.Active Then
-                        Using faded As Image = OM.Common.Modcommon.ChangeOpacity(My.Resources.add3_blue, CDbl(opacityvalue))
-                            e.Graphics.DrawImageUnscaled(faded, e.CellBounds.Left + e.CellBounds.Width - 30, e.CellBounds.Top, 19, 19)
-                        End Using
-                    Else
-                        Using faded As Image = OM.Common.Modcommon.ChangeOpacity(My.Resources.add3, CDbl(opacityvalue))
-                            e.Graphics.DrawImageUnscaled(faded, e.CellBounds.Left + e.CellBounds.Width - 30, e.CellBounds.Top, 19, 19)
-                        End Using
-                    End If
-                End If
-
-                If tac.Tag = "AI" AndAlso ALLOW_AI_ASSISTANTS Then
-                    If Me.tip.Active Then
-                        Using faded As Image = OM.Common.Modcommon.ChangeOpacity(My.Resources.add3_blue, CDbl(opacityvalue))
-                            e.Graphics.DrawImageUnscaled(faded, e.CellBounds.Left + e.CellBounds.Width - 30, e.CellBounds.Top, 19, 19)
-                        End Using
-                    Else
-                        Using faded As Image = OM.Common.Modcommon.ChangeOpacity(My.Resources.add3, CDbl(opacityvalue))
-                            e.Graphics.DrawImageUnscaled(faded, e.CellBounds.Left + e.CellBounds.Width - 30, e.CellBounds.Top, 19, 19)
-                        End Using
-                    End If
+                If (tac.Tag = "C" AndAlso ENABLED_CREATE_CHATROOM) OrElse (tac.Tag = "AI" AndAlso ALLOW_AI_ASSISTANTS) Then
+                    Using faded As Image = OM.Common.Modcommon.ChangeOpacity(If(Me.tip.Active, My.Resources.add3_blue, My.Resources.add3), CDbl(opacityvalue))
+                        e.Graphics.DrawImageUnscaled(faded, e.CellBounds.Left + e.CellBounds.Width - 30, e.CellBounds.Top, 19, 19)
+                    End Using
                 End If
 
                 text = "  " & text.Trim()

@@ -450,10 +450,6 @@ Partial Public Class frmUsers
                                                     Return 1
                                                 End If
                                             End If
-                                            If arrX.Length > 9 AndAlso arrY.Length > 9 Then
-                                                xIndex = arrX.ElementAt(9)
-                                                yIndex = arrY.ElementAt(9)
-                                            End If
                                             If xIndex > 0 AndAlso yIndex > 0 AndAlso xIndex <> yIndex Then
                                                 Return Int32.Parse(xIndex).CompareTo(Int32.Parse(yIndex))
                                             Else
@@ -493,10 +489,6 @@ Partial Public Class frmUsers
                                         Else
                                             If yIsInsideGroup Then
                                                 Return 1
-                                            End If
-                                            If arrX.Length > 9 AndAlso arrY.Length > 9 Then
-                                                xIndex = arrX.ElementAt(9)
-                                                yIndex = arrY.ElementAt(9)
                                             End If
                                             If xIndex > 0 AndAlso yIndex > 0 AndAlso xIndex <> yIndex Then
                                                 Return Int32.Parse(xIndex).CompareTo(Int32.Parse(yIndex))

@@ -292,11 +292,6 @@ Partial Public Class frmViewLog
                 Invalidate()
             End If
 
-            If log IsNot Nothing Then
-                log.Dispose()
-                log = Nothing
-            End If
-
             If searchByText AndAlso Not isAppendMessage Then
                 If Not WebFilterText.IsDisposed Then
                     ' The first message is opened only when the main view is empty or shows the

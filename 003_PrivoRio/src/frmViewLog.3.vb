@@ -344,11 +344,6 @@ Partial Public Class frmViewLog
                 Me.Invalidate()
             End If
 
-            If Not chatLogList Is Nothing Then
-                chatLogList.Dispose()
-                chatLogList = Nothing
-            End If
-
             ' Runs only after a fresh text search, when the main view shows no history. In that
             ' case the first result is opened.
             If isTextSearch AndAlso Not isAppendMessage AndAlso Not WebFilterText.IsDisposed AndAlso IsNoMessageHistoryShown(_htmlDocument.body.innerHTML) Then

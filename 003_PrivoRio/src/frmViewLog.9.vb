@@ -225,7 +225,6 @@ Partial Public Class frmViewLog
     Function GetIHtmlDocument(ByVal html As String) As IHTMLElement
         Try
             Dim al_webv As WebBrowser
-            Dim doc As IHTMLDocument2
             Dim descIID As Object
             al_webv = New WebBrowser
             al_webv.ScriptErrorsSuppressed = True
@@ -233,7 +232,6 @@ Partial Public Class frmViewLog
             al_webv.Document.OpenNew(True)
             al_webv.Document.Write(html)
             al_webv.Refresh()
-            doc = TryCast(al_webv.Document.DomDocument, IHTMLDocument2)
             descIID = al_webv.Document.GetElementsByTagName("div")(0).GetAttribute("id")
             ' If the first div has no id, or has a wrapper id, the first other div with a
             ' non-wrapper id is used. If none exists, descIID keeps the original value.

@@ -92,9 +92,10 @@ Public NotInheritable Class RdProVideo
         End Get
     End Property
 
-    Private Shared Function Quote(ByVal s As String) As String
+    Friend Shared Function Quote(ByVal s As String) As String
         ' Embedded quotes are dropped, not escaped, so a value cannot close the argument early:
-        ' ab"c becomes "abc".
+        ' ab"c becomes "abc". Trailing backslashes are doubled, so they do not escape the closing
+        ' quote.
         Dim t As String = s.Replace(ControlChars.Quote, "")
         Dim n As Integer = t.Length - t.TrimEnd("\"c).Length
         Return ControlChars.Quote + t + New String("\"c, n) + ControlChars.Quote

@@ -106,17 +106,9 @@ Public NotInheritable Class RdProVideoRoom
         sb.Append(" --kbps ").Append(opt.Kbps)
         ' Title and name are added only when non-empty, and are quoted because they may
         ' contain spaces.
-        If Not String.IsNullOrEmpty(opt.Title) Then sb.Append(" --title ").Append(Quote(opt.Title))
-        If Not String.IsNullOrEmpty(opt.DisplayName) Then sb.Append(" --name ").Append(Quote(opt.DisplayName))
+        If Not String.IsNullOrEmpty(opt.Title) Then sb.Append(" --title ").Append(RdProVideo.Quote(opt.Title))
+        If Not String.IsNullOrEmpty(opt.DisplayName) Then sb.Append(" --name ").Append(RdProVideo.Quote(opt.DisplayName))
         Return sb.ToString()
-    End Function
-
-    Private Shared Function Quote(s As String) As String
-        ' Embedded double quotes are removed, not escaped, so a value cannot end the argument
-        ' early. For example, My "Room" becomes "My Room". Trailing backslashes are doubled, so
-        ' they do not escape the closing quote.
-        Dim t As String = s.Replace("""", "")
-        Return """" & t & New String("\"c, t.Length - t.TrimEnd("\"c).Length) & """"
     End Function
 
     ' -------------------------------------------------------------------------

@@ -116,14 +116,11 @@ Partial Public Class OboChat
             ' here on returns False through the outer handler.
             Try
                 userLogLst = DBHelper.OMLOGDB.GetEarlierChatLog(Me.Key, fromDate, lastMessageID, noOfMessage, False, New Date(1900, 1, 1), "", False, ModCommon.GetDevelopmentDate)
-            Catch
+            Finally
+                ' Hidden before the empty check, so the loader also disappears when nothing more is
+                ' found or the query fails.
                 HidePrevMessageLoader(lastMessageID)
-                Throw
             End Try
-
-            ' Hidden before the empty check, so the loader also disappears when nothing more is
-            ' found.
-            HidePrevMessageLoader(lastMessageID)
 
             If (userLogLst Is Nothing OrElse userLogLst.Count = 0) Then
                 If isInitialLoad Then

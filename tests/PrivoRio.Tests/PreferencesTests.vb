@@ -147,7 +147,6 @@ Public Class PreferencesTests
     Public Sub TheLogsOthersFilterCanBeChosenAgainAfterAnotherFilter()
         Using sv As New StandIn()
             SignIn(sv, "ann")
-            Modcommon.OMLOGDB = New OMLogRepository(Path.Combine(sv.Dir, "OMLog.db3"))
             Dim f As New PrivoRio.frmViewLog()
             f.Show()
             f.mnuOthers.PerformClick()
@@ -162,7 +161,6 @@ Public Class PreferencesTests
     Public Sub EnterInTheLogsSearchListPicksTheUserDownHighlighted()
         Using sv As New StandIn()
             SignIn(sv, "ann")
-            Modcommon.OMLOGDB = New OMLogRepository(Path.Combine(sv.Dir, "OMLog.db3"))
             For Each u In {(9801L, "QUILLA"), (9802L, "QUILLB"), (9803L, "QUILLC")}
                 OM.User.UserCollection.Add(u.Item1, New OM.User.LUser With {.UserId = u.Item1, .Name = u.Item2, .Key = u.Item1 & "@test.local", .UserStatus = OM.User.UserStatus.Online})
             Next

@@ -185,7 +185,7 @@ Public Class AdminJobsTests
         m.UsersToolStripMenuItem.PerformClick()
         m.cboUserRows.Text = "10"
         ' the last page's arrow, then "Ann" typed in the name box and Enter
-        GetType(Main).GetMethod("picLast_Click", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(m, {m.picLast, EventArgs.Empty})
+        ClickLabel(m, "picLast_Click")
         Assert.Equal("Page 2 of 2", m.lblUsersPage.Text)
         m.txtUserDisplayName.Text = "Ann"
         GetType(Main).GetMethod("txtUserDisplayName_KeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(m, {m.txtUserDisplayName, New KeyEventArgs(Keys.Enter)})

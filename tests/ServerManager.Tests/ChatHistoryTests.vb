@@ -12,35 +12,12 @@ Public Class ChatHistoryTests
 
     <Fact>
     Public Sub AppendLog_ShowsTheUsersMessagesFromTheLogPath()
-        Dim dir As String = Path.Combine(Path.GetTempPath(), "smtest-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(dir)
-        Try
-            gLS = New LSRepository("D", Path.Combine(dir, "OMLS.db3"))
-            ' As Main_Load sets them.
-            PHOTO_PATH = Path.Combine(dir, "Photos")
-            PHOTO_SMALL_PATH = Path.Combine(PHOTO_PATH, "Small")
-            COMPANY_ID = gLS.AddCompany(New Company With {.CompanyName = "Acme"})
-            Dim logDir As String = Path.Combine(dir, "logs")
-            gLS.SaveSettings(New Settings With {.CompanyID = COMPANY_ID, .Type = "LP", .Value = logDir})
-            Dim userID As Long = gLS.AddUser(New User With {.CompanyID = COMPANY_ID, .DisplayName = "Ann Lee", .LoginName = "ann", .Active = True, .Role = "U"})
-            Dim userDir As String = Path.Combine(logDir, CStr(COMPANY_ID), CStr(userID))
-            Directory.CreateDirectory(userDir)
-            File.WriteAllLines(Path.Combine(userDir, Date.UtcNow.ToString("yyyyMM") & ".csv"),
-                               {Date.UtcNow.ToString("yyyy-MM-dd HH:mm:ss") & ",99,S,Ann Lee,m1,quarterly numbers>C> please,0,,0,0",
-                                Date.UtcNow.AddDays(-3).ToString("yyyy-MM-dd HH:mm:ss") & ",99,S,Ann Lee,m0,old news,0,,0,0"})
+        Dim html As String = ShowLog({Date.UtcNow.ToString("yyyy-MM-dd HH:mm:ss") & ",99,S,Ann Lee,m1,quarterly numbers>C> please,0,,0,0",
+                                      Date.UtcNow.AddDays(-3).ToString("yyyy-MM-dd HH:mm:ss") & ",99,S,Ann Lee,m0,old news,0,,0,0"})
 
-            Dim view As New ViewLog()
-            view.AppendLog(Date.UtcNow.Date.AddDays(-1), Date.UtcNow.Date.AddDays(1), userID, False)
-            Dim html As String = view.GetLogList()
-
-            Assert.Contains("quarterly numbers, please", html)
-            Assert.Contains("Ann Lee", html)
-            Assert.DoesNotContain("old news", html)
-        Finally
-            gLS.Close()
-            gLS = Nothing
-            Directory.Delete(dir, True)
-        End Try
+        Assert.Contains("quarterly numbers, please", html)
+        Assert.Contains("Ann Lee", html)
+        Assert.DoesNotContain("old news", html)
     End Sub
 
     <Fact>
@@ -68,12 +45,13 @@ Public Class ChatHistoryTests
         Assert.Contains("src='https://files.example/plugins/Ny1jaGFydC5wbmc.png'", html)
     End Sub
 
-    ''' <summary>Ann's log with the given month CSV rows, shown as AppendLog_ShowsTheUsersMessagesFromTheLogPath shows it.</summary>
+    ''' <summary>Ann's log with the given CSV rows in the month file of the first row, shown for yesterday to tomorrow.</summary>
     Private Shared Function ShowLog(rows As String()) As String
         Dim dir As String = Path.Combine(Path.GetTempPath(), "smtest-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(dir)
         Try
             gLS = New LSRepository("D", Path.Combine(dir, "OMLS.db3"))
+            ' As Main_Load sets them.
             PHOTO_PATH = Path.Combine(dir, "Photos")
             PHOTO_SMALL_PATH = Path.Combine(PHOTO_PATH, "Small")
             COMPANY_ID = gLS.AddCompany(New Company With {.CompanyName = "Acme"})
