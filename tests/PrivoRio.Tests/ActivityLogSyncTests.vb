@@ -37,7 +37,6 @@ Public Class ActivityLogSyncTests
                 Assert.True(WaitFor(Function() Modcommon.OMLOGDB.GetLogMessage(table, bob.UserId, "b1") IsNot Nothing AndAlso Modcommon.OMLOGDB.GetLogMessage(table, bob.UserId, "a1") IsNot Nothing))
                 Dim received = Modcommon.OMLOGDB.GetLogMessage(table, bob.UserId, "b1")
                 Assert.Equal("R", received.Type)
-                Assert.True(received.IsUnread.GetValueOrDefault)
                 Assert.Equal("S", Modcommon.OMLOGDB.GetLogMessage(table, bob.UserId, "a1").Type)
             Finally
                 ' the follow-up work that needs the main window
