@@ -53,7 +53,7 @@ Partial Public Class ChatMaster
         End Try
     End Sub
 
-#If False Then ' repeats of members built from ChatMaster.9.vb
+#If False Then ' repeats of members built from ChatMaster.SmoothLogLoading.vb
     Private Sub ShowPrevMessageLoader(xArg As ExtendsChatArgs, ByVal lastMessageId As String, Optional ByVal isForwardMessage As Boolean = False)
         Try
             If IsDisposed Then Exit Sub

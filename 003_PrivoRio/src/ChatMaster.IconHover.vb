@@ -96,7 +96,7 @@ Partial Public Class ChatMaster
 
 #End Region
 
-#If False Then ' repeats of members built from ChatMaster.26.vb
+#If False Then ' repeats of members built from ChatMaster.ChatToolIcons.vb
 #Region "Chatr_Master_tools"
 
     Public Sub DisplayChatToolIcons(xArg As ExtendsChatArgs, Optional addmuteicon As Boolean = False)
