@@ -197,7 +197,6 @@ Partial Public Class ChatMaster
             If ENABLE_BUZZ Then
                 pnlMoreIcons.Controls.Add(picBuzz)
             End If
-            '''Ticket: #1450 : Remove text icon in chat window
             If ICHAT_DESIGN.IsShowFontIconInChatToolbar() Then
                 pnlMoreIcons.Controls.Add(picText)
             End If
