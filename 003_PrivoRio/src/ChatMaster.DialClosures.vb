@@ -8,7 +8,7 @@ Partial Public Class ChatMaster
         Public bhs As String
         Public bht As String
         Public bhv As ChatMaster.im
-        Public bhw As MethodInvoker
+        Public ConnectFailedInvoker As MethodInvoker
 
         Friend Sub ConnectPeer()
             ' When bhr is set, any existing link to this peer is hung up before dialing again.
@@ -18,11 +18,11 @@ Partial Public Class ChatMaster
             If Not Me.bhv.bhk.Room.Connect(Me.bhv.bhl, Me.bhs, Me.bht, Nothing) Then
                 Dim method As MethodInvoker
                 ' The failure delegate is created once and reused by later failed connects.
-                If Me.bhw IsNot Nothing Then
-                    method = Me.bhw
+                If Me.ConnectFailedInvoker IsNot Nothing Then
+                    method = Me.ConnectFailedInvoker
                 Else
-                    Me.bhw = New MethodInvoker(AddressOf OnConnectFailed)
-                    method = Me.bhw
+                    Me.ConnectFailedInvoker = New MethodInvoker(AddressOf OnConnectFailed)
+                    method = Me.ConnectFailedInvoker
                 End If
                 ChatMaster.RunP2PVoiceOnUi(method)
             End If
