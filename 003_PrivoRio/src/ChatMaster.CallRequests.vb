@@ -534,17 +534,17 @@ Partial Public Class ChatMaster
                         ADDRDhandler(xArg)
                         REMOTEDESKRECEIVE_KEY = xArg.Key
                         If xArg.IsGroupChat OrElse xArg.IsChatRoom Then
-                            xArg.RD.ConnectToServer(Is_SSL_VOIP_SERVER, DirectCast(ExClient.Client(), XMPPConnection).ServerIP, False, ExClient.Client().Displayname, osendername, CStr(iq.GetAttribute("K")),
+                            xArg.RD.ConnectToServer(Is_SSL_VOIP_SERVER, DirectCast(ExClient.Client(), XMPPConnection).ServerIP, False, ExClient.Client().Displayname, osendername, iq.GetAttribute("K"),
                                                     True, False, False, Nothing, True, Nothing, False, Is_Above_1_9_22_Server())
                         Else
                             xArg.RD.ConnectToServer(Is_SSL_VOIP_SERVER, DirectCast(ExClient.Client(), XMPPConnection).ServerIP, False, ExClient.Client().Displayname, UserCollection.GetUser(UserID(xArg.Key)).Name,
-                                                    CStr(iq.GetAttribute("K")), True, False, False, Nothing, False, Nothing, False, Is_Above_1_9_22_Server())
+                                                    iq.GetAttribute("K"), True, False, False, Nothing, False, Nothing, False, Is_Above_1_9_22_Server())
                         End If
                     Else
                         xArg.RDB = New OM.RD.RemoteDesktop
                         ADDRDBhandler(xArg)
                         xArg.RDB.ConnectToServer(Is_SSL_VOIP_SERVER, DirectCast(ExClient.Client(), XMPPConnection).ServerIP, False, ExClient.Client().Displayname, UserCollection.GetUser(UserID(xArg.Key)).Name,
-                                                 CStr(iq.GetAttribute("K")), True, False, False, Nothing, False, Nothing, True, Is_Above_1_9_22_Server())
+                                                 iq.GetAttribute("K"), True, False, False, Nothing, False, Nothing, True, Is_Above_1_9_22_Server())
                     End If
                 Else
                     VIDEOCALL = True

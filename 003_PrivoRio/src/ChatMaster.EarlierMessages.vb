@@ -460,7 +460,7 @@ Partial Public Class ChatMaster
                 Dim plusUrl As String = HtmlHelper.EmbedImageToSourcePath(GetResourceImage("more2_18", "more2_18_g"), GetTemplateValue("more2_18.png", "more2_18_g.png"))
 
                 ' The final 'true' marks a gallery request. The chat version passes 'false'.
-                command = "window.external.ShowMorelog('" & xArg.Key & "', " & CStr(monthCnt) & ",'" & CStr(lastMessageID) & "','" & CStr(xArg.GalleryChatHistoryType) & "','true')"
+                command = "window.external.ShowMorelog('" & xArg.Key & "', " & CStr(monthCnt) & ",'" & lastMessageID & "','" & CStr(xArg.GalleryChatHistoryType) & "','true')"
                 Dim text As String = ChangeLanguageForText("Show Previous Messages")
 
                 html = String.Format("<div id='{0}' class='galleryprevious_message'><img class='load' src=""{1}"" /><img class='info' src=""{2}"" onclick=""{3}"" title='{4}' style='display:inline' /></div><div class='sep'></div>", elementID, loadingUrl, plusUrl, command, text)
@@ -500,7 +500,7 @@ Partial Public Class ChatMaster
             Dim plusUrl As String = HtmlHelper.EmbedImageToSourcePath(GetResourceImage("more2_18", "more2_18_g"), GetTemplateValue("more2_18.png", "more2_18_g.png"))
             Dim loadingUrl As String = HtmlHelper.EmbedImageToSourcePath(GetResourceImage("dots_loading", "dots_loading_g3"), GetTemplateValue("dots_loading.gif", "dots_loading_g3.gif"))
 
-            command = "window.external.ShowMorelog('" & xArg.Key & "', " & CStr(monthCnt) & ",'" & CStr(lastMessageID) & "','" & CStr(xArg.ChatHistoryType) & "','false')"
+            command = "window.external.ShowMorelog('" & xArg.Key & "', " & CStr(monthCnt) & ",'" & lastMessageID & "','" & CStr(xArg.ChatHistoryType) & "','false')"
 
             html = String.Format("<div id='{0}' class='previous_message'><img class='load' src=""{2}"" /><img class='info' onclick=""{3}"" title='{4}' src=""{1}"" style='display:inline' /></div><div class='sep'></div>", elementID, plusUrl, loadingUrl, command, ChangeLanguageForText("Show Previous Messages"))
 

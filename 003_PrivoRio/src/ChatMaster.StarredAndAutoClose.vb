@@ -609,7 +609,7 @@ Partial Public Class ChatMaster
             ' For plugin tabs the plugin's own draft replaces the textbox content, even if it is
             ' empty.
             If xArg.IsPlugin Then
-                Dim pDetail = DirectCast(BrowserHelper.GetPluginDetail(xArg), Details)
+                Dim pDetail = BrowserHelper.GetPluginDetail(xArg)
                 If pDetail IsNot Nothing Then
                     msgToSend = pDetail.DraftText
                 End If
