@@ -6,7 +6,7 @@ Imports OM.Packet.protocol.client
 Imports Xunit
 Imports Application = System.Windows.Forms.Application
 
-''' <summary>Jobs mended for issues 19, 20, 26 and 30 that had no test: a video call's answer and a peer's video mute, signing in again after a sign-out, the login screen's personal message after it, a refused connection.</summary>
+''' <summary>A video call's answer and a peer's video mute, signing in again after a sign-out, the login screen's personal message after it, a refused connection.</summary>
 Public Class MissingJobTests
 
     <Fact>
