@@ -123,7 +123,7 @@ Namespace Client
         ''' <summary>Asks for the user list; with skipPresence the server sends no presences after it.</summary>
         Public Sub RequestRoster(skipPresence As Boolean)
             Dim riq As New RosterIq(IqType.get)
-            If skipPresence Then CType(riq, Element).SetAttribute("skippresence", "1")
+            If skipPresence Then riq.SetAttribute("skippresence", "1")
             IsRosterEnd = False
             Send(riq)
         End Sub
