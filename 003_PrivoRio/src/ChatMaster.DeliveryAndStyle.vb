@@ -302,8 +302,7 @@ Partial Public Class ChatMaster
         Try
             RaiseEvent SetStyleSheet(wBrowser)
 
-            Dim xArg = GetExtendsArg()
-            ClearPrevData(xArg)
+            ClearPrevData(GetExtendsArg())
         Catch ex As Exception
             Func.LogData(ex)
         End Try
@@ -418,8 +417,7 @@ Partial Public Class ChatMaster
 
     Public Sub LoadStyleSheet()
         Try
-            Dim xArg = GetExtendsArg()
-            ClearPrevData(xArg)
+            ClearPrevData(GetExtendsArg())
 
             LoadStyleSheet(webChat)
         Catch ex As Exception

@@ -308,8 +308,7 @@ Partial Public Class ChatMaster
 
     '/// Load next logs
     Private Sub DisplayShowPreviousMessageLink(ByVal monthCnt As Int16, ByVal lastMessageID As String)
-        Dim xArg As ExtendsChatArgs = GetExtendsArg()
-        DisplayShowPreviousMessageLink(xArg, monthCnt, lastMessageID)
+        DisplayShowPreviousMessageLink(GetExtendsArg(), monthCnt, lastMessageID)
     End Sub
 
     Private Function DisplayShowEarlierMessageLink(ByVal xArg As ExtendsChatArgs, Optional ByVal isForward As Boolean = False) As Boolean

@@ -415,8 +415,7 @@ Partial Public Class ChatMaster
     End Sub
 
     Private Sub mnuAllLog_Click(sender As Object, e As EventArgs) Handles mnuAllLog.Click, mnuAllHistory.Click
-        Dim xArg As ExtendsChatArgs = GetExtendsArg()
-        OnAllLogClick(xArg)
+        OnAllLogClick(GetExtendsArg())
     End Sub
 
     ''' <summary>
@@ -447,8 +446,7 @@ Partial Public Class ChatMaster
 
     Private Sub mnuLast1Month_Click(sender As Object, e As EventArgs) Handles mnuLast1Month.Click, mnuLast1Month1.Click
         Try
-            Dim xArg As ExtendsChatArgs = GetExtendsArg()
-            OnLast1MonthClick(xArg)
+            OnLast1MonthClick(GetExtendsArg())
 
         Catch ex As Exception
             LogData(ex)
@@ -475,8 +473,7 @@ Partial Public Class ChatMaster
 
     Private Sub mnuLast3Days_Click(sender As Object, e As EventArgs) Handles mnuLast3Days.Click, mnuLast3Days1.Click
         Try
-            Dim xArg As ExtendsChatArgs = GetExtendsArg()
-            OnLast3DaysClick(xArg)
+            OnLast3DaysClick(GetExtendsArg())
         Catch ex As Exception
             LogData(ex)
         End Try
@@ -501,8 +498,7 @@ Partial Public Class ChatMaster
 
     Private Sub mnuLast3Months_Click(sender As Object, e As EventArgs) Handles mnuLast3Months.Click, mnuLast3Months1.Click
         Try
-            Dim xArg As ExtendsChatArgs = GetExtendsArg()
-            OnLast3MonthsClick(xArg)
+            OnLast3MonthsClick(GetExtendsArg())
         Catch ex As Exception
             LogData(ex)
         End Try
@@ -527,8 +523,7 @@ Partial Public Class ChatMaster
 
     Private Sub mnuLast7Days_Click(sender As Object, e As EventArgs) Handles mnuLast7Days.Click, mnuLast7Days1.Click
         Try
-            Dim xArg As ExtendsChatArgs = GetExtendsArg()
-            OnLast7DaysClick(xArg)
+            OnLast7DaysClick(GetExtendsArg())
         Catch ex As Exception
             LogData(ex)
         End Try
@@ -553,8 +548,7 @@ Partial Public Class ChatMaster
 
     Private Sub mnuToday_Click(sender As Object, e As EventArgs) Handles mnuToday.Click, mnuToday1.Click
         Try
-            Dim xArg As ExtendsChatArgs = GetExtendsArg()
-            OnTodayClick(xArg)
+            OnTodayClick(GetExtendsArg())
         Catch ex As Exception
             LogData(ex)
         End Try
@@ -583,8 +577,7 @@ Partial Public Class ChatMaster
 
     Private Sub mnuYesterday_Click(sender As Object, e As EventArgs) Handles mnuYesterday.Click, mnuYesterday1.Click
         Try
-            Dim xArg As ExtendsChatArgs = GetExtendsArg()
-            OnYesterdayClick(xArg)
+            OnYesterdayClick(GetExtendsArg())
         Catch ex As Exception
             LogData(ex)
         End Try
