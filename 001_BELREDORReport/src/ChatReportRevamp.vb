@@ -9,7 +9,7 @@ Public Class Actions
             Dim msg As New Message() With {.Type = MessageType.plugin}
             msg.From = OM.User.UserServices.GetCurrentUser().JKey
             msg.SetAttribute("mt", 5)
-            msg.SetAttribute("cmd", 144)
+            msg.SetAttribute("cmd", OM.Common.Commands.CAD.REPORT)
             msg.SetAttribute("pluginid", ModCommon.PLUGIN_ID)
             msg.SetAttribute("mode", "GROUPS_ROOMS")
             OM.User.UserServices.SendMessage(msg)
@@ -37,7 +37,7 @@ Public Class Actions
             Dim msg As New Message() With {.Type = MessageType.plugin}
             msg.From = OM.User.UserServices.GetCurrentUser().JKey
             msg.SetAttribute("mt", 5)
-            msg.SetAttribute("cmd", 144)
+            msg.SetAttribute("cmd", OM.Common.Commands.CAD.REPORT)
             msg.SetAttribute("pluginid", ModCommon.PLUGIN_ID)
             msg.SetAttribute("mode", mode)
             msg.Body = ModCommon.ToObjectToString(summaryDetails)
@@ -128,7 +128,7 @@ Public Class Actions
             Dim msg As New Message() With {.Type = MessageType.plugin}
             msg.From = OM.User.UserServices.GetCurrentUser().JKey
             msg.SetAttribute("mt", 5)
-            msg.SetAttribute("cmd", 144)
+            msg.SetAttribute("cmd", OM.Common.Commands.CAD.REPORT)
             msg.SetAttribute("pluginid", ModCommon.PLUGIN_ID)
             msg.SetAttribute("mode", mode)
             msg.SetAttribute("tz", OM.Common.Func.GetCurrentOffset())

@@ -157,16 +157,16 @@ Public Class ApiChatProvider
             End If
 
             Select Case CInt(type)
-                Case 3 ' Chat
+                Case OboCAD.SEARCHMSG ' Chat
                     SendApiMessage(message, search, id, agent)
 
-                Case 10 ' CancelAIChat
+                Case OboCAD.STOP_SEARCH ' CancelAIChat
                     _service.CancelCurrentRequest()
 
-                Case 52 ' Debug
+                Case OboCAD.DEBUG ' Debug
                     Console.WriteLine($"ApiChatProvider: Debug - {message}")
 
-                Case 12 ' GetAIList
+                Case OboCAD.AGENT_LIST ' GetAIList
                     ' Return empty plugin list for API mode
                     Dim response As New OboDataDetails()
                     response.type = CStr(12)
@@ -174,7 +174,7 @@ Public Class ApiChatProvider
                     response.d = True
                     RaiseEvent MessageReceived(response)
 
-                Case 9 ' GetCurrentAI
+                Case OboCAD.MODEL_DETAILS ' GetCurrentAI
                     Dim response As New OboDataDetails()
                     response.type = CStr(9)
                     response.message = $"{{""name"":""{ _service.Client.ModelName }""}}"
