@@ -11,12 +11,12 @@ Public Class ClientSettingsRequests
     ''' <summary>GET answers with the stored sections (none when the asker's sync date is current; empty syncdate when nothing is stored).
     ''' ADD… merges the sections the body carries, answers the sender and tells the user's other devices (sessionid = the sender's).</summary>
     Public Shared Function Handle(server As ChatServer, session As ClientSession, msg As Message) As Boolean
-        If msg.GetAttribute("mt") <> "5" OrElse msg.GetAttribute("cmd") <> "60" Then Return False
+        If msg.GetAttribute("mt") <> "5" OrElse msg.GetAttribute("cmd") <> CStr(CInt(IQSubTypeCommand.SyncClientSettings)) Then Return False
         Dim file = Path.Combine(server.DataDir, "ClientSettings", session.User.UserID & ".json")
         Dim mode = msg.GetAttribute("mode")
         Dim reply As New Message With {.Type = msg.Type, .To = New Jid(session.FullJid), .Id = msg.Id}
         reply.SetAttribute("mt", "5")
-        reply.SetAttribute("cmd", "60")
+        reply.SetAttribute("cmd", CInt(IQSubTypeCommand.SyncClientSettings))
         reply.SetAttribute("mode", mode)
         SyncLock _lock
             Dim stored = If(IO.File.Exists(file), JObject.Parse(IO.File.ReadAllText(file)), Nothing)

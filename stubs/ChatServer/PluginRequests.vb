@@ -18,7 +18,7 @@ Public Class PluginRequests
     Public Shared Function Handle(server As ChatServer, session As ClientSession, msg As Message) As Boolean
         If msg.GetAttribute("mt") <> "5" Then Return False
         Select Case msg.GetAttribute("cmd")
-            Case "144" : Report(server, session, msg)
+            Case CStr(CInt(OM.Common.Commands.CAD.REPORT)) : Report(server, session, msg)
             Case "148" : Workflow(server, session, msg)
             Case Else : Return False
         End Select
@@ -333,7 +333,7 @@ Public Class PluginRequests
     ''' <summary>The user's other clients sync their workflows (cmd 116, with the plug-in id the client routes it by).</summary>
     Private Shared Sub NotifyOtherSessions(server As ChatServer, session As ClientSession, request As Message)
         For Each s In server.SessionsOf(session.User.UserID).Where(Function(x) x IsNot session)
-            Dim m As New Message With {.To = New Jid(s.FullJid), .Type = CType(4, MessageType)}
+            Dim m As New Message With {.To = New Jid(s.FullJid), .Type = MessageType.plugin}
             m.SetAttribute("mt", 5)
             m.SetAttribute("cmd", 116)
             m.SetAttribute("pluginid", request.GetAttribute("pluginid"))

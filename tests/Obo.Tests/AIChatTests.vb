@@ -43,7 +43,7 @@ Public Class AIChatTests
 
         Dim c As New Collector()
         AddHandler provider.MessageReceived, AddressOf c.OnMessage
-        provider.SendMessage(CStr(3), "how are the builds today")
+        provider.SendMessage(CStr(OboCAD.SEARCHMSG), "how are the builds today")
         Assert.True(c.Done.WaitOne(15000))
         Assert.Equal("53", c.Chunks(0).type)
         Assert.True(c.Chunks.Where(Function(x) x.type = "3" AndAlso x.s AndAlso Not x.d).Count() > 3)
@@ -57,7 +57,7 @@ Public Class AIChatTests
         For Each question In {"first question", "second question"}
             Dim c As New Collector()
             AddHandler provider.MessageReceived, AddressOf c.OnMessage
-            provider.SendMessage(CStr(3), question)
+            provider.SendMessage(CStr(OboCAD.SEARCHMSG), question)
             Assert.True(c.Done.WaitOne(15000))
             RemoveHandler provider.MessageReceived, AddressOf c.OnMessage
             If question.StartsWith("second") Then Assert.Contains("question 2 of this conversation", c.Text())
@@ -70,7 +70,7 @@ Public Class AIChatTests
         Dim provider = Assistant()
         Dim c As New Collector()
         AddHandler provider.MessageReceived, AddressOf c.OnMessage
-        provider.SendMessage(CStr(3), "tell me a long story about many many things")
+        provider.SendMessage(CStr(OboCAD.SEARCHMSG), "tell me a long story about many many things")
         Thread.Sleep(300)
         provider.StopCurrentRequest()
         Assert.True(c.Done.WaitOne(10000))

@@ -13,7 +13,7 @@ Public Class PreferencesSyncTests
         Using sv As New StandIn()
             Dim dir = sv.Dir
             ' what Actions.ProcessMessage does with a cmd 60 message
-            Dim sync As XMPPClient.OnMessageEventHandler = Sub(s, m) If m.GetAttribute("cmd") = "60" Then PrivoRio.SyncClientSettings.Process(m)
+            Dim sync As XMPPClient.OnMessageEventHandler = Sub(s, m) If m.GetAttribute("cmd") = CStr(CInt(IQSubTypeCommand.SyncClientSettings)) Then PrivoRio.SyncClientSettings.Process(m)
             Dim firstDB = New OMRepository(Path.Combine(dir, "OM1.db3"))
             Dim secondDB = New OMRepository(Path.Combine(dir, "OM2.db3"))
             Try

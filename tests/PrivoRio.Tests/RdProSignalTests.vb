@@ -50,7 +50,7 @@ Public Class RdProSignalTests
             Assert.Equal(bobJid.Bare, codecs.From.Bare)
 
             ' bob's accept, built as AcceptVideoVoiceRequest builds it, reaches the one-to-one voice and video handlers
-            Dim accept As New Message With {.Type = CType(4, MessageType), .To = New Jid(ann.UserId & "@test.local")}
+            Dim accept As New Message With {.Type = MessageType.normal, .To = New Jid(ann.UserId & "@test.local")}
             accept.SetAttribute("mt", 2)
             accept.SetAttribute("A", "1")
             accept.SetAttribute("K", "chan1")

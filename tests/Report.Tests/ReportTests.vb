@@ -48,7 +48,7 @@ Public Class ReportTests
 
     Private Function ReportReply(mode As String, body As String) As Message
         Dim msg As New Message() With {.Body = body}
-        msg.SetAttribute("cmd", 144)
+        msg.SetAttribute("cmd", CInt(OM.Common.Commands.CAD.REPORT))
         msg.SetAttribute("mode", mode)
         Return msg
     End Function
