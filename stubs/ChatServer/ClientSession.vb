@@ -511,13 +511,13 @@ Public Class ClientSession
         End If
         ' a set: the user's own profile, and the machine details ServerManager shows
         Dim v = viq.Vcard
-        Dim u2 = User
-        If v.HasTag("EMAIL") Then u2.Email = v.GetTag("EMAIL")
-        If v.HasTag("MOBILE_PHONE") Then u2.MobilePhone = v.GetTag("MOBILE_PHONE")
+        Dim account = User
+        If v.HasTag("EMAIL") Then account.Email = v.GetTag("EMAIL")
+        If v.HasTag("MOBILE_PHONE") Then account.MobilePhone = v.GetTag("MOBILE_PHONE")
         _server.Db(Function(r)
-                       r.UpdateUser(u2, False)
+                       r.UpdateUser(account, False)
                        Dim photo = v.Photo
-                       If photo IsNot Nothing AndAlso Not photo.HasTag("BINVAL") Then r.DeletePhoto(u2.UserID)
+                       If photo IsNot Nothing AndAlso Not photo.HasTag("BINVAL") Then r.DeletePhoto(account.UserID)
                        Return True
                    End Function)
         If v.HasTag("HOSTNAME") OrElse v.HasTag("OS") Then
