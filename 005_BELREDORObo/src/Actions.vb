@@ -378,8 +378,7 @@ Public Class Actions
         Dim objmatch As Match = objRegex.Match(content)
         If objmatch.Success Then
             ' A group name not defined in the pattern yields an empty string rather than an error.
-            Dim value As String = objmatch.Groups(groupname).Value
-            Return value
+            Return objmatch.Groups(groupname).Value
         End If
         Return String.Empty
     End Function

@@ -127,8 +127,7 @@ Friend Module ModCommon
     End Function
 
     Public Function ToJsonString(Of T)(obj As T) As String
-        Dim s1 As String = JsonConvert.SerializeObject(obj)
-        Return s1
+        Return JsonConvert.SerializeObject(obj)
     End Function
 
     ''' <summary>
