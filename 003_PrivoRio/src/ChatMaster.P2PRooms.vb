@@ -134,7 +134,7 @@ Partial Public Class ChatMaster : Inherits OM.Plugin.Details
       If _p2pRoomLeftChannels.TryGetValue(channel, at) Then
         ' A channel counts as recently left for 25000 ms. Older entries are removed only when they
         ' are looked up here.
-        If (DateTime.UtcNow - at).TotalMilliseconds < 25000 Then Return True
+        If (DateTime.UtcNow - at).TotalMilliseconds < P2PRoomLeftCooldownMs Then Return True
         _p2pRoomLeftChannels.Remove(channel)
       End If
     End SyncLock
@@ -382,7 +382,7 @@ Partial Public Class ChatMaster : Inherits OM.Plugin.Details
       P2PVoiceLog("room join key=" & xArg.Key & " channel=" & channel)
 
       'a join that no one answers in time times out
-      c.JoinTimer = New Threading.Timer(Sub() P2PRoomJoinTimeout(c), Nothing, 15000, Threading.Timeout.Infinite)
+      c.JoinTimer = New Threading.Timer(Sub() P2PRoomJoinTimeout(c), Nothing, P2PRoomJoinAnswerMs, Threading.Timeout.Infinite)
       Return True
     Catch ex As Exception
       OM.Common.Func.LogData("StartP2PRoomVoice", ex)

@@ -118,7 +118,7 @@ Partial Public Class ChatMaster
             _rdProFallbackTimer = New System.Windows.Forms.Timer()
             ' The 45 in the log line and in OnRDProFallbackTimerTick is hard-coded. Keep them in
             ' step with this interval.
-            _rdProFallbackTimer.Interval = 45000
+            _rdProFallbackTimer.Interval = RDPRO_FALLBACK_WAIT_MS
             AddHandler _rdProFallbackTimer.Tick, AddressOf OnRDProFallbackTimerTick
             _rdProFallbackTimer.Start()
             OM.Common.Func.LogData("RDPro: fallback timer armed (" & 45 & "s) for " & chatKey)

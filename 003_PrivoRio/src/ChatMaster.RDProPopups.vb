@@ -132,7 +132,7 @@ Partial Public Class ChatMaster
             _rdProViewerAccepted.Remove(xArg.Key)
             ' Older than 60000 ms (one minute) means the request is not this share's duplicate. It
             ' then goes through the normal ask.
-            If DateTime.UtcNow.Subtract(acceptedAt).TotalMilliseconds > 60000 Then Return False
+            If DateTime.UtcNow.Subtract(acceptedAt).TotalMilliseconds > RDPRO_FALLBACK_AUTOACCEPT_MS Then Return False
             LogData("RDPro: duplicate RD request ignored - auto-accepting TeamTalk fallback for already-accepted RDPro share (" & xArg.Key & ")")
             AcceptVideoVoiceRequest(xArg, "remotedesktop", chan, sendername)
             Return True

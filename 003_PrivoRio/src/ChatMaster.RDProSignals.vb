@@ -477,7 +477,7 @@ Partial Public Class ChatMaster
             ' 180000 ms is three minutes. A failure 179 s ago counts as dead; one 181 s ago is
             ' removed here and counts as alive. Stale entries are removed only when they are
             ' checked.
-            If (DateTime.UtcNow - deadAt).TotalMilliseconds <= 180000 Then
+            If (DateTime.UtcNow - deadAt).TotalMilliseconds <= RDPRO_DEAD_COOLDOWN_MS Then
                 Return True
             End If
             _rdProP2PDead.Remove(RDProDeadKey(chatKey, role))
