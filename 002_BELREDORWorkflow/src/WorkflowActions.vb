@@ -427,12 +427,12 @@ Public Class WorkflowActions
                 Dim oMinTask = (From t In workflowList Order By t.ModifiedDate Select t.ModifiedDate).FirstOrDefault()
 
                 Dim oOTSettings = New OTSettings()
-                Dim oActualOrderedWitness As IOrderedEnumerable(Of OTWorkflowArgs) =
+                Dim orderedWorkflows As IOrderedEnumerable(Of OTWorkflowArgs) =
                               From t In workflowList Order By t.ModifiedDate Descending
 
                 ' The newest ModifiedDate becomes the next sync date. For rules modified at 10:00
                 ' and 10:05, 10:05 is stored.
-                Dim oMaxWorkflow = (From t In oActualOrderedWitness Select t.ModifiedDate).FirstOrDefault()
+                Dim oMaxWorkflow = (From t In orderedWorkflows Select t.ModifiedDate).FirstOrDefault()
                 'Save last sync date of user's workflows
                 oOTSettings.AddSetting(OTDB, "workflow_sync_date", ConvertFullDate(oMaxWorkflow))
             End If

@@ -21,8 +21,8 @@ Public Class BubbleChatView
             Dim sl As New System.Text.StringBuilder
             Dim hp As String = "<pre([\S\s]*?)>(?<msg>([\S\s]*))<\/pre>"
             Dim pd As String = "<span\s*class=""?message-data-time""?.*?([\S\s]*?)>(?<time>([\S\s]*?))<\/span>"
-            Dim sev, spd, html, msg, sname, stime As String
-            sev = String.Empty : spd = String.Empty
+            Dim prevName, prevTime, html, msg, sname, stime As String
+            prevName = String.Empty : prevTime = String.Empty
             For Each html In thm
                 msg = String.Empty
                 sname = String.Empty
@@ -37,16 +37,16 @@ Public Class BubbleChatView
                 stime = ReplaceVBCRLF(GetRegexValue(html, pd, "time"))
                 If Not String.IsNullOrEmpty(msg) Then
                     If String.IsNullOrEmpty(sname) Then
-                        sname = sev : stime = spd
+                        sname = prevName : stime = prevTime
                     End If
                     If Not String.IsNullOrEmpty(sname) Then
                         If sl.Length > 0 Then sl.Append(vbCrLf)
                         sl.AppendFormat("{0}  {1}", sname, stime).Append(vbCrLf)
                     End If
                     sl.Append(msg).Append(vbCrLf)
-                    sev = String.Empty : spd = String.Empty
+                    prevName = String.Empty : prevTime = String.Empty
                 ElseIf Not String.IsNullOrEmpty(sname) Then
-                    sev = sname : spd = stime
+                    prevName = sname : prevTime = stime
                 End If
             Next
             If sl.Length > 0 Then sl.Remove(sl.Length - 2, 2) : txtMsg = sl.ToString()

@@ -206,21 +206,21 @@ Public Class ViewLog
 
                 If isAnnouncement Then
                     _newName = String.Empty
-                    Dim logDexp As String
+                    Dim announcement As String
                     If mailType.Equals("A") Then
                         If ownMsg Then
-                            logDexp = "Announcement To: " + toName
+                            announcement = "Announcement To: " + toName
                         Else
-                            logDexp = "Announcement From: " + fromName
+                            announcement = "Announcement From: " + fromName
                         End If
-                        AppendChatLog("<div id=" & """" & _clrbk & """>" & "<div  class=" & """" & "logfromname" & """" & ">" & HtmlHelper.EmbedImageToHtmlImage(My.Resources.announcement, "ac1.png", "", "bottom") & "   " + logDexp + "</div></div><br>")
+                        AppendChatLog("<div id=" & """" & _clrbk & """>" & "<div  class=" & """" & "logfromname" & """" & ">" & HtmlHelper.EmbedImageToHtmlImage(My.Resources.announcement, "ac1.png", "", "bottom") & "   " + announcement + "</div></div><br>")
                     Else
                         If ownMsg Then
-                            logDexp = "Mail To: " + toName
+                            announcement = "Mail To: " + toName
                         Else
-                            logDexp = "Mail From: " + fromName
+                            announcement = "Mail From: " + fromName
                         End If
-                        AppendChatLog("<div id=" & """" & _clrbk & """>" & "<div  class=" & """" & "logfromname" & """" & ">" & HtmlHelper.EmbedImageToHtmlImage(My.Resources.emaill, "ac3.png", "", "bottom") & "   " + logDexp + "</div></div><br>")
+                        AppendChatLog("<div id=" & """" & _clrbk & """>" & "<div  class=" & """" & "logfromname" & """" & ">" & HtmlHelper.EmbedImageToHtmlImage(My.Resources.emaill, "ac3.png", "", "bottom") & "   " + announcement + "</div></div><br>")
                     End If
                 Else
                     AppendChatLog("<div id=" & """" & _clrbk & """>" & "<div  class=""logfromname " & """" & ">" & HtmlHelper.GetUserImage(photoKey, "middle") & "   " + uName + "</div></div><br>")
