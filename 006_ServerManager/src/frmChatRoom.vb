@@ -31,8 +31,8 @@ Public Class frmChatRoom
         End Function
     End Class
 
-    Private _du As TextAndImageColumn
-    Private _duc As TextAndImageColumn
+    Private _usersColumn As TextAndImageColumn
+    Private _membersColumn As TextAndImageColumn
     Public CHAT_ROOM_USER_COUNT As String
     Public OWNER_AVAILABLE As Boolean
     Private _roomKey As String
@@ -57,15 +57,15 @@ Public Class frmChatRoom
             .ShowCellToolTips = False
             .AllowUserToAddRows = False
         End With
-        _du = New TextAndImageColumn
-        With _du
+        _usersColumn = New TextAndImageColumn
+        With _usersColumn
             .DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleLeft
             .ReadOnly = True
             .AutoSizeMode = DataGridViewAutoSizeColumnMode.Fill
         End With
         ' All cell access elsewhere reads column 0 as a TextAndImageCell, so this column must stay
         ' first.
-        dgvGUsers.Columns.Insert(0, _du)
+        dgvGUsers.Columns.Insert(0, _usersColumn)
 
         With dgvGroupusers
             .CellBorderStyle = DataGridViewCellBorderStyle.None
@@ -73,13 +73,13 @@ Public Class frmChatRoom
             .AllowUserToAddRows = False
         End With
 
-        _duc = New TextAndImageColumn
-        With _duc
+        _membersColumn = New TextAndImageColumn
+        With _membersColumn
             .DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleLeft
             .ReadOnly = True
             .AutoSizeMode = DataGridViewAutoSizeColumnMode.Fill
         End With
-        dgvGroupusers.Columns.Insert(0, _duc)
+        dgvGroupusers.Columns.Insert(0, _membersColumn)
 
         Try
             Dim uList As OMLSDB.DTO.User() = gLS.GetUserList(COMPANY_ID)
@@ -372,7 +372,7 @@ Public Class frmChatRoom
 
     Private Sub dgvGroupusers_CellMouseDown(sender As Object, e As DataGridViewCellMouseEventArgs) Handles dgvGroupusers.CellMouseDown
         If e.Button = Windows.Forms.MouseButtons.Right Then
-            Dim zrr = dgvGroupusers.GetCellDisplayRectangle(0, e.RowIndex, True)
+            Dim cellRect = dgvGroupusers.GetCellDisplayRectangle(0, e.RowIndex, True)
             ' Rows with empty text, or roles other than "A", "O" and "M", get no menu.
             If Not DirectCast(dgvGroupusers(0, e.RowIndex), TextAndImageCell).Value.ToString.Equals("") Then
                 Select Case DirectCast(dgvGroupusers(0, e.RowIndex), TextAndImageCell).Role
@@ -380,11 +380,11 @@ Public Class frmChatRoom
                         mnuAdmin.Visible = False
                         mnuremoveadmin.Visible = True
                         ' Menu opens 40px right of the cell's left edge, level with its top.
-                        mnuSetAdmin.Show(dgvGroupusers, zrr.Left + 40, zrr.Top)
+                        mnuSetAdmin.Show(dgvGroupusers, cellRect.Left + 40, cellRect.Top)
                     Case "M"
                         mnuAdmin.Visible = True
                         mnuremoveadmin.Visible = False
-                        mnuSetAdmin.Show(dgvGroupusers, zrr.Left + 40, zrr.Top)
+                        mnuSetAdmin.Show(dgvGroupusers, cellRect.Left + 40, cellRect.Top)
                 End Select
             End If
         End If
