@@ -30,10 +30,10 @@ Public MustInherit Class CSBaseConnection
         Try
             ' Holds the first IPv4 address of this machine, used when no server is configured. It
             ' stays empty if the host has none.
-            Dim Z = ""
+            Dim localIPv4 = ""
             For Each ip In System.Net.Dns.GetHostAddresses(System.Net.Dns.GetHostName())
                 If ip.AddressFamily = System.Net.Sockets.AddressFamily.InterNetwork Then
-                    Z = ip.ToString()
+                    localIPv4 = ip.ToString()
                     Exit For
                 End If
             Next
@@ -69,7 +69,7 @@ Public MustInherit Class CSBaseConnection
             Dim strIPAddress = ""
             Dim strPort = ""
             If String.IsNullOrEmpty(LSConfigure.ContactServer) Then
-                strIPAddress = Z
+                strIPAddress = localIPv4
             Else
                 strIPAddress = LSConfigure.ContactServer
             End If
