@@ -250,7 +250,7 @@ Public Class OboClient
     End Sub
     Public Sub OnMessageReceived(response As OboDataDetails)
         Try
-            ' Before sign-in only AUTH and NOT_AUTH are acted on. Other types are not dispatched
+            ' Before sign-in only AUTHENTICATE and AUTH_FAILED are acted on. Other types are not dispatched
             ' but still reach MessageReceived.
             If Not Authenticated Then
                 Select Case response.type
