@@ -3,19 +3,19 @@ Imports OM.Plugin
 Partial Public Class ChatMaster
     Inherits Details
 
-    Partial Friend NotInheritable Class ir
-        Public bhr As Boolean
-        Public bhs As String
-        Public bht As String
-        Public bhv As ChatMaster.im
+    Partial Friend NotInheritable Class PeerDialClosure
+        Public Replacing As Boolean
+        Public Pin As String
+        Public Candidates As String
+        Public Peer As ChatMaster.PeerDialTarget
         Public ConnectFailedInvoker As MethodInvoker
 
         Friend Sub ConnectPeer()
-            ' When bhr is set, any existing link to this peer is hung up before dialing again.
-            If Me.bhr Then
-                Me.bhv.bhk.Room.HangUpPeer(Me.bhv.bhl)
+            ' When Replacing is set, any existing link to this peer is hung up before dialing again.
+            If Me.Replacing Then
+                Me.Peer.RoomCall.Room.HangUpPeer(Me.Peer.PeerName)
             End If
-            If Not Me.bhv.bhk.Room.Connect(Me.bhv.bhl, Me.bhs, Me.bht, Nothing) Then
+            If Not Me.Peer.RoomCall.Room.Connect(Me.Peer.PeerName, Me.Pin, Me.Candidates, Nothing) Then
                 Dim method As MethodInvoker
                 ' The failure delegate is created once and reused by later failed connects.
                 If Me.ConnectFailedInvoker IsNot Nothing Then
@@ -29,19 +29,19 @@ Partial Public Class ChatMaster
         End Sub
 
         Friend Sub OnConnectFailed()
-            ' Acts only while the room is live and the peer's entry is still the one held in bhu.
+            ' Acts only while the room is live and the peer's entry is still the one held in Entry.
             ' If a newer attempt has replaced that entry, this failure is ignored and the newer
             ' attempt is kept.
-            If Not Me.bhv.bhk.Ended AndAlso Me.bhv.bhk.Peers.ContainsKey(Me.bhv.bhl) AndAlso Me.bhv.bhk.Peers(Me.bhv.bhl) Is Me.bhu Then
-                Me.bhv.bhk.Peers.Remove(Me.bhv.bhl)
-                ChatMaster.SwitchP2PVideoRoomToTeamTalk(Me.bhv.bhk, "could not dial " & Me.bhv.bhl)
+            If Not Me.Peer.RoomCall.Ended AndAlso Me.Peer.RoomCall.Peers.ContainsKey(Me.Peer.PeerName) AndAlso Me.Peer.RoomCall.Peers(Me.Peer.PeerName) Is Me.Entry Then
+                Me.Peer.RoomCall.Peers.Remove(Me.Peer.PeerName)
+                ChatMaster.SwitchP2PVideoRoomToTeamTalk(Me.Peer.RoomCall, "could not dial " & Me.Peer.PeerName)
             End If
         End Sub
     End Class
 
     Friend NotInheritable Class PeerCandidatesClosure
         Public Candidates As String
-        Public Peer As ChatMaster.im
+        Public Peer As ChatMaster.PeerDialTarget
 
         Friend Sub OnCandidatesTimer(ByVal state As Object)
             AddCandidates()
@@ -51,51 +51,51 @@ Partial Public Class ChatMaster
         ''' Adds the peer's ICE candidates to the room.
         ''' </summary>
         Friend Sub AddCandidates()
-            Me.Peer.bhk.Room.AddPeerCandidates(Me.Peer.bhl, Me.Candidates)
+            Me.Peer.RoomCall.Room.AddPeerCandidates(Me.Peer.PeerName, Me.Candidates)
         End Sub
     End Class
 
-    Partial Friend NotInheritable Class iu
+    Partial Friend NotInheritable Class PeerLinkClosure
         Public PeerName As String
 
         Friend Sub OnPeerLeft()
             ' If other peers remain, the room is dropped and a rejoin offer is shown. Otherwise
             ' the call is ended.
-            If Not bie.Ended Then
-                If bie.HasPeer() Then
-                    ChatMaster.DropP2PVideoRoom(bie.Key)
-                    ChatMaster.ShowP2PVideoRoomRejoin(bie.Key)
+            If Not RoomCall.Ended Then
+                If RoomCall.HasPeer() Then
+                    ChatMaster.DropP2PVideoRoom(RoomCall.Key)
+                    ChatMaster.ShowP2PVideoRoomRejoin(RoomCall.Key)
                     Return
                 End If
-                ChatMaster.EndP2PVideoRoomCall(bie, bie.Key)
+                ChatMaster.EndP2PVideoRoomCall(RoomCall, RoomCall.Key)
             End If
         End Sub
 
         Friend Sub OnPeerConnected()
             Dim peer As ChatMaster.P2PVideoRoomPeer = Nothing
-            If Not bie.Ended AndAlso bie.Peers.TryGetValue(PeerName, peer) Then
+            If Not RoomCall.Ended AndAlso RoomCall.Peers.TryGetValue(PeerName, peer) Then
                 peer.Connected = True
-                ChatMaster.P2PVideoLog("room connected to " & PeerName & " key=" & bie.Key)
-                ChatMaster.MarkP2PVideoRoomConnected(bie)
-                ChatMaster.ShowP2PVideoRoomMemberIcon(bie.Key, PeerName)
+                ChatMaster.P2PVideoLog("room connected to " & PeerName & " key=" & RoomCall.Key)
+                ChatMaster.MarkP2PVideoRoomConnected(RoomCall)
+                ChatMaster.ShowP2PVideoRoomMemberIcon(RoomCall.Key, PeerName)
             End If
         End Sub
     End Class
 
     Friend NotInheritable Class PeerAnswerClosure
         Public Sdp As String
-        Public Owner As ChatMaster.iu
+        Public Owner As ChatMaster.PeerLinkClosure
 
         ''' <summary>
         ''' Sends the room SDP answer to the peer.
         ''' </summary>
         Friend Sub SendAnswer()
-            If Not Owner.bie.Ended Then
+            If Not Owner.RoomCall.Ended Then
                 Dim peer As ChatMaster.P2PVideoRoomPeer = Nothing
                 ' Only the side that did not send the offer replies with an answer, so each link
                 ' gets one answer.
-                If Owner.bie.Peers.TryGetValue(Owner.PeerName, peer) AndAlso Not peer.WeOffered Then
-                    ChatMaster.SendP2PVideoRoomDirect(Owner.bie, Owner.PeerName, "answer", Nothing, Sdp)
+                If Owner.RoomCall.Peers.TryGetValue(Owner.PeerName, peer) AndAlso Not peer.WeOffered Then
+                    ChatMaster.SendP2PVideoRoomDirect(Owner.RoomCall, Owner.PeerName, "answer", Nothing, Sdp)
                 End If
             End If
         End Sub
@@ -103,11 +103,11 @@ Partial Public Class ChatMaster
 
     Friend NotInheritable Class PeerLinkEndedClosure
         Public Reason As String
-        Public Owner As ChatMaster.iu
+        Public Owner As ChatMaster.PeerLinkClosure
 
         Friend Sub HandleLinkEnded()
             Dim peer As ChatMaster.P2PVideoRoomPeer = Nothing
-            If Not Owner.bie.Ended AndAlso Owner.bie.Peers.TryGetValue(Owner.PeerName, peer) Then
+            If Not Owner.RoomCall.Ended AndAlso Owner.RoomCall.Peers.TryGetValue(Owner.PeerName, peer) Then
                 ' Both a local and a remote hangup count as a deliberate end. Any other reason
                 ' counts as a failure or an interruption.
                 Dim isHangUp As Boolean = Reason = "hangup" OrElse Reason = "remote-hangup"
@@ -115,36 +115,36 @@ Partial Public Class ChatMaster
                 ' is left in place so the newer attempt survives.
                 If Not peer.Connected Then
                     If isHangUp Then
-                        ChatMaster.P2PVideoLog("room earlier link to " & Owner.PeerName & " ended (" & Reason & ") - newer attempt kept key=" & Owner.bie.Key)
+                        ChatMaster.P2PVideoLog("room earlier link to " & Owner.PeerName & " ended (" & Reason & ") - newer attempt kept key=" & Owner.RoomCall.Key)
                         Return
                     End If
                 End If
-                Owner.bie.Peers.Remove(Owner.PeerName)
-                ChatMaster.P2PVideoLog("room link to " & Owner.PeerName & " ended (" & Reason & ") key=" & Owner.bie.Key & " connected=" & CStr(peer.Connected))
+                Owner.RoomCall.Peers.Remove(Owner.PeerName)
+                ChatMaster.P2PVideoLog("room link to " & Owner.PeerName & " ended (" & Reason & ") key=" & Owner.RoomCall.Key & " connected=" & CStr(peer.Connected))
                 If peer.Connected Then
-                    ChatMaster.RemoveP2PVideoRoomMemberIcon(Owner.bie.Key, Owner.PeerName)
+                    ChatMaster.RemoveP2PVideoRoomMemberIcon(Owner.RoomCall.Key, Owner.PeerName)
                 End If
                 ' A link that never connected cannot carry video, so the whole room falls back to
                 ' a group voice call.
                 If Not peer.Connected Then
-                    ChatMaster.SwitchP2PVideoRoomToTeamTalk(Owner.bie, "link to " & Owner.PeerName & " failed (" & Reason & ")")
+                    ChatMaster.SwitchP2PVideoRoomToTeamTalk(Owner.RoomCall, "link to " & Owner.PeerName & " failed (" & Reason & ")")
                     Return
                 End If
                 ' An unexpected drop of the last peer marks the room Interrupted before the call
                 ' is ended below.
-                If Not isHangUp AndAlso Not Owner.bie.HasPeer() Then
-                    Owner.bie.Interrupted = True
+                If Not isHangUp AndAlso Not Owner.RoomCall.HasPeer() Then
+                    Owner.RoomCall.Interrupted = True
                 End If
                 ' Other peers still remain, so a join is sent to re-link this peer instead of
                 ' ending the room.
-                If Not isHangUp AndAlso Owner.bie.HasPeer() Then
-                    ChatMaster.P2PVideoLog("room link to " & Owner.PeerName & " interrupted - re-linking key=" & Owner.bie.Key)
-                    ChatMaster.SendP2PVideoRoomDirect(Owner.bie, Owner.PeerName, "join", Nothing, Nothing)
+                If Not isHangUp AndAlso Owner.RoomCall.HasPeer() Then
+                    ChatMaster.P2PVideoLog("room link to " & Owner.PeerName & " interrupted - re-linking key=" & Owner.RoomCall.Key)
+                    ChatMaster.SendP2PVideoRoomDirect(Owner.RoomCall, Owner.PeerName, "join", Nothing, Nothing)
                     Return
                 End If
                 ' A hangup that leaves no peers ends the call.
-                If Not Owner.bie.HasPeer() Then
-                    ChatMaster.EndP2PVideoRoomCall(Owner.bie, Owner.bie.Key)
+                If Not Owner.RoomCall.HasPeer() Then
+                    ChatMaster.EndP2PVideoRoomCall(Owner.RoomCall, Owner.RoomCall.Key)
                 End If
             End If
         End Sub

@@ -338,8 +338,8 @@ Partial Public Class ChatMaster
             End If
             Dim peer As P2PVideoRoomPeer = Nothing
             c.Peers.TryGetValue(peerName, peer)
-            Dim dial As New ir() With {.bhr = replacing, .bhs = pin, .bht = cand, .bhu = peer,
-                                       .bhv = New im() With {.bhk = c, .bhl = peerName}}
+            Dim dial As New PeerDialClosure() With {.Replacing = replacing, .Pin = pin, .Candidates = cand, .Entry = peer,
+                                       .Peer = New PeerDialTarget() With {.RoomCall = c, .PeerName = peerName}}
             dial.ConnectPeer()
         Catch ex As Exception
             LogData("RunP2PVideoRoomDial", ex)
@@ -350,7 +350,7 @@ Partial Public Class ChatMaster
     Private Shared Sub RunP2PVideoRoomAccept(c As P2PVideoRoomCall, peerName As String, cand As String)
         Try
             If c Is Nothing OrElse c.Ended OrElse c.Room Is Nothing Then Return
-            Dim add As New PeerCandidatesClosure() With {.Candidates = cand, .Peer = New im() With {.bhk = c, .bhl = peerName}}
+            Dim add As New PeerCandidatesClosure() With {.Candidates = cand, .Peer = New PeerDialTarget() With {.RoomCall = c, .PeerName = peerName}}
             add.AddCandidates()
         Catch ex As Exception
             LogData("RunP2PVideoRoomAccept", ex)
@@ -359,7 +359,7 @@ Partial Public Class ChatMaster
 
     ''' <summary>A link gathered its candidates: a member that offered gets them as the answer. Returns the member's row.</summary>
     Private Shared Function GetP2PVideoRoomPeer(c As P2PVideoRoomCall, peerName As String, candidates As String) As P2PVideoRoomPeer
-        Dim owner As New iu() With {.PeerName = peerName, .bie = c}
+        Dim owner As New PeerLinkClosure() With {.PeerName = peerName, .RoomCall = c}
         Dim answer As New PeerAnswerClosure() With {.Sdp = candidates, .Owner = owner}
         answer.SendAnswer()
         Dim peer As P2PVideoRoomPeer = Nothing
@@ -369,7 +369,7 @@ Partial Public Class ChatMaster
 
     ''' <summary>A member's link ended.</summary>
     Private Shared Sub FinishP2PVideoRoomPeer(c As P2PVideoRoomCall, peerName As String, peer As P2PVideoRoomPeer, reason As String)
-        Dim ended As New PeerLinkEndedClosure() With {.Reason = reason, .Owner = New iu() With {.PeerName = peerName, .bie = c}}
+        Dim ended As New PeerLinkEndedClosure() With {.Reason = reason, .Owner = New PeerLinkClosure() With {.PeerName = peerName, .RoomCall = c}}
         ended.HandleLinkEnded()
     End Sub
 
