@@ -7,7 +7,7 @@ Imports Xunit
 Imports Application = System.Windows.Forms.Application
 
 ''' <summary>A video call's answer and a peer's video mute, signing in again after a sign-out, the login screen's personal message after it, a refused connection.</summary>
-Public Class MissingJobTests
+Public Class VideoCallAndLoginScreenTests
 
     <Fact>
     Public Sub AnAcceptedVideoCallIsAnsweredAndAPeersMuteIsShownAndNotSentBack()
