@@ -558,7 +558,7 @@ Partial Public Class frmMain
                         ' _isShortcutReport lasts for one call. When it is set, the tool icons
                         ' keep their current selection and the flag is cleared, so the next open
                         ' changes the selection again.
-                        If Not _isShortcutReport Then 'added shortcut report for #2366
+                        If Not _isShortcutReport Then
                             SetDeselectedIcon()
                             CType(c, PluginImage).SetSelectedImage(Nothing)
                         Else

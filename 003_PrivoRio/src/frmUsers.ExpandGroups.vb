@@ -261,9 +261,6 @@ Partial Public Class frmUsers
                         Dim user As LUser
                         user = UserCollection.GetUser(cell.UserId)
                         If user Is Nothing Then
-                            'Added for Bug Fixes
-                            'Change 05 Mar 2018
-                            'Issue 1 - > 15. [SECTIONHEADING] [SUBSECTIONHEADING] ADD SUPPORT FOR REQUESTED USERS TAB [/SUBSECTIONHEADING][/SECTIONHEADING]
                             If cell.GroupName.Equals("Chat Rooms") OrElse cell.GroupName.Equals("Groups") OrElse cell.GroupName.Equals("Departments") OrElse cell.GroupName.Equals("AI Assistants") Then
                                 dgv.Rows(rowPosition).Visible = True
                                 cell.Expand = True
@@ -276,8 +273,6 @@ Partial Public Class frmUsers
                                 End If
                                 Continue For
                             End If
-                            'Issue ended at this point
-                            'Ended on 14 Feburary 2019
                         End If
                         If user Is Nothing Then
                             rowPosition = rowPosition + 1
@@ -306,9 +301,6 @@ Partial Public Class frmUsers
                             SaveHideGroupSettings()
                         End If
 
-                        'Added for Bug Fixes
-                        'Change 05 Mar 2018
-                        'Issue 1 - > 15. [SECTIONHEADING][SUBSECTIONHEADING] ADD SUPPORT FOR REQUESTED USERS TAB [/SUBSECTIONHEADING][/SECTIONHEADING]
                         If gname.Trim().Equals(group) AndAlso cell.User AndAlso (cell.Tag = "OU" OrElse cell.Tag = "U") Then
                             dgv.Rows(rowPosition).Visible = True
                         ElseIf cell.User = True AndAlso cell.Tag = "CU" AndAlso cell.CustomChatGroupName.Equals(group) Then
@@ -319,8 +311,6 @@ Partial Public Class frmUsers
                                 cell.Expand = True
                             End If
                         End If
-                        'Issue ended at this point
-                        'Ended on 14 Feburary 2019
                     End If
                     rowPosition = rowPosition + 1
                 Next
