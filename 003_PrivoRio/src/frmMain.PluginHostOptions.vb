@@ -174,7 +174,7 @@ Partial Public Class frmMain
     Try
       ' Flashing is queued onto the form's UI thread. The call returns before it runs, so
       ' exceptions inside the lambda never reach this Try.
-      Me.BeginInvoke(New MethodInvoker(Sub() FlashWin.Flash(DirectCast(hwnd, IntPtr))))
+      Me.BeginInvoke(New MethodInvoker(Sub() FlashWin.Flash(hwnd)))
     Catch ex As Exception
       Func.LogData(ex)
     End Try
@@ -182,7 +182,7 @@ Partial Public Class frmMain
 
   Public Sub StopFlashWindow(hwnd As System.IntPtr) Implements IPluginHost.StopFlashWindow
     Try
-      FlashWin.StopWin(DirectCast(hwnd, IntPtr))
+      FlashWin.StopWin(hwnd)
     Catch ex As Exception
       Func.LogData(ex)
     End Try
@@ -251,7 +251,7 @@ Partial Public Class frmMain
 
   Public Function IsActivePluginWindow(hwnd As System.IntPtr) As Boolean Implements IPluginHost.IsActivePluginWindow
     Try
-      Return CBool(Me.Invoke(New System.Func(Of Boolean)(Function() PluginServices.IsActivePluginWindow(DirectCast(hwnd, IntPtr)))))
+      Return CBool(Me.Invoke(New System.Func(Of Boolean)(Function() PluginServices.IsActivePluginWindow(hwnd))))
     Catch ex As Exception
       Func.LogData(ex)
     End Try

@@ -177,8 +177,8 @@ Partial Public Class frmUsers
                 ' The cell value packs name, status, personal message and key, each followed by
                 ' TEXT_SEPARATOR, including the last one. The painter splits it back in this
                 ' order.
-                dgvkey = CStr(user.Name & TEXT_SEPARATOR & user.UserStatus.ToString & TEXT_SEPARATOR &
-                                  user.PersonalMessage & TEXT_SEPARATOR & user.Key & TEXT_SEPARATOR)
+                dgvkey = user.Name & TEXT_SEPARATOR & user.UserStatus.ToString & TEXT_SEPARATOR &
+                                  user.PersonalMessage & TEXT_SEPARATOR & user.Key & TEXT_SEPARATOR
                 e.Value = dgvkey
 
                 ' Rows are 54 high when photos are shown and 20 otherwise. The same rule is
@@ -212,7 +212,7 @@ Partial Public Class frmUsers
                 txtcell.GroupName = user.Groupname
                 txtcell.Key = user.JKey
                 txtcell.UserId = CType(user.UserId, Integer)
-                txtcell.ckey = CStr(user.Key)
+                txtcell.ckey = user.Key
                 txtcell.status = user.UserStatus
                 txtcell.ToolTipText = String.Empty
                 txtcell.DeviceImage = IPRangeHelper.GetDeviceImage(user.NetworkID)
@@ -252,7 +252,7 @@ Partial Public Class frmUsers
 
                 Dim recent = RecentCollection.GetRecent(parts(3))
                 If recent Is Nothing Then Exit Sub
-                e.Value = CStr(parts(0) & TEXT_SEPARATOR & parts(3) & TEXT_SEPARATOR & "")
+                e.Value = parts(0) & TEXT_SEPARATOR & parts(3) & TEXT_SEPARATOR & ""
 
                 ' A chat room without its own image gets the hash icon. It is stored back into the
                 ' recent record, so later calls reuse it.
@@ -277,7 +277,7 @@ Partial Public Class frmUsers
                 txtcell.chatroomid = recent.ChatRoomID
                 txtcell.chatroomUserscount = recent.chatroomUserscount
                 txtcell.role = recent.role
-                txtcell.ckey = CStr(parts(3))
+                txtcell.ckey = parts(3)
                 txtcell.LeaveChatroom = recent.LeaveChatroom
                 txtcell.status = UserStatus.Chatroom
                 txtcell.ToolTipText = String.Empty
@@ -285,7 +285,7 @@ Partial Public Class frmUsers
 
                 Dim recent = RecentCollection.GetRecent(parts(3))
                 If recent Is Nothing Then Exit Sub
-                e.Value = CStr(parts(0) & TEXT_SEPARATOR & parts(3) & TEXT_SEPARATOR)
+                e.Value = parts(0) & TEXT_SEPARATOR & parts(3) & TEXT_SEPARATOR
 
                 If Not HIDE_PHOTO Then
                     dgvUsers.Rows(ci).Height = 54
@@ -307,7 +307,7 @@ Partial Public Class frmUsers
                 txtcell.chatroomUserscount = recent.chatroomUserscount
                 txtcell.role = recent.role
                 txtcell.Key = Nothing
-                txtcell.ckey = CStr(parts(3))
+                txtcell.ckey = parts(3)
                 txtcell.LeaveChatroom = recent.LeaveChatroom
                 txtcell.MessageUpdatedDate = recent.MessageUpdatedDate
                 txtcell.Recentcount = recent.Recentcount
@@ -330,7 +330,7 @@ Partial Public Class frmUsers
                 Dim recent = RecentCollection.GetRecent(parts(3))
                 If recent Is Nothing Then Exit Sub
 
-                e.Value = CStr(parts(0) & TEXT_SEPARATOR & parts(3) & TEXT_SEPARATOR)
+                e.Value = parts(0) & TEXT_SEPARATOR & parts(3) & TEXT_SEPARATOR
 
                 If Not HIDE_PHOTO Then
                     dgvUsers.Rows(ci).Height = 54
@@ -353,7 +353,7 @@ Partial Public Class frmUsers
                 txtcell.DeviceImage = Nothing
                 txtcell.ToolTipText = String.Empty
                 txtcell.Key = Nothing
-                txtcell.ckey = CStr(parts(3))
+                txtcell.ckey = parts(3)
                 txtcell.MsgDate = recent.MessageUpdatedDate
                 txtcell.NewMessage = recent.NewMessage
                 ' The preview line is always the localized word "Announcement", never the message
@@ -367,7 +367,7 @@ Partial Public Class frmUsers
             ElseIf parts(1).Equals("GC") AndAlso parts(8) = "True" Then
                 Dim recent = RecentCollection.GetRecent(parts(3))
                 If recent Is Nothing Then Exit Sub
-                e.Value = CStr(parts(0) & TEXT_SEPARATOR & parts(3) & TEXT_SEPARATOR)
+                e.Value = parts(0) & TEXT_SEPARATOR & parts(3) & TEXT_SEPARATOR
 
                 If Not HIDE_PHOTO Then
                     dgvUsers.Rows(ci).Height = 54
@@ -390,7 +390,7 @@ Partial Public Class frmUsers
                 txtcell.chatroomid = parts(3)
                 txtcell.GroupName = "Group chat"
                 txtcell.Key = Nothing
-                txtcell.ckey = CStr(parts(3))
+                txtcell.ckey = parts(3)
                 txtcell.DeviceImage = Nothing
                 txtcell.MessageUpdatedDate = recent.MessageUpdatedDate
                 txtcell.Recentcount = recent.Recentcount
@@ -413,7 +413,7 @@ Partial Public Class frmUsers
                 Dim recent = RecentCollection.GetRecent(parts(3))
                 If recent Is Nothing Then Exit Sub
 
-                e.Value = CStr(parts(0) & TEXT_SEPARATOR & parts(3) & TEXT_SEPARATOR)
+                e.Value = parts(0) & TEXT_SEPARATOR & parts(3) & TEXT_SEPARATOR
 
                 If Not HIDE_PHOTO Then
                     dgvUsers.Rows(ci).Height = 54
@@ -429,7 +429,7 @@ Partial Public Class frmUsers
                 txtcell.UserId = 0
                 txtcell.GroupName = "AI Assistants"
                 txtcell.chatroomid = recent.ChatRoomID
-                txtcell.ckey = CStr(parts(3))
+                txtcell.ckey = parts(3)
                 txtcell.Key = Nothing
                 txtcell.DeviceImage = Nothing
                 txtcell.ModelName = recent.ModelName
@@ -460,8 +460,8 @@ Partial Public Class frmUsers
                 user = UserCollection.GetUser(UserID(parts(3)))
                 If user Is Nothing Then Exit Sub
 
-                dgvkey = CStr(user.Name & TEXT_SEPARATOR & user.UserStatus.ToString & TEXT_SEPARATOR &
-                                      user.PersonalMessage & TEXT_SEPARATOR & user.Key & TEXT_SEPARATOR)
+                dgvkey = user.Name & TEXT_SEPARATOR & user.UserStatus.ToString & TEXT_SEPARATOR &
+                                      user.PersonalMessage & TEXT_SEPARATOR & user.Key & TEXT_SEPARATOR
                 e.Value = dgvkey
 
                 If Not HIDE_PHOTO Then
@@ -487,7 +487,7 @@ Partial Public Class frmUsers
                 ' user record.
                 txtcell.GroupName = parts(4)
                 txtcell.Key = user.JKey
-                txtcell.ckey = CStr(user.Key)
+                txtcell.ckey = user.Key
                 txtcell.UserId = CType(user.UserId, Integer)
                 txtcell.status = user.UserStatus
                 txtcell.ToolTipText = String.Empty
