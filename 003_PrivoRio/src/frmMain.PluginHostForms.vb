@@ -599,8 +599,7 @@ Partial Public Class frmMain
                     If pInfo IsNot Nothing AndAlso pInfo.ListingClassName.Equals(listformFullClassName) Then
                         ' Creates a new list instance on every call. TryCast gives Nothing if the
                         ' created object is not a List.
-                        Dim plugin As List = TryCast(PluginServices.CreateInstance(pInfo.AssemblyPath, pInfo.ListingClassName), List)
-                        Return plugin
+                        Return TryCast(PluginServices.CreateInstance(pInfo.AssemblyPath, pInfo.ListingClassName), List)
                     End If
                 End If
             Next

@@ -22,8 +22,7 @@ Partial Public Class frmViewLog : Inherits frmBorder
 
     Private Function GetLoadHtml() As String
         Dim src = HtmlHelper.EmbedImageToSourcePath(GetResourceImage("load_20", "load_20_2"), GetTemplateValue("load_20.gif", "load_20_2.gif"))
-        Dim html = String.Format("<div class=""load"" style=""background-image: url('{0}');"" ></div>", src)
-        Return html
+        Return String.Format("<div class=""load"" style=""background-image: url('{0}');"" ></div>", src)
     End Function
 
     Private Sub ShowLogforSearchDays(ByVal startdate As DateTime, ByVal enddate As DateTime, Optional ByVal userid As Integer = 0, Optional ByVal chatroomkey As String = "", Optional ByVal searchMessageID As String = "")
