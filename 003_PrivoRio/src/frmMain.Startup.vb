@@ -291,15 +291,11 @@ Partial Public Class frmMain
     ''' them again and passes them to the plugins.
     ''' </summary>
     Private Function GetOMPath() As String
-        Dim result = ""
-        result = Path.Combine(ToDbPath(FILE_PATH), "OM.db3")
-        Return result
+        Return Path.Combine(ToDbPath(FILE_PATH), "OM.db3")
     End Function
 
     Private Function GetOMLogPath() As String
-        Dim result = ""
-        result = Path.Combine(ToDbPath(LOG_PATH), "OMLog.db3")
-        Return result
+        Return Path.Combine(ToDbPath(LOG_PATH), "OMLog.db3")
     End Function
 
     ''' <summary>
