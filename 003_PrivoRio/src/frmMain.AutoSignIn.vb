@@ -185,7 +185,7 @@ Partial Public Class frmMain
             End If
 
             If winauth OrElse hasADAccount OrElse isADUser OrElse (savePasswd AndAlso (Not String.IsNullOrEmpty(passwd) OrElse Not String.IsNullOrEmpty(token))) Then
-                LoadForms(8, True, False)
+                LoadForms(FrmType.AutoSignIn, True, False)
                 ' Two-way authentication is required for a domain account without a saved
                 ' password, unless an auth code for the user is in the registry.
                 If hasADAccount AndAlso Not savePasswd Then _xClient.NeedTwoWayAuthentication = Not RegistryHelper.GetAuthCodeFromReg(cfg.UserName)

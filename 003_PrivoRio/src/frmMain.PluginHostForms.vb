@@ -292,7 +292,7 @@ Partial Public Class frmMain
             For Each c As Control In pnlTools.Controls
                 If c.Name = "Information" Then
                     SetSelectedIcon(c)
-                    LoadForms(7, True, False)
+                    LoadForms(FrmType.Information, True, False)
                     If txtSearch.Visible = True Then HideSearch(False, True, False, False)
                     If Not Modcommon.IS_EXPAND_RIGHT_SIDE_PLUGIN Then lblExpandRightPlugins_Click(Nothing, Nothing)
                     Exit For
@@ -310,7 +310,7 @@ Partial Public Class frmMain
             For Each c As Control In pnlTools.Controls
                 If c.Name = "User" Then
                     SetSelectedIcon(c)
-                    LoadForms(3, True, False)
+                    LoadForms(FrmType.User, True, False)
                     If txtSearch.Visible = True Then HideSearch(False, True, False, False)
                     If Not Modcommon.IS_EXPAND_RIGHT_SIDE_PLUGIN Then lblExpandRightPlugins_Click(Nothing, Nothing)
                     Exit For

@@ -310,7 +310,7 @@ Partial Public Class frmMain
                 frmUsers.HideFilterUsers()
             End If
             SetSelectedIcon(sender)
-            LoadForms(3, True, False)
+            LoadForms(FrmType.User, True, False)
         Catch ex As Exception
             LogData(ex)
         End Try
@@ -414,7 +414,7 @@ Partial Public Class frmMain
                                 Dim infoImage = TryCast(GetControlFromPluginTools("Information"), PluginImage)
                                 If infoImage IsNot Nothing Then infoImage.SetSelectedImage(Nothing)
 
-                                LoadForms(7, True, False)
+                                LoadForms(FrmType.Information, True, False)
                                 Exit For
                             Case "OutputWall"
                                 ShowPlugin("OutputWall", False)
@@ -544,7 +544,7 @@ Partial Public Class frmMain
     Private Sub ShowInformation(sender As Object, e As EventArgs)
         Try
             SetSelectedIcon(sender)
-            LoadForms(7, True, False)
+            LoadForms(FrmType.Information, True, False)
 
             If txtSearch.Visible Then
                 Call HideSearch(False, True, False, False)
@@ -617,7 +617,7 @@ Partial Public Class frmMain
             Select Case name
                 Case "User"
                     _searchPluginName = String.Empty
-                    LoadForms(3, True, rightside)
+                    LoadForms(FrmType.User, True, rightside)
                 Case "OutputWall"
                     ShowServerPlugin(_plugin)
                     ShowMainWindow()

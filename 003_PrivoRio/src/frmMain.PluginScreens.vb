@@ -115,7 +115,7 @@ Partial Public Class frmMain
                     If Not stcCenter.Panel2Collapsed Then
                         SaveRightSidePlugin("OutputWall")
                     End If
-                    LoadForms(9, True, False)
+                    LoadForms(FrmType.OfficeWall, True, False)
                     lblPluginTitle.Text = ChangeLanguageForText("Office Wall")
             End Select
             If txtSearch.Visible Then HideSearch(False, True, False, False)

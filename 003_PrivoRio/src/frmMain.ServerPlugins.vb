@@ -593,7 +593,7 @@ Partial Public Class frmMain
                             If Not IsUserForm() Then
                                 Dim uControl = GetControlFromPluginTools("User")
                                 If uControl IsNot Nothing Then SetSelectedIcon(uControl)
-                                LoadForms(3, True, False)
+                                LoadForms(FrmType.User, True, False)
                             End If
 
                             ShowSearch("")

@@ -201,7 +201,7 @@ Partial Public Class frmMain
                 ResetToDefault()
             Else
                 lblUsername.Text = String.Empty
-                LoadForms(0, True, False)
+                LoadForms(FrmType.Login, True, False)
             End If
             ' The size starts at the collapsed minimum, and SetWindowSize may then change it.
             ' MinimumSize stays at the collapsed value.
