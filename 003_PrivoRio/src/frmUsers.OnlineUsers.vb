@@ -26,7 +26,7 @@ Partial Public Class frmUsers
             ' In the favourites view only the favourite entry changes. Exit Function returns
             ' False, so the caller does not re-add the user to the grid.
             If SHOW_FAVOURITE_USERS AndAlso Not RECENT_TAB_SELECTED AndAlso Not ALL_USERS_TAB_SELECTED Then
-                ChangeStatusForFavoriteUser(ruser, CType(-1, UserStatus))
+                ChangeStatusForFavoriteUser(ruser, UserStatus.None)
                 Exit Function
             ElseIf RECENT_TAB_SELECTED AndAlso Not dgvFilterUsers.Visible Then
                 ' On the recent tab a mobile status counts as offline unless
@@ -47,7 +47,7 @@ Partial Public Class frmUsers
             ' dropped and False is returned, so the caller skips the re-add.
             If CheckUserOfflineInTable(ruser.Key, "OU") Then
                 RemoveUserFromDataTable(ruser.Key, "U")
-                ChangePersonalMessageAndStatus(ruser, CType(-1, UserStatus))
+                ChangePersonalMessageAndStatus(ruser, UserStatus.None)
                 Exit Function
             End If
 
@@ -217,7 +217,7 @@ Partial Public Class frmUsers
                     RemoveUserFromDataTable(ruser.Groupname, "G")
                 End If
                 If SHOW_FAVOURITE_USERS AndAlso Not RECENT_TAB_SELECTED AndAlso Not ALL_USERS_TAB_SELECTED Then
-                    ChangeStatusForFavoriteUser(ruser, CType(-1, UserStatus))
+                    ChangeStatusForFavoriteUser(ruser, UserStatus.None)
                 End If
             Catch ex As Exception
                 LogData("AddUserOnline2", ex)

@@ -168,7 +168,7 @@ Partial Public Class frmUsers
             LogData("RemoveRecentUserFromDataTable", ex)
         End Try
     End Sub
-    Public Sub AddUserToDataTable(ByVal name As String, ByVal celltype As String, Optional ByVal userstatus1 As OM.User.UserStatus = -1, Optional ByVal userkey As String = "", Optional ByVal groupname As String = "", Optional ByVal customgroupid As String = "", Optional ByVal customgroupname As String = "", Optional ByVal isdefaultgroup As Boolean = False, Optional ByVal isfromrecenttab As Boolean = False, Optional ByVal insert As Boolean = False, Optional sortorder As Integer = 0)
+    Public Sub AddUserToDataTable(ByVal name As String, ByVal celltype As String, Optional ByVal userstatus1 As OM.User.UserStatus = OM.User.UserStatus.None, Optional ByVal userkey As String = "", Optional ByVal groupname As String = "", Optional ByVal customgroupid As String = "", Optional ByVal customgroupname As String = "", Optional ByVal isdefaultgroup As Boolean = False, Optional ByVal isfromrecenttab As Boolean = False, Optional ByVal insert As Boolean = False, Optional sortorder As Integer = 0)
         Try
             ' This counts every call, including the ones the next line turns away.
             userscounttotal += 1
