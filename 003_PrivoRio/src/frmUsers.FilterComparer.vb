@@ -134,7 +134,7 @@ Partial Public Class frmUsers
                         ' The branches below repeat one order of tie-breaks and differ only in
                         ' where favourite users and search rows are weighed. After those come
                         ' group, rank (higher first), second word of the name, and then the name.
-                        If SORT_VIEW = 0 Then
+                        If SORT_VIEW = SortType.Groups Then
                             ' With a filter applied and favourites shown, two favourite users are
                             ' ordered by the search rules. When only one of the two is a
                             ' favourite, that favourite goes first before anything else is
@@ -1779,7 +1779,7 @@ Partial Public Class frmUsers
                         Return 1
                     End If
                 End If
-                If OFFLINEUSER_SEPARATEGROUP OrElse filter OrElse SORT_VIEW = 0 Then
+                If OFFLINEUSER_SEPARATEGROUP OrElse filter OrElse SORT_VIEW = SortType.Groups Then
                     If mode1 = "OU" AndAlso mode2 = "G" Then
                         If IsDefault2 Then
                             Return 1
