@@ -175,25 +175,25 @@ Partial Public Class frmMain
     Private Sub ChangeWindowStateAfterShow(ByVal fchat As Plugin.Details, ByVal prevActiveWin As Long)
         Try
             Dim key1 As String = fchat.Key
-            Dim df As Boolean = False
-            Dim b As Boolean
-            Dim ds As Boolean
-            Dim cd As Boolean
-            Dim ew As Boolean
+            Dim isSnooze As Boolean = False
+            Dim isSeal As Boolean
+            Dim isGroupChat As Boolean
+            Dim isNotification As Boolean
+            Dim isReceivedBuzz As Boolean
             Dim tag As String
 
             Dim chatform As ChatMaster = TryCast(fchat, ChatMaster)
             If chatform IsNot Nothing Then
-                Dim chatreward As ExtendsChatArgs = ICHAT_TABS.GetExtendsArg(fchat.Key)
+                Dim chatArgs As ExtendsChatArgs = ICHAT_TABS.GetExtendsArg(fchat.Key)
                 ' For chat forms the key becomes the bare JID of the send key; other detail forms
                 ' keep fchat.Key and leave every flag False and tag Nothing.
                 key1 = chatform._sendKey.BareJid.ToString()
-                b = chatreward.IsSeal
-                ds = chatreward.IsGroupChat
-                cd = chatreward.IsNotification
-                df = chatreward.IsSnooze
-                Dim test As Boolean = chatreward.IsChatRoom
-                ew = chatreward.IsReceivedBuzz
+                isSeal = chatArgs.IsSeal
+                isGroupChat = chatArgs.IsGroupChat
+                isNotification = chatArgs.IsNotification
+                isSnooze = chatArgs.IsSnooze
+                Dim isChatRoom As Boolean = chatArgs.IsChatRoom
+                isReceivedBuzz = chatArgs.IsReceivedBuzz
                 tag = CStr(chatform.ChatPanel.Tag)
             End If
 
@@ -227,15 +227,15 @@ Partial Public Class frmMain
                     End If
                     Return
                 Else
-                    If ds AndAlso Not cd Then
+                    If isGroupChat AndAlso Not isNotification Then
                         Return
                     End If
-                    If df Then
+                    If isSnooze Then
                         Return
                     End If
                     isbring = Not IsActiveTabIsNotChat()
 
-                    If Not b Then
+                    If Not isSeal Then
                         ' Both sides are upper-cased, so the setting matches case-insensitively; a
                         ' CHAT_POPUP value matching none of these texts falls through to the final
                         ' flash only.
@@ -269,7 +269,7 @@ Partial Public Class frmMain
                                     ' Both bounds are inclusive; outside this idle window a
                                     ' notification is not raised, only the active key is updated.
                                     If (IDLECOUNT >= NON_DISTURB_MINIMUM_TIME) AndAlso (IDLECOUNT <= NON_DISTURB_MAXIMUM_TIME) Then
-                                        If cd AndAlso Not df Then
+                                        If isNotification AndAlso Not isSnooze Then
                                             ChangeMinimizedWindowState()
                                             Me.Activate()
                                             Me.BringToFront()
@@ -298,7 +298,7 @@ Partial Public Class frmMain
             Else
                 ' A buzz brings the window up in every status except Busy, before any popup
                 ' setting is consulted.
-                If ew AndAlso Not UserServices.GetCurrentUser().UserStatus = OM.User.UserStatus.Busy Then
+                If isReceivedBuzz AndAlso Not UserServices.GetCurrentUser().UserStatus = OM.User.UserStatus.Busy Then
                     If fchat.WindowState = FormWindowState.Minimized Then
                         ' Tag "M" on the chat panel restores a minimized window straight to
                         ' maximized instead of normal size.
@@ -326,7 +326,7 @@ Partial Public Class frmMain
                         FlashBeginChatAlways(fchat.Handle)
                         Return
                     Else
-                        If Not b Then
+                        If Not isSeal Then
                             Select Case CHAT_POPUP.ToUpper()
                                 Case "Always on Top".ToUpper()
                                     If CheckTopWindowExists(fchat.Key) Then Return
@@ -356,7 +356,7 @@ Partial Public Class frmMain
                                             FlashBeginChatAlways(fchat.Handle)
                                         End If
                                     ElseIf (IDLECOUNT >= NON_DISTURB_MINIMUM_TIME) AndAlso (IDLECOUNT <= NON_DISTURB_MAXIMUM_TIME) Then
-                                        If cd AndAlso Not df Then
+                                        If isNotification AndAlso Not isSnooze Then
                                             fchat.Activate()
                                             fchat.BringToFront()
                                             WinMod.MakeWindowTop(fchat.Handle)
@@ -643,8 +643,8 @@ Partial Public Class frmMain
             If String.IsNullOrEmpty(lastMessage) Then
                 CollectionHelper.DeleteDraftMsg(chatKey)
 
-                Dim chatreward As ExtendsChatArgs = BrowserChatCollection.GetExtendsChatArg(chatKey)
-                If chatreward IsNot Nothing Then chatreward.SendBox = ""
+                Dim chatArgs As ExtendsChatArgs = BrowserChatCollection.GetExtendsChatArg(chatKey)
+                If chatArgs IsNot Nothing Then chatArgs.SendBox = ""
                 Dim chatRecentinfo As RecentInfo = RecentCollection.GetRecent(chatKey)
                 If chatRecentinfo IsNot Nothing Then
                     chatRecentinfo.draftmsg = ""

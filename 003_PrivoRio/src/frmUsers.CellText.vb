@@ -1100,20 +1100,20 @@ drawImage:
                                         smallRect = New Rectangle(loc2.X, loc2.Y, dgv.Width - 70, 28)
                                         ChangePersonalMessageColorInRecentTab(tac.IsTyping, tac.IsDraft, e.Graphics, str2, fontSubTitle, smallRect, color2TypingText, flags, isTerminalClient, tac, bubbleImage, isLeaves)
                                     Else
-                                        Dim loc39 As New Rectangle(loc2.X, loc2.Y, dgv.Width - 70, 27)
+                                        Dim messageRect As New Rectangle(loc2.X, loc2.Y, dgv.Width - 70, 27)
 
                                         If bubbleImage IsNot Nothing Then
                                             e.Graphics.DrawImageUnscaled(bubbleImage, e.CellBounds.X + 50, e.CellBounds.Y + 27)
-                                            ChangePersonalMessageColorInRecentTab(tac.IsTyping, tac.IsDraft, e.Graphics, str2, fontSubTitle, loc39, selectionTextColor, flags, isTerminalClient, tac, bubbleImage, isLeaves)
+                                            ChangePersonalMessageColorInRecentTab(tac.IsTyping, tac.IsDraft, e.Graphics, str2, fontSubTitle, messageRect, selectionTextColor, flags, isTerminalClient, tac, bubbleImage, isLeaves)
                                         Else
                                             loc2 = New Point(loc.X, loc.Y + 20)
-                                            ChangePersonalMessageColorInRecentTab(tac.IsTyping, tac.IsDraft, e.Graphics, str2, fontSubTitle, loc39, selectionTextColor, flags, isTerminalClient, tac, bubbleImage, isLeaves)
+                                            ChangePersonalMessageColorInRecentTab(tac.IsTyping, tac.IsDraft, e.Graphics, str2, fontSubTitle, messageRect, selectionTextColor, flags, isTerminalClient, tac, bubbleImage, isLeaves)
                                         End If
                                     End If
                                 Else
                                     If Not String.IsNullOrEmpty(tac.ModelName) Then
-                                        Dim loc104 As New Rectangle(loc2.X, loc2.Y, dgv.Width - loc2.X - 28, 27)
-                                        TextRenderer.DrawText(e.Graphics, tac.ModelName, fontSubTitle, loc104, selectionTextColor, flags)
+                                        Dim modelNameRect As New Rectangle(loc2.X, loc2.Y, dgv.Width - loc2.X - 28, 27)
+                                        TextRenderer.DrawText(e.Graphics, tac.ModelName, fontSubTitle, modelNameRect, selectionTextColor, flags)
                                     End If
                                 End If
                             ElseIf tac.Tag.Equals("A") Then
@@ -1124,8 +1124,8 @@ drawImage:
                                         loc2 = New Point(loc.X + 24, loc.Y + 20)
                                     End If
 
-                                    Dim loc11 As New Rectangle(loc2.X, loc2.Y, dgv.Width - 70, 28)
-                                    TextRenderer.DrawText(e.Graphics, tac.message, fontSubTitle, FitSearchMessageRect(e, loc11), selectionTextColor, flags)
+                                    Dim searchMessageRect As New Rectangle(loc2.X, loc2.Y, dgv.Width - 70, 28)
+                                    TextRenderer.DrawText(e.Graphics, tac.message, fontSubTitle, FitSearchMessageRect(e, searchMessageRect), selectionTextColor, flags)
                                 End If
                             ElseIf tac.Tag.Equals("GC") Then
                                 loc2 = New Point(loc.X + 3, loc.Y + 20)

@@ -380,7 +380,7 @@ Partial Public Class frmUsers
             End If
 
             ' A running fade keeps its step count and only changes direction. A show fade at alpha
-            ' 85 that is reversed continues at oaray(4 - 2 - 1) = 85, with no jump back to opaque.
+            ' 85 that is reversed continues at alphas(4 - 2 - 1) = 85, with no jump back to opaque.
             If _scrollbarTimer IsNot Nothing AndAlso _scrollbarTimer.Enabled Then
                 _scrollbarTimer.Interval = dto
                 _scrollbarTimer.Tag = isShow
@@ -422,23 +422,23 @@ Partial Public Class frmUsers
             ' Four fade steps: a show fade sets alpha 0, 85, 170, 255 and a hide fade reads the
             ' array backwards (255, 170, 85, 0). EndScrollbarTimer resets the step to -1, so the
             ' first tick lands on index 0.
-            Dim oaray As Short() = {0, 85, 170, 255}
-            Dim ol As Int16 = oaray.Length
+            Dim alphas As Short() = {0, 85, 170, 255}
+            Dim alphaCount As Int16 = alphas.Length
 
             'opacity = 0 'transparent, 255 'opaque
             _scrollbarToggleValue += 1
 
             If isShow Then
                 lblHideScrollbar.Visible = True
-                lblHideScrollbar.BackColor = Color.FromArgb(oaray(_scrollbarToggleValue), Template.LEFT_BG_COLOR)
+                lblHideScrollbar.BackColor = Color.FromArgb(alphas(_scrollbarToggleValue), Template.LEFT_BG_COLOR)
             Else
                 lblHideScrollbar.BackColor = Color.FromArgb(
-                    oaray(ol - _scrollbarToggleValue - 1), Template.LEFT_BG_COLOR)
+                    alphas(alphaCount - _scrollbarToggleValue - 1), Template.LEFT_BG_COLOR)
             End If
 
-            ' The fade is complete after index 3 (ol - 1). Visibility is set only here, so a hide
+            ' The fade is complete after index 3 (alphaCount - 1). Visibility is set only here, so a hide
             ' fade keeps the label on screen until fully transparent.
-            If _scrollbarToggleValue >= ol - 1 Then
+            If _scrollbarToggleValue >= alphaCount - 1 Then
                 lblHideScrollbar.Visible = isShow
                 EndScrollbarTimer()
             End If

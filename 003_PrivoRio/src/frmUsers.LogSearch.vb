@@ -116,12 +116,12 @@ Partial Public Class frmUsers
                 e.Effect = DragDropEffects.Move
             ElseIf e.Data.GetDataPresent(DataFormats.Html) Then
                 e.Effect = DragDropEffects.Move
-                Dim ihmtl As String = CStr(e.Data.GetData(DataFormats.Html, True))
+                Dim html As String = CStr(e.Data.GetData(DataFormats.Html, True))
                 isfiledrop = False
-                Dim iTmp As Integer = ihmtl.ToString().IndexOf("<html>", StringComparison.InvariantCultureIgnoreCase)
+                Dim iTmp As Integer = html.ToString().IndexOf("<html>", StringComparison.InvariantCultureIgnoreCase)
                 If iTmp > 0 Then
                     isfiledrop = True
-                    Dim sKey As String = ihmtl.ToString().Substring(iTmp)
+                    Dim sKey As String = html.ToString().Substring(iTmp)
                     isfiledrop = GetHtmlImages(sKey)
                 End If
             ElseIf e.Data.GetDataPresent(DataFormats.Text) Then
