@@ -22,9 +22,9 @@ Partial Public Class frmUsers
             ' "<html>" tag onward is passed on. When no tag is found (-1), this step is skipped.
             If e.Data.GetDataPresent(DataFormats.Html) Then
                 fTmp = CStr(e.Data.GetData(DataFormats.Html, True))
-                iTmp = fTmp.ToString().IndexOf("<html>", StringComparison.InvariantCultureIgnoreCase)
+                iTmp = fTmp.IndexOf("<html>", StringComparison.InvariantCultureIgnoreCase)
                 If iTmp > 0 Then
-                    FILEDRAG_PATH = DD_GetHtmlImages(fTmp.ToString().Substring(iTmp))
+                    FILEDRAG_PATH = DD_GetHtmlImages(fTmp.Substring(iTmp))
                 End If
             End If
 
@@ -118,10 +118,10 @@ Partial Public Class frmUsers
                 e.Effect = DragDropEffects.Move
                 Dim html As String = CStr(e.Data.GetData(DataFormats.Html, True))
                 isfiledrop = False
-                Dim iTmp As Integer = html.ToString().IndexOf("<html>", StringComparison.InvariantCultureIgnoreCase)
+                Dim iTmp As Integer = html.IndexOf("<html>", StringComparison.InvariantCultureIgnoreCase)
                 If iTmp > 0 Then
                     isfiledrop = True
-                    Dim sKey As String = html.ToString().Substring(iTmp)
+                    Dim sKey As String = html.Substring(iTmp)
                     isfiledrop = GetHtmlImages(sKey)
                 End If
             ElseIf e.Data.GetDataPresent(DataFormats.Text) Then
