@@ -14,7 +14,7 @@ Partial Public Class frmUsers
     Partial Public Class CDataGridViewComparer
         Inherits Comparer(Of String)
 
-        Private filter As Boolean = False     '#Added for filter
+        Private filter As Boolean = False
 
 #Region "Comma Separated Parser"
         ''' <summary>
