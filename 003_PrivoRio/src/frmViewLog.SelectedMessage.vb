@@ -491,16 +491,16 @@ Partial Public Class frmViewLog
 
     Private Sub mnustarredmessage_Click(sender As Object, e As EventArgs) Handles mnustarredmessage.Click
         Try
-            Dim smg As SelectMessageArg = GetSelectMessageDetails()
-            If Not smg.IsValid Then Return
+            Dim selectedMsg As SelectMessageArg = GetSelectMessageDetails()
+            If Not selectedMsg.IsValid Then Return
             ' The log table is chosen from the message date. A forwarded message is starred under
             ' its outer message id.
-            Dim tableName As String = OMLOGDB.CTableName(ToDateTime(If(smg.IsDriveFile, smg.OrgMessageDate, smg.MessageDate)))
-            Dim msgId = smg.OrgMessageID
-            If Not String.IsNullOrEmpty(smg.ParentID) Then
-                msgId = smg.ParentID
+            Dim tableName As String = OMLOGDB.CTableName(ToDateTime(If(selectedMsg.IsDriveFile, selectedMsg.OrgMessageDate, selectedMsg.MessageDate)))
+            Dim msgId = selectedMsg.OrgMessageID
+            If Not String.IsNullOrEmpty(selectedMsg.ParentID) Then
+                msgId = selectedMsg.ParentID
             End If
-            ToggleStarredMessage(msgId, tableName, smg.DisplayName)
+            ToggleStarredMessage(msgId, tableName, selectedMsg.DisplayName)
         Catch ex As Exception
             Func.LogData(ex)
         End Try
@@ -623,21 +623,21 @@ Partial Public Class frmViewLog
             Dim messageDate As String = String.Empty
             Dim isFile As Boolean
 
-            Dim smg As SelectMessageArg = GetSelectMessageDetails()
-            If Not smg.IsValid Then Return
-            divContent = smg.Content
-            senderName = smg.DisplayName
-            messageID = smg.MessageID
-            messageDate = smg.MessageDate
-            isFile = smg.IsFile
+            Dim selectedMsg As SelectMessageArg = GetSelectMessageDetails()
+            If Not selectedMsg.IsValid Then Return
+            divContent = selectedMsg.Content
+            senderName = selectedMsg.DisplayName
+            messageID = selectedMsg.MessageID
+            messageDate = selectedMsg.MessageDate
+            isFile = selectedMsg.IsFile
             divContent = StringHelper.ReplaceMessageForSave(divContent)
-            If Not String.IsNullOrEmpty(smg.FileDescription) Then
-                smg.FileDescription = StringHelper.ReplaceMessageForSave(smg.FileDescription)
+            If Not String.IsNullOrEmpty(selectedMsg.FileDescription) Then
+                selectedMsg.FileDescription = StringHelper.ReplaceMessageForSave(selectedMsg.FileDescription)
             End If
 
             ' Non-drive files are forwarded from their local path. If the URI does not map to an
             ' existing file, the forward stops silently.
-            If isFile AndAlso Not smg.IsDriveFile Then
+            If isFile AndAlso Not selectedMsg.IsDriveFile Then
                 Dim filePath As String
                 Try
                     filePath = Func.ConvertFileUriToLocalPath(divContent)
@@ -647,13 +647,13 @@ Partial Public Class frmViewLog
                 divContent = filePath
             End If
 
-            Dim originalMessageID = smg.OrgMessageID
-            If Not String.IsNullOrEmpty(smg.ParentID) Then
-                originalMessageID = smg.ParentID
+            Dim originalMessageID = selectedMsg.OrgMessageID
+            If Not String.IsNullOrEmpty(selectedMsg.ParentID) Then
+                originalMessageID = selectedMsg.ParentID
             End If
             ' Drive files are looked up by OrgMessageDate because MessageDate then holds the drive
             ' file's date, not the message's. A forwarded message is looked up by its outer id.
-            Dim usrLog = OMLOGDB.GetLogMessage(OMLOGDB.CTableName(IIf(smg.IsDriveFile, ToDateTime(smg.OrgMessageDate), ToDateTime(messageDate))), 0, originalMessageID)
+            Dim usrLog = OMLOGDB.GetLogMessage(OMLOGDB.CTableName(IIf(selectedMsg.IsDriveFile, ToDateTime(selectedMsg.OrgMessageDate), ToDateTime(messageDate))), 0, originalMessageID)
             If usrLog Is Nothing Then Exit Sub
             Dim strList As String = frmMain.GetFilterUsersList()
             If String.IsNullOrEmpty(strList) Then
@@ -663,7 +663,7 @@ Partial Public Class frmViewLog
             End If
             ' The log lookup can outlast the form, so nothing is touched once it is disposed.
             If IsDisposed Then Return
-            If (Not String.IsNullOrEmpty(smg.OrgMessageID)) Then
+            If (Not String.IsNullOrEmpty(selectedMsg.OrgMessageID)) Then
 
                 ' The message stays highlighted while the modal dialog is open and is unselected
                 ' after it closes.
@@ -689,7 +689,7 @@ Partial Public Class frmViewLog
             End If
             frm.ParentKey = parentKey
             lRoomKey = 0
-            frm.Init(senderName, divContent, messageDate, isFile, lRoomKey, smg.OrgMessageID, False, "", smg.FileDescription, smg.IsDriveFile)
+            frm.Init(senderName, divContent, messageDate, isFile, lRoomKey, selectedMsg.OrgMessageID, False, "", selectedMsg.FileDescription, selectedMsg.IsDriveFile)
             frm.ShowDialog()
             frm.Dispose()
             webViewLog.Document.InvokeScript("unselectelement", New String() {messageID})
