@@ -440,14 +440,14 @@ NotInheritable Class PluginServices
         End Try
     End Function
 
-    ''' <summary>
-    ''' Returns Nothing both when the name is absent and when the lookup or cast throws.
-    ''' </summary>
     ''' <summary>A new office wall form (the server's Output Wall plug-in).</summary>
     Public Shared Function CreateWallPlugin() As OutputPlugin
         Return New OfficeWallApi()
     End Function
 
+    ''' <summary>
+    ''' Returns Nothing both when the name is absent and when the lookup or cast throws.
+    ''' </summary>
     Public Shared Function GetPlugin(ByVal name As String) As OutputPlugin
         Try
             Return DirectCast(PluginForms.Item(name), OutputPlugin)

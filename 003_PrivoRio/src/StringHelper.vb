@@ -1400,7 +1400,6 @@ Public Class StringHelper
         End Try
         Return content
     End Function
-    ''' <summary>Text cut to maxLength characters, the cut marked with "...".</summary>
     ''' <summary>A department as the pickers show it, "Sales (12)", back to its own name "Sales".</summary>
     Public Shared Function ConvertToGroupName(name As String) As String
         If String.IsNullOrEmpty(name) Then Return name
@@ -1409,6 +1408,7 @@ Public Class StringHelper
         Return name
     End Function
 
+    ''' <summary>Text cut to maxLength characters, the cut marked with "...".</summary>
     Public Shared Function ThreeDots(content As String, maxLength As Integer) As String
         If String.IsNullOrEmpty(content) OrElse content.Length <= maxLength Then Return content
         Return content.Substring(0, maxLength) & "..."

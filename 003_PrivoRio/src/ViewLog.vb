@@ -1154,9 +1154,6 @@ Public Class ViewLog
         End Try
     End Sub
 
-    ''' <summary>
-    ''' Forwards unchanged to the design's file HTML builder.
-    ''' </summary>
     ''' <summary>The chat key of a user id (the user's key, or the id on the signed-in server when the user is unknown).</summary>
     Private Shared Function ToUserKey(userID As Long) As String
         Dim u = UserCollection.GetUser(userID)
@@ -1164,6 +1161,9 @@ Public Class ViewLog
         Return Modcommon.CreateJID(CStr(userID)).Bare
     End Function
 
+    ''' <summary>
+    ''' Forwards unchanged to the design's file HTML builder.
+    ''' </summary>
     Public Function GetFileLogHtml(chatKey As String, createdTime As Date, filename As String, filepath As String, filemode As String, fromname As String, filehash As String, Optional isGroupFile As Boolean = False, Optional imageWidth As Long = 0, Optional imageHeight As Long = 0, Optional userID As Long = 0, Optional fileType As String = "", Optional messageID As String = "", Optional fileID As String = "", Optional parentKey As String = "", Optional errorMessage As String = "") As String
         Return Modcommon.ICHAT_DESIGN.GetViewFileLogHtml(chatKey, createdTime, filename, filepath, filemode, fromname, filehash, isGroupFile, imageWidth, imageHeight, userID, fileType, messageID, fileID, parentKey, errorMessage)
     End Function
