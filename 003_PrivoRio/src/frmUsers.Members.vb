@@ -559,9 +559,9 @@ Partial Public Class frmUsers
                                        Optional isGroupChat As Boolean = False, Optional isChatRoom As Boolean = False,
                                        Optional isOutgoing As Boolean = False, Optional isVoiceCall As Boolean = False,
                                        Optional displayName As String = "", Optional isAnnouncement As Boolean = False,
-                                       Optional arg10 As String = "", Optional arg11 As Boolean = False, Optional arg12 As String = "",
-                                       Optional arg13 As Boolean = False, Optional arg14 As Boolean = False, Optional arg15 As Object = Nothing,
-                                       Optional arg16 As String = "", Optional arg17 As Boolean = False, Optional isFile As Boolean = False,
+                                       Optional replyMessageID As String = "", Optional arg11 As Boolean = False, Optional arg12 As String = "",
+                                       Optional isAcknowledgement As Boolean = False, Optional isHtml As Boolean = False, Optional arg15 As Object = Nothing,
+                                       Optional fromName As String = "", Optional isRSSingleChat As Boolean = False, Optional isFile As Boolean = False,
                                        Optional arg19 As Boolean = False, Optional arg20 As Boolean = False, Optional arg21 As Boolean = False,
                                        Optional arg22 As Boolean = False, Optional isReactMessage As Boolean = False)
         Try
