@@ -1,6 +1,6 @@
 ''' <summary>
 ''' The files of received messages that were stored under another name (files received while
-''' offline), by message id, until the message's text is mended to the new names (ToDoFileTask).
+''' offline), by message id, until the message's text is changed to the new names (ToDoFileTask).
 ''' </summary>
 Public NotInheritable Class MessageFileCollection
 

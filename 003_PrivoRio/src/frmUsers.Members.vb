@@ -396,7 +396,7 @@ Partial Public Class frmUsers
 
     ''' <summary>
     ''' Shows or hides the photos in the list as HIDE_PHOTO says (the start and the settings set it
-    ''' first; it toggled here before, so every start flipped the saved choice).
+    ''' first).
     ''' </summary>
     Public Sub ShowProfilePicture()
         Try
