@@ -88,7 +88,7 @@ Public Class BrowserTabbedWindowView
     Public Overridable Sub AddWebUserChatTab(cMaster As ChatMaster, xArg As ExtendsChatArgs, isActive As Boolean, tabhtml As String, chattopicons As String, UserStatusHtmlClass As String) Implements IBrowserWindowView.AddWebUserChatTab
         Try
             If cMaster.IsWebBrowserDisposed(True) OrElse cMaster.webChat.Document Is Nothing Then Exit Sub
-            cMaster.webChat.Document.InvokeScript("addtab", {xArg.Key, tabhtml, CStr(Func.CBit(isActive)), String.Empty, CStr(Func.CBit(IS_SINGLE_WINDOW_VIEW))})
+            cMaster.webChat.Document.InvokeScript("addtab", {xArg.Key, tabhtml, Func.CBit(isActive), String.Empty, Func.CBit(IS_SINGLE_WINDOW_VIEW)})
             cMaster.webChat.Document.InvokeScript("addbodycontainer", {xArg.Key, GetChatBody(xArg, chattopicons, UserStatusHtmlClass, isActive)})
         Catch ex As Exception
             LogData(ex)
@@ -98,7 +98,7 @@ Public Class BrowserTabbedWindowView
     Public Overridable Sub AddWebGroupChatTab(cMaster As ChatMaster, xArg As ExtendsChatArgs, tabhtml As String, vUsersHtml As String, hUsersHtml As String, usersCount As Integer, chattopiconshtml As String, isActive As Boolean) Implements IBrowserWindowView.AddWebGroupChatTab
         Try
             If cMaster.IsWebBrowserDisposed(True) OrElse cMaster.webChat.Document Is Nothing Then Exit Sub
-            cMaster.webChat.Document.InvokeScript("addtab", {xArg.Key, tabhtml, CStr(Func.CBit(isActive)), String.Empty, CStr(Func.CBit(IS_SINGLE_WINDOW_VIEW))})
+            cMaster.webChat.Document.InvokeScript("addtab", {xArg.Key, tabhtml, Func.CBit(isActive), String.Empty, Func.CBit(IS_SINGLE_WINDOW_VIEW)})
             cMaster.webChat.Document.InvokeScript("addbodycontainer", {xArg.Key, GetChatBody(xArg, chattopiconshtml, String.Empty, isActive)})
             cMaster.webChat.Document.InvokeScript("clearaddgroupuser", New String() {xArg.Key, vUsersHtml, hUsersHtml})
         Catch ex As Exception
@@ -260,7 +260,7 @@ Public Class BrowserTabbedWindowView
             Dim ch As BrowserChat = BrowserChatCollection.GetChat(oldKey)
             If ch Is Nothing Then Exit Sub
             Dim cForm As ChatMaster = ch.ChatForm
-            If cForm IsNot Nothing AndAlso cForm.webChat.Document IsNot Nothing Then cForm.webChat.Document.InvokeScript("closechattabheader", New String() {oldKey, CStr(Func.CBit(IS_SINGLE_WINDOW_VIEW))})
+            If cForm IsNot Nothing AndAlso cForm.webChat.Document IsNot Nothing Then cForm.webChat.Document.InvokeScript("closechattabheader", New String() {oldKey, Func.CBit(IS_SINGLE_WINDOW_VIEW)})
             BrowserChatCollection.Remove(oldKey)
             ICHAT_TABS.OpenPlugin(frm.Key, frm)
         Catch ex As Exception

@@ -15,7 +15,7 @@ Friend NotInheritable Class UnreadMessageCollection
                 user = New UnreadUser With {.Key = key}
                 _users.Add(key, user)
             End If
-            Dim table = user.GetTable(CStr(OMLOGDB.CTableName(createdTime)), True)
+            Dim table = user.GetTable(OMLOGDB.CTableName(createdTime), True)
             If Not table.MessageList.Any(Function(m) m.MessageID = messageID) Then
                 table.MessageList.Add(New UnreadUserMessage With {.MessageID = messageID, .IsOTR = isOTR, .CreatedTime = createdTime})
             End If

@@ -368,7 +368,7 @@ Public NotInheritable Class WallApi
 
             ' The v1 user list comes from the web API root, not the Wall path, but still carries
             ' the Wall token.
-            Return SendWithTokenRetry(Function(token) Send("GET", CStr(GetWebApiUrl() & "/wapi/wall/get_details"), String.Empty, token, False))
+            Return SendWithTokenRetry(Function(token) Send("GET", GetWebApiUrl() & "/wapi/wall/get_details", String.Empty, token, False))
         Catch ex As Exception
             LogData("WallApi.GetUsers", ex)
             Return WallApiResult.Failed(ex.Message)
