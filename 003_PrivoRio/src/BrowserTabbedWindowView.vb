@@ -124,11 +124,11 @@ Public Class BrowserTabbedWindowView
 
     Public Overridable Sub ChangeCurrentUserStatusInGroupChat() Implements IBrowserWindowView.ChangeCurrentUserStatusInGroupChat
         Try
-            Dim me1 As OM.User.UserInfo = UserCollection.GetUser(CInt(ExClient.Client().UserId))
-            If me1 Is Nothing Then Exit Sub
+            Dim currentUser As OM.User.UserInfo = UserCollection.GetUser(CInt(ExClient.Client().UserId))
+            If currentUser Is Nothing Then Exit Sub
             For Each ch As BrowserChat In BrowserChatCollection.GetChats()
                 If ch.ChatForm Is Nothing OrElse Not (ch.ExtendsArgs.IsGroupChat OrElse ch.ExtendsArgs.IsChatRoom) Then Continue For
-                ICHAT_TABS.ChatRoomUserStatusChange(ch.ChatForm, ch.ExtendsArgs, me1)
+                ICHAT_TABS.ChatRoomUserStatusChange(ch.ChatForm, ch.ExtendsArgs, currentUser)
             Next
         Catch ex As Exception
             LogData(ex)

@@ -245,10 +245,10 @@ Partial Public Class ChatMaster
         RunP2PVoiceOnUi(Sub()
                             Try
                                 If c Is Nothing OrElse c.Shell Is Nothing Then Return
-                                Dim me0 As String = ExClient.Client().Displayname
+                                Dim myName As String = ExClient.Client().Displayname
                                 For Each u In c.Shell.Users.ToList()
                                     Dim p As P2PRoomPeer = Nothing
-                                    If Not String.Equals(u, me0) AndAlso Not (c.Peers.TryGetValue(u, p) AndAlso p.Connected) AndAlso Not c.RtcRoster.Contains(u) Then c.Shell.RaiseUserLeftVoice(u)
+                                    If Not String.Equals(u, myName) AndAlso Not (c.Peers.TryGetValue(u, p) AndAlso p.Connected) AndAlso Not c.RtcRoster.Contains(u) Then c.Shell.RaiseUserLeftVoice(u)
                                 Next
                                 SendRoomRoster(c, True)
                                 RefreshVoiceTooltipFor(c.Key)

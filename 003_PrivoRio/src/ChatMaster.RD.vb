@@ -446,12 +446,12 @@ Partial Public Class ChatMaster
                 DropP2PVoice(key)
                 DropP2PVideo(key)
                 DropP2PVideoRoom(key)
-                Dim xa As ExtendsChatArgs = ICHAT_TABS.GetExtendsArg(key)
+                Dim xArg As ExtendsChatArgs = ICHAT_TABS.GetExtendsArg(key)
                 Dim f As ChatMaster = GetCallForm(key)
-                If xa Is Nothing OrElse f Is Nothing Then Continue For
-                f.CloseRD(xa, "V")
-                f.CloseRD(xa, "E")
-                f.CloseRD(xa, "RD")
+                If xArg Is Nothing OrElse f Is Nothing Then Continue For
+                f.CloseRD(xArg, "V")
+                f.CloseRD(xArg, "E")
+                f.CloseRD(xArg, "RD")
             Next
             VOICECALL = False
             VIDEOCALL = False

@@ -447,10 +447,10 @@ Partial Public Class frmUsers
             For Each r In rooms
                 ' The own role in the room, and all its members as its count (as the room sync counts them).
                 Dim members = OMDB.GetChatRoomUsers(r.ChatRoomID)
-                Dim me1 = members.FirstOrDefault(Function(m) m.ServerUserID = ExClient.Client().UserId)
+                Dim ownMember = members.FirstOrDefault(Function(m) m.ServerUserID = ExClient.Client().UserId)
                 ' a row already listed (a sign-in lists the rooms twice; an edit rewrites the row) gives way to this one
                 RemoveUserFromDataTable(r.ChatRoomKey, "CU")
-                AddChatRoomsToGrid(r.ChatRoomKey, r.ChatRoomName, r.ChatRoomID, If(me1 Is Nothing, "", me1.Role), CStr(members.Count), r.ChatRoomNotification.GetValueOrDefault(True), False,
+                AddChatRoomsToGrid(r.ChatRoomKey, r.ChatRoomName, r.ChatRoomID, If(ownMember Is Nothing, "", ownMember.Role), CStr(members.Count), r.ChatRoomNotification.GetValueOrDefault(True), False,
                                    r.LeaveRoom.GetValueOrDefault(), r.AdminOnlyChat.GetValueOrDefault(), r.PhotoKey)
             Next
             SortGrid()
