@@ -110,8 +110,7 @@ Partial Public Class frmMain
                     e.SuppressKeyPress = True
                 Case Keys.Enter, Keys.Up, Keys.Down
                     If Not IsUserForm() Then Exit Sub
-                    Dim grid As DataGridView = If(frmUsers.dgvFilterUsers.Visible, frmUsers.dgvFilterUsers, frmUsers.dgvUsers)
-                    frmUsers.dgvUsers_KeyDown(grid, e)
+                    frmUsers.dgvUsers_KeyDown(If(frmUsers.dgvFilterUsers.Visible, frmUsers.dgvFilterUsers, frmUsers.dgvUsers), e)
                     e.SuppressKeyPress = True
             End Select
         Catch ex As Exception

@@ -108,8 +108,7 @@ Partial Public Class frmUsers
     ''' <summary>"No users" shows only when the visible list is empty.</summary>
     Private Sub SetNoUserText()
         Try
-            Dim dgv = GetDataGridVisible()
-            lblNouser.Visible = dgv.RowCount = 0
+            lblNouser.Visible = GetDataGridVisible().RowCount = 0
             If lblNouser.Visible Then
                 lblNouser.Text = If(RECENT_TAB_SELECTED, ChangeLanguageForText("No recent chats"), ChangeLanguageForText("No users"))
             End If
