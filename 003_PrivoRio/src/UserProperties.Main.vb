@@ -85,7 +85,7 @@ Partial Public Class UserProperties
         lblPhoto.Invalidate()
     End Sub
 
-    ''' <summary>The vCard answer (Actions.OnIQ): the details again, and the title it carried.</summary>
+    ''' <summary>The vCard answer (Actions.ProcessIQ): the details again, and the title it carried.</summary>
     Private Sub OnReadInfo(title As String)
         Try
             If IsDisposed OrElse Not IsHandleCreated Then Exit Sub
