@@ -403,7 +403,7 @@ Partial Public Class frmUsers
     Public Class GenderComparer
         Inherits Comparer(Of String)
 
-        Private ReadOnly _rows As New CDataGridViewComparer(False)
+        Private ReadOnly _rowComparer As New CDataGridViewComparer(False)
 
         Public Overrides Function Compare(x As String, y As String) As Integer
             Dim fx = x.Split({"|^|"}, StringSplitOptions.None)
@@ -412,7 +412,7 @@ Partial Public Class frmUsers
                 Dim c = String.Compare(GenderOf(fx(3)), GenderOf(fy(3)), StringComparison.OrdinalIgnoreCase)
                 If c <> 0 Then Return c
             End If
-            Return _rows.Compare(x, y)
+            Return _rowComparer.Compare(x, y)
         End Function
 
         Private Shared Function GenderOf(key As String) As String
