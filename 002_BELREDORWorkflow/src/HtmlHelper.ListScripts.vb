@@ -35,13 +35,13 @@ padding-right:30px;
     End Function
 
     Public Shared Function GetListJS() As String
-        Dim strandards As String = GetRomeJS() 'Polyfill
+        Dim romeJs As String = GetRomeJS() 'Polyfill
         Dim commonjs As String = GetCommonJs()
         Dim strmain As String = GetListMainJS()
         ' Order matters: the polyfill goes first so later scripts can rely on it, and the main
         ' script comes last because it calls helpers such as getElementsByClassName and
         ' changelanguage that it does not define.
-        Return strandards & vbCrLf &
+        Return romeJs & vbCrLf &
             commonjs & vbCrLf &
             strmain
     End Function
@@ -272,11 +272,11 @@ function setcustomscrollbar(theme) {
     ''' Same order as GetListJS, with the user search script appended after the main script.
     ''' </summary>
     Public Shared Function GetAddJS() As String
-        Dim strandards As String = GetRomeJS() 'Polyfill
+        Dim romeJs As String = GetRomeJS() 'Polyfill
         Dim commonjs As String = GetCommonJs()
         Dim strmain As String = GetAddMainJS()
         Dim strsearch As String = GetSearchUserJS()
-        Return strandards & vbCrLf &
+        Return romeJs & vbCrLf &
             commonjs & vbCrLf &
             strmain & vbCrLf &
             strsearch

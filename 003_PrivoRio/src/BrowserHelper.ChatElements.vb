@@ -664,7 +664,7 @@ color:#ffffff;
     Public Shared Function GetReactEmojiHtml(chatKey As String) As String
         Try
             Dim sb As New StringBuilder()
-            Dim Smimg = HtmlHelper.EmbedImageToSourcePath(My.Resources.emoji, "emoji.png")
+            Dim emojiImg = HtmlHelper.EmbedImageToSourcePath(My.Resources.emoji, "emoji.png")
             Dim plushimg = HtmlHelper.EmbedImageToSourcePath(My.Resources.plus_math_20, "plus_math_20.png")
             Dim fwdimg = HtmlHelper.EmbedImageToSourcePath(My.Resources.forward_arrow_light_20, "forward_arrow_light_20.png")
             Dim fwdimgX = HtmlHelper.EmbedImageToSourcePath(My.Resources.forward_arrow_dark_20, "forward_arrow_dark_20.png")
@@ -677,7 +677,7 @@ color:#ffffff;
             With sb
                 .Append("<div class='react-message'>")
                 .Append("<span class='smile-trigger'>")
-                .AppendFormat("<img class='react-img' onclick=""togglereactbar(this);"" src='{0}' />", Smimg)
+                .AppendFormat("<img class='react-img' onclick=""togglereactbar(this);"" src='{0}' />", emojiImg)
                 .Append("</span>")
                 ' The bar starts hidden and is shown by the togglereactbar handler on the trigger
                 ' image.

@@ -786,12 +786,12 @@ margin-left: 5px;
                 Dim alllVotedOptions As String() = Split(votedUsers, ";")
                 Dim aVotedOpt As String()
                 Dim allusers As String()
-                Dim lchg As List(Of ReactedUserDetails)
+                Dim optionVotes As List(Of ReactedUserDetails)
                 Dim optval As String
                 ' A trailing ";" in the input yields empty entries, which are dropped before
                 ' parsing.
                 Dim allvotedUserOpts = alllVotedOptions.Where(Function(ru) Not String.IsNullOrEmpty(ru)).ToArray()
-                Dim dichg As New SafeDictionary(Of String, List(Of ReactedUserDetails))
+                Dim votesByOption As New SafeDictionary(Of String, List(Of ReactedUserDetails))
                 ' Votes are attributed by display name. The current user's selections are the
                 ' entries whose name equals this client's display name.
                 Dim curUser = ExClient.Client.Displayname
@@ -804,15 +804,15 @@ margin-left: 5px;
                         allusers = Split(aVotedOpt(1), ",")
                         For Each itemUser In allusers
                             optval = itemUser
-                            If dichg.ContainsKey(optval) Then
-                                lchg = dichg(optval)
+                            If votesByOption.ContainsKey(optval) Then
+                                optionVotes = votesByOption(optval)
                             Else
-                                lchg = New List(Of ReactedUserDetails)
-                                dichg.Add(optval, lchg)
+                                optionVotes = New List(Of ReactedUserDetails)
+                                votesByOption.Add(optval, optionVotes)
                             End If
                             ' The list is keyed by option index. Its length is that option's vote
                             ' count, and the voter's name is kept with each vote.
-                            lchg.Add(New ReactedUserDetails With {.Emoji = optval, .Name = aVotedOpt(0)})
+                            optionVotes.Add(New ReactedUserDetails With {.Emoji = optval, .Name = aVotedOpt(0)})
                             If aVotedOpt(0) = curUser Then
                                 sbcur.AppendFormat("{0};", optval)
                             End If
@@ -825,16 +825,16 @@ margin-left: 5px;
                 Dim votedCnt As Short
                 Dim votedPercentage As Short
                 With sb
-                    For Each item In dichg.Keys
-                        lchg = dichg(item)
-                        votedCnt = lchg.Count
+                    For Each item In votesByOption.Keys
+                        optionVotes = votesByOption(item)
+                        votedCnt = optionVotes.Count
                         If votedCnt > maxCnt Then
                             maxCnt = votedCnt
                         End If
                     Next
-                    For Each item In dichg.Keys
-                        lchg = dichg(item)
-                        votedCnt = lchg.Count
+                    For Each item In votesByOption.Keys
+                        optionVotes = votesByOption(item)
+                        votedCnt = optionVotes.Count
                         If maxCnt > 0 Then
                             ' The share is measured against the most-voted option, not the total,
                             ' so the leader is always 100. Example: counts 3, 2 and 1 give 100, 66
@@ -846,8 +846,8 @@ margin-left: 5px;
                     ' Drops the trailing ";". When there are no votes the result stays "".
                     If sb.Length > 0 Then sb.Remove(sb.Length - 1, 1)
                 End With
-                dichg.Clear()
-                dichg = Nothing
+                votesByOption.Clear()
+                votesByOption = Nothing
                 If sbcur.Length > 0 Then
                     sbcur.Remove(sbcur.Length - 1, 1)
                 End If

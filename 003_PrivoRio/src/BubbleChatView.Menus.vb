@@ -180,17 +180,17 @@ Partial Public Class BubbleChatView
                     isMeetingContainer = eClass.Equals("vc_container")
                     If tn = "img" OrElse tn = "audio" Then
                         isImage = True
-                        Dim zeClass As String = pE.parentElement.getAttribute("classname")
-                        If Not String.IsNullOrEmpty(zeClass) Then
+                        Dim parentClass As String = pE.parentElement.getAttribute("classname")
+                        If Not String.IsNullOrEmpty(parentClass) Then
                             ' An image inside a vc-lbox wrapper is judged by the wrapper's parent.
                             ' Inside a meeting card it is not treated as an image.
-                            If zeClass = "vc-lbox" Then
+                            If parentClass = "vc-lbox" Then
                                 pE = pE.parentElement
-                                zeClass = pE.parentElement.className
+                                parentClass = pE.parentElement.className
                             End If
-                            If zeClass.Contains("vc_container") Then
+                            If parentClass.Contains("vc_container") Then
                                 isImage = False
-                            ElseIf zeClass.Contains("reply_message") Then
+                            ElseIf parentClass.Contains("reply_message") Then
                                 pE = pE.parentElement
                             End If
                         End If
@@ -405,8 +405,8 @@ Partial Public Class BubbleChatView
                         ' In this method the flag only enables the open-folder and move-file items
                         ' at 426.
                         isMeetingContainer = True
-                        Dim zeClass As String = pE.parentElement.getAttribute("classname")
-                        If Not String.IsNullOrEmpty(zeClass) AndAlso zeClass.Contains("reply_message") Then
+                        Dim parentClass As String = pE.parentElement.getAttribute("classname")
+                        If Not String.IsNullOrEmpty(parentClass) AndAlso parentClass.Contains("reply_message") Then
                             pE = pE.parentElement
                         End If
                     End If

@@ -19,7 +19,7 @@ Partial Public Class BubbleChatView
         Dim RTLSideClass As Boolean
         Dim msgbuffer As String = String.Empty
         Dim finalText As String
-        Dim extrA As String = String.Empty
+        Dim editBulletClass As String = String.Empty
         Dim fileBullet As String = String.Empty
         Dim bullet As String
         Dim replyMessageHtml As String = String.Empty
@@ -168,7 +168,7 @@ Partial Public Class BubbleChatView
                 ElseIf type.Equals("R") AndAlso AckUnreadMessageCollection.CheckMessageExists(xArg.Key, msgID) Then
                     bullet = GetBulletImage("", "o_edit")
                 End If
-                extrA = " edit_bullet"
+                editBulletClass = " edit_bullet"
             End If
 
             xArg.GalleryChatTime = chattime
@@ -280,7 +280,7 @@ Partial Public Class BubbleChatView
                 End If
                 ' Reply markup goes before the text and forwarded markup after it.
                 msgbuffer &= GetMessageHTML(xArg, fromName, replyMessageHtml & finalText & forwardMessage, msgID,
-                                            "bullet " & extrA & fileBullet, "",
+                                            "bullet " & editBulletClass & fileBullet, "",
                                             bullet, sameUser, chattime, ackBullet, xArg.IsChatRoom OrElse xArg.IsGroupChat, ackUsers, isStarred, "", "", fileDescription, displayNameHtml, fileCss, userProfileHtml, "", False, "", "")
             End If
 

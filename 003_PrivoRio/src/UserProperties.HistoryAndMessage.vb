@@ -43,30 +43,30 @@ Partial Public Class UserProperties
             Dim extraNetworkLoadNeeded As Boolean
             Dim startDate As Date
             Dim currentStartDate As Date
-            Dim dco As Integer
+            Dim networkID As Integer
             Dim scrollDetails As UserStatusScrollDetails
 
             ' The flag is set just before the request goes out, so repeated scroll events cannot
             ' queue the same block twice.
             If _isScrollPending Then Return
-            ' A Tag that is not a number leaves dco at 0.
-            Integer.TryParse(dgvStatusHistory.Tag, dco)
+            ' A Tag that is not a number leaves networkID at 0.
+            Integer.TryParse(dgvStatusHistory.Tag, networkID)
 
             ' ----- EXTRA NETWORKS -----
             If _extraNetworks IsNot Nothing AndAlso _extraNetworks.Count > 0 Then
-                extraNetworkLoadNeeded = _extraNetworks.Contains(dco)
+                extraNetworkLoadNeeded = _extraNetworks.Contains(networkID)
 
                 If extraNetworkLoadNeeded Then
                     ' The network is taken out of the list here, so this first-load branch runs
                     ' only once for each network number.
-                    _extraNetworks = _extraNetworks.Where(Function(t) t <> dco).ToArray
+                    _extraNetworks = _extraNetworks.Where(Function(t) t <> networkID).ToArray
                     If dgvStatusHistory.RowCount = 0 Then
                         ToggleLoadingStatus(True)
                         ' The 1/1/1900 dates are passed as both ends of the first request for a
                         ' network with no rows yet. This path returns without setting the pending
                         ' flag.
                         RequestStatusHistory(_xmppClient, _user.JKey, #1/1/1900#, #1/1/1900#,
-                                             dco, True)
+                                             networkID, True)
                         Return
                     End If
                 End If
@@ -78,7 +78,7 @@ Partial Public Class UserProperties
             ' the list above may go on with an empty grid.
             If Not extraNetworkLoadNeeded AndAlso dgvStatusHistory.RowCount = 0 Then Return
 
-            scrollDetails = GetUserStatusScrollDetails(dco)
+            scrollDetails = GetUserStatusScrollDetails(networkID)
             ' No details, or IsDone, means there is no older history left to ask for.
             If scrollDetails Is Nothing OrElse scrollDetails.IsDone Then Return
 
@@ -115,7 +115,7 @@ Partial Public Class UserProperties
             Dim time2 As Date = startDate
             ToggleLoadingStatus(True)
 
-            RequestStatusHistory(_xmppClient, _user.JKey, time1, time2, dco, True)
+            RequestStatusHistory(_xmppClient, _user.JKey, time1, time2, networkID, True)
 
         Catch ex As Exception
             LogData(ex)

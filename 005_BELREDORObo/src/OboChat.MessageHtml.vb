@@ -215,15 +215,15 @@ Partial Public Class OboChat
             Dim title As String = "Obo"
             Dim desc As String = ChangeLanguageForText("I'm the PrivoRio bot. Ask me in plain language and I'll help you get things done across your workspace.")
 
-            Dim musthave As String = ChangeLanguageForText("Here are a few things you can ask me:")
-            Dim maths As New List(Of String) From {
+            Dim heading As String = ChangeLanguageForText("Here are a few things you can ask me:")
+            Dim items As New List(Of String) From {
                 ChangeLanguageForText("Manage your reminders, tasks, meetings and leave"),
                 ChangeLanguageForText("Show your calendar"),
                 ChangeLanguageForText("Search your chat logs and Drive files")
             }
 
-            Dim maths1 As String = ChangeLanguageForText("For example, say ""show my meetings"", ""remind me in 10 minutes about the meeting with John"" or ""create a reminder for bill payment today at 6 PM"".")
-            Return GetAboutHtml(imgHtml, title, desc, musthave, maths, maths1)
+            Dim footer As String = ChangeLanguageForText("For example, say ""show my meetings"", ""remind me in 10 minutes about the meeting with John"" or ""create a reminder for bill payment today at 6 PM"".")
+            Return GetAboutHtml(imgHtml, title, desc, heading, items, footer)
 
         Catch ex As Exception
             Common.Func.LogData(ex)
@@ -240,8 +240,8 @@ Partial Public Class OboChat
             ' is shown.
             Dim title As String = If(String.IsNullOrEmpty(_chatName), "Assistant", _chatName)
             Dim desc As String = ChangeLanguageForText("This is your Assistant. Type a message below to start the conversation.")
-            Dim maths1 As String = ChangeLanguageForText("Use the settings icon to change the provider, model or system prompt.")
-            Return GetAboutHtml(imgHtml, title, desc, Nothing, Nothing, maths1)
+            Dim footer As String = ChangeLanguageForText("Use the settings icon to change the provider, model or system prompt.")
+            Return GetAboutHtml(imgHtml, title, desc, Nothing, Nothing, footer)
         Catch ex As Exception
             Common.Func.LogData(ex)
         End Try

@@ -262,11 +262,11 @@ Partial Public Class Main
 
     Private Sub mnuGroupNew_Click(sender As Object, e As EventArgs) Handles mnuGroupNew.Click
         Dim AddGroup As New ServerManager.frmGroup
-        Dim gg As ServerManager.frmGroup
+        Dim groupForm As ServerManager.frmGroup
         Try
             Cursor = Cursors.WaitCursor
-            gg = AddGroup
-            With gg
+            groupForm = AddGroup
+            With groupForm
                 .Tag = 0
                 ' LoadData runs before ShowDialog so the dialog is filled before it opens. A Tag
                 ' of 0 means a new group.
@@ -292,20 +292,20 @@ Partial Public Class Main
 
     Private Sub mnuGroupEdit_Click(sender As Object, e As EventArgs) Handles mnuGroupEdit.Click
         Dim EditGroup As New ServerManager.frmGroup
-        Dim gg As ServerManager.frmGroup
+        Dim groupForm As ServerManager.frmGroup
 
         If Not HaveSelectedItems() Then Exit Sub
         Try
             Cursor = Cursors.WaitCursor
-            gg = EditGroup
-            With gg
+            groupForm = EditGroup
+            With groupForm
                 .Tag = lstView.SelectedItems(0).Tag
                 .LoadData()
                 If .ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
                     With lstView.SelectedItems(0)
-                        .Text = gg.txtGroupName.Text
-                        If Not String.IsNullOrEmpty(gg.RESTRICTIONGROUPS) Then
-                            .SubItems(1).Text = getFilterCaption(gg.GetFilterType) & gg.RESTRICTIONGROUPS
+                        .Text = groupForm.txtGroupName.Text
+                        If Not String.IsNullOrEmpty(groupForm.RESTRICTIONGROUPS) Then
+                            .SubItems(1).Text = getFilterCaption(groupForm.GetFilterType) & groupForm.RESTRICTIONGROUPS
                         Else
                             .SubItems(1).Text = ""
                         End If

@@ -375,25 +375,25 @@ Partial Public Class Main
     End Sub
 
     Private Sub SetDBCaption()
-        Dim dbt As String
-        dbt = ConfigOpt.GetOption("DatabaseType", "D")
+        Dim dbType As String
+        dbType = ConfigOpt.GetOption("DatabaseType", "D")
 
-        Dim dbn As String
-        dbn = "Current Database: "
+        Dim dbCaption As String
+        dbCaption = "Current Database: "
         ' Any code other than D, C or M is shown as SQL Server. When no option is set, the code
         ' defaults to D.
-        Select Case dbt
+        Select Case dbType
             Case "D"
-                dbn &= "SQLite"
+                dbCaption &= "SQLite"
             Case "C"
-                dbn &= "Microsoft SQL Compact Edition"
+                dbCaption &= "Microsoft SQL Compact Edition"
             Case "M"
-                dbn &= "MySQL Server"
+                dbCaption &= "MySQL Server"
             Case Else
-                dbn &= "Microsoft SQL Server"
+                dbCaption &= "Microsoft SQL Server"
         End Select
 
-        lblDatabase.Text = dbn
+        lblDatabase.Text = dbCaption
         ' The switch link is placed right after the label, whose width changes with the caption.
         lnkSwitchDatabase.Left = lblDatabase.Left + lblDatabase.Width
     End Sub
