@@ -575,7 +575,7 @@ color:#ffffff;
                     Exit While
                 End If
                 iele = iele.parentElement
-                num = CShort(num + 1S)
+                num = num + 1S
                 ' The counter is raised after each step up, so the element reached when it passes
                 ' 10 is never tested.
                 If num > 10 Then

@@ -111,7 +111,7 @@ Partial Public Class BubbleChatView
             ' The name header and avatar are shown only for the first message of a run from the
             ' same sender.
             If Not sameUser Then
-                userInfoHtml = GetNameHtml(displayName, CDate(receivedDate), xArg.Gcolor(displayName))
+                userInfoHtml = GetNameHtml(displayName, receivedDate, xArg.Gcolor(displayName))
 
                 Dim luser As LUser = UserCollection.GetUserByName(displayName)
                 userAvatar = GetUserProfileHtml(luser, displayName)
@@ -124,7 +124,7 @@ Partial Public Class BubbleChatView
             ' The reply HTML comes before the content and the forward HTML after it.
             html = GetMessageHTML(xArg, displayName, replyMessage & content & forwardMessage,
                                               messageID, "bullet", bulletStyle,
-                                              readImg, sameUser, CDate(receivedDate), ackMessage,
+                                              readImg, sameUser, receivedDate, ackMessage,
                                               True, "", False, "", "", fileDescription, userInfoHtml,
                                               customCss, userAvatar)
 
@@ -179,7 +179,7 @@ Partial Public Class BubbleChatView
             End If
 
             If Not sameUser Then
-                userInfoHtml = GetNameHtml(displayName, CDate(sentDate), xArg.Gcolor(displayName))
+                userInfoHtml = GetNameHtml(displayName, sentDate, xArg.Gcolor(displayName))
                 Dim luser As LUser = UserCollection.GetUserByName(displayName)
                 userAvatar = GetUserProfileHtml(luser, displayName)
             End If
@@ -191,7 +191,7 @@ Partial Public Class BubbleChatView
             ' The reply HTML is placed before the content.
             html = GetMessageHTML(xArg, displayName, replyMessage & content,
                                           messageID, "bullet", bulletStyle, readImg,
-                                          sameUser, CDate(sentDate), ackMessage,
+                                          sameUser, sentDate, ackMessage,
                                           True, "", False, "", "", fileDescription, userInfoHtml,
                                           customCss, userAvatar)
 
@@ -629,7 +629,7 @@ Partial Public Class BubbleChatView
                                 ' Avatars are looked up only in groups and rooms. One-to-one
                                 ' bubbles get the name header alone.
                                 If Not sameUser Then
-                                    userInfoHtml = GetNameHtml(fromName, CDate(chattime), xArg.Gcolor(fromName))
+                                    userInfoHtml = GetNameHtml(fromName, chattime, xArg.Gcolor(fromName))
 
                                     If xArg.IsChatRoom OrElse xArg.IsGroupChat Then
                                         Dim luser As LUser = UserCollection.GetUserByName(fromName)
@@ -649,7 +649,7 @@ Partial Public Class BubbleChatView
                                 ' file classes.
                                 html &= GetMessageHTML(xArg, fromName, replyMessage & str & forwardMessage,
                                                        msgID, "bullet " & bulletstyle & filebulletclass, , bullet, sameUser,
-                                                        CDate(chattime), acknowledgement,
+                                                        chattime, acknowledgement,
                                                         (xArg.IsChatRoom OrElse xArg.IsGroupChat), ackUsers,
                                                         isStarredMessage, "", "", fileDescription, userInfoHtml,
                                                         reply_bubbleclass, userAvatar, , , , reactedUsers)
@@ -712,7 +712,7 @@ Partial Public Class BubbleChatView
                                 Dim userInfoHtml As String = String.Empty
 
                                 If Not sameUser Then
-                                    userInfoHtml = GetNameHtml(fromName, CDate(chattime), xArg.Gcolor(fromName))
+                                    userInfoHtml = GetNameHtml(fromName, chattime, xArg.Gcolor(fromName))
 
                                     If xArg.IsChatRoom OrElse xArg.IsGroupChat Then
                                         Dim luser As LUser = UserCollection.GetUserByName(fromName)
@@ -727,7 +727,7 @@ Partial Public Class BubbleChatView
 
                                 html &= GetMessageHTML(xArg, fromName, replyMessage & str & forwardMessage,
                                                        msgID, "bullet " & bulletstyle & filebulletclass, , bullet, sameUser,
-                                                        CDate(chattime), acknowledgement,
+                                                        chattime, acknowledgement,
                                                        (xArg.IsChatRoom OrElse xArg.IsGroupChat), ackUsers,
                                                        isStarredMessage, "", "", fileDescription, userInfoHtml, reply_bubbleclass,
                                                        userAvatar, , , , reactedUsers)

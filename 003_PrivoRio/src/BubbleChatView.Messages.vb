@@ -194,7 +194,7 @@ Partial Public Class BubbleChatView
             ' Plugin files take precedence, then plain text, then file markup. Call entries keep
             ' the raw text for GetVoiceMessage.
             If isPluginFile Then
-                finalText = CStr(HtmlHelper.GetPluginFileHTML(msg, False))
+                finalText = HtmlHelper.GetPluginFileHTML(msg, False)
             ElseIf Not isVoicecall.GetValueOrDefault Then
                 If String.IsNullOrEmpty(filestr) Then
                     msg = ReplaceEmojiSymbolToImage(msg)

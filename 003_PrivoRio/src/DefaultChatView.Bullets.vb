@@ -35,12 +35,12 @@ Partial Public Class DefaultChatView
     Public Function GetDisplaynameHTML(displayName As String, dt As Date, Optional userColor As String = "") As String Implements IChatView.GetDisplaynameHTML
         ' Invariant culture keeps the dt attribute in 12-hour "hh:mm AM/PM" form on every locale.
         ' The display name is HTML-encoded. The visible time comes from ToFullDateTimeFormat.
-        Return "<span  class=""currentusernickname""  dt='" & CDate(dt).ToString("hh:mm tt", Globalization.CultureInfo.InvariantCulture) & "' >" & System.Net.WebUtility.HtmlEncode(displayName) & " </span><span class=""msg_time"">" & ToFullDateTimeFormat(dt) & "</span><div class='sep'></div>"
+        Return "<span  class=""currentusernickname""  dt='" & dt.ToString("hh:mm tt", Globalization.CultureInfo.InvariantCulture) & "' >" & System.Net.WebUtility.HtmlEncode(displayName) & " </span><span class=""msg_time"">" & ToFullDateTimeFormat(dt) & "</span><div class='sep'></div>"
     End Function
 
 
     Public Function GetToUserDisplaynameHTML(displayName As String, dt As Date, Optional userColor As String = "") As String Implements IChatView.GetToUserDisplaynameHTML
-        Return "<span  class=""nickname""  dt='" & CDate(dt).ToString("hh:mm tt", Globalization.CultureInfo.InvariantCulture) & "' >" & System.Net.WebUtility.HtmlEncode(displayName) & " </span><span class=""msg_time"">" & ToFullDateTimeFormat(dt) & "</span><div class='sep'></div>"
+        Return "<span  class=""nickname""  dt='" & dt.ToString("hh:mm tt", Globalization.CultureInfo.InvariantCulture) & "' >" & System.Net.WebUtility.HtmlEncode(displayName) & " </span><span class=""msg_time"">" & ToFullDateTimeFormat(dt) & "</span><div class='sep'></div>"
     End Function
 
     Public Function GetToUserDisplaynameHTML(myName As String, displayName As String, dt As Date, Optional userColor As String = "") As String Implements IChatView.GetToUserDisplaynameHTML

@@ -18,7 +18,7 @@ Partial Public Class DefaultChatView
                 End If
             Next
 
-            Dim activeElementName As String = (DirectCast(activeElement, mshtml.IHTMLElement)).tagName.ToUpper
+            Dim activeElementName As String = activeElement.tagName.ToUpper
 
             If activeElementName = "P" OrElse activeElementName = "PRE" Then
                 activeElement = activeElement.parentElement
@@ -46,13 +46,13 @@ Partial Public Class DefaultChatView
             If divClassName = "reply_name" OrElse divClassName = "room-id" Then
                 ' If fewer than two ancestors exist, the call fails. The exception is caught at
                 ' the end and the method returns False without a menu.
-                Dim VPlus = TryCast(activeElement.parentElement.parentElement, mshtml.IHTMLElement)
+                Dim VPlus = activeElement.parentElement.parentElement
                 If VPlus.className.Contains("vc_container") Then
                     divClassName = "vc_container"
                     activeElement = activeElement.parentElement
                 End If
             ElseIf divClassName = "vc_link" Then
-                Dim VPlus = TryCast(activeElement.parentElement.parentElement.parentElement, mshtml.IHTMLElement)
+                Dim VPlus = activeElement.parentElement.parentElement.parentElement
                 If VPlus.className.Contains("vc_container") Then
                     activeElement = activeElement.parentElement.parentElement
                     divClassName = "vc_container"
@@ -75,7 +75,7 @@ Partial Public Class DefaultChatView
             ' branch below, where isNotify is set.
             If divClassName.Contains("notify-context") Then
                 If divClassName.Contains("msg_notify") OrElse divClassName.Contains("nickname") Then
-                    Dim V = TryCast(activeElement.parentElement.parentElement, mshtml.IHTMLElement)
+                    Dim V = activeElement.parentElement.parentElement
                     If V.className.Contains("notify_container") Then
                         activeElement = activeElement.parentElement.parentElement
                         divClassName = "notify_container"
@@ -84,7 +84,7 @@ Partial Public Class DefaultChatView
 
                     divClassName = "notify_container"
                 ElseIf divClassName.Contains("notify") Then
-                    Dim V = TryCast(activeElement.parentElement, mshtml.IHTMLElement)
+                    Dim V = activeElement.parentElement
                     If V.className.Contains("notify_container") Then
                         activeElement = activeElement.parentElement
                         divClassName = "notify_container"
@@ -192,7 +192,7 @@ Partial Public Class DefaultChatView
                 ElseIf divClassName = "reply_container" Then
                 Else
                     activeElement = activeElement.parentElement.parentElement.parentElement
-                    divClassName = DirectCast(activeElement, mshtml.IHTMLElement).getAttribute("classname")
+                    divClassName = activeElement.getAttribute("classname")
                 End If
 
                 ' How much further to climb depends on the class found at that level.
@@ -206,9 +206,9 @@ Partial Public Class DefaultChatView
 
                 ' The resolved element must carry an id. Without one no menu is shown and the
                 ' method returns False.
-                messageID = (DirectCast(activeElement, mshtml.IHTMLElement)).getAttribute("id")
+                messageID = activeElement.getAttribute("id")
                 If String.IsNullOrEmpty(messageID) Then Return False
-                divClassName = (DirectCast(activeElement, mshtml.IHTMLElement)).getAttribute("classname")
+                divClassName = activeElement.getAttribute("classname")
                 Dim msgDetails As MessageDetails = GetMessageDetails(chatForm, activeElement)
                 messageID = msgDetails.MessageId
                 isOtr = IsOTRMessage(chatForm, messageID)
@@ -220,7 +220,7 @@ Partial Public Class DefaultChatView
                 End If
 
             ElseIf divClassName = "filename" Then
-                messageID = (DirectCast(activeElement.parentElement.parentElement, mshtml.IHTMLElement)).getAttribute("id")
+                messageID = activeElement.parentElement.parentElement.getAttribute("id")
                 If String.IsNullOrEmpty(messageID) Then Return False
 
                 Dim msgDetails As MessageDetails = GetMessageDetails(chatForm, activeElement.parentElement.parentElement)

@@ -319,7 +319,7 @@ Partial Public Class UserProperties
                 My.Resources.key_16, "key_16.png")
 
             If Not String.IsNullOrEmpty(m.Body) Then
-                Dim dev() As DeviceInfoDetails = ToClassObject(Of DeviceInfoDetails())(DirectCast(m.Body, String))
+                Dim dev() As DeviceInfoDetails = ToClassObject(Of DeviceInfoDetails())(m.Body)
                 Dim itemCount As Short
                 Dim clearImgKey As String
                 Dim imgSrc As String

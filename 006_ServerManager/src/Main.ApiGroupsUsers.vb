@@ -443,7 +443,7 @@ Partial Public Class Main
     Private Sub SetPagingLinks(totalRows As Integer, pageSize As Integer)
         ' Page count is rounded up. For example, 45 rows at 20 per page gives 45 \ 20 = 2, and the
         ' remainder of 5 adds a page, making 3.
-        If pageSize > 0 Then _UsersTotalPages = CInt(totalRows \ pageSize) Else _UsersTotalPages = 0
+        If pageSize > 0 Then _UsersTotalPages = totalRows \ pageSize Else _UsersTotalPages = 0
         If pageSize > 0 AndAlso totalRows Mod pageSize > 0 Then _UsersTotalPages = _UsersTotalPages + 1
         ' All four arrows are reset to their disabled images first, and each branch below swaps in
         ' the enabled image only for the arrows it enables.
