@@ -865,7 +865,6 @@ margin-left: 5px;
     ''' divided by 5 never ends in .5, so the rounding mode does not matter.
     ''' </summary>
     Private Shared Function RoundValue(val As Integer) As Integer
-        Dim t = Math.Round(val / 5) * 5
-        Return t
+        Return Math.Round(val / 5) * 5
     End Function
 End Class

@@ -181,8 +181,7 @@ Partial Public Class DefaultChatView
         Else
             lbltext = "   Announcement To: "
         End If
-        Dim html = "<div id=""" & bgID & """ class='" & bgColor & "'><div class='bottom_8_sep'></div><span  class=""logfromnamea"">" & HtmlHelper.EmbedImageToHtmlImage(My.Resources.ann3, "ac6.png", , "bottom") & lbltext & fromName & "</span> <span class=""msg_timeannounce"">" & Modcommon.ToFullDateTimeFormat(dt) & "</span></div><br />"
-        Return html
+        Return "<div id=""" & bgID & """ class='" & bgColor & "'><div class='bottom_8_sep'></div><span  class=""logfromnamea"">" & HtmlHelper.EmbedImageToHtmlImage(My.Resources.ann3, "ac6.png", , "bottom") & lbltext & fromName & "</span> <span class=""msg_timeannounce"">" & Modcommon.ToFullDateTimeFormat(dt) & "</span></div><br />"
     End Function
 
     Public Function GetViewLogMailDisplayname(ByVal bgID As String, ByVal fromName As String, ByVal dt As Date, Optional ByVal ccName As String = "", Optional ByVal type As String = "") As String Implements IChatView.GetViewLogMailDisplayname
