@@ -26,7 +26,7 @@ Partial Public Class BrowserHelper
         'In compact view, unlike bubble view, .msg_body may be wrapping single_inline_block with all file related message elements like filename, progress bar and other elements. We need to place filename on first line and progress below filename.
 
         cssElement.Add("
-/* ============ Compact view file card (mirrors bubble PR5, scoped to .msg_body) ============
+/* ============ Compact view file card (mirrors the bubble file card, scoped to .msg_body) ============
    Scope: .msg_body:not(.img-message):not(.has-img-msg) — same pattern as bubble view. The bubble
    class FileWorker.vb emits with Actions.GetFileImageCss includes ' img-message' for image files;
    the HtmlHelper scanner adds/strips .img-message (big images) and .has-img-msg (small images) on

@@ -15,7 +15,7 @@ Partial Public Class BrowserHelper
         Dim modernCssElement As New XElement(XName.Get("css"))
 
         modernCssElement.Add("
-/* ============ PR4: Modern split palette (outgoing bold / incoming light) ============ */
+/* ============ Modern split palette (outgoing bold / incoming light) ============ */
 
 /* Outgoing (scolorN) — bold, saturated, white text. Used for ""my-message"" bubble + outgoing picker swatches. */
 .bubble-colors .scolor1,body.bcolor-scolor1 .my-message{background-color:#7c3aed !important;color:#ffffff !important;}
