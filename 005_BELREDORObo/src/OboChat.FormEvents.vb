@@ -255,7 +255,7 @@ Partial Public Class OboChat
             ' message for the current stream ID and agent before handlers are removed and the chat
             ' is unregistered.
             If lblStop.Visible AndAlso _chatProvider IsNot Nothing Then
-                _chatProvider.SendMessage(CStr(10), "", "", "", "", Me._streamMessageID, Me.Agent)
+                _chatProvider.SendMessage(CInt(OboCAD.STOP_SEARCH), "", "", "", "", Me._streamMessageID, Me.Agent)
             End If
             RemoveHandlers()
             DeleteAiChat(Me.Key)

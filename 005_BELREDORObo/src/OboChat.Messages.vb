@@ -38,7 +38,7 @@ Partial Public Class OboChat
                 ToggleCanSend(True)
                 ' Debug requests re-enable sending at once. Their type 52 reply is only rendered,
                 ' never saved, and no stop button is shown.
-                _chatProvider.SendMessage(52, sendMsg, "", "", "", "", "")
+                _chatProvider.SendMessage(CInt(OboCAD.DEBUG), sendMsg, "", "", "", "", "")
             Else
                 Dim messageID = GetUniqueAlphaNumericID()
 
@@ -75,7 +75,7 @@ Partial Public Class OboChat
 
                     PLUGIN_HOST.ChangeAIChatRecentGrid(Key, sendMsg, True, "")
 
-                    _chatProvider.SendMessage(3, sendMsg, "", "", _selFileDetails, messageID, usableAgent)
+                    _chatProvider.SendMessage(CInt(OboCAD.SEARCHMSG), sendMsg, "", "", _selFileDetails, messageID, usableAgent)
                 End If
 
                 ToggleStopButton(True)
@@ -111,7 +111,7 @@ Partial Public Class OboChat
 
             Dim messageID = GetUniqueAlphaNumericID()
 
-            _chatProvider.SendMessage(13, "", "", "", "", messageID, "")
+            _chatProvider.SendMessage(CInt(OboCAD.SAMPLES), "", "", "", "", messageID, "")
         Catch ex As Exception
             LogData(ex)
         End Try
@@ -380,8 +380,8 @@ Partial Public Class OboChat
 
             ' After sign-in the agent list (12) and model details (9) are requested. Their replies
             ' are handled by the matching cases in OnMessageReceived.
-            _chatProvider.SendMessage(12, "", "", "", "", "", "")
-            _chatProvider.SendMessage(9, "", "", "", "", "", "")
+            _chatProvider.SendMessage(CInt(OboCAD.AGENT_LIST), "", "", "", "", "", "")
+            _chatProvider.SendMessage(CInt(OboCAD.MODEL_DETAILS), "", "", "", "", "", "")
         Catch ex As Exception
             LogData(ex)
         End Try
@@ -419,13 +419,13 @@ Partial Public Class OboChat
     Private Sub OnMessageReceived(response As OboDataDetails)
         Try
             Select Case response.type
-                Case 3
+                Case OboCAD.SEARCHMSG
                     ProcessSearchMessage(response)
-                Case 13
+                Case OboCAD.SAMPLES
                     ProcessSearchMessage(response, True)
-                Case 5
+                Case OboCAD.CHATLOG
                     ProcessMatchedLog(response)
-                Case 53
+                Case OboCAD.STATUS
                     SetStatusMessage(response.message)
                 Case 54
                     ' An error ends the request, so sending is re-enabled and the stop button
@@ -434,17 +434,17 @@ Partial Public Class OboChat
                     _message = String.Empty
                     ToggleCanSend(True)
                     ToggleStopButton(False)
-                Case 12
+                Case OboCAD.AGENT_LIST
                     StoreAgentList(response.message)
                     webChat.Document.InvokeScript("populateAgentDropdown", {response.message})
                     ' The default Agent is selected only after the dropdown is populated, since it
                     ' must already be in the list.
                     webChat.Document.InvokeScript("selectagent", {Agent})
-                Case 9
+                Case OboCAD.MODEL_DETAILS
                     webChat.Document.InvokeScript("updatemodeldetails", {response.message})
                 ' Type 11, like any unlisted type, produces no action.
-                Case 11
-                Case 52
+                Case OboCAD.SEARCH_IN
+                Case OboCAD.DEBUG
                     AppendHtml(GetDebugMessage(response.message))
             End Select
         Catch ex As Exception

@@ -324,7 +324,7 @@ Partial Public Class OboChat
         Try
             ' The stop request must carry the current stream ID. It must come before
             ' ToggleStopButton, which clears _streamMessageID.
-            _chatProvider.SendMessage(10, "", "", "", "", _streamMessageID, Agent)
+            _chatProvider.SendMessage(CInt(OboCAD.STOP_SEARCH), "", "", "", "", _streamMessageID, Agent)
             Me.webChat.Document?.InvokeScript("hideloading")
             ToggleStopButton(False)
             ToggleCanSend(True)
