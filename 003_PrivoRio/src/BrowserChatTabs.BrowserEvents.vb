@@ -545,7 +545,7 @@ Partial Public Class BrowserChatTabs
                 End If
                 Dim tabhtml As String = BrowserHelper.GetPluginTab(xArg, pluginFrm)
                 ' The active and single-window flags go to the script as strings.
-                cMaster.webChat.Document.InvokeScript("addtab", {xArg.Key, tabhtml, CStr(Func.CBit(isActive)), pluginName, CStr(Func.CBit(IS_SINGLE_WINDOW_VIEW))})
+                cMaster.webChat.Document.InvokeScript("addtab", {xArg.Key, tabhtml, Func.CBit(isActive), pluginName, Func.CBit(IS_SINGLE_WINDOW_VIEW)})
                 Dim bodyhtml As String = GetPluginBody(xArg, pluginFrm, tabKey, isActive)
                 cMaster.webChat.Document.InvokeScript("addbodycontainer", {tabKey, bodyhtml})
             End If
@@ -622,7 +622,7 @@ Partial Public Class BrowserChatTabs
                 Exit Sub
             End If
             cForm.webChat.Document.InvokeScript("changenetworkicon", {u.Key, CStr(u.NetworkID), IPRangeHelper.GetNerworkName(u.NetworkID)})
-            cForm.webChat.Document.InvokeScript("toggleterminalclient", {u.Key, CStr(Func.CBit(u.IsTerminalClient))})
+            cForm.webChat.Document.InvokeScript("toggleterminalclient", {u.Key, Func.CBit(u.IsTerminalClient)})
         Catch ex As Exception
             Func.LogData(ex)
         End Try

@@ -42,7 +42,7 @@ Partial Public Class BrowserChatTabs
 
 			' The script gets the inverse of the notification flag as a string, so the snooze
 			' control is hidden exactly when notifications are on.
-			cForm.webChat.Document.InvokeScript("snoozehide", New String() {xArg.Key, CStr(OM.Common.Func.CBit(Not xArg.IsNotification))})
+			cForm.webChat.Document.InvokeScript("snoozehide", New String() {xArg.Key, OM.Common.Func.CBit(Not xArg.IsNotification)})
 
 			' Both image sources go into the handler so the page can swap between them on hover
 			' without calling back.

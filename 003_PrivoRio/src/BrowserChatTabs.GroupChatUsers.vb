@@ -114,7 +114,7 @@ Partial Public Class BrowserChatTabs
                     Dim st As UserStatus = UserStatus.Online
                     Dim statusText As String = Modcommon.GetUserListStatus(Nothing, st)
 
-                    cForm.webChat.Document.InvokeScript("userstatuschange", {xArg.Key, statusText, CStr(BrowserHelper.GetUserStatusHtmlClass(Nothing, False, st)), CStr(BrowserHelper.GetUserStatusHtmlClass(Nothing, True, st))})
+                    cForm.webChat.Document.InvokeScript("userstatuschange", {xArg.Key, statusText, BrowserHelper.GetUserStatusHtmlClass(Nothing, False, st), BrowserHelper.GetUserStatusHtmlClass(Nothing, True, st)})
                 End If
             End If
 
@@ -322,7 +322,7 @@ Partial Public Class BrowserChatTabs
                 If numUsers <= 1 Then
                     st = UserStatus.Offline
                 End If
-                cForm.webChat.Document.InvokeScript("userstatuschange", {xArg.Key, Modcommon.GetUserListStatus(Nothing, st), CStr(BrowserHelper.GetUserStatusHtmlClass(Nothing, False, st)), CStr(BrowserHelper.GetUserStatusHtmlClass(Nothing, True, st))})
+                cForm.webChat.Document.InvokeScript("userstatuschange", {xArg.Key, Modcommon.GetUserListStatus(Nothing, st), BrowserHelper.GetUserStatusHtmlClass(Nothing, False, st), BrowserHelper.GetUserStatusHtmlClass(Nothing, True, st)})
             End If
 
             ' Sending is off when the user is alone (count 1 or less), and for every group
@@ -357,7 +357,7 @@ Partial Public Class BrowserChatTabs
                 exitDisable.Remove(exitDisable.Length - 1, 1)
             End If
             If cForm.webChat.Document IsNot Nothing Then
-                cForm.webChat.Document.InvokeScript("togglechattopicons", {xArg.Key, CStr(Func.CBit(enableButtonBar)), exitDisable.ToString()})
+                cForm.webChat.Document.InvokeScript("togglechattopicons", {xArg.Key, Func.CBit(enableButtonBar), exitDisable.ToString()})
             End If
         Catch ex As Exception
             OM.Common.Func.LogData(ex)
@@ -502,7 +502,7 @@ Partial Public Class BrowserChatTabs
             GetGroupUsersHtml(cForm, xArg, V, H, userCount, True)
             cForm.webChat.Document.InvokeScript("clearaddgroupuser", {xArg.Key, V, H})
 
-            cForm.webChat.Document.InvokeScript("showadduser", {xArg.Key, CStr(Func.CBit(xArg.ShowManage))})
+            cForm.webChat.Document.InvokeScript("showadduser", {xArg.Key, Func.CBit(xArg.ShowManage)})
             cForm.ClearShortCutCommandUsers(xArg)
         Catch ex As Exception
             OM.Common.Func.LogData(ex)
