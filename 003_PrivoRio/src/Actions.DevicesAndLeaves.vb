@@ -28,7 +28,7 @@ Partial Friend NotInheritable Class Actions
         Try
             Modcommon.ConvertToDriveFileKey(filePath)
             Dim msg As New OM.Packet.protocol.client.Message
-            msg.Type = CType(4, MessageType)
+            msg.Type = MessageType.normal
             msg.Id = messageID
             msg.To = toJid
             msg.SetAttribute("mt", 5)
@@ -210,7 +210,7 @@ Partial Friend NotInheritable Class Actions
     Public Shared Sub RequestUserLeave(ByVal userJID As Jid, Optional ByVal isToolTip As Boolean = False)
         Try
             Dim m As New OM.Packet.protocol.client.Message
-            m.Type = CType(4, MessageType)
+            m.Type = MessageType.normal
             m.From = UserServices.GetCurrentUser.JKey
             m.To = userJID
             m.SetAttribute("mt", 5)
@@ -391,7 +391,7 @@ Partial Friend NotInheritable Class Actions
     Public Shared Sub RequestDeviceHistory(ByVal userID As Long)
         Try
             Dim m As New OM.Packet.protocol.client.Message()
-            m.Type = CType(4, MessageType)
+            m.Type = MessageType.normal
             m.From = ExClient.Client.MyJid
             m.To = Modcommon.CreateJID(CStr(userID))
             m.SetAttribute("mt", 5)
@@ -408,7 +408,7 @@ Partial Friend NotInheritable Class Actions
             Dim m As New OM.Packet.protocol.client.Message()
             ' The device record to revoke travels in the message ID.
             m.Id = CStr(deviceInfoID)
-            m.Type = CType(4, MessageType)
+            m.Type = MessageType.normal
             m.From = ExClient.Client.MyJid
             m.To = Modcommon.CreateJID(CStr(userID))
             m.SetAttribute("mt", 5)
@@ -436,7 +436,7 @@ Partial Friend NotInheritable Class Actions
     Public Shared Sub SignoutOtherDevice(ByVal sID As String)
         Try
             Dim m As New OM.Packet.protocol.client.Message()
-            m.Type = CType(4, MessageType)
+            m.Type = MessageType.normal
             m.From = ExClient.Client.MyJid
             m.SetAttribute("mt", 5)
             m.SetAttribute("cmd", 103)
@@ -480,7 +480,7 @@ Partial Friend NotInheritable Class Actions
         Try
 
             Dim m As New OM.Packet.protocol.client.Message()
-            m.Type = CType(4, MessageType)
+            m.Type = MessageType.normal
             m.Id = Func.GetUniqueAlphaNumericID
             m.From = UserServices.GetCurrentUser.JKey
             m.SetAttribute("mt", 5)

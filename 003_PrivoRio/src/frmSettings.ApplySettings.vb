@@ -423,7 +423,7 @@ Partial Public Class frmSettings
 				successSetting.successOutputDeviceName = String.Empty
 			End If
 
-			vcop.soundsystem = CType(5, String)
+			vcop.soundsystem = CStr(SoundSystem.SOUNDSYSTEM_WASAPI)
 			vcop.echocancel = chkechocancel.Checked
 
 			Dim itmd = CType(cboSndinput.CBox.SelectedItem, ItemData)
