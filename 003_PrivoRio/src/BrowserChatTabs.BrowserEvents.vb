@@ -43,25 +43,19 @@ Partial Public Class BrowserChatTabs
                     ' changed.
                     Select Case xArgs.PluginName
                         Case "Mail"
-                            Dim mailpln = Util.MailForms.Item(xArgs.Key)
-                            pDetail = mailpln
+                            pDetail = Util.MailForms.Item(xArgs.Key)
                         Case "Announcement"
                             pDetail = Util.GetAnnouncementForm(xArgs.Key)
                         Case "Reminder"
-                            Dim rp = Util.ReminderForms.Item(xArgs.Key)
-                            pDetail = rp
+                            pDetail = Util.ReminderForms.Item(xArgs.Key)
                         Case "Meeting"
-                            Dim mp = Util.MeetingForms.Item(xArgs.Key)
-                            pDetail = mp
+                            pDetail = Util.MeetingForms.Item(xArgs.Key)
                         Case "OutputDesk"
-                            Dim dp = Util.DeskForms.Item(xArgs.Key)
-                            pDetail = dp
+                            pDetail = Util.DeskForms.Item(xArgs.Key)
                         Case "Obo"
-                            Dim aichatp = Util.AiChatForms.Item(xArgs.Key)
-                            pDetail = aichatp
+                            pDetail = Util.AiChatForms.Item(xArgs.Key)
                         Case "Task"
-                            Dim tp = Util.TaskForms.Item(xArgs.Key)
-                            pDetail = tp
+                            pDetail = Util.TaskForms.Item(xArgs.Key)
                     End Select
                     If (pDetail IsNot Nothing) Then
                         pDetail.RaiseEnablePanelForDragDrop(st)

@@ -514,8 +514,7 @@ Partial Public Class frmSettings
             element.text = GetJavascript() & vbNewLine & EmojiMenu.GetJavascript()
             head.AppendChild(scriptEl)
             If Not wBrowser.Document Is Nothing Then
-                Dim varargin As String = String.Empty
-                wBrowser.Document.InvokeScript("emojishow", New String() {varargin})
+                wBrowser.Document.InvokeScript("emojishow", New String() {String.Empty})
                 wBrowser.Document.InvokeScript("refresh")
                 ' On older engines the picker is replaced by a plain notice.
                 If IE_VERSION < 9 Then

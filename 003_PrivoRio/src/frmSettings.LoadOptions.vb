@@ -201,9 +201,7 @@ Partial Public Class frmSettings
         'Context: group rows span the client width of the flow panel, less a small
         'margin so that no horizontal scroll appears.
         Try
-            Dim _vScrollVisible As Boolean = flpCustomGroup.VerticalScroll.Visible
-            Dim width As Integer = flpCustomGroup.ClientSize.Width - 2
-            Return width
+            Return flpCustomGroup.ClientSize.Width - 2
         Catch ex As Exception
             Call LogData(ex)
         End Try

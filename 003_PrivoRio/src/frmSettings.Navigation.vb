@@ -549,8 +549,7 @@ Partial Public Class frmSettings
             ' for custom groups
             _msg.SetAttribute("cmd", 105)
             'add custom group
-            Dim txt = $"{serverCustomGroupID}||{customGroupName}||{sortorder}"
-            _msg.Body = txt
+            _msg.Body = $"{serverCustomGroupID}||{customGroupName}||{sortorder}"
             ExClient.Client().Send(_msg)
         Catch ex As Exception
             LogData(ex)
@@ -566,8 +565,7 @@ Partial Public Class frmSettings
             ' for custom groups
             _msg.SetAttribute("cmd", 150)
             ' Body is "id||order". Example: id 12, order 3 gives "12||3", sent with cmd 150.
-            Dim txt = $"{serverCustomGroupID}||{sortOrder}"
-            _msg.Body = txt
+            _msg.Body = $"{serverCustomGroupID}||{sortOrder}"
             ExClient.Client().Send(_msg)
         Catch ex As Exception
             LogData(ex)

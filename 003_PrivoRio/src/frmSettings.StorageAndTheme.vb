@@ -323,8 +323,7 @@ Partial Public Class frmSettings
                 ' Subtracting the window height places the theme window so its bottom edge sits
                 ' level with the label.
                 Dim targettop As Integer = pt.Y + Me.lblTitle.Height + Me.lblChooseTheme.Location.Y - _chooseTheme.Height
-                Dim p2 As Point = New Point(targetleft, targettop)
-                _chooseTheme.Location = p2
+                _chooseTheme.Location = New Point(targetleft, targettop)
                 AddHandler _chooseTheme.FormClosed, AddressOf CloseChooseTheme
                 _chooseTheme.Show()
                 _chooseTheme.BringToFront()
