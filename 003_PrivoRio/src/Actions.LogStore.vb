@@ -86,10 +86,10 @@ Partial Friend NotInheritable Class Actions
                             UpdateSingleChatAcknowledgedUser(Modcommon.UserID(fArg.Key), eve.Id, toName, tableName)
                         End If
                     ElseIf eve.Displayed Then
-                        Dim sine As String = msg.GetAttribute("sessionid")
+                        Dim receiptSessionId As String = msg.GetAttribute("sessionid")
                         ' Read receipts that carry this client's own session id are skipped,
                         ' because this session sent them.
-                        If String.IsNullOrEmpty(sine) = False AndAlso sine = ExClient.Client.SessionID Then
+                        If String.IsNullOrEmpty(receiptSessionId) = False AndAlso receiptSessionId = ExClient.Client.SessionID Then
                             Exit Sub
                         End If
                         UpdateUnreadMessage(_userID, splitids, tableName, False)
