@@ -16,40 +16,40 @@ Public Class BubbleChatView
 
     Public Function FormatCopyMessage(ByVal htmlMsg As String, ByVal txtMsg As String) As String Implements IChatView.FormatCopyMessage
         Try
-            Dim thm() As String = Split(htmlMsg, "<DIV class=""sep""></DIV>")
-            Dim pn As String = "<span\s*class=""?message-data-name""?.*?([\S\s]*?)>(?<name>([\S\s]*?))<\/span>"
-            Dim sl As New System.Text.StringBuilder
-            Dim hp As String = "<pre([\S\s]*?)>(?<msg>([\S\s]*))<\/pre>"
-            Dim pd As String = "<span\s*class=""?message-data-time""?.*?([\S\s]*?)>(?<time>([\S\s]*?))<\/span>"
+            Dim htmlRows() As String = Split(htmlMsg, "<DIV class=""sep""></DIV>")
+            Dim namePattern As String = "<span\s*class=""?message-data-name""?.*?([\S\s]*?)>(?<name>([\S\s]*?))<\/span>"
+            Dim copyText As New System.Text.StringBuilder
+            Dim msgPattern As String = "<pre([\S\s]*?)>(?<msg>([\S\s]*))<\/pre>"
+            Dim timePattern As String = "<span\s*class=""?message-data-time""?.*?([\S\s]*?)>(?<time>([\S\s]*?))<\/span>"
             Dim prevName, prevTime, html, msg, sname, stime As String
             prevName = String.Empty : prevTime = String.Empty
-            For Each html In thm
+            For Each html In htmlRows
                 msg = String.Empty
                 sname = String.Empty
                 stime = String.Empty
-                msg = GetRegexValue(html, hp, "msg").Trim
+                msg = GetRegexValue(html, msgPattern, "msg").Trim
                 If Not String.IsNullOrEmpty(msg) Then
                     msg = StripHtmlToPlainText(msg).Trim
                 Else
                     msg = FormatMessageRow(html)
                 End If
-                sname = System.Net.WebUtility.HtmlDecode(GetRegexValue(html, pn, "name"))
-                stime = ReplaceVBCRLF(GetRegexValue(html, pd, "time"))
+                sname = System.Net.WebUtility.HtmlDecode(GetRegexValue(html, namePattern, "name"))
+                stime = ReplaceVBCRLF(GetRegexValue(html, timePattern, "time"))
                 If Not String.IsNullOrEmpty(msg) Then
                     If String.IsNullOrEmpty(sname) Then
                         sname = prevName : stime = prevTime
                     End If
                     If Not String.IsNullOrEmpty(sname) Then
-                        If sl.Length > 0 Then sl.Append(vbCrLf)
-                        sl.AppendFormat("{0}  {1}", sname, stime).Append(vbCrLf)
+                        If copyText.Length > 0 Then copyText.Append(vbCrLf)
+                        copyText.AppendFormat("{0}  {1}", sname, stime).Append(vbCrLf)
                     End If
-                    sl.Append(msg).Append(vbCrLf)
+                    copyText.Append(msg).Append(vbCrLf)
                     prevName = String.Empty : prevTime = String.Empty
                 ElseIf Not String.IsNullOrEmpty(sname) Then
                     prevName = sname : prevTime = stime
                 End If
             Next
-            If sl.Length > 0 Then sl.Remove(sl.Length - 2, 2) : txtMsg = sl.ToString()
+            If copyText.Length > 0 Then copyText.Remove(copyText.Length - 2, 2) : txtMsg = copyText.ToString()
         Catch ex As Exception
             OM.Common.Func.LogData(ex)
         End Try
