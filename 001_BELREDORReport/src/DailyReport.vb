@@ -667,16 +667,16 @@ Public Class DailyReport
             ' Applies only when the server flagged IsMaxUsers. It keeps a custom range within
             ' about a week, to match the shorter preset list.
             If _dailySummary Is Nothing OrElse Not _dailySummary.IsMaxUsers Then Exit Sub
-            Dim cdt1 As Date = dtpCustomDate1.Value.Date
-            Dim cdt2 As Date = dtpCustomDate2.Value.Date
+            Dim fromDate As Date = dtpCustomDate1.Value.Date
+            Dim toDate As Date = dtpCustomDate2.Value.Date
             ' A difference of exactly 7 days is kept. Beyond that, the other picker is set 6 days
             ' from the one just changed. That assignment raises this handler again, but the 6-day
             ' gap ends the loop. A To date before From is left alone.
-            If DateDiff(DateInterval.Day, cdt1, cdt2) > 7 Then
+            If DateDiff(DateInterval.Day, fromDate, toDate) > 7 Then
                 If DirectCast(sender, DateTimePicker).Name = dtpCustomDate1.Name Then
-                    dtpCustomDate2.Value = cdt1.AddDays(6)
+                    dtpCustomDate2.Value = fromDate.AddDays(6)
                 Else
-                    dtpCustomDate1.Value = cdt2.AddDays(-6)
+                    dtpCustomDate1.Value = toDate.AddDays(-6)
                 End If
             End If
         Catch ex As Exception
