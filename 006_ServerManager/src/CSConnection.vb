@@ -219,10 +219,10 @@ Public Class CSClient
             Dim os = ReadVCardElement(viq, "OS")
             Dim ram = ReadVCardElement(viq, "RAM")
             Dim proc = ReadVCardElement(viq, "PROCESSOR")
-            Dim ost = ReadVCardElement(viq, "OSBIT")
+            Dim osBit = ReadVCardElement(viq, "OSBIT")
             Dim sdrive = ReadVCardElement(viq, "SYSTEMDRIVE")
             Dim rprocess = ReadVCardElement(viq, "RUNNINGPROCESS")
-            Dim cRole = ReadVCardElement(viq, "VERSION")
+            Dim clientVersion = ReadVCardElement(viq, "VERSION")
 
             Dim info As New VCardInfo()
             info.Displayname = dname
@@ -234,8 +234,8 @@ Public Class CSClient
             info.Processor = proc
             info.SystemDrive = sdrive
             info.NoOfRunningProcess = rprocess
-            info.Version = cRole
-            info.OSBit = ost
+            info.Version = clientVersion
+            info.OSBit = osBit
             ' A missing or empty ROLE defaults to "U". Any other absent element leaves its field
             ' as an empty string.
             If String.IsNullOrEmpty(role) Then role = "U"
