@@ -45,26 +45,26 @@ Public MustInherit Class CSBaseConnection
             AddHandler _socket2.Received_Anonymous, AddressOf OnReceived_Anonymous
             AddHandler _socket2.ErrorConnection, AddressOf OnServerErrorConnecttion
 
-            Dim ip1 = ""
-            Dim ip2 = ""
+            Dim serverAddress = ""
+            Dim secondServer = ""
 
             If ConnectingCounter = 1 Then
-                ip1 = ConfigOpt.GetOption("ContactServer", "")
+                serverAddress = ConfigOpt.GetOption("ContactServer", "")
                 ConnectingCounter = 2
             Else
                 ' Reload picks up a ContactServer2 edited since the last read.
                 ConfigOpt.Reload()
-                ip2 = ConfigOpt.GetOption("ContactServer2", "")
-                If String.IsNullOrEmpty(ip2) Then
-                    ip1 = ConfigOpt.GetOption("ContactServer", "")
+                secondServer = ConfigOpt.GetOption("ContactServer2", "")
+                If String.IsNullOrEmpty(secondServer) Then
+                    serverAddress = ConfigOpt.GetOption("ContactServer", "")
                 Else
-                    ip1 = ip2
+                    serverAddress = secondServer
                 End If
                 ConnectingCounter = 1
             End If
 
-            LSConfigure.ContactServer = ModConnection.ServerIP(ip1)
-            LSConfigure.ContactServerPort = ModConnection.ServerPort(ip1)
+            LSConfigure.ContactServer = ModConnection.ServerIP(serverAddress)
+            LSConfigure.ContactServerPort = ModConnection.ServerPort(serverAddress)
 
             Dim strIPAddress = ""
             Dim strPort = ""
