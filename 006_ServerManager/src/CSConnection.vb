@@ -38,12 +38,12 @@ Public MustInherit Class CSBaseConnection
                 End If
             Next
 
-            Dim _socket2 = New XmppClientSocket()
-            Me.setConnection(_socket2)
+            Dim clientSocket = New XmppClientSocket()
+            Me.setConnection(clientSocket)
             ' Handlers are attached before Connect so that no event from the socket is missed.
-            AddHandler _socket2.Connected, AddressOf ServerConnected
-            AddHandler _socket2.Received_Anonymous, AddressOf OnReceived_Anonymous
-            AddHandler _socket2.ErrorConnection, AddressOf OnServerErrorConnecttion
+            AddHandler clientSocket.Connected, AddressOf ServerConnected
+            AddHandler clientSocket.Received_Anonymous, AddressOf OnReceived_Anonymous
+            AddHandler clientSocket.ErrorConnection, AddressOf OnServerErrorConnecttion
 
             Dim serverAddress = ""
             Dim secondServer = ""
@@ -85,7 +85,7 @@ Public MustInherit Class CSBaseConnection
 
 
             Console.WriteLine("Connecting Contact Server: {0}:{1}", strIPAddress, strPort)
-            _socket2.Connect(strIPAddress, strPort, Nothing)
+            clientSocket.Connect(strIPAddress, strPort, Nothing)
             ' True only means no exception was thrown while starting. Connection success or
             ' failure arrives through the attached handlers.
             Return True
