@@ -243,22 +243,22 @@ Public Class frmChatRoom
                 ' AddChatRoomUser below writes the new one, so it holds the membership from before
                 ' this save.
                 If Not newRoom Then
-                    Dim ex As List(Of OMLSDB.DTO.ChatRoomUser) = gLS.GetChatRoomUser(name)
-                    Dim nc As String() = sbUI.ToString.Split(","c)
-                    Dim xsb As New System.Text.StringBuilder
+                    Dim storedUsers As List(Of OMLSDB.DTO.ChatRoomUser) = gLS.GetChatRoomUser(name)
+                    Dim memberIds As String() = sbUI.ToString.Split(","c)
+                    Dim removedKeys As New System.Text.StringBuilder
 
-                    For Each k As OMLSDB.DTO.ChatRoomUser In ex
+                    For Each k As OMLSDB.DTO.ChatRoomUser In storedUsers
                         ' Matches on the decimal text of UserID, so it must format exactly like
                         ' the ids written into sbUI.
-                        If Not nc.Contains(CStr(k.UserID.Value)) Then
-                            xsb.AppendFormat("{0},", k.UserKey)
+                        If Not memberIds.Contains(CStr(k.UserID.Value)) Then
+                            removedKeys.AppendFormat("{0},", k.UserKey)
                         End If
                     Next
-                    If xsb.Length > 1 Then
-                        xsb.Remove(xsb.Length - 1, 1)
+                    If removedKeys.Length > 1 Then
+                        removedKeys.Remove(removedKeys.Length - 1, 1)
                         ' Comma-separated keys of the dropped members; btnOk_Click passes them to
                         ' the web service.
-                        _removingUser = xsb.ToString
+                        _removingUser = removedKeys.ToString
                     End If
                 End If
             End If
