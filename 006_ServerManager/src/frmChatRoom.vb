@@ -273,14 +273,14 @@ Public Class frmChatRoom
     End Sub
 
     Private Shared Sub RemoveRemainingUser(roomKey As String, users As String)
-        Dim ex As List(Of OMLSDB.DTO.ChatRoomUser) = gLS.GetChatRoomUser(roomKey)
-        Dim nc As String() = users.ToString.Split(","c)
+        Dim storedUsers As List(Of OMLSDB.DTO.ChatRoomUser) = gLS.GetChatRoomUser(roomKey)
+        Dim memberIds As String() = users.ToString.Split(","c)
 
         Try
-            For Each k As OMLSDB.DTO.ChatRoomUser In ex
-                Dim flag As Boolean = nc.Contains(CStr(k.UserID.Value))
+            For Each k As OMLSDB.DTO.ChatRoomUser In storedUsers
+                Dim isMember As Boolean = memberIds.Contains(CStr(k.UserID.Value))
             Next
-        Catch ex1 As Exception
+        Catch ex As Exception
 
         End Try
     End Sub
