@@ -198,7 +198,7 @@ Public Class frmChatRoom
 
     Private Sub AddChatRoomToDB(chatRoomID As Integer)
         Try
-            Dim members As OMLSDB.DTO.ChatRoom = New OMLSDB.DTO.ChatRoom
+            Dim room As OMLSDB.DTO.ChatRoom = New OMLSDB.DTO.ChatRoom
             Dim sb As New System.Text.StringBuilder()
             Dim sbUI, sbNames As System.Text.StringBuilder
             Dim name As String
@@ -215,12 +215,12 @@ Public Class frmChatRoom
                 newRoom = True
             End If
             _roomKey = name
-            members = New OMLSDB.DTO.ChatRoom() With {.ChatRoomID = chatRoomID, .RoomName = txtCusGroup.Text.Trim, .RoomKey = name, .UpdatedDate = Now, .CompanyID = COMPANY_ID}
-            members = gLS.AddChatRoom(members)
-            chatRoomID = CInt(members.ChatRoomID)
+            room = New OMLSDB.DTO.ChatRoom() With {.ChatRoomID = chatRoomID, .RoomName = txtCusGroup.Text.Trim, .RoomKey = name, .UpdatedDate = Now, .CompanyID = COMPANY_ID}
+            room = gLS.AddChatRoom(room)
+            chatRoomID = CInt(room.ChatRoomID)
             ' Tag now holds the saved id, so a later save edits this room instead of creating
             ' another.
-            Me.Tag = members.ChatRoomID
+            Me.Tag = room.ChatRoomID
             sbUI = New System.Text.StringBuilder
             sbNames = New System.Text.StringBuilder
             OWNER_AVAILABLE = False
