@@ -86,13 +86,13 @@ Public Class frmChatRoom
             For Each item As OMLSDB.DTO.User In uList
                 ' Taken before Rows.Add, so it is the index of the new row while the grid is still
                 ' unsorted.
-                Dim ux As Integer = Me.dgvGUsers.Rows.Count
+                Dim rowIndex As Integer = Me.dgvGUsers.Rows.Count
                 Dim userCell As TextAndImageCell
                 dgvGUsers.Rows.Add(item.DisplayName)
-                Me.dgvGUsers.Rows(ux).Height = 20
+                Me.dgvGUsers.Rows(rowIndex).Height = 20
                 Me.dgvGUsers.RowTemplate.Height = 20
-                dgvGUsers(0, ux).ReadOnly = True
-                userCell = DirectCast(dgvGUsers(0, ux), TextAndImageCell)
+                dgvGUsers(0, rowIndex).ReadOnly = True
+                userCell = DirectCast(dgvGUsers(0, rowIndex), TextAndImageCell)
 
                 userCell.Image = GetGenderImage(item.Gender)
                 userCell.UserId = CInt(item.UserID)
