@@ -134,20 +134,20 @@ Public Class frmChatRoom
             Dim userCell As TextAndImageCell
             ' Walks backwards because rows are removed by index inside the loop; going forward
             ' would skip the row that slides into each removed slot.
-            For xi As Integer = Me.dgvGUsers.Rows.Count - 1 To 0 Step -1
-                userCell = DirectCast(dgvGUsers(0, xi), TextAndImageCell)
-                Dim x As Integer
+            For rowIndex As Integer = Me.dgvGUsers.Rows.Count - 1 To 0 Step -1
+                userCell = DirectCast(dgvGUsers(0, rowIndex), TextAndImageCell)
+                Dim newRowIndex As Integer
 
                 user = chatRoomUsers.Where(Function(u) u.UserID = userCell.UserId).FirstOrDefault()
 
                 If user IsNot Nothing Then
-                    Me.dgvGUsers.Rows.RemoveAt(xi)
-                    x = Me.dgvGroupusers.Rows.Count
+                    Me.dgvGUsers.Rows.RemoveAt(rowIndex)
+                    newRowIndex = Me.dgvGroupusers.Rows.Count
                     Me.dgvGroupusers.Rows.Add(gLS.GetUserDisplayName(user.UserID.Value))
-                    Me.dgvGroupusers.Rows(x).Height = 20
+                    Me.dgvGroupusers.Rows(newRowIndex).Height = 20
                     Me.dgvGroupusers.RowTemplate.Height = 20
-                    dgvGroupusers(0, x).ReadOnly = True
-                    With DirectCast(dgvGroupusers(0, x), TextAndImageCell)
+                    dgvGroupusers(0, newRowIndex).ReadOnly = True
+                    With DirectCast(dgvGroupusers(0, newRowIndex), TextAndImageCell)
                         .Image = GetRoleImage(user.Role, userCell.Gender)
                         .UserId = CInt(user.UserID.Value)
                         .UserKey = userCell.UserKey
