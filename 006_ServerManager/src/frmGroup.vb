@@ -14,12 +14,12 @@ Public Class frmGroup
             ' filter type is set.
             Return Nothing
         Else
-            Dim grl = New List(Of GroupRestriction)
+            Dim restrictions = New List(Of GroupRestriction)
             Dim groups = Me.lstUsers.CheckedItems
             For Each g As ListViewItem In groups
-                grl.Add(New GroupRestriction With {.RestrictionGroupID = g.Tag, .DisplayName = g.Text})
+                restrictions.Add(New GroupRestriction With {.RestrictionGroupID = g.Tag, .DisplayName = g.Text})
             Next
-            Return grl
+            Return restrictions
         End If
 
     End Function
