@@ -63,20 +63,20 @@ Public Class frmGroup
         LoadListView(g.RestrictionGroups)
     End Sub
 
-    Private Sub LoadListView(gr As List(Of GroupRestriction))
+    Private Sub LoadListView(restrictions As List(Of GroupRestriction))
 
-        Dim gs = gLS.GetGroupList(COMPANY_ID)
+        Dim groups = gLS.GetGroupList(COMPANY_ID)
         lstUsers.Columns.Clear()
         lstUsers.Columns.Add("Group", lstUsers.Width - 24, HorizontalAlignment.Left)
         lstUsers.Sorting = SortOrder.None
         lstUsers.Items.Clear()
 
-        For Each g In gs
-            Dim lst As ListViewItem
-            lst = lstUsers.Items.Add(g.GroupName, IMAGE.GROUP)
-            lst.Tag = g.GroupID
-            If gr IsNot Nothing AndAlso gr.Where(Function(r) r.RestrictionGroupID = g.GroupID).Count > 0 Then
-                lst.Checked = True
+        For Each g In groups
+            Dim item As ListViewItem
+            item = lstUsers.Items.Add(g.GroupName, IMAGE.GROUP)
+            item.Tag = g.GroupID
+            If restrictions IsNot Nothing AndAlso restrictions.Where(Function(r) r.RestrictionGroupID = g.GroupID).Count > 0 Then
+                item.Checked = True
             End If
         Next
     End Sub
