@@ -9,21 +9,21 @@ Public Class frmChatRoom
         ''' </summary>
         Public Function Compare(ByVal x As Object, ByVal y As Object) As Integer Implements IComparer.Compare
             Dim intResult As Integer
-            Dim cellA As DataGridViewRow
-            Dim cellB As DataGridViewRow
-            Dim strA As String
-            Dim strB As String
+            Dim rowA As DataGridViewRow
+            Dim rowB As DataGridViewRow
+            Dim nameA As String
+            Dim nameB As String
 
-            cellA = DirectCast(x, DataGridViewRow)
-            cellB = DirectCast(y, DataGridViewRow)
-            strA = DirectCast(cellA.Cells(0), TextAndImageCell).Value.ToString().ToLower()
-            strB = DirectCast(cellB.Cells(0), TextAndImageCell).Value.ToString().ToLower()
+            rowA = DirectCast(x, DataGridViewRow)
+            rowB = DirectCast(y, DataGridViewRow)
+            nameA = DirectCast(rowA.Cells(0), TextAndImageCell).Value.ToString().ToLower()
+            nameB = DirectCast(rowB.Cells(0), TextAndImageCell).Value.ToString().ToLower()
 
-            If strA = strB Then
+            If nameA = nameB Then
                 intResult = 0
-            ElseIf strA > strB Then
+            ElseIf nameA > nameB Then
                 intResult = 1
-            ElseIf strA < strB Then
+            ElseIf nameA < nameB Then
                 intResult = -1
             End If
 
