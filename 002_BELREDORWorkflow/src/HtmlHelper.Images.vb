@@ -13,14 +13,14 @@ Partial Public Class HtmlHelper
 	Public Shared Function EmbedImageToSourcePath(img As Image, fileName As String, Optional ByVal needApostropheConvert As Boolean = True) As String
 		Try
 			'将处理过的图片放入临时文件夹下，以便下文获取图片的地址
-			Dim tmp2 As String = IO.Path.Combine(APP_TEMP_PATH, fileName)
+			Dim imagePath As String = IO.Path.Combine(APP_TEMP_PATH, fileName)
 			' An existing file with this name is kept as is, even if img differs.
-			If Not File.Exists(tmp2) Then
-				img.Save(tmp2)
+			If Not File.Exists(imagePath) Then
+				img.Save(imagePath)
 			End If
-			tmp2 = (New Uri(tmp2, True)).AbsoluteUri
-			If needApostropheConvert Then tmp2 = ConvertApostrophe(tmp2)
-			Return tmp2
+			imagePath = (New Uri(imagePath, True)).AbsoluteUri
+			If needApostropheConvert Then imagePath = ConvertApostrophe(imagePath)
+			Return imagePath
 		Catch ex As Exception
 			' Any failure gives an empty string rather than an exception.
 			Return ""
