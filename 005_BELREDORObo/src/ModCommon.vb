@@ -122,8 +122,8 @@ Friend Module ModCommon
     ''' returns the JSON without the marker.
     ''' </summary>
     Public Function ToJsonByte(Of T)(ByVal obj As T) As Byte()
-        Dim s1 As String = JsonConvert.SerializeObject(obj)
-        Return StringToBytes(String.Format("{0}{1}", s1, ";EOL;"))
+        Dim json As String = JsonConvert.SerializeObject(obj)
+        Return StringToBytes(String.Format("{0}{1}", json, ";EOL;"))
     End Function
 
     Public Function ToJsonString(Of T)(obj As T) As String
