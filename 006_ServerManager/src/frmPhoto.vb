@@ -17,7 +17,7 @@ Public Class frmPhoto
     Private staticX, staticY As Boolean
 
     Private Const GAP As Single = 20 ' Gap from left and right 
-    Dim dragging, dragging1 As Boolean
+    Dim dragging, resizing As Boolean
     Dim bm_source As Bitmap
     Public File_Name As String
     Public m_CroppedBm As Bitmap
@@ -204,7 +204,7 @@ Public Class frmPhoto
     Private Sub lblSelector_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles lblSelector.MouseUp
         Try
             dragging = False
-            dragging1 = False
+            resizing = False
             adjustResizePos(lblSelector.Location.X, lblSelector.Location.Y)
         Catch ex As Exception
 
@@ -219,7 +219,7 @@ Public Class frmPhoto
     Private Sub lblResize_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles lblResize.MouseDown
         curX = e.X
         curY = e.Y
-        dragging1 = True
+        resizing = True
         lblSelector.SuspendLayout()
         lblResize.Cursor = Cursors.SizeNWSE
     End Sub
@@ -232,7 +232,7 @@ Public Class frmPhoto
         Dim wid As Integer
         Dim ht As Integer
         Try
-            If dragging1 Then
+            If resizing Then
 
                 lblSelector.Cursor = Cursors.SizeAll
                 Dim c As Control = CType(sender, Control)
@@ -282,7 +282,7 @@ Public Class frmPhoto
     End Sub
 
     Private Sub lblResize_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles lblResize.MouseUp
-        dragging1 = False
+        resizing = False
         dragging = False
         lblSelector.BorderStyle = BorderStyle.Fixed3D
         adjustResizePos(lblSelector.Location.X, lblSelector.Location.Y)
