@@ -276,15 +276,15 @@ Public Class OboClient
             Else
                 Select Case response.type
                     Case OboCAD.SUGGESTREPLY
-                        'SUGGEST_REPLY
+                        'SUGGESTREPLY
                         Actions.ResponseSuggestReply(response.message, response.s, response.d)
 
                     Case OboCAD.ALTERNATEREPLY
-                        'ALTER_REPLY
+                        'ALTERNATEREPLY
                         Actions.ResponseAlternateReply(response.message, response.s, response.d)
 
                     Case OboCAD.EMAILIMPROVE
-                        'IMPROV_EMAIL
+                        'EMAILIMPROVE
                         Actions.ResponseEmailImprove(response.message, response.s, response.d, response.key)
 
                 End Select
