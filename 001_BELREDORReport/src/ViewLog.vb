@@ -98,7 +98,7 @@ Public Class ViewLog
         Dim IsEdited As Boolean = False
         Try
             Dim u As String = String.Empty
-            Dim rU As String = String.Empty
+            Dim fromName As String = String.Empty
 
             If _chatLogs Is Nothing OrElse isAllUser Then
                 If isAllUser Then
@@ -236,11 +236,11 @@ Public Class ViewLog
                     Dim toName As String
                     Dim fileUserID As Long
                     If displayChat.Type.Equals("S") Then
-                        rU = u
+                        fromName = u
                         toName = displayName
                         fileUserID = userID
                     Else
-                        rU = displayName
+                        fromName = displayName
                         toName = u
                         fileUserID = CLng(displayChat.UserID)
                     End If
@@ -274,8 +274,8 @@ Public Class ViewLog
                     End If
 
 
-                    AppendChatLog(chatTime, u, rU, toName, msg, strAttachedFiles, CBoolean(displayChat.IsCustomMessage), displayChat.MailType, displayChat.FilesAttached, CBoolean(displayChat.IsSecure), CBoolean(displayChat.IsApiNotify), displayChat.ApiColor, displayChat.MailSubject, CBoolean(displayChat.IsVoiceCall), displayChat.MessageID, CStr(userID), displayChat.UserID, replyMessage, IsEdited, IsDeleted, displayChat.ReplyMessageID)
-                    _prevName = rU
+                    AppendChatLog(chatTime, u, fromName, toName, msg, strAttachedFiles, CBoolean(displayChat.IsCustomMessage), displayChat.MailType, displayChat.FilesAttached, CBoolean(displayChat.IsSecure), CBoolean(displayChat.IsApiNotify), displayChat.ApiColor, displayChat.MailSubject, CBoolean(displayChat.IsVoiceCall), displayChat.MessageID, CStr(userID), displayChat.UserID, replyMessage, IsEdited, IsDeleted, displayChat.ReplyMessageID)
+                    _prevName = fromName
                     _prevDate = chatTime
                     _lastMessageID = displayChat.MessageID
                     _chatCount += 1
