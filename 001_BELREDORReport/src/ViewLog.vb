@@ -792,7 +792,7 @@ Public Class ViewLog
                     _clrbk = "whitebk"
                 End If
 
-                Dim gc1 As String = HtmlHelper.EmbedImageToHtmlImage(My.Resources.GC1, "gc1.png", "", "middle")
+                Dim groupImage As String = HtmlHelper.EmbedImageToHtmlImage(My.Resources.GC1, "gc1.png", "", "middle")
 
                 If Not String.IsNullOrEmpty(filename) Then
                     Dim file As String = IO.Path.Combine(ModCommon.TEMP_APPDATA_PATH, filename)
@@ -800,11 +800,11 @@ Public Class ViewLog
                         Dim w As Short = 24
                         Dim h As Short = 24
                         GetAvgSize(file, w, h)
-                        gc1 = HtmlHelper.EmbedImageToHtmlImage(file, "", "middle", w, h)
+                        groupImage = HtmlHelper.EmbedImageToHtmlImage(file, "", "middle", w, h)
                     End If
                 End If
 
-                AppendChatLog("<div id=""" & _clrbk + """><div  class=""logfromName"">" & gc1 & "   " & WebUtility.HtmlEncode(gUsers) & "</div></div><br>")
+                AppendChatLog("<div id=""" & _clrbk + """><div  class=""logfromName"">" & groupImage & "   " & WebUtility.HtmlEncode(gUsers) & "</div></div><br>")
 
                 If Not String.IsNullOrEmpty(subject) Then AppendChatLog(subject)
             End If
