@@ -243,10 +243,10 @@ Public Class ViewLog
                 End If
                 If Not String.IsNullOrEmpty(attachedFiles) Then
                     Dim sb As New StringBuilder()
-                    Dim uidt As String = IIf(ownMsg, fromID, uID)
+                    Dim fileUserID As String = IIf(ownMsg, fromID, uID)
                     For Each attachment In attachedFiles.Split(";"c)
                         If Not String.IsNullOrEmpty(attachment) Then
-                            Dim annFilePath As String = Path.Combine(_fileLogPath, CStr(COMPANY_ID), chattime.ToString("yyyyMM"), uidt, $"{messageID}_{attachment}")
+                            Dim annFilePath As String = Path.Combine(_fileLogPath, CStr(COMPANY_ID), chattime.ToString("yyyyMM"), fileUserID, $"{messageID}_{attachment}")
                             If File.Exists(annFilePath) Then
                                 annFilePath = New Uri(annFilePath).AbsoluteUri
                                 sb.AppendFormat("<span class='file_link' onclick=""window.external.OpenURL('{1}')"" >{0}</span>; ", attachment, annFilePath)
