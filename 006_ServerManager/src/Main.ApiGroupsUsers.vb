@@ -492,15 +492,15 @@ Partial Public Class Main
     Private Function GetGenderKey(gender As String, role As String) As Object
         ' Role "A" gives "ADMIN", role "M" gives "MALE_MANAGER", and any other role gives "MALE".
         ' These strings are used as image keys for the list items.
-        Dim rv As String = "MALE"
+        Dim imageKey As String = "MALE"
         Select Case role
             Case "A"
-                rv = "ADMIN"
+                imageKey = "ADMIN"
             Case "M"
-                rv = String.Format("{0}_MANAGER", rv)
+                imageKey = String.Format("{0}_MANAGER", imageKey)
         End Select
 
-        Return rv
+        Return imageKey
     End Function
 
     Private Sub UpdateUserActiveBackColor(lvItem As ListViewItem, isActive As Boolean)
