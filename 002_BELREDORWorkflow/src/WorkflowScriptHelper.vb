@@ -136,28 +136,28 @@ Public Class WorkflowScriptHelper
     ''' </summary>
     Public Function GetCurrentStartingTime(dt As String) As String
         Try
-            Dim dateStr As Date = Now.Date
+            Dim checkDate As Date = Now.Date
             If Not String.IsNullOrEmpty(dt) Then
-                dateStr = Common.Modcommon.ConvertDateString(GetCultureInfo(), dt).Date
+                checkDate = Common.Modcommon.ConvertDateString(GetCultureInfo(), dt).Date
             End If
 
-            Dim dif As Long = DateDiff(DateInterval.Day, dateStr, Now.Date)
+            Dim dif As Long = DateDiff(DateInterval.Day, checkDate, Now.Date)
 
             If dif <> 0 Then Return String.Empty
 
-            ' The result is always strictly later than now. At 10:17 b is 13, giving 10:30:00.
-            ' At 10:30 b stays 30, giving 11:00:00. At 10:00 b is 0 and becomes 30, giving
+            ' The result is always strictly later than now. At 10:17 minutesToAdd is 13, giving 10:30:00.
+            ' At 10:30 minutesToAdd stays 30, giving 11:00:00. At 10:00 minutesToAdd is 0 and becomes 30, giving
             ' 10:30:00.
-            Dim currentStartingTime As Short = Now.Minute
-            Dim a As Short = currentStartingTime Mod 30
-            Dim b As Short = currentStartingTime
-            If a > 0 Then
-                b = 30 - a
+            Dim currentMinute As Short = Now.Minute
+            Dim pastHalfHour As Short = currentMinute Mod 30
+            Dim minutesToAdd As Short = currentMinute
+            If pastHalfHour > 0 Then
+                minutesToAdd = 30 - pastHalfHour
             End If
-            If b <= 0 Then b = 30
+            If minutesToAdd <= 0 Then minutesToAdd = 30
             ' The seconds of Now are carried through the addition and then dropped by the
             ' format. For example, 10:17:45 plus 13 minutes gives "10:30:00".
-            Return DateAdd(DateInterval.Minute, b, Now).ToString("HH:mm") & ":00"
+            Return DateAdd(DateInterval.Minute, minutesToAdd, Now).ToString("HH:mm") & ":00"
         Catch ex As Exception
             Func.LogData(ex)
         End Try
