@@ -167,8 +167,8 @@ Public Class WorkflowScriptHelper
     Public Function ConvertSceduleToDisplayFormat(sDate As String, sTime As String, repeat As String)
         Try
             Dim datestr As Date = Common.Modcommon.ConvertDateString(GetCultureInfo(), sDate)
-            Dim dtnow As Date = Common.Modcommon.ConvertDateString(GetCultureInfo(), sDate & " " & sTime)
-            Return WorkflowActions.ConvertSceduleToDisplayFormat(_addWorkflow.CalSettings, dtnow, repeat, False)
+            Dim scheduledAt As Date = Common.Modcommon.ConvertDateString(GetCultureInfo(), sDate & " " & sTime)
+            Return WorkflowActions.ConvertSceduleToDisplayFormat(_addWorkflow.CalSettings, scheduledAt, repeat, False)
         Catch ex As Exception
             Func.LogData(ex)
         End Try
