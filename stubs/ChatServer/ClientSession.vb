@@ -366,8 +366,8 @@ Public Class ClientSession
                     Dim fwd = DirectCast(StreamParser.ParseElement(msg.ToString()), Message)
                     fwd.To = inv.To
                     fwd.From = room
-                    For Each i2 In fwd.SelectElements("x").SelectMany(Function(xx) xx.SelectElements(Of Invite)())
-                        i2.From = New Jid(FullJid)
+                    For Each forwardedInvite In fwd.SelectElements("x").SelectMany(Function(xx) xx.SelectElements(Of Invite)())
+                        forwardedInvite.From = New Jid(FullJid)
                     Next
                     _server.Deliver(invitee, fwd)
                 Next
