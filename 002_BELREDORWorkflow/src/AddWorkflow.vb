@@ -330,8 +330,8 @@ Public Class AddWorkflow
   ''' </summary>
   Private Function GetHtml() As String
     Try
-      Dim loadimage16 As String = PLUGIN_HOST.GetEmbedImageToSourcePath("load_20", "load_20_2", "load_20.gif", "load_20_2.gif")
-      Dim loadimage20 As String = PLUGIN_HOST.GetEmbedImageToSourcePath("load_40", "load_40_2", "load_40.gif", "load_40_2.gif")
+      Dim loadImage20 As String = PLUGIN_HOST.GetEmbedImageToSourcePath("load_20", "load_20_2", "load_20.gif", "load_20_2.gif")
+      Dim loadImage40 As String = PLUGIN_HOST.GetEmbedImageToSourcePath("load_40", "load_40_2", "load_40.gif", "load_40_2.gif")
       Dim clock20 As String = HtmlHelper.EmbedImageToSourcePath(GetResourceImage("clock_20", "clock_20_g"), GetTemplateValue("clock_20.png", "clock_20_g.png"), True)
       Dim message20 As String = HtmlHelper.EmbedImageToSourcePath(GetResourceImage("message_20", "message_20_g"), GetTemplateValue("message_20.png", "message_20_g.png"), True)
       Dim task20 As String = HtmlHelper.EmbedImageToSourcePath(GetResourceImage("task_20", "task_20_g"), GetTemplateValue("task_20.png", "task_20_g.png"), True)
@@ -521,7 +521,7 @@ Public Class AddWorkflow
           <div class="col" >
             <div id="testapiwf" style="display:none;">
               <a id="testapilink" href="javascript:void(0);" onclick="testapiwf(this);">]]><%= ChangeLanguageForText("Test API") %><![CDATA[</a>
-              <img id="testapiload" class="pl-3" style="display:none;" src="]]><%= loadimage16 %><![CDATA[" />
+              <img id="testapiload" class="pl-3" style="display:none;" src="]]><%= loadImage20 %><![CDATA[" />
             </div>
             <div id="wfconditionalert" class="alert alert-danger mt-3" style="display:none;">
               ]]><%= ChangeLanguageForText("URL is required") %><![CDATA[
@@ -774,14 +774,14 @@ Public Class AddWorkflow
           </div>
         </div>
         <div class="form-group col text-right">
-          <img class="pull-right add-load" src="]]><%= loadimage16 %><![CDATA[">
+          <img class="pull-right add-load" src="]]><%= loadImage20 %><![CDATA[">
           <button type="button" id="btnsaveworkflow" class="btn btn-primary btn-sm" onclick='addworkflow(this);'>]]><%= ChangeLanguageForText("Save") %><![CDATA[</button>
           <button type="button" class="btn btn-light btn-sm ml-1" onclick='cancelactionmessages();'>]]><%= ChangeLanguageForText("Cancel") %><![CDATA[</button>
         </div>
       </div>
     </div>
   </div>
-  <div id="loading"><img src="]]><%= loadimage20 %><![CDATA["></div>
+  <div id="loading"><img src="]]><%= loadImage40 %><![CDATA["></div>
 </div>
                ]]></html>
 
