@@ -311,10 +311,10 @@ Public Class AddWorkflow
         Return
       End If
       BeginInvoke(Sub()
-                    Dim error1 As String = errorMessage
+                    Dim resultMessage As String = errorMessage
                     ' On success the server's message is replaced by the localized "Success".
-                    If isSuccess Then error1 = ChangeLanguageForText("Success")
-                    webWorkflow.Document.InvokeScript("updatetestapiwfresult", New String() {CBit(isSuccess), error1})
+                    If isSuccess Then resultMessage = ChangeLanguageForText("Success")
+                    webWorkflow.Document.InvokeScript("updatetestapiwfresult", New String() {CBit(isSuccess), resultMessage})
                   End Sub)
     Catch ex As Exception
       LogData(ex)
