@@ -226,8 +226,8 @@ Public Class WorkflowScriptHelper
             ' The past-date check applies only to a new workflow (ServerWorkflowID 0) that has
             ' both a date and a time. Edits of saved workflows always pass.
             If _addWorkflow.ServerWorkflowID = 0 AndAlso Not String.IsNullOrEmpty(sDate) AndAlso Not String.IsNullOrEmpty(sTime) Then
-                Dim dateTime1 As DateTime = Common.Modcommon.ConvertDateString(GetCultureInfo(), String.Format("{0} {1}", sDate, sTime))
-                If DateTime.Compare(dateTime1, Now) < 0 Then
+                Dim whenDate As DateTime = Common.Modcommon.ConvertDateString(GetCultureInfo(), String.Format("{0} {1}", sDate, sTime))
+                If DateTime.Compare(whenDate, Now) < 0 Then
                     strResult = ModCommon.ChangeLanguageForText("The selected date cannot be in the past. Please choose a future date")
                 End If
             End If
