@@ -741,11 +741,11 @@ Friend NotInheritable Class HtmlHelper
     Public Shared Function GetPluginFileHTML(url As String)
         Dim img As String = url
         Try
-            Dim FileArray As String() = url.Split("/")
-            Dim filename As String = Func.Base64String(IO.Path.GetFileNameWithoutExtension(FileArray(FileArray.Length - 1)))
-            Dim FileArray2 As String() = filename.Split("-")
-            If FileArray2.Length > 1 Then
-                filename = String.Join("-", FileArray2, 1, FileArray2.Length - 1)
+            Dim urlParts As String() = url.Split("/")
+            Dim filename As String = Func.Base64String(IO.Path.GetFileNameWithoutExtension(urlParts(urlParts.Length - 1)))
+            Dim nameParts As String() = filename.Split("-")
+            If nameParts.Length > 1 Then
+                filename = String.Join("-", nameParts, 1, nameParts.Length - 1)
             End If
             Dim isImage As Boolean = ImageHandler.IsValidImageExtension(filename)
             Dim fileUrl As String = url
