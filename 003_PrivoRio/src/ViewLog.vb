@@ -797,7 +797,7 @@ Public Class ViewLog
                                 If Not String.IsNullOrEmpty(pluginTabInfo.ChatTabName) OrElse Not String.IsNullOrEmpty(pluginTabInfo.ChatHeader) Then
                                     ' When the tab name equals the header, it is shown once;
                                     ' otherwise the two are joined as "Tab - Header".
-                                    If pluginTabInfo.ChatTabName = pluginTabInfo.ChatHeader Then '#15031
+                                    If pluginTabInfo.ChatTabName = pluginTabInfo.ChatHeader Then
                                         gusers = pluginTabInfo.ChatTabName
                                     Else
                                         gusers = String.Format("{0} - {1}", pluginTabInfo.ChatTabName, pluginTabInfo.ChatHeader)
