@@ -471,30 +471,30 @@ Partial Public Class ChatMaster
                     End If
                 End If
                 ' Sent as a message of type 4, not as an IQ.
-                Dim iq As New Message
+                Dim msg As New Message
                 ' In a group, the accept goes to the caller, looked up by name, with the group key
                 ' attached. In a one-to-one chat it goes straight to the chat's send key.
                 If xArg.IsGroupChat OrElse xArg.IsChatRoom Then
-                    iq.Type = 4
-                    iq.To = UserCollection.GetUserByName(osendername).JKey
-                    iq.SetAttribute("gkey", xArg.SendKey.Bare)
-                    If xArg.IsChatRoom Then iq.SetAttribute("chatroom", "1")
+                    msg.Type = 4
+                    msg.To = UserCollection.GetUserByName(osendername).JKey
+                    msg.SetAttribute("gkey", xArg.SendKey.Bare)
+                    If xArg.IsChatRoom Then msg.SetAttribute("chatroom", "1")
                 Else
-                    iq.Type = 4
-                    iq.To = xArg.SendKey
-                    iq.SetAttribute("mt", 2)
+                    msg.Type = 4
+                    msg.To = xArg.SendKey
+                    msg.SetAttribute("mt", 2)
                 End If
                 ' A=1 marks acceptance and K carries the channel. The cmd set below is 56 for
                 ' voice, 54 for remote desktop and 55 for video, the same mapping used when
                 ' cancelling on other devices.
-                iq.SetAttribute("A", "1")
-                iq.SetAttribute("K", chan)
+                msg.SetAttribute("A", "1")
+                msg.SetAttribute("K", chan)
                 Dim autoAcceptedP2P As Boolean = False
                 If str.ToLower.Equals("voice") Then
                     VOICECALL = True
                     VOICECALL_KEY = xArg.Key
                     ChangeVoicechatImage(xArg, "G")
-                    iq.SetAttribute("cmd", 56)
+                    msg.SetAttribute("cmd", 56)
                     xArg.RDVC = New OM.RD.RemoteDesktop
                     If xArg.IsGroupChat OrElse xArg.IsChatRoom Then
                         AddMuteMicIcon(xArg, True)
@@ -511,7 +511,7 @@ Partial Public Class ChatMaster
                         AddMuteMicIcon(xArg, True)
                         ' If the peer session starts, the server connection is skipped and the
                         ' accept message below is not sent.
-                        If StartP2PVoiceAsCallee(xArg, iq) Then
+                        If StartP2PVoiceAsCallee(xArg, msg) Then
                             autoAcceptedP2P = True
                         Else
                             xArg.RDVC.ConnectToServer(Is_SSL_VOIP_SERVER, DirectCast(ExClient.Client(), XMPPConnection).ServerIP, False, ExClient.Client().Displayname, xArg.ToUser.Name, xArg.Vchannel, False,
@@ -526,7 +526,7 @@ Partial Public Class ChatMaster
                     End If
                 ElseIf remotedesk Then
                     REMOTEDESK = True
-                    iq.SetAttribute("cmd", 54)
+                    msg.SetAttribute("cmd", 54)
                     ' If a remote desktop session already exists for this chat, a second one is
                     ' opened in RDB, so the existing RD is not replaced.
                     If xArg.RD Is Nothing Then
@@ -534,17 +534,17 @@ Partial Public Class ChatMaster
                         ADDRDhandler(xArg)
                         REMOTEDESKRECEIVE_KEY = xArg.Key
                         If xArg.IsGroupChat OrElse xArg.IsChatRoom Then
-                            xArg.RD.ConnectToServer(Is_SSL_VOIP_SERVER, DirectCast(ExClient.Client(), XMPPConnection).ServerIP, False, ExClient.Client().Displayname, osendername, iq.GetAttribute("K"),
+                            xArg.RD.ConnectToServer(Is_SSL_VOIP_SERVER, DirectCast(ExClient.Client(), XMPPConnection).ServerIP, False, ExClient.Client().Displayname, osendername, msg.GetAttribute("K"),
                                                     True, False, False, Nothing, True, Nothing, False, Is_Above_1_9_22_Server())
                         Else
                             xArg.RD.ConnectToServer(Is_SSL_VOIP_SERVER, DirectCast(ExClient.Client(), XMPPConnection).ServerIP, False, ExClient.Client().Displayname, UserCollection.GetUser(UserID(xArg.Key)).Name,
-                                                    iq.GetAttribute("K"), True, False, False, Nothing, False, Nothing, False, Is_Above_1_9_22_Server())
+                                                    msg.GetAttribute("K"), True, False, False, Nothing, False, Nothing, False, Is_Above_1_9_22_Server())
                         End If
                     Else
                         xArg.RDB = New OM.RD.RemoteDesktop
                         ADDRDBhandler(xArg)
                         xArg.RDB.ConnectToServer(Is_SSL_VOIP_SERVER, DirectCast(ExClient.Client(), XMPPConnection).ServerIP, False, ExClient.Client().Displayname, UserCollection.GetUser(UserID(xArg.Key)).Name,
-                                                 iq.GetAttribute("K"), True, False, False, Nothing, False, Nothing, True, Is_Above_1_9_22_Server())
+                                                 msg.GetAttribute("K"), True, False, False, Nothing, False, Nothing, True, Is_Above_1_9_22_Server())
                     End If
                 Else
                     VIDEOCALL = True
@@ -553,7 +553,7 @@ Partial Public Class ChatMaster
                         ChangeVideochatImage(xArg, "G")
                     End If
                     RDPopupInPopupView(xArg)
-                    iq.SetAttribute("cmd", 55)
+                    msg.SetAttribute("cmd", 55)
                     ' Discarded again below when the peer-to-peer video room takes the call.
                     xArg.RDV = New OM.RD.RemoteDesktop
                     If xArg.IsGroupChat OrElse xArg.IsChatRoom Then
@@ -568,7 +568,7 @@ Partial Public Class ChatMaster
                                                      True, False, Nothing, True, groupCount, False, Is_Above_1_9_22_Server())
                         End If
                     Else
-                        If StartP2PVideoAsCallee(xArg, iq) Then
+                        If StartP2PVideoAsCallee(xArg, msg) Then
                             autoAcceptedP2P = True
                         Else
                             AddMuteMicIcon(xArg, True)
@@ -582,7 +582,7 @@ Partial Public Class ChatMaster
                 ' The accept message goes out only when no peer session took the call over. Other
                 ' devices are told below in every case.
                 If Not autoAcceptedP2P Then
-                    ExClient.Client().Send(iq)
+                    ExClient.Client().Send(msg)
                 End If
                 ' Runs even after a peer-to-peer accept, so the user's other devices always stop
                 ' ringing for this request.
@@ -602,25 +602,25 @@ Partial Public Class ChatMaster
             End If
             ' Addressed to the user's own JID so the user's other sessions see the cancel. A=0
             ' marks it as not an accept.
-            Dim iq As New Message
+            Dim msg As New Message
             If xArg.IsGroupChat OrElse xArg.IsChatRoom Then
-                iq.Type = 4
-                iq.To = ExClient.Client().MyJid
-                iq.SetAttribute("gkey", xArg.SendKey.Bare)
-                If xArg.IsChatRoom Then iq.SetAttribute("chatroom", "1")
+                msg.Type = 4
+                msg.To = ExClient.Client().MyJid
+                msg.SetAttribute("gkey", xArg.SendKey.Bare)
+                If xArg.IsChatRoom Then msg.SetAttribute("chatroom", "1")
             Else
-                iq.Type = 4
-                iq.To = ExClient.Client().MyJid
+                msg.Type = 4
+                msg.To = ExClient.Client().MyJid
             End If
-            iq.SetAttribute("A", "0")
+            msg.SetAttribute("A", "0")
             If str.Equals("voice") Then
-                iq.SetAttribute("cmd", 56)
+                msg.SetAttribute("cmd", 56)
             ElseIf str.Equals("remotedesktop") Then
-                iq.SetAttribute("cmd", 54)
+                msg.SetAttribute("cmd", 54)
             Else
-                iq.SetAttribute("cmd", 55)
+                msg.SetAttribute("cmd", 55)
             End If
-            ExClient.Client().Send(iq)
+            ExClient.Client().Send(msg)
         Catch ex As Exception
             OM.Common.Func.LogData(ex)
         End Try
@@ -648,18 +648,18 @@ Partial Public Class ChatMaster
                 Exit Sub
             End If
             If Not (kind = "voice" AndAlso DeclineVoiceCallRtc(xArg.Key)) Then
-                Dim iq As New Message With {.Type = 4}
+                Dim msg As New Message With {.Type = 4}
                 If xArg.IsGroupChat OrElse xArg.IsChatRoom Then
-                    iq.To = UserCollection.GetUserByName(name).JKey
-                    iq.SetAttribute("gkey", xArg.SendKey.Bare)
-                    If xArg.IsChatRoom Then iq.SetAttribute("chatroom", "1")
+                    msg.To = UserCollection.GetUserByName(name).JKey
+                    msg.SetAttribute("gkey", xArg.SendKey.Bare)
+                    If xArg.IsChatRoom Then msg.SetAttribute("chatroom", "1")
                 Else
-                    iq.To = xArg.SendKey
-                    iq.SetAttribute("mt", 2)
+                    msg.To = xArg.SendKey
+                    msg.SetAttribute("mt", 2)
                 End If
-                iq.SetAttribute("A", "0")
-                iq.SetAttribute("cmd", If(kind = "voice", 56, If(kind = "remotedesktop", 54, 55)))
-                ExClient.Client().Send(iq)
+                msg.SetAttribute("A", "0")
+                msg.SetAttribute("cmd", If(kind = "voice", 56, If(kind = "remotedesktop", 54, 55)))
+                ExClient.Client().Send(msg)
             End If
             HideVoiceVideoRequestPanel(xArg)
             StopVoiceRequestTimer()
