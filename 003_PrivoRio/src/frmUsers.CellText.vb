@@ -64,7 +64,7 @@ Partial Public Class frmUsers
             Dim fontSubTitle As Font = _cellFontSubtitle
 
             Dim str As String = ""
-            Dim str2 As String = ""
+            Dim personalMessage As String = ""
 
             Dim widh As Integer = 0
             Dim drawRing As Boolean = False
@@ -121,7 +121,7 @@ Partial Public Class frmUsers
                     bubbleImage = GetChatBullet(tac.ckey, tac)
                 End If
 
-                str2 = GetPersonalMessage(chatroom, tac, RECENT_TAB_SELECTED, search, str)
+                personalMessage = GetPersonalMessage(chatroom, tac, RECENT_TAB_SELECTED, search, str)
 
                 Dim chatroomSize As SizeF = e.Graphics.MeasureString(chatroom, fontSubTitle, dgv.Width - 75)
 
@@ -137,7 +137,7 @@ Partial Public Class frmUsers
                     chatroomSize.Height = 0
                 End If
 
-                If String.IsNullOrEmpty(str2) Then
+                If String.IsNullOrEmpty(personalMessage) Then
                     chatroom = str
                 End If
 
@@ -249,12 +249,12 @@ Partial Public Class frmUsers
                     End If
                 End If
 
-                Dim text1 As String = splittedValues(0)
+                Dim nameText As String = splittedValues(0)
                 If tac.ckey IsNot Nothing AndAlso AckUnreadMessageCollection.CheckUserExists(tac.ckey) Then
                     textSize = TextRenderer.MeasureText(splittedValues(0), fontName)
 
                     If textSize.Width > (e.CellBounds.Width - 100) Then
-                        text1 = AcknowledgeNameTrim(splittedValues(0), textSize, fontName, e.CellBounds.Width)
+                        nameText = AcknowledgeNameTrim(splittedValues(0), textSize, fontName, e.CellBounds.Width)
                     End If
                 End If
 
@@ -273,9 +273,9 @@ Partial Public Class frmUsers
                 End If
 
                 If cellSelected AndAlso tac.dblclickrow AndAlso Not _ctrlkeyheld Then
-                    TextRenderer.DrawText(e.Graphics, text1, fontName, tmpRect, Template.ROW_SEL_FORE_COLOR, flags)
+                    TextRenderer.DrawText(e.Graphics, nameText, fontName, tmpRect, Template.ROW_SEL_FORE_COLOR, flags)
                 ElseIf tac.dblclickrow AndAlso Not drawRing Then
-                    TextRenderer.DrawText(e.Graphics, text1, fontName, tmpRect, Template.ROW_SEL_FORE_COLOR, flags)
+                    TextRenderer.DrawText(e.Graphics, nameText, fontName, tmpRect, Template.ROW_SEL_FORE_COLOR, flags)
                 Else
                     If drawRing OrElse str.Equals(ChangeLanguageForText("Offline")) Then
                         userStatus = tac.status.ToString
@@ -344,7 +344,7 @@ Partial Public Class frmUsers
                                 End If
                             End If
 draw:
-                            TextRenderer.DrawText(e.Graphics, text1, fontName, tmpRect, Template.ROW_SEL_FORE_DEACTIVE_COLOR, flags)
+                            TextRenderer.DrawText(e.Graphics, nameText, fontName, tmpRect, Template.ROW_SEL_FORE_DEACTIVE_COLOR, flags)
                             GoTo drawPersonalAndChatroomMessages
                         End If
                     End If
@@ -369,7 +369,7 @@ draw:
                             tmpRect = New Rectangle(tmpRect.X + 22, tmpRect.Y, tmpRect.Width, tmpRect.Height)
                         End If
 
-                        TextRenderer.DrawText(e.Graphics, text1, fontName, tmpRect, Template.ROW_SEL_FORE_DEACTIVE_COLOR, flags)
+                        TextRenderer.DrawText(e.Graphics, nameText, fontName, tmpRect, Template.ROW_SEL_FORE_DEACTIVE_COLOR, flags)
                     Else
                         userStatus = tac.status.ToString
 
@@ -397,7 +397,7 @@ draw:
                                 tmpRect = New Rectangle(loc.X + 4, loc.Y, dgv.Width - 70, 28)
                             End If
 
-                            TextRenderer.DrawText(e.Graphics, text1, fontName, tmpRect, Template.ROW_SEL_FORE_COLOR, flags)
+                            TextRenderer.DrawText(e.Graphics, nameText, fontName, tmpRect, Template.ROW_SEL_FORE_COLOR, flags)
                         Else
 
                             userStatus = tac.status.ToString
@@ -411,28 +411,28 @@ draw:
                                     End If
                                 End If
 
-                                TextRenderer.DrawText(e.Graphics, text1, fontName, tmpRect, Template.ROW_SEL_FORE_COLOR, flags)
+                                TextRenderer.DrawText(e.Graphics, nameText, fontName, tmpRect, Template.ROW_SEL_FORE_COLOR, flags)
                             Else
 
                                 userStatus = tac.status.ToString
 
                                 If userStatus.ToLower.Equals("mobile") AndAlso Not HIDE_PHOTO AndAlso DISPLAY_MOBILE_STATUS_ONLINE AndAlso Not search AndAlso RECENT_TAB_SELECTED Then
                                     tmpRect = New Rectangle(loc.X + 2, loc.Y, dgv.Width - 70, 28)
-                                    TextRenderer.DrawText(e.Graphics, text1, fontName, tmpRect, Template.ROW_SEL_FORE_COLOR, flags)
+                                    TextRenderer.DrawText(e.Graphics, nameText, fontName, tmpRect, Template.ROW_SEL_FORE_COLOR, flags)
                                 Else
 
                                     userStatus = tac.status.ToString
 
                                     If userStatus.ToLower.Equals("mobile") AndAlso Not HIDE_PHOTO AndAlso DISPLAY_MOBILE_STATUS_ONLINE AndAlso RECENT_TAB_SELECTED Then
                                         tmpRect = New Rectangle(loc.X + 2, loc.Y, dgv.Width - 70, 28)
-                                        TextRenderer.DrawText(e.Graphics, text1, fontName, tmpRect, Template.ROW_SEL_FORE_COLOR, flags)
+                                        TextRenderer.DrawText(e.Graphics, nameText, fontName, tmpRect, Template.ROW_SEL_FORE_COLOR, flags)
                                     Else
 
                                         userStatus = tac.status.ToString
 
                                         If userStatus.ToLower.Equals("mobile") AndAlso Not HIDE_PHOTO AndAlso DISPLAY_MOBILE_STATUS_ONLINE Then
                                             tmpRect = New Rectangle(loc.X + 22, loc.Y, dgv.Width - 70, 28)
-                                            TextRenderer.DrawText(e.Graphics, text1, fontName, tmpRect, Template.ROW_SEL_FORE_COLOR, flags)
+                                            TextRenderer.DrawText(e.Graphics, nameText, fontName, tmpRect, Template.ROW_SEL_FORE_COLOR, flags)
                                         Else
                                             If RECENT_TAB_SELECTED AndAlso bubbleImage Is Nothing AndAlso Not search AndAlso HIDE_PHOTO Then
                                                 If tac.Tag.Equals("OU") OrElse tac.Tag.Equals("U") Then
@@ -450,7 +450,7 @@ draw:
                                                         End If
                                                     End If
 
-                                                    TextRenderer.DrawText(e.Graphics, text1, fontName, tmpRect, Template.ROW_SEL_FORE_COLOR, flags)
+                                                    TextRenderer.DrawText(e.Graphics, nameText, fontName, tmpRect, Template.ROW_SEL_FORE_COLOR, flags)
                                                     GoTo drawPersonalAndChatroomMessages
                                                 End If
                                             End If
@@ -484,7 +484,7 @@ draw:
                                                 tmpRect = New Rectangle(loc.X + draw_background + 12, loc.Y, dgv.Width - 70, 28)
                                             End If
 
-                                            TextRenderer.DrawText(e.Graphics, text1, fontName, tmpRect, Template.ROW_SEL_FORE_COLOR, flags)
+                                            TextRenderer.DrawText(e.Graphics, nameText, fontName, tmpRect, Template.ROW_SEL_FORE_COLOR, flags)
                                         End If
                                     End If
                                 End If
@@ -549,7 +549,7 @@ drawPersonalAndChatroomMessages:
                         TextRenderer.DrawText(e.Graphics, tac.ModelName, fontSubTitle, loc2, selectionTextColor)
                     End If
 
-                    If Not str2.Trim.Equals("") Then
+                    If Not personalMessage.Trim.Equals("") Then
 
                         If RECENT_TAB_SELECTED AndAlso Not String.IsNullOrEmpty(tac.LastMessage) AndAlso Not search Then
                             If tac.NewMessage AndAlso Not tac.IsTyping AndAlso Not tac.IsDraft Then
@@ -572,7 +572,7 @@ drawPersonalAndChatroomMessages:
                                     smallRect = New Rectangle(loc2.X - 8, loc2.Y, dgv.Width - 70, 28)
                                 End If
 
-                                ChangePersonalMessageColorInRecentTab(tac.IsTyping, tac.IsDraft, e.Graphics, " " & str2, fontSubTitle, smallRect, color2TypingText, flags, isTerminalClient, tac, bubbleImage, isLeaves)
+                                ChangePersonalMessageColorInRecentTab(tac.IsTyping, tac.IsDraft, e.Graphics, " " & personalMessage, fontSubTitle, smallRect, color2TypingText, flags, isTerminalClient, tac, bubbleImage, isLeaves)
                             ElseIf bubbleImage IsNot Nothing Then
                                 If IS_ENABLED_IP_RANGE AndAlso tac.DeviceImage IsNot Nothing AndAlso Not drawRing Then
                                     widh = 50
@@ -645,7 +645,7 @@ drawImage:
                                 End If
 
                                 smallRect = New Rectangle(loc2.X - 3, loc2.Y, e.CellBounds.Width, e.CellBounds.Height)
-                                ChangePersonalMessageColorInRecentTab(tac.IsTyping, tac.IsDraft, e.Graphics, " " & str2, fontSubTitle, smallRect, selectionTextColor, flags, isTerminalClient, tac, bubbleImage, isLeaves)
+                                ChangePersonalMessageColorInRecentTab(tac.IsTyping, tac.IsDraft, e.Graphics, " " & personalMessage, fontSubTitle, smallRect, selectionTextColor, flags, isTerminalClient, tac, bubbleImage, isLeaves)
                             Else
                                 loc2 = New Point(loc2.X - 5, loc2.Y)
 
@@ -663,7 +663,7 @@ drawImage:
                                 End If
 
                                 smallRect = New Rectangle(loc2.X, loc2.Y, e.CellBounds.Width, e.CellBounds.Height)
-                                ChangePersonalMessageColorInRecentTab(tac.IsTyping, tac.IsDraft, e.Graphics, " " & str2, fontSubTitle, smallRect, selectionTextColor, flags, isTerminalClient, tac, bubbleImage, isLeaves)
+                                ChangePersonalMessageColorInRecentTab(tac.IsTyping, tac.IsDraft, e.Graphics, " " & personalMessage, fontSubTitle, smallRect, selectionTextColor, flags, isTerminalClient, tac, bubbleImage, isLeaves)
                             End If
                         Else
                             If tac.status <> OM.User.UserStatus.MOBILE AndAlso Not str.Equals(ChangeLanguageForText("Online")) Then
@@ -688,7 +688,7 @@ drawImage:
                     End If
                 Else
 
-                    If RECENT_TAB_SELECTED AndAlso Not dgvFilterUsers.Visible AndAlso IsRTL(str2, False) Then
+                    If RECENT_TAB_SELECTED AndAlso Not dgvFilterUsers.Visible AndAlso IsRTL(personalMessage, False) Then
                         flags = flags Or TextFormatFlags.RightToLeft
                     End If
 
@@ -724,13 +724,13 @@ drawImage:
                                             loc2 = New Point(loc2.X - 5, loc2.Y)
                                         End If
 
-                                        TextRenderer.DrawText(e.Graphics, str2, fontSubTitle, tmpRect, color, flags)
+                                        TextRenderer.DrawText(e.Graphics, personalMessage, fontSubTitle, tmpRect, color, flags)
                                     ElseIf bubbleImage IsNot Nothing Then
                                         e.Graphics.DrawImageUnscaled(bubbleImage, e.CellBounds.X + 50, e.CellBounds.Y + 27)
-                                        TextRenderer.DrawText(e.Graphics, str2, fontSubTitle, tmpRect, selectionTextColor, flags)
+                                        TextRenderer.DrawText(e.Graphics, personalMessage, fontSubTitle, tmpRect, selectionTextColor, flags)
                                     Else
                                         loc2 = New Point(loc2.X - 5, loc2.Y)
-                                        TextRenderer.DrawText(e.Graphics, str2, fontSubTitle, tmpRect, selectionTextColor, flags)
+                                        TextRenderer.DrawText(e.Graphics, personalMessage, fontSubTitle, tmpRect, selectionTextColor, flags)
                                     End If
                                 Else
                                     If tac.IsMessage Then
@@ -773,7 +773,7 @@ drawImage:
                                             tmpRect = New Rectangle(tmpRect.X + 16, tmpRect.Y + 2, tmpRect.Width, tmpRect.Height)
                                         End If
 
-                                        ChangePersonalMessageColorInRecentTab(tac.IsTyping, tac.IsDraft, e.Graphics, str2, fontSubTitle, tmpRect, color2TypingText, flags, isTerminalClient, tac, bubbleImage, isLeaves)
+                                        ChangePersonalMessageColorInRecentTab(tac.IsTyping, tac.IsDraft, e.Graphics, personalMessage, fontSubTitle, tmpRect, color2TypingText, flags, isTerminalClient, tac, bubbleImage, isLeaves)
 
                                     ElseIf bubbleImage IsNot Nothing Then
                                         tmpRect = New Rectangle(loc.X + 22, loc.Y + 21, dgv.Width - 70, 28)
@@ -784,7 +784,7 @@ drawImage:
                                             If bubbleImage.Height >= 9 Then
                                                 e.Graphics.DrawImage(bubbleImage, e.CellBounds.X + 63, e.CellBounds.Y + 24, bubbleImage.Width, bubbleImage.Height)
                                                 tmpRect = New Rectangle(loc.X + 25, loc.Y + 24, dgv.Width - 70, 28)
-                                                ChangePersonalMessageColorInRecentTab(tac.IsTyping, tac.IsDraft, e.Graphics, str2, fontSubTitle, tmpRect, selectionTextColor, flags, isTerminalClient, tac, bubbleImage, isLeaves)
+                                                ChangePersonalMessageColorInRecentTab(tac.IsTyping, tac.IsDraft, e.Graphics, personalMessage, fontSubTitle, tmpRect, selectionTextColor, flags, isTerminalClient, tac, bubbleImage, isLeaves)
                                             Else
                                                 If bubbleImage.Height >= 9 Then
                                                     e.Graphics.DrawImage(bubbleImage, e.CellBounds.X + 63, e.CellBounds.Y + 27, bubbleImage.Width, bubbleImage.Height)
@@ -792,7 +792,7 @@ drawImage:
                                                     e.Graphics.DrawImage(bubbleImage, e.CellBounds.X + 63, e.CellBounds.Y + 29, 5, 5)
                                                 End If
 
-                                                ChangePersonalMessageColorInRecentTab(tac.IsTyping, tac.IsDraft, e.Graphics, str2, fontSubTitle, tmpRect, selectionTextColor, flags, isTerminalClient, tac, bubbleImage, isLeaves)
+                                                ChangePersonalMessageColorInRecentTab(tac.IsTyping, tac.IsDraft, e.Graphics, personalMessage, fontSubTitle, tmpRect, selectionTextColor, flags, isTerminalClient, tac, bubbleImage, isLeaves)
                                             End If
 
                                             Return
@@ -887,11 +887,11 @@ drawImage:
                                                 tmpRect = New Rectangle(loc.X + widh, loc.Y + 23, dgv.Width - 70, 28)
                                             End If
 
-                                            ChangePersonalMessageColorInRecentTab(tac.IsTyping, tac.IsDraft, e.Graphics, str2, fontSubTitle, tmpRect, selectionTextColor, flags, isTerminalClient, tac, bubbleImage, isLeaves)
+                                            ChangePersonalMessageColorInRecentTab(tac.IsTyping, tac.IsDraft, e.Graphics, personalMessage, fontSubTitle, tmpRect, selectionTextColor, flags, isTerminalClient, tac, bubbleImage, isLeaves)
                                         Else
                                             tmpRect = New Rectangle(loc.X + 25, loc.Y + 19, dgv.Width - 70, 28)
                                             e.Graphics.DrawImage(bubbleImage, e.CellBounds.X + 72, e.CellBounds.Y + 31, 5, 5)
-                                            ChangePersonalMessageColorInRecentTab(tac.IsTyping, tac.IsDraft, e.Graphics, str2, fontSubTitle, tmpRect, selectionTextColor, flags, isTerminalClient, tac, bubbleImage, isLeaves)
+                                            ChangePersonalMessageColorInRecentTab(tac.IsTyping, tac.IsDraft, e.Graphics, personalMessage, fontSubTitle, tmpRect, selectionTextColor, flags, isTerminalClient, tac, bubbleImage, isLeaves)
                                         End If
                                     Else
                                         If Not startDrawShape Then
@@ -916,7 +916,7 @@ drawImage:
                                             End If
                                         End If
 
-                                        ChangePersonalMessageColorInRecentTab(tac.IsTyping, tac.IsDraft, e.Graphics, str2, fontSubTitle, tmpRect, selectionTextColor, flags, isTerminalClient, tac, bubbleImage, isLeaves)
+                                        ChangePersonalMessageColorInRecentTab(tac.IsTyping, tac.IsDraft, e.Graphics, personalMessage, fontSubTitle, tmpRect, selectionTextColor, flags, isTerminalClient, tac, bubbleImage, isLeaves)
                                     End If
                                 Else
                                     If tac.IsMessage Then
@@ -996,7 +996,7 @@ drawImage:
                             End If
                         End If
                     Else
-                            If String.IsNullOrEmpty(str2) AndAlso Not tac.Tag.Equals("CU") AndAlso Not tac.Tag.Equals("AIU") AndAlso
+                            If String.IsNullOrEmpty(personalMessage) AndAlso Not tac.Tag.Equals("CU") AndAlso Not tac.Tag.Equals("AIU") AndAlso
                               Not tac.Tag.Equals("CG") AndAlso Not tac.Tag.Equals("GC") Then
 
                                 If Not RECENT_TAB_SELECTED Then
@@ -1055,16 +1055,16 @@ drawImage:
                                         End If
 
                                         smallRect = New Rectangle(loc2.X, loc2.Y, dgv.Width - 70, 28)
-                                        ChangePersonalMessageColorInRecentTab(tac.IsTyping, tac.IsDraft, e.Graphics, str2, fontSubTitle, smallRect, color2TypingText, flags, isTerminalClient, tac, bubbleImage, isLeaves)
+                                        ChangePersonalMessageColorInRecentTab(tac.IsTyping, tac.IsDraft, e.Graphics, personalMessage, fontSubTitle, smallRect, color2TypingText, flags, isTerminalClient, tac, bubbleImage, isLeaves)
                                     Else
                                         Dim newRectangle As New Rectangle(loc2.X, loc2.Y, dgv.Width - 70, 27)
 
                                         If bubbleImage IsNot Nothing Then
                                             e.Graphics.DrawImageUnscaled(bubbleImage, e.CellBounds.X + 50, e.CellBounds.Y + 27)
-                                            ChangePersonalMessageColorInRecentTab(tac.IsTyping, tac.IsDraft, e.Graphics, str2, fontSubTitle, newRectangle, selectionTextColor, flags, isTerminalClient, tac, bubbleImage, isLeaves)
+                                            ChangePersonalMessageColorInRecentTab(tac.IsTyping, tac.IsDraft, e.Graphics, personalMessage, fontSubTitle, newRectangle, selectionTextColor, flags, isTerminalClient, tac, bubbleImage, isLeaves)
                                         Else
                                             loc2 = New Point(loc.X, loc.Y + 20)
-                                            ChangePersonalMessageColorInRecentTab(tac.IsTyping, tac.IsDraft, e.Graphics, str2, fontSubTitle, newRectangle, selectionTextColor, flags, isTerminalClient, tac, bubbleImage, isLeaves)
+                                            ChangePersonalMessageColorInRecentTab(tac.IsTyping, tac.IsDraft, e.Graphics, personalMessage, fontSubTitle, newRectangle, selectionTextColor, flags, isTerminalClient, tac, bubbleImage, isLeaves)
                                         End If
                                     End If
                                 Else
@@ -1098,16 +1098,16 @@ drawImage:
                                 If RECENT_TAB_SELECTED AndAlso Not String.IsNullOrEmpty(tac.LastMessage) AndAlso Not search Then
                                     If tac.NewMessage AndAlso Not tac.IsTyping AndAlso Not tac.IsDraft Then
                                         smallRect = New Rectangle(loc2.X, loc2.Y, dgv.Width - 70, 28)
-                                        ChangePersonalMessageColorInRecentTab(tac.IsTyping, tac.IsDraft, e.Graphics, str2, fontSubTitle, smallRect, color2TypingText, flags, isTerminalClient, tac, bubbleImage, isLeaves)
+                                        ChangePersonalMessageColorInRecentTab(tac.IsTyping, tac.IsDraft, e.Graphics, personalMessage, fontSubTitle, smallRect, color2TypingText, flags, isTerminalClient, tac, bubbleImage, isLeaves)
                                     Else
                                         Dim messageRect As New Rectangle(loc2.X, loc2.Y, dgv.Width - 70, 27)
 
                                         If bubbleImage IsNot Nothing Then
                                             e.Graphics.DrawImageUnscaled(bubbleImage, e.CellBounds.X + 50, e.CellBounds.Y + 27)
-                                            ChangePersonalMessageColorInRecentTab(tac.IsTyping, tac.IsDraft, e.Graphics, str2, fontSubTitle, messageRect, selectionTextColor, flags, isTerminalClient, tac, bubbleImage, isLeaves)
+                                            ChangePersonalMessageColorInRecentTab(tac.IsTyping, tac.IsDraft, e.Graphics, personalMessage, fontSubTitle, messageRect, selectionTextColor, flags, isTerminalClient, tac, bubbleImage, isLeaves)
                                         Else
                                             loc2 = New Point(loc.X, loc.Y + 20)
-                                            ChangePersonalMessageColorInRecentTab(tac.IsTyping, tac.IsDraft, e.Graphics, str2, fontSubTitle, messageRect, selectionTextColor, flags, isTerminalClient, tac, bubbleImage, isLeaves)
+                                            ChangePersonalMessageColorInRecentTab(tac.IsTyping, tac.IsDraft, e.Graphics, personalMessage, fontSubTitle, messageRect, selectionTextColor, flags, isTerminalClient, tac, bubbleImage, isLeaves)
                                         End If
                                     End If
                                 Else
@@ -1147,14 +1147,14 @@ drawImage:
                                         End If
 
                                         smallRect = New Rectangle(loc2.X, loc2.Y, dgv.Width - 70, 28)
-                                        ChangePersonalMessageColorInRecentTab(tac.IsTyping, tac.IsDraft, e.Graphics, str2, fontSubTitle, smallRect, color2TypingText, flags, isTerminalClient, tac, bubbleImage, isLeaves)
+                                        ChangePersonalMessageColorInRecentTab(tac.IsTyping, tac.IsDraft, e.Graphics, personalMessage, fontSubTitle, smallRect, color2TypingText, flags, isTerminalClient, tac, bubbleImage, isLeaves)
                                     ElseIf Not bubbleImage Is Nothing Then
                                         e.Graphics.DrawImageUnscaled(bubbleImage, e.CellBounds.X + 50, e.CellBounds.Y + 27)
-                                        ChangePersonalMessageColorInRecentTab(tac.IsTyping, tac.IsDraft, e.Graphics, str2, fontSubTitle, New Rectangle(loc2.X, loc2.Y, dgv.Width - 70, 28), selectionTextColor, flags, isTerminalClient, tac, bubbleImage, isLeaves)
+                                        ChangePersonalMessageColorInRecentTab(tac.IsTyping, tac.IsDraft, e.Graphics, personalMessage, fontSubTitle, New Rectangle(loc2.X, loc2.Y, dgv.Width - 70, 28), selectionTextColor, flags, isTerminalClient, tac, bubbleImage, isLeaves)
                                     Else
                                         loc2 = New Point(loc.X, loc.Y + 20)
                                         smallRect = New Rectangle(loc2.X, loc2.Y, dgv.Width - 70, 28)
-                                        ChangePersonalMessageColorInRecentTab(tac.IsTyping, tac.IsDraft, e.Graphics, str2, fontSubTitle, smallRect, selectionTextColor, flags, isTerminalClient, tac, bubbleImage, isLeaves)
+                                        ChangePersonalMessageColorInRecentTab(tac.IsTyping, tac.IsDraft, e.Graphics, personalMessage, fontSubTitle, smallRect, selectionTextColor, flags, isTerminalClient, tac, bubbleImage, isLeaves)
                                     End If
                                 End If
                             Else
@@ -1228,7 +1228,7 @@ drawImage:
                                                 End If
                                             End If
 
-                                            ChangePersonalMessageColorInRecentTab(tac.IsTyping, tac.IsDraft, e.Graphics, str2, fontSubTitle, tmpRect, color2TypingText, flags, isTerminalClient, tac, bubbleImage, isLeaves)
+                                            ChangePersonalMessageColorInRecentTab(tac.IsTyping, tac.IsDraft, e.Graphics, personalMessage, fontSubTitle, tmpRect, color2TypingText, flags, isTerminalClient, tac, bubbleImage, isLeaves)
                                         Else
                                             tmpRect = New Rectangle(tmpRect.X - 9, tmpRect.Y, tmpRect.Width, tmpRect.Height)
 
@@ -1237,7 +1237,7 @@ drawImage:
                                                     tmpRect = New Rectangle(tmpRect.X + 14, tmpRect.Y, tmpRect.Width, tmpRect.Height)
                                                     e.Graphics.DrawImage(bubbleImage, e.CellBounds.X + 60, e.CellBounds.Y + 26, 10, 12)
 
-                                                    TextRenderer.DrawText(e.Graphics, str2, fontSubTitle, tmpRect, If(tac.NewMessage, color2TypingText, selectionTextColor), flags)
+                                                    TextRenderer.DrawText(e.Graphics, personalMessage, fontSubTitle, tmpRect, If(tac.NewMessage, color2TypingText, selectionTextColor), flags)
                                                 Else
                                                     If startDrawShape Then
                                                         tmpRect = New Rectangle(tmpRect.X + 28, tmpRect.Y + 4, tmpRect.Width, tmpRect.Height)
@@ -1248,7 +1248,7 @@ drawImage:
                                                             e.Graphics.DrawImage(bubbleImage, e.CellBounds.X + 63, e.CellBounds.Y + 27, 5, 5)
                                                         End If
 
-                                                        ChangePersonalMessageColorInRecentTab(tac.IsTyping, tac.IsDraft, e.Graphics, str2, fontSubTitle, tmpRect, selectionTextColor, flags, isTerminalClient, tac, bubbleImage, isLeaves)
+                                                        ChangePersonalMessageColorInRecentTab(tac.IsTyping, tac.IsDraft, e.Graphics, personalMessage, fontSubTitle, tmpRect, selectionTextColor, flags, isTerminalClient, tac, bubbleImage, isLeaves)
                                                     Else
                                                         tmpRect = New Rectangle(tmpRect.X + 20, tmpRect.Y + 2, tmpRect.Width, tmpRect.Height)
 
@@ -1294,7 +1294,7 @@ drawImage:
                                                             e.Graphics.DrawImage(bubbleImage, e.CellBounds.X + widh, e.CellBounds.Y + 31, 5, 5)
                                                         End If
 
-                                                        ChangePersonalMessageColorInRecentTab(tac.IsTyping, tac.IsDraft, e.Graphics, str2, fontSubTitle, tmpRect, selectionTextColor, flags, isTerminalClient, tac, bubbleImage, isLeaves)
+                                                        ChangePersonalMessageColorInRecentTab(tac.IsTyping, tac.IsDraft, e.Graphics, personalMessage, fontSubTitle, tmpRect, selectionTextColor, flags, isTerminalClient, tac, bubbleImage, isLeaves)
                                                     End If
                                                 End If
                                             Else
@@ -1323,7 +1323,7 @@ drawImage:
                                                     tmpRect = New Rectangle(tmpRect.X + 10, tmpRect.Y, tmpRect.Width, tmpRect.Height)
                                                 End If
 
-                                                ChangePersonalMessageColorInRecentTab(tac.IsTyping, tac.IsDraft, e.Graphics, str2, fontSubTitle, tmpRect, selectionTextColor, flags, isTerminalClient, tac, bubbleImage, isLeaves)
+                                                ChangePersonalMessageColorInRecentTab(tac.IsTyping, tac.IsDraft, e.Graphics, personalMessage, fontSubTitle, tmpRect, selectionTextColor, flags, isTerminalClient, tac, bubbleImage, isLeaves)
                                             End If
                                         End If
                                     Else
@@ -1365,9 +1365,9 @@ drawImage:
                                         End If
                                     End If
                                 Else
-                                    If Not String.IsNullOrEmpty(str2) Then
+                                    If Not String.IsNullOrEmpty(personalMessage) Then
                                         If chatroom.Equals("") Then
-                                            chatroom = str2
+                                            chatroom = personalMessage
                                         End If
 
                                         smallRect = New Rectangle(loc2.X, loc2.Y, dgv.Width - 70, 28)
