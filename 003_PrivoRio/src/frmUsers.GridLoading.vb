@@ -388,21 +388,21 @@ Partial Public Class frmUsers
 
             dgvFilterUsers.Item(0, newrowcount).ReadOnly = True
 
-            Dim tagno As TextAndImageCell = dgvFilterUsers.Item(0, newrowcount)
+            Dim cell As TextAndImageCell = dgvFilterUsers.Item(0, newrowcount)
 
-            tagno.Image = img
-            tagno.Tag = "CU"
-            tagno.User = True
-            tagno.GroupName = "Chat Rooms"
+            cell.Image = img
+            cell.Tag = "CU"
+            cell.User = True
+            cell.GroupName = "Chat Rooms"
             ' CInt overflows for ids above 2,147,483,647. The row has already been added by then,
             ' so it stays without its tag data, and the exception is only logged.
-            tagno.chatroomid = CStr(CInt(cid))
-            tagno.chatroomUserscount = userscount
-            tagno.role = role
-            tagno.ckey = chatroomkey
-            tagno.LeaveChatroom = leavechatroom
-            tagno.status = OM.User.UserStatus.Available
-            tagno.ToolTipText = String.Empty
+            cell.chatroomid = CStr(CInt(cid))
+            cell.chatroomUserscount = userscount
+            cell.role = role
+            cell.ckey = chatroomkey
+            cell.LeaveChatroom = leavechatroom
+            cell.status = OM.User.UserStatus.Available
+            cell.ToolTipText = String.Empty
 
             ' The filter count is raised before ChangeFilterChatRoomsCount reads it.
             GroupCollection.GetGroup("Chat RoomsF").UsersListCount += 1
@@ -426,17 +426,17 @@ Partial Public Class frmUsers
             dgvFilterUsers.Item(0, newrowcount).Style.ForeColor = Color.FromArgb(124, 119, 119)
             dgvFilterUsers.Item(0, newrowcount).Style.Font = usgroupFont
 
-            Dim tagno As TextAndImageCell = dgvFilterUsers.Item(0, newrowcount)
+            Dim cell As TextAndImageCell = dgvFilterUsers.Item(0, newrowcount)
 
-            tagno.ToolTipText = String.Empty
-            tagno.Image = My.Resources.c_gc
-            tagno.chatroomUserscount = userscount
-            tagno.CustomGroupId = customgroupid
-            tagno.CustomChatGroupName = customgroupname
-            tagno.Tag = "CG"
-            tagno.User = True
+            cell.ToolTipText = String.Empty
+            cell.Image = My.Resources.c_gc
+            cell.chatroomUserscount = userscount
+            cell.CustomGroupId = customgroupid
+            cell.CustomChatGroupName = customgroupname
+            cell.Tag = "CG"
+            cell.User = True
             ' Custom groups are listed under "Groups" but counted in "GroupsF".
-            tagno.GroupName = "Groups"
+            cell.GroupName = "Groups"
 
             Dim group As OM.User.GroupInfo = GroupCollection.GetGroup("GroupsF")
             If group IsNot Nothing Then
@@ -490,17 +490,17 @@ Partial Public Class frmUsers
 
             dgvFilterUsers.Item(0, newrowcount).ReadOnly = True
 
-            Dim tagno As TextAndImageCell = dgvFilterUsers.Item(0, newrowcount)
+            Dim cell As TextAndImageCell = dgvFilterUsers.Item(0, newrowcount)
 
-            tagno.Image = img
-            tagno.Tag = "AIU"
-            tagno.User = True
-            tagno.GroupName = "AI Assistants"
-            tagno.chatroomid = CStr(CInt(aichatId))
-            tagno.ckey = ckey
-            tagno.ModelName = modelName
-            tagno.status = OM.User.UserStatus.Available
-            tagno.ToolTipText = String.Empty
+            cell.Image = img
+            cell.Tag = "AIU"
+            cell.User = True
+            cell.GroupName = "AI Assistants"
+            cell.chatroomid = CStr(CInt(aichatId))
+            cell.ckey = ckey
+            cell.ModelName = modelName
+            cell.status = OM.User.UserStatus.Available
+            cell.ToolTipText = String.Empty
 
             g = GroupCollection.GetGroup("AI ChatF")
             If g IsNot Nothing Then g.UsersListCount += 1
@@ -533,15 +533,15 @@ Partial Public Class frmUsers
             dgvFilterUsers.Item(0, newrowcount).Style.ForeColor = Color.FromArgb(124, 119, 119)
             dgvFilterUsers.Item(0, newrowcount).Style.Font = usgroupFont
 
-            Dim tagno As TextAndImageCell = dgvFilterUsers.Item(0, newrowcount)
+            Dim cell As TextAndImageCell = dgvFilterUsers.Item(0, newrowcount)
 
-            tagno.ToolTipText = String.Empty
-            tagno.Image = My.Resources.arrow_down1
-            tagno.GroupName = groupname
-            tagno.status = OM.User.UserStatus.Offline
-            tagno.Tag = "G"
-            tagno.User = False
-            tagno.GroupName = groupname
+            cell.ToolTipText = String.Empty
+            cell.Image = My.Resources.arrow_down1
+            cell.GroupName = groupname
+            cell.status = OM.User.UserStatus.Offline
+            cell.Tag = "G"
+            cell.User = False
+            cell.GroupName = groupname
 
             For Each usr As LUser In u
                 ' Hidden users get no row of their own.
