@@ -17,7 +17,7 @@ Partial Public Class frmUsers
             dgvUsers.SuspendLayout()
             ' Captured before any rows move, so the view can be put back at the same row after the
             ' sort below.
-            Dim fdsri = dgvUsers.FirstDisplayedScrollingRowIndex
+            Dim firstDisplayedRowIndex = dgvUsers.FirstDisplayedScrollingRowIndex
             If userstable.PrimaryKey.Length = 0 Then
                 ' Upsert in CopyToDataTable matches incoming rows to existing ones by primary key.
                 ' Without the cellgrid key, an expanded row already in userstable would be
@@ -124,8 +124,8 @@ Partial Public Class frmUsers
             Try
                 ' Best effort only: an index of 0 needs no restore, and a failure here is only
                 ' logged.
-                If fdsri > 0 AndAlso userstable.Rows.Count >= fdsri Then
-                    dgvUsers.FirstDisplayedScrollingRowIndex = fdsri
+                If firstDisplayedRowIndex > 0 AndAlso userstable.Rows.Count >= firstDisplayedRowIndex Then
+                    dgvUsers.FirstDisplayedScrollingRowIndex = firstDisplayedRowIndex
                 End If
             Catch ex As Exception
                 LogData(ex)
