@@ -327,7 +327,7 @@ Partial Public Class frmViewLog
             Dim isDark As Boolean = Template.IS_DARK_THEME
 
             Dim mainCanvas As Color = If(isDark, Template.BACKGROUND_COLOR, Color.White)
-            Dim sidecar As Color = Template.LEFT_BG_COLOR
+            Dim railColor As Color = Template.LEFT_BG_COLOR
             Dim labelFore As Color = If(isDark, Template.FORE_COLOR, SystemColors.ControlText)
 
             ' On the first call in light theme, the base background and title bar are left as
@@ -341,9 +341,9 @@ Partial Public Class frmViewLog
             End If
 
             'Header rail and icon rail share the same background color; search box rounded.
-            pnlTop.BackColor = sidecar
-            pnlTop1.BackColor = sidecar
-            pnlTop2.BackColor = sidecar
+            pnlTop.BackColor = railColor
+            pnlTop1.BackColor = railColor
+            pnlTop2.BackColor = railColor
             pnlTop3.FillColor = If(isDark, Template.SEARCH_BOX_COLOR, Color.White)
             ' The border color depends on the theme, so it is re-applied from the box's actual
             ' focus state.
