@@ -561,8 +561,8 @@ Partial Public Class frmUsers
                                        Optional replyMessageID As String = "", Optional arg11 As Boolean = False, Optional arg12 As String = "",
                                        Optional isAcknowledgement As Boolean = False, Optional isHtml As Boolean = False, Optional arg15 As Object = Nothing,
                                        Optional fromName As String = "", Optional isRSSingleChat As Boolean = False, Optional isFile As Boolean = False,
-                                       Optional arg19 As Boolean = False, Optional arg20 As Boolean = False, Optional arg21 As Boolean = False,
-                                       Optional arg22 As Boolean = False, Optional isReactMessage As Boolean = False)
+                                       Optional arg19 As Boolean = False, Optional isVotedMessage As Boolean = False, Optional isDraft As Boolean = False,
+                                       Optional isTyping As Boolean = False, Optional isReactMessage As Boolean = False)
         Try
             If String.IsNullOrEmpty(key) Then Exit Sub
             Dim isUnread = Not isActive AndAlso Not isOutgoing AndAlso Not String.IsNullOrEmpty(lastMessage)
