@@ -46,14 +46,14 @@ Partial Public Class DefaultChatView
             If divClassName = "reply_name" OrElse divClassName = "room-id" Then
                 ' If fewer than two ancestors exist, the call fails. The exception is caught at
                 ' the end and the method returns False without a menu.
-                Dim VPlus = activeElement.parentElement.parentElement
-                If VPlus.className.Contains("vc_container") Then
+                Dim ancestor = activeElement.parentElement.parentElement
+                If ancestor.className.Contains("vc_container") Then
                     divClassName = "vc_container"
                     activeElement = activeElement.parentElement
                 End If
             ElseIf divClassName = "vc_link" Then
-                Dim VPlus = activeElement.parentElement.parentElement.parentElement
-                If VPlus.className.Contains("vc_container") Then
+                Dim ancestor = activeElement.parentElement.parentElement.parentElement
+                If ancestor.className.Contains("vc_container") Then
                     activeElement = activeElement.parentElement.parentElement
                     divClassName = "vc_container"
                     ' Clearing tagName keeps a vc_link anchor out of the anchor branch, so it is
@@ -75,8 +75,8 @@ Partial Public Class DefaultChatView
             ' branch below, where isNotify is set.
             If divClassName.Contains("notify-context") Then
                 If divClassName.Contains("msg_notify") OrElse divClassName.Contains("nickname") Then
-                    Dim V = activeElement.parentElement.parentElement
-                    If V.className.Contains("notify_container") Then
+                    Dim ancestor = activeElement.parentElement.parentElement
+                    If ancestor.className.Contains("notify_container") Then
                         activeElement = activeElement.parentElement.parentElement
                         divClassName = "notify_container"
                     End If
@@ -84,8 +84,8 @@ Partial Public Class DefaultChatView
 
                     divClassName = "notify_container"
                 ElseIf divClassName.Contains("notify") Then
-                    Dim V = activeElement.parentElement
-                    If V.className.Contains("notify_container") Then
+                    Dim ancestor = activeElement.parentElement
+                    If ancestor.className.Contains("notify_container") Then
                         activeElement = activeElement.parentElement
                         divClassName = "notify_container"
                     End If
