@@ -37,9 +37,9 @@ Partial Public Class ChatMaster
                 MobileVideoLog("start refused - a call is already active key=" & key)
                 Return
             End If
-            Dim ch = Modcommon.ICHAT_TABS.GetExtendsArg(key)
-            If ch Is Nothing OrElse ch.IsGroupChat OrElse ch.IsChatRoom Then Return
-            Dim peerName = If(ch.ToUser IsNot Nothing, ch.ToUser.Name, key)
+            Dim xArg = Modcommon.ICHAT_TABS.GetExtendsArg(key)
+            If xArg Is Nothing OrElse xArg.IsGroupChat OrElse xArg.IsChatRoom Then Return
+            Dim peerName = If(xArg.ToUser IsNot Nothing, xArg.ToUser.Name, key)
             HookMobileVideoEvents()
             DropMobileVideo(key)
             Dim id = Guid.NewGuid().ToString("N").Substring(0, 12)
@@ -140,8 +140,8 @@ Partial Public Class ChatMaster
                     End If
                     HookMobileVideoEvents()
                     DropMobileVideo(key)
-                    Dim ch = Modcommon.ICHAT_TABS.GetExtendsArg(key)
-                    Dim peerName = If(ch IsNot Nothing AndAlso ch.ToUser IsNot Nothing, ch.ToUser.Name, key)
+                    Dim xArg = Modcommon.ICHAT_TABS.GetExtendsArg(key)
+                    Dim peerName = If(xArg IsNot Nothing AndAlso xArg.ToUser IsNot Nothing, xArg.ToUser.Name, key)
                     Dim c As New MobileVideoCall() With {.Key = key, .Id = id, .IsCaller = False, .PeerName = peerName, .PeerJid = msg.From, .Pin = pin, .CallerCandidates = cands}
                     SyncLock _mvLock
                         _mvCalls(key) = c
