@@ -33,7 +33,7 @@ Partial Public Class BrowserHelper
                 Dim totalReactedUsers As Short = reactedUserArray.Length
                 Dim removebyclick As String = " onclick='deletereactmessage(this);' style='cursor:pointer;' "
                 Dim myname As String = ExClient.Client.Displayname
-                Dim iemini9 As Boolean = IE_VERSION > 9
+                Dim useMiniIcons As Boolean = IE_VERSION > 9
 
 
                 For Each ru As String In reactedUserArray
@@ -64,7 +64,7 @@ Partial Public Class BrowserHelper
                 With sbHtml
                     ' react-mini and react-max select the 18px and 22px icon sizes in the
                     ' stylesheet.
-                    .AppendFormat("<ul class='react-{0}'>", IIf(iemini9 = True, "mini", "max"))
+                    .AppendFormat("<ul class='react-{0}'>", IIf(useMiniIcons = True, "mini", "max"))
                     For Each emoji In allReactedUsers.Keys
                         userList = allReactedUsers.Item(emoji)
 
@@ -81,7 +81,7 @@ Partial Public Class BrowserHelper
                             End If
                         End If
 
-                        If iemini9 = True Then
+                        If useMiniIcons = True Then
                             ' The emoji goes into a single-quoted JS string inside a double-quoted
                             ' attribute. ReactionJsString escapes every character that is not a
                             ' letter or digit, so quotes cannot end either one.
