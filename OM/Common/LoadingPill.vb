@@ -203,9 +203,9 @@ Public Class LoadingPill
         Dim r As Single = 1.0F
         ' At height 32 this is (32 - 1 - 14) / 2 = 8.5, giving a ring box of (13, 9.5, 12, 12);
         ' the 1 px inset keeps the 2 px pen inside the 14 px ring square.
-        Dim [rWidth] = CSng(Height - 1 - [RING_SIZE]) / 2
+        Dim ringTop = CSng(Height - 1 - [RING_SIZE]) / 2
         Return New RectangleF([PAD_LEFT] + r,
-                              rWidth + r,
+                              ringTop + r,
                               [RING_SIZE] - 2,
                               [RING_SIZE] - 2)
     End Function
