@@ -16,26 +16,26 @@ Public Class LoadingPill
     Inherits System.Windows.Forms.Control
 
     ''' <summary> Chiều cao pill (px). </summary>
-    Public Const [PILL_HEIGHT] As Integer = 32
-    Private Const [RING_SIZE] As Integer = 14
-    Private Const [RING_WIDTH] As Single = 2F
-    Private Const [ARC_SWEEP] As Single = 90F      ' cung chạy ~1/4 vòng
-    Private Const [PAD_LEFT] As Integer = 12
-    Private Const [PAD_RIGHT] As Integer = 16
-    Private Const [RING_GAP] As Integer = 8
-    Private Const [BOTTOM_GAP] As Integer = 16     ' neo đáy cách mép host
-    Private Const [FRAME_MS] As Integer = 40       ' ~25 fps
+    Public Const PILL_HEIGHT As Integer = 32
+    Private Const RING_SIZE As Integer = 14
+    Private Const RING_WIDTH As Single = 2F
+    Private Const ARC_SWEEP As Single = 90F      ' cung chạy ~1/4 vòng
+    Private Const PAD_LEFT As Integer = 12
+    Private Const PAD_RIGHT As Integer = 16
+    Private Const RING_GAP As Integer = 8
+    Private Const BOTTOM_GAP As Integer = 16     ' neo đáy cách mép host
+    Private Const FRAME_MS As Integer = 40       ' ~25 fps
     ''' <summary> Độ quay mỗi frame — ~1 vòng trong ~1 giây. </summary>
-    Private Const [DEGREES_PER_FRAME] As Single = 14.4F
+    Private Const DEGREES_PER_FRAME As Single = 14.4F
 
     ''' <summary>The report rows' font (Segoe UI 9), in which the caption is measured and drawn.</summary>
-    Private Shared ReadOnly [ROW_FONT] As New Font("Segoe UI", 9.0F)
+    Private Shared ReadOnly ROW_FONT As New Font("Segoe UI", 9.0F)
 
     Private Const MEASURE_FLAGS As TextFormatFlags =
         TextFormatFlags.NoPrefix Or TextFormatFlags.SingleLine Or TextFormatFlags.NoPadding
 
     ''' <summary>Chọn vị trí pill trong host.</summary>
-    Public Enum [PillPlacement]
+    Public Enum PillPlacement
         ''' <summary>Neo đáy-giữa host (mặc định).</summary>
         BottomCenter
         ''' <summary>Canh giữa host (dọc + ngang).</summary>
@@ -67,7 +67,7 @@ Public Class LoadingPill
     End Property
 
     ''' <summary>Gap in pixels between the pill and the host's bottom (and right) edge.</summary>
-    Public Property EdgeGap As Integer = [BOTTOM_GAP]
+    Public Property EdgeGap As Integer = BOTTOM_GAP
 
     Public Sub New()
         SetStyle(ControlStyles.UserPaint Or
@@ -81,7 +81,7 @@ Public Class LoadingPill
         TabStop = False
 
         _timer = New Timer()
-        _timer.Interval = [FRAME_MS]
+        _timer.Interval = FRAME_MS
         ' No parent exists yet, so only the size is set here and PlaceInHost returns early.
         FitToText()
     End Sub
@@ -158,11 +158,11 @@ Public Class LoadingPill
         Try
             ' A 100 px caption gives a width of 12 + 14 + 8 + 100 + 16 = 150 and a height of 32.
             Dim textWidth = TextRenderer.MeasureText(If(Me.Text, String.Empty),
-                                                     [ROW_FONT],
+                                                     ROW_FONT,
                                                      Size.Empty,
                                                      MEASURE_FLAGS).Width
-            Size = New Size([PAD_LEFT] + [RING_SIZE] + [RING_GAP] + textWidth + [PAD_RIGHT],
-                            [PILL_HEIGHT])
+            Size = New Size(PAD_LEFT + RING_SIZE + RING_GAP + textWidth + PAD_RIGHT,
+                            PILL_HEIGHT)
             ' The width just changed, so the horizontal centring is recomputed.
             PlaceInHost()
         Catch ex As Exception
@@ -203,11 +203,11 @@ Public Class LoadingPill
         Dim r As Single = 1.0F
         ' At height 32 this is (32 - 1 - 14) / 2 = 8.5, giving a ring box of (13, 9.5, 12, 12);
         ' the 1 px inset keeps the 2 px pen inside the 14 px ring square.
-        Dim ringTop = CSng(Height - 1 - [RING_SIZE]) / 2
-        Return New RectangleF([PAD_LEFT] + r,
+        Dim ringTop = CSng(Height - 1 - RING_SIZE) / 2
+        Return New RectangleF(PAD_LEFT + r,
                               ringTop + r,
-                              [RING_SIZE] - 2,
-                              [RING_SIZE] - 2)
+                              RING_SIZE - 2,
+                              RING_SIZE - 2)
     End Function
 
 #End Region
@@ -224,23 +224,23 @@ Public Class LoadingPill
             Using path = PillPath(New RectangleF(0.5F, 0.5F,
                                                  Width - 1.5F,
                                                  Height - 1.5F))
-                Using br As New SolidBrush([CommonCardStyle].CardBackColor)
+                Using br As New SolidBrush(CommonCardStyle.CardBackColor)
                     g.FillPath(br, path)
                 End Using
-                Using pen As New Pen([CommonCardStyle].CardBorderColor, 1.0F)
+                Using pen As New Pen(CommonCardStyle.CardBorderColor, 1.0F)
                     g.DrawPath(pen, path)
                 End Using
             End Using
 
             ' Nền vòng: ring đầy mờ, cung xanh chạy trên đó.
             Dim ringRect = RingBounds()
-            Using trackPen As New Pen([CommonCardStyle].TrackColor, [RING_WIDTH])
+            Using trackPen As New Pen(CommonCardStyle.TrackColor, RING_WIDTH)
                 g.DrawEllipse(trackPen, ringRect)
             End Using
-            Using arcPen As New Pen([Common].Template.SELECT_BLUE_COLOR, [RING_WIDTH])
+            Using arcPen As New Pen(Common.Template.SELECT_BLUE_COLOR, RING_WIDTH)
                 arcPen.StartCap = LineCap.Round
                 arcPen.EndCap = LineCap.Round
-                g.DrawArc(arcPen, ringRect, _angle, [ARC_SWEEP])
+                g.DrawArc(arcPen, ringRect, _angle, ARC_SWEEP)
             End Using
 
             ' Caption trong phần sau vòng quay; EndEllipsis để
@@ -248,10 +248,10 @@ Public Class LoadingPill
             g.SmoothingMode = SmoothingMode.Default
             ' The text box is 2 px wider than the measured caption, because Width minus 34 minus
             ' 16 plus 2 equals the measured width plus 2.
-            Dim tx As Integer = [PAD_LEFT] + [RING_SIZE] + [RING_GAP]
-            TextRenderer.DrawText(g, Me.Text, [ROW_FONT],
-                                  New Rectangle(tx, 0, Width - tx - [PAD_RIGHT] + 2, Height - 1),
-                                  [CommonCardStyle].FigureColor, Color.Transparent,
+            Dim tx As Integer = PAD_LEFT + RING_SIZE + RING_GAP
+            TextRenderer.DrawText(g, Me.Text, ROW_FONT,
+                                  New Rectangle(tx, 0, Width - tx - PAD_RIGHT + 2, Height - 1),
+                                  CommonCardStyle.FigureColor, Color.Transparent,
                                   TextFormatFlags.EndEllipsis Or
                                   TextFormatFlags.NoPrefix Or
                                   TextFormatFlags.SingleLine Or
@@ -266,9 +266,9 @@ Public Class LoadingPill
         Dim p As New GraphicsPath()
         ' Both ends are half circles with a diameter equal to the height; a proper pill needs
         ' width of at least height, and FitToText always gives 50 or more against 32.
-        Dim [d] = r.Height
-        p.AddArc(r.X, r.Y, [d], [d], 90F, 180F)
-        p.AddArc(r.Right - [d], r.Y, [d], [d], 270F, 180F)
+        Dim d = r.Height
+        p.AddArc(r.X, r.Y, d, d, 90F, 180F)
+        p.AddArc(r.Right - d, r.Y, d, d, 270F, 180F)
         p.CloseFigure()
         Return p
     End Function

@@ -11,14 +11,14 @@ Public Class ToolIconButton
     Inherits System.Windows.Forms.Control
 
     ''' <summary>Kích thước cố định vùng bấm (px, vuông).</summary>
-    Public Const [BUTTON_SIZE] As Integer = 28
+    Public Const BUTTON_SIZE As Integer = 28
     ''' <summary>
     ''' Stroke width scales against this base size: a 30 px glyph gets a 1.4 * 30 / 15 = 2.8 px pen.
     ''' </summary>
-    Private Const [DEFAULT_GLYPH_SIZE] As Integer = 15
-    Private Const [DEFAULT_STROKE] As Single = 1.4F
+    Private Const DEFAULT_GLYPH_SIZE As Integer = 15
+    Private Const DEFAULT_STROKE As Single = 1.4F
 
-    Public Enum [IconKind]
+    Public Enum IconKind
         Download
         Refresh
         Back
@@ -152,7 +152,7 @@ Public Class ToolIconButton
     End Sub
 
     Public Sub New()
-        Me.Size = New System.Drawing.Size([BUTTON_SIZE], [BUTTON_SIZE])
+        Me.Size = New System.Drawing.Size(BUTTON_SIZE, BUTTON_SIZE)
         Me.Cursor = System.Windows.Forms.Cursors.Hand
         Me.TabStop = False
         Me.SetStyle(ControlStyles.UserPaint Or
