@@ -358,7 +358,7 @@ Partial Public Class ChatMaster
     End Sub
 
     ''' <summary>A link gathered its candidates: a member that offered gets them as the answer. Returns the member's row.</summary>
-    Private Shared Function GetP2PVideoRoomPeer(c As P2PVideoRoomCall, peerName As String, candidates As String) As P2PVideoRoomPeer
+    Private Shared Function AnswerP2PVideoRoomPeer(c As P2PVideoRoomCall, peerName As String, candidates As String) As P2PVideoRoomPeer
         Dim owner As New PeerLinkClosure() With {.PeerName = peerName, .RoomCall = c}
         Dim answer As New PeerAnswerClosure() With {.Sdp = candidates, .Owner = owner}
         answer.SendAnswer()

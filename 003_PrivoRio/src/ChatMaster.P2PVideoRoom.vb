@@ -649,7 +649,7 @@ Partial Public Class ChatMaster
         Select Case name
             Case "vcallroom.candidates"
                 Dim candidates As String = RdProVoice.JoinList(TryCast(params("candidates"), JArray))
-                RunP2PVoiceOnUi(Sub() peer = GetP2PVideoRoomPeer(roomCall, peerName, candidates))
+                RunP2PVoiceOnUi(Sub() peer = AnswerP2PVideoRoomPeer(roomCall, peerName, candidates))
 
             Case "vcallroom.connected"
                 RunP2PVoiceOnUi(Sub() MarkP2PVideoRoomConnected(roomCall))
