@@ -28,9 +28,9 @@ Partial Public Class ChatMaster
                     ' other members can still share.
                     Dim isAuthorativeDup As Boolean = True
                     If xArg.IsGroupChat OrElse xArg.IsChatRoom Then
-                        Dim gv As RdProGroupOffer = GetRDProGroupOffer(xArg.Key, DictValue(_rdProGroupViewHost, xArg.Key))
-                        isAuthorativeDup = gv IsNot Nothing AndAlso
-                            String.Equals(gv.HostName, sendername, StringComparison.OrdinalIgnoreCase)
+                        Dim groupOffer As RdProGroupOffer = GetRDProGroupOffer(xArg.Key, DictValue(_rdProGroupViewHost, xArg.Key))
+                        isAuthorativeDup = groupOffer IsNot Nothing AndAlso
+                            String.Equals(groupOffer.HostName, sendername, StringComparison.OrdinalIgnoreCase)
                     End If
                     If isAuthorativeDup Then
                         OM.Common.Func.LogData("RDPRO-VIEWER REJECT duplicate TeamTalk RD request from " & sendername &
