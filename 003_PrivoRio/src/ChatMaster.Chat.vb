@@ -214,8 +214,8 @@ Partial Public Class ChatMaster
                 MobileVideoLog("connected key=" & c.Key)
                 RunP2PVoiceOnUi(Sub() MarkMobileVideoConnected(c.Key))
             Case "vcall.ended"
-                Dim r = sender.EndReason, w = sender.Connected
-                RunP2PVoiceOnUi(Sub() OnMobileVideoEnded(c, r, w))
+                Dim reason = sender.EndReason, wasConnected = sender.Connected
+                RunP2PVoiceOnUi(Sub() OnMobileVideoEnded(c, reason, wasConnected))
             Case "vcall.muted"
                 Dim muted = False
                 Try : If params IsNot Nothing AndAlso params("muted") IsNot Nothing Then muted = params("muted").ToObject(Of Boolean)()
