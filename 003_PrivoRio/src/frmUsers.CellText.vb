@@ -69,7 +69,7 @@ Partial Public Class frmUsers
             Dim widh As Integer = 0
             Dim drawRing As Boolean = False
             Dim userLeaveExists As Boolean
-            Dim compareColor1 As Boolean
+            Dim isLeaveTomorrow As Boolean
             Dim color As Color = ToColor("#f89406")
             Dim color2TypingText As Color = Color.FromArgb(255, 140, 0)
 
@@ -100,7 +100,7 @@ Partial Public Class frmUsers
                     Dim u As LUser = UserCollection.GetUser(tac.UserId)
 
                     userLeaveExists = UserLeavesHelper.CheckUserInTodayLeave(tac.UserId)
-                    compareColor1 = UserLeavesHelper.CheckUserInTomorrowLeave(tac.UserId)
+                    isLeaveTomorrow = UserLeavesHelper.CheckUserInTomorrowLeave(tac.UserId)
 
                     If u IsNot Nothing Then
                         tac.status = u.UserStatus
@@ -109,7 +109,7 @@ Partial Public Class frmUsers
                 End If
 
                 Dim isTerminalClient = tac.IsTerminalClient
-                Dim isLeaves = If(userLeaveExists = True, True, compareColor1)
+                Dim isLeaves = If(userLeaveExists = True, True, isLeaveTomorrow)
 
                 If tac.LastMessage Is Nothing Then
                     tac.LastMessage = String.Empty
@@ -178,9 +178,9 @@ Partial Public Class frmUsers
                             e.Graphics.DrawImage(My.Resources.ai_10, If(RECENT_TAB_SELECTED = True, e.CellBounds.X + 27, e.CellBounds.X + 31), e.CellBounds.Y + 4, 10, 10)
                         Case Else
                             If IS_ENABLED_IP_RANGE AndAlso tac.DeviceImage IsNot Nothing Then
-                                loc = ShowNetworkIcon(e, tac, loc, userLeaveExists, compareColor1, isTerminalClient, RECENT_TAB_SELECTED, search)
+                                loc = ShowNetworkIcon(e, tac, loc, userLeaveExists, isLeaveTomorrow, isTerminalClient, RECENT_TAB_SELECTED, search)
                             Else
-                                HideNetworkIcon(e, tac, loc, userLeaveExists, compareColor1, isTerminalClient, RECENT_TAB_SELECTED, search)
+                                HideNetworkIcon(e, tac, loc, userLeaveExists, isLeaveTomorrow, isTerminalClient, RECENT_TAB_SELECTED, search)
                             End If
                     End Select
                 Else
@@ -208,9 +208,9 @@ Partial Public Class frmUsers
                         Case "CU", "CG", "GC", "A", "AIU"
                         Case Else
                             If IS_ENABLED_IP_RANGE AndAlso tac.DeviceImage IsNot Nothing AndAlso Not drawRing Then
-                                ShowNetworkIconWithPhoto(e, tac, dgv, search, startDrawShape, chatroomSize, widh, userLeaveExists, compareColor1, isTerminalClient, RECENT_TAB_SELECTED)
+                                ShowNetworkIconWithPhoto(e, tac, dgv, search, startDrawShape, chatroomSize, widh, userLeaveExists, isLeaveTomorrow, isTerminalClient, RECENT_TAB_SELECTED)
                             Else
-                                HideNetworkIconWithPhoto(e, tac, dgv, search, startDrawShape, chatroomSize, widh, userLeaveExists, compareColor1, isTerminalClient, RECENT_TAB_SELECTED)
+                                HideNetworkIconWithPhoto(e, tac, dgv, search, startDrawShape, chatroomSize, widh, userLeaveExists, isLeaveTomorrow, isTerminalClient, RECENT_TAB_SELECTED)
                             End If
                     End Select
                 End If
