@@ -63,7 +63,7 @@ Partial Public Class frmUsers
             Dim fontNameBold As Font = _cellFontNameBold
             Dim fontSubTitle As Font = _cellFontSubtitle
 
-            Dim str As String = ""
+            Dim statusText As String = ""
             Dim personalMessage As String = ""
 
             Dim widh As Integer = 0
@@ -104,7 +104,7 @@ Partial Public Class frmUsers
 
                     If u IsNot Nothing Then
                         tac.status = u.UserStatus
-                        str = GetUserListStatus(u, True)
+                        statusText = GetUserListStatus(u, True)
                     End If
                 End If
 
@@ -121,7 +121,7 @@ Partial Public Class frmUsers
                     bubbleImage = GetChatBullet(tac.ckey, tac)
                 End If
 
-                personalMessage = GetPersonalMessage(chatroom, tac, RECENT_TAB_SELECTED, search, str)
+                personalMessage = GetPersonalMessage(chatroom, tac, RECENT_TAB_SELECTED, search, statusText)
 
                 Dim chatroomSize As SizeF = e.Graphics.MeasureString(chatroom, fontSubTitle, dgv.Width - 75)
 
@@ -138,7 +138,7 @@ Partial Public Class frmUsers
                 End If
 
                 If String.IsNullOrEmpty(personalMessage) Then
-                    chatroom = str
+                    chatroom = statusText
                 End If
 
                 Dim cellSelected As Boolean = dgv.Item(e.ColumnIndex, e.RowIndex).Selected
@@ -223,7 +223,7 @@ Partial Public Class frmUsers
                     End If
                 End If
 
-                If RECENT_TAB_SELECTED AndAlso HIDE_PHOTO AndAlso Not search AndAlso Not String.IsNullOrEmpty(str) Then
+                If RECENT_TAB_SELECTED AndAlso HIDE_PHOTO AndAlso Not search AndAlso Not String.IsNullOrEmpty(statusText) Then
                     loc.X = loc.X + 7
                 End If
 
@@ -277,7 +277,7 @@ Partial Public Class frmUsers
                 ElseIf tac.dblclickrow AndAlso Not drawRing Then
                     TextRenderer.DrawText(e.Graphics, nameText, fontName, tmpRect, Template.ROW_SEL_FORE_COLOR, flags)
                 Else
-                    If drawRing OrElse str.Equals(ChangeLanguageForText("Offline")) Then
+                    If drawRing OrElse statusText.Equals(ChangeLanguageForText("Offline")) Then
                         userStatus = tac.status.ToString
 
                         If userStatus.ToLower.Equals("mobile") AndAlso Not search Then
@@ -349,7 +349,7 @@ draw:
                         End If
                     End If
 
-                    If drawRing OrElse str.Equals(ChangeLanguageForText("Offline")) Then
+                    If drawRing OrElse statusText.Equals(ChangeLanguageForText("Offline")) Then
 
                         If Not isLeaves AndAlso HIDE_PHOTO AndAlso tac.DeviceImage Is Nothing AndAlso bubbleImage Is Nothing AndAlso RECENT_TAB_SELECTED AndAlso Not search Then
                             tmpRect = New Rectangle(loc.X - 8, loc.Y, dgv.Width - 70, 28)
@@ -517,8 +517,8 @@ drawPersonalAndChatroomMessages:
                         End If
                     End If
 
-                    If Not RECENT_TAB_SELECTED AndAlso Not str.Equals(ChangeLanguageForText("Online")) AndAlso
-                       Not str.ToLower.Contains(ChangeLanguageForText("offline  |")) AndAlso Not str.Equals(ChangeLanguageForText("Offline")) AndAlso
+                    If Not RECENT_TAB_SELECTED AndAlso Not statusText.Equals(ChangeLanguageForText("Online")) AndAlso
+                       Not statusText.ToLower.Contains(ChangeLanguageForText("offline  |")) AndAlso Not statusText.Equals(ChangeLanguageForText("Offline")) AndAlso
                        Not tac.Tag.Equals("CU") AndAlso Not tac.Tag.Equals("AIU") AndAlso Not tac.Tag.Equals("GC") AndAlso Not tac.Tag.Equals("A") Then
 
                         If isTerminalClient AndAlso tac.status <> OM.User.UserStatus.OFFLINE_MODE Then
@@ -531,9 +531,9 @@ drawPersonalAndChatroomMessages:
                             End If
                         End If
 
-                        TextRenderer.DrawText(e.Graphics, "(" & str & ")", fontSubTitle, loc2, color)
+                        TextRenderer.DrawText(e.Graphics, "(" & statusText & ")", fontSubTitle, loc2, color)
 
-                        Dim statusSize As Size = TextRenderer.MeasureText("(" & str & ")", fontSubTitle)
+                        Dim statusSize As Size = TextRenderer.MeasureText("(" & statusText & ")", fontSubTitle)
                         loc2 = New Point(loc2.X + statusSize.Width, loc2.Y)
                     End If
 
@@ -666,7 +666,7 @@ drawImage:
                                 ChangePersonalMessageColorInRecentTab(tac.IsTyping, tac.IsDraft, e.Graphics, " " & personalMessage, fontSubTitle, smallRect, selectionTextColor, flags, isTerminalClient, tac, bubbleImage, isLeaves)
                             End If
                         Else
-                            If tac.status <> OM.User.UserStatus.MOBILE AndAlso Not str.Equals(ChangeLanguageForText("Online")) Then
+                            If tac.status <> OM.User.UserStatus.MOBILE AndAlso Not statusText.Equals(ChangeLanguageForText("Online")) Then
                                 If tac.DeviceImage IsNot Nothing AndAlso bubbleImage IsNot Nothing Then
                                     loc2 = New Point(loc2.X + 6, loc2.Y)
                                     If isLeaves Then
@@ -676,7 +676,7 @@ drawImage:
                             End If
 
                             '_onlinetext is not empty, so if context is not online means it will offline. so there is no device picture and bubbles
-                            If Not str.Equals(ChangeLanguageForText("Online")) AndAlso tac.DeviceImage Is Nothing Then
+                            If Not statusText.Equals(ChangeLanguageForText("Online")) AndAlso tac.DeviceImage Is Nothing Then
                                 If isLeaves Then
                                     loc2 = New Point(loc2.X + 18, loc2.Y)
                                 End If
@@ -709,7 +709,7 @@ drawImage:
                     End If
                     loc2 = New Point(loc.X + 13, loc.Y + 20)
 
-                    If drawRing OrElse str.Equals(ChangeLanguageForText("Online")) OrElse str.Equals(ChangeLanguageForText("Offline")) Then
+                    If drawRing OrElse statusText.Equals(ChangeLanguageForText("Online")) OrElse statusText.Equals(ChangeLanguageForText("Offline")) Then
                         If Not tac.Tag.Equals("CU") AndAlso Not tac.Tag.Equals("AIU") AndAlso Not tac.Tag.Equals("CG") AndAlso
                            Not tac.Tag.Equals("GC") Then
 
@@ -1161,21 +1161,21 @@ drawImage:
                                 If tac.status <> OM.User.UserStatus.MOBILE Then
                                     Dim rect2 As String = ""
 
-                                    str = String.Format("{0} ", str)
+                                    statusText = String.Format("{0} ", statusText)
 
                                     'Do not use DrawString function to get string width with additional space at the end of the string and
                                     'use TextRenderer.MeasureText to get string width.
-                                    Dim strSize As SizeF
+                                    Dim statusTextSize As SizeF
 
-                                    strSize = TextRenderer.MeasureText(str, fontSubTitle)
+                                    statusTextSize = TextRenderer.MeasureText(statusText, fontSubTitle)
 
                                     'This code is to shift text in right direction due to line wrapping issue.
-                                    If (Convert.ToInt32(Decimal.Truncate(chatroomSize.Width)) + Convert.ToInt32(Decimal.Truncate(strSize.Width))) = 134 Then
+                                    If (Convert.ToInt32(Decimal.Truncate(chatroomSize.Width)) + Convert.ToInt32(Decimal.Truncate(statusTextSize.Width))) = 134 Then
                                         loc2 = New Point(loc2.X, loc2.Y + 4)
                                     End If
 
                                     tmpRect = New Rectangle(loc2.X, loc2.Y, e.CellBounds.Width, 40)
-                                    rect2 = GetRect2(str, loc2, dgv, strSize, fontSubTitle)
+                                    rect2 = GetRect2(statusText, loc2, dgv, statusTextSize, fontSubTitle)
 
                                     If Not RECENT_TAB_SELECTED OrElse (search AndAlso Not tac.IsMessage) Then
                                         If IS_ENABLED_IP_RANGE AndAlso tac.DeviceImage IsNot Nothing Then
@@ -1204,12 +1204,12 @@ drawImage:
                                                 loc2 = New Point(loc2.X + 22, loc2.Y)
                                             End If
 
-                                            TextRenderer.DrawText(e.Graphics, str, fontSubTitle, loc2, color)
+                                            TextRenderer.DrawText(e.Graphics, statusText, fontSubTitle, loc2, color)
                                         End If
 
                                     End If
 
-                                    Dim loc16 As New Point(CInt(loc2.X + strSize.Width), loc2.Y)
+                                    Dim loc16 As New Point(CInt(loc2.X + statusTextSize.Width), loc2.Y)
 
                                     If RECENT_TAB_SELECTED AndAlso Not String.IsNullOrEmpty(tac.LastMessage) AndAlso Not search Then
                                         If tac.IsAcknowledgement Then
@@ -1255,12 +1255,12 @@ drawImage:
                                                         If bubbleImage.Height >= 9 Then
                                                             If IS_ENABLED_IP_RANGE AndAlso tac.DeviceImage IsNot Nothing AndAlso Not drawRing Then
                                                                 tmpRect = New Rectangle(tmpRect.X + 18, tmpRect.Y, tmpRect.Width, tmpRect.Height)
-                                                                If tac.status <> OM.User.UserStatus.OFFLINE_MODE AndAlso strSize.Width = 134 Then
+                                                                If tac.status <> OM.User.UserStatus.OFFLINE_MODE AndAlso statusTextSize.Width = 134 Then
                                                                     tmpRect = New Rectangle(tmpRect.X, tmpRect.Y - 4, tmpRect.Width, tmpRect.Height)
                                                                 End If
                                                                 widh = 86
                                                             Else
-                                                                If tac.status <> OM.User.UserStatus.OFFLINE_MODE AndAlso strSize.Width = 134 Then
+                                                                If tac.status <> OM.User.UserStatus.OFFLINE_MODE AndAlso statusTextSize.Width = 134 Then
                                                                     tmpRect = New Rectangle(tmpRect.X + 5, tmpRect.Y - 4, tmpRect.Width, tmpRect.Height)
                                                                 Else
                                                                     tmpRect = New Rectangle(tmpRect.X + 5, tmpRect.Y, tmpRect.Width,
@@ -1303,13 +1303,13 @@ drawImage:
                                                 If IS_ENABLED_IP_RANGE AndAlso tac.DeviceImage IsNot Nothing AndAlso bubbleImage IsNot Nothing AndAlso Not drawRing Then
                                                     tmpRect = New Rectangle(tmpRect.X + 23, tmpRect.Y + 1, tmpRect.Width, tmpRect.Height)
                                                 ElseIf IS_ENABLED_IP_RANGE AndAlso tac.DeviceImage IsNot Nothing AndAlso bubbleImage Is Nothing AndAlso Not drawRing Then
-                                                    If strSize.Width = 134 Then
+                                                    If statusTextSize.Width = 134 Then
                                                         tmpRect = New Rectangle(tmpRect.X + 24, tmpRect.Y - 3, tmpRect.Width, tmpRect.Height)
                                                     Else
                                                         tmpRect = New Rectangle(tmpRect.X + 24, tmpRect.Y + 2, tmpRect.Width, tmpRect.Height)
                                                     End If
                                                 ElseIf Not IS_ENABLED_IP_RANGE AndAlso bubbleImage Is Nothing Then
-                                                    If strSize.Width = 134 Then
+                                                    If statusTextSize.Width = 134 Then
                                                         tmpRect = New Rectangle(tmpRect.X + 11, tmpRect.Y - 3, tmpRect.Width, tmpRect.Height)
                                                     Else
                                                         tmpRect = New Rectangle(tmpRect.X + 11, tmpRect.Y,
