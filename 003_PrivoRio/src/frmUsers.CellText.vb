@@ -1388,9 +1388,9 @@ drawImage:
                     End If
 
                     strDate = FormatSearchDate(tac.MsgDate)
-                    Dim fontSize As SizeF = GetTextSize(strDate)
+                    Dim dateSize As SizeF = GetTextSize(strDate)
 
-                    loc2 = New Point(CInt(loc2.X + 62 - fontSize.Width), loc2.Y + 1)
+                    loc2 = New Point(CInt(loc2.X + 62 - dateSize.Width), loc2.Y + 1)
 
                     TextRenderer.DrawText(e.Graphics, strDate, _cellFontDate, loc2, ColorTranslator.FromHtml("#b1b1ae"))
 
