@@ -145,11 +145,11 @@ Partial Public Class ChatMaster
         End Try
     End Sub
 
-    Public Sub AddMuteMicIcon(xarg As ExtendsChatArgs, str As Boolean)
+    Public Sub AddMuteMicIcon(xarg As ExtendsChatArgs, show As Boolean)
         Try
             ' picMore and its panel are removed and added back so they stay after the mic icon in
             ' the container's control order.
-            If str Then
+            If show Then
                 pnlChatToolContainer.Controls.Remove(picMore)
                 pnlChatToolContainer.Controls.Remove(pnlMoreIcons)
                 pnlChatToolContainer.Controls.Add(picMicMute)
