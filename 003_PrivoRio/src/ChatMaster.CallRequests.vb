@@ -11,15 +11,15 @@ Imports System.Net.Http
 Partial Public Class ChatMaster
     Inherits OM.Plugin.Details
 
-    Public Sub ShowVideoVoiceRequest(xArg As ExtendsChatArgs, str As String, chan As String,
+    Public Sub ShowVideoVoiceRequest(xArg As ExtendsChatArgs, callType As String, chan As String,
                                      msg As Protocol.client.Message, Optional sendername As String = "")
         Try
 
             If xArg IsNot Nothing Then
-                OM.Common.Func.LogData("RDPro: RD request received (" & str & ") for " & xArg.Key)
+                OM.Common.Func.LogData("RDPro: RD request received (" & callType & ") for " & xArg.Key)
             End If
 
-            If xArg IsNot Nothing AndAlso str.ToLower().Equals("remotedesktop") Then
+            If xArg IsNot Nothing AndAlso callType.ToLower().Equals("remotedesktop") Then
                 Dim activeViewer = BELREDOR.RDPro.RdProSessions.IsViewing(xArg.Key)
                 If activeViewer Then
                     ' In a one-to-one chat, any second remote desktop request while an RDPro
@@ -42,14 +42,14 @@ Partial Public Class ChatMaster
 
             ' A true result means the request was handled by the RDPro fallback, so no ringing or
             ' prompt is shown.
-            If TryAutoAcceptRDProFallback(xArg, str, chan, sendername) Then
+            If TryAutoAcceptRDProFallback(xArg, callType, chan, sendername) Then
                 Exit Sub
             End If
 
             ' Only an exact "voice" or "remotedesktop" is recognised here. Any other value is
             ' handled as a video request.
-            Dim voicecall As Boolean = str.Equals("voice")
-            Dim remotedesk As Boolean = str.Equals("remotedesktop")
+            Dim voicecall As Boolean = callType.Equals("voice")
+            Dim remotedesk As Boolean = callType.Equals("remotedesktop")
             ' The codec settings are stored in a shared global and stay in effect for later calls.
             If msg.HasAttribute("codecsettings") Then
                 OM.Common.Modcommon.VOICE_CODEC_SETTINGS = msg.GetAttribute("codecsettings")
@@ -164,16 +164,16 @@ Partial Public Class ChatMaster
             OM.Common.Func.LogData("AddMuteMIcIcon", ex)
         End Try
     End Sub
-    Public Sub ReJoinChannel(xArg As ExtendsChatArgs, str As String)
+    Public Sub ReJoinChannel(xArg As ExtendsChatArgs, callType As String)
         Try
             ' Any rejoin other than desktop sharing closes the previous sessions first when a
             ' voice or video call is flagged.
-            If Not str.ToLower.Equals("desktop") Then
+            If Not callType.ToLower.Equals("desktop") Then
                 If VOICECALL OrElse VIDEOCALL Then
                     ClosePreviousRD()
                 End If
             End If
-            If str.ToLower.Equals("voice") Then
+            If callType.ToLower.Equals("voice") Then
                 VOICECALL = True
                 VOICECALL_KEY = xArg.Key
                 ChangeVoicechatImage(xArg, "G")
@@ -191,7 +191,7 @@ Partial Public Class ChatMaster
                 End If
                 ADDRDVChandler(xArg)
                 xArg.RDVC.ActivatePopup(xArg.MuteChatTag, False, True, REMOTEDESK, "")
-            ElseIf str.Equals("desktop") Then
+            ElseIf callType.Equals("desktop") Then
                 xArg.RD = New OM.RD.RemoteDesktop
                 ADDRDhandler(xArg)
                 Dim groupCall As Boolean = False
@@ -412,11 +412,11 @@ Partial Public Class ChatMaster
             Return False
         End Try
     End Function
-    Public Sub AcceptVideoVoiceRequest(xArg As ExtendsChatArgs, str As String, chan As String, Optional sendername As String = "")
+    Public Sub AcceptVideoVoiceRequest(xArg As ExtendsChatArgs, callType As String, chan As String, Optional sendername As String = "")
         Try
             ' A pending RDPro offer for this chat takes the RDPro accept path and skips the server
             ' remote desktop flow entirely.
-            If str.ToLower().Equals("remotedesktop") AndAlso xArg IsNot Nothing Then
+            If callType.ToLower().Equals("remotedesktop") AndAlso xArg IsNot Nothing Then
                 If _rdProPendingViewOffers.ContainsKey(xArg.Key) OrElse
                    _rdProPendingGroupViewOffers.ContainsKey(xArg.Key) Then
                     StopRinging()
@@ -427,7 +427,7 @@ Partial Public Class ChatMaster
             End If
 
             Try
-                Dim remotedesk As Boolean = str.ToLower().Equals("remotedesktop")
+                Dim remotedesk As Boolean = callType.ToLower().Equals("remotedesktop")
                 ' When a remote desktop share is accepted during an ongoing call on the same chat,
                 ' Vchannel and Vsender are kept. Overwriting them would point the running call at
                 ' the share's channel.
@@ -490,7 +490,7 @@ Partial Public Class ChatMaster
                 msg.SetAttribute("A", "1")
                 msg.SetAttribute("K", chan)
                 Dim autoAcceptedP2P As Boolean = False
-                If str.ToLower.Equals("voice") Then
+                If callType.ToLower.Equals("voice") Then
                     VOICECALL = True
                     VOICECALL_KEY = xArg.Key
                     ChangeVoicechatImage(xArg, "G")
@@ -586,7 +586,7 @@ Partial Public Class ChatMaster
                 End If
                 ' Runs even after a peer-to-peer accept, so the user's other devices always stop
                 ' ringing for this request.
-                CancelVideoVoiceRequestofOtherDevices(xArg, str)
+                CancelVideoVoiceRequestofOtherDevices(xArg, callType)
             Catch ex As Exception
                 OM.Common.Func.LogData(ex)
             End Try
@@ -595,7 +595,7 @@ Partial Public Class ChatMaster
         End Try
     End Sub
 
-    Public Sub CancelVideoVoiceRequestofOtherDevices(xArg As ExtendsChatArgs, str As String, Optional sendername As String = "")
+    Public Sub CancelVideoVoiceRequestofOtherDevices(xArg As ExtendsChatArgs, callType As String, Optional sendername As String = "")
         Try
             If xArg Is Nothing Then
                 Exit Sub
@@ -613,9 +613,9 @@ Partial Public Class ChatMaster
                 msg.To = ExClient.Client().MyJid
             End If
             msg.SetAttribute("A", "0")
-            If str.Equals("voice") Then
+            If callType.Equals("voice") Then
                 msg.SetAttribute("cmd", 56)
-            ElseIf str.Equals("remotedesktop") Then
+            ElseIf callType.Equals("remotedesktop") Then
                 msg.SetAttribute("cmd", 54)
             Else
                 msg.SetAttribute("cmd", 55)
