@@ -466,16 +466,16 @@ Partial Public Class frmUsers
             Dim img As Image = Nothing
             If Not String.IsNullOrEmpty(providerName) Then
                 Dim providerFileName As String = $"{providerName}.png"
-                Dim imgFile1 As String = IO.Path.Combine(TEMP_AI_CHAT_PATH, providerFileName)
+                Dim providerImagePath As String = IO.Path.Combine(TEMP_AI_CHAT_PATH, providerFileName)
 
                 ' Provider icons are cached as "<provider>.png" and fetched only when the file is
                 ' missing.
-                If Not IO.File.Exists(imgFile1) Then
+                If Not IO.File.Exists(providerImagePath) Then
                     ProviderImageHelper.GetProviderImage(TEMP_AI_CHAT_PATH, serverUrl, providerName)
                 End If
 
                 ' Checked again because the fetch may not produce the file.
-                If IO.File.Exists(imgFile1) Then
+                If IO.File.Exists(providerImagePath) Then
                     img = OM.Common.Modcommon.CropToCircle(OM.Common.Modcommon.ImageFromFile(IO.Path.Combine(TEMP_AI_CHAT_PATH, providerFileName), False, False), 21)
                 End If
             End If
