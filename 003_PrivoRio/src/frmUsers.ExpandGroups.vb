@@ -336,24 +336,24 @@ Partial Public Class frmUsers
         Try
             ' Cleared first so that reopening the menu does not duplicate items.
             menu.DropDownItems.Clear()
-            Dim gps As List(Of CustomGroup)
+            Dim customGroups As List(Of CustomGroup)
 
             If Not String.IsNullOrEmpty(chatroomKey) Then
-                gps = OMDB.GetDefaultCustomGroup()
+                customGroups = OMDB.GetDefaultCustomGroup()
             Else
-                gps = OMDB.GetAllCustomGroups()
+                customGroups = OMDB.GetAllCustomGroups()
             End If
 
-            If gps IsNot Nothing Then
+            If customGroups IsNot Nothing Then
                 ' When the list has no default group, a Favorites item with id 0 is still offered
                 ' first.
-                If gps.Where(Function(g) g.IsDefault).Count = 0 Then
+                If customGroups.Where(Function(g) g.IsDefault).Count = 0 Then
                     menu.DropDownItems.Add(New GroupToolStripMenuItem(0, ChangeLanguageForText("Favorites"), False, AddressOf AddToMyGroup, "", ""))
                 End If
             End If
 
             ' An empty list leaves only that Favorites item; Nothing leaves the menu empty.
-            If gps Is Nothing OrElse gps.Count = 0 Then Return
+            If customGroups Is Nothing OrElse customGroups.Count = 0 Then Return
 
             Dim allGroupUsers As List(Of CustomGroupUser) = OMDB.GetCustomGroupUsers()
             Dim group As OM.OMDB.DTO.CustomGroup
@@ -361,7 +361,7 @@ Partial Public Class frmUsers
             Dim containUser As Boolean
             Dim userCount As Integer = 0
 
-            For Each group In gps
+            For Each group In customGroups
                 containUser = False
                 ' Only direct members are counted; rows with a ParentServerCustomGroupId are left
                 ' out.
