@@ -236,9 +236,8 @@ Public Class Actions
 
     Public Shared Sub RequestSuggestReply(chatKey As String, message As String, pluginid As String)
         Try
-            ' Unlike alternate replies and email improvement, this sends on the existing client
-            ' without queuing or connecting first.
-            OBO_CLIENT.SendMessage(CInt(OboCAD.SUGGESTREPLY), message, chatKey, pluginid, "", "", "")
+            ' As with alternate replies, a request made before sign-in waits under PRE_REQUEST.
+            ConnectAndSendMessage(CInt(OboCAD.SUGGESTREPLY), message, chatKey, pluginid)
         Catch ex As Exception
             LogData(ex)
         End Try

@@ -43,6 +43,36 @@ Public Class OboBotTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ASuggestReplyAskedBeforeAnyConnectionGetsItsReply()
+        Dim host As New FakeHost(GetType(OM.Plugin.IPluginHost))
+        host.Results("GetServerIpOnly") = "127.0.0.1"
+        host.Results("GetCustomAuthMessage") = "auth-message"
+        host.Results("GetSessionID") = "session-1"
+        Dim oboModule As New OboModule()
+        oboModule.Init(host.Proxy(Of OM.Plugin.IPluginHost)(), "obo", CStr(_port))
+        ' the help-desk plug-in asks for a suggested reply while no bot connection exists
+        Dim request As New OM.Packet.protocol.client.Message()
+        request.SetAttribute("suggestreply", "is the invoice paid")
+        request.SetAttribute("chatkey", "desk-7")
+        request.SetAttribute("plugin_id", "desk")
+        Try
+            Actions.ProcessMessage(request)
+
+            ' the whole reply reaches the help-desk plug-in under the request's chat key
+            Assert.True(WaitFor(Function()
+                                    SyncLock host.Calls
+                                        Return host.Calls.Any(Function(c) c.MethodName = "SendMessageToMyPlugin" AndAlso
+                                            CType(c.Args(1), OM.Packet.protocol.client.Message).Id = "desk-7" AndAlso
+                                            CType(c.Args(1), OM.Packet.protocol.client.Message).HasAttribute("suggestreply") AndAlso
+                                            CType(c.Args(1), OM.Packet.protocol.client.Message).GetAttribute("done") = "1")
+                                    End SyncLock
+                                End Function))
+        Finally
+            oboModule.SignOff()
+        End Try
+    End Sub
+
     Private Shared Function WaitFor(cond As Func(Of Boolean)) As Boolean
         Dim until = DateTime.UtcNow.AddSeconds(10)
         While DateTime.UtcNow < until
