@@ -290,6 +290,9 @@ Public Class DailyReport
 
     Private Sub OnReceivedDailyReportSummary(ByVal mode As String, ByVal summaryDetails As DailySummaryDetails)
         Try
+            ' A late reply for an earlier filter is dropped, so it does not reach the grid cleared
+            ' for the new one.
+            If _dailySummary IsNot Nothing AndAlso (summaryDetails.StartDate <> _dailySummary.StartDate OrElse summaryDetails.EndDate <> _dailySummary.EndDate OrElse summaryDetails.Department <> _dailySummary.Department OrElse summaryDetails.UserID <> _dailySummary.UserID) Then Return
             ' The server's object replaces the request, and its IsDone, IsMaxUsers and IsFullLoad
             ' drive scrolling, the date caps and export.
             _dailySummary = summaryDetails

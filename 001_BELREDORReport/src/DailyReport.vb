@@ -347,6 +347,9 @@ Public Class DailyReport
     Private _slimScrollDaily As SlimGridScrollBar
     Private Sub OnReceivedDailyReportSummary(mode As String, summaryDetails As DailySummaryDetails)
         Try
+            ' A late reply for an earlier filter is dropped, so it does not reach the grid cleared
+            ' for the new one.
+            If _dailySummary IsNot Nothing AndAlso (summaryDetails.StartDate <> _dailySummary.StartDate OrElse summaryDetails.EndDate <> _dailySummary.EndDate OrElse summaryDetails.Department <> _dailySummary.Department OrElse summaryDetails.UserID <> _dailySummary.UserID) Then Return
             ' The server's object replaces the request object. Its IsDone, IsMaxUsers and
             ' IsFullLoad flags drive scrolling, date trimming and export from here on.
             _dailySummary = summaryDetails

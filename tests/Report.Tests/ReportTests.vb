@@ -96,6 +96,22 @@ Public Class ReportTests
         Assert.Equal(3, rows.Single().SC)
     End Sub
 
+    ''' <summary>The date is changed while the first WorkTime reply is on its way: that late reply for the old range stays out of the grid.</summary>
+    <Fact>
+    Public Sub LateWorkTimeReplyForTheOldDateIsNotShown()
+        TestDisplay.Ensure()
+        Using form As New DailyReport(New ReportGroupsRooms With {.Departments = {"Sales"}})
+            form.Show()
+            Dim oldReply = JObject.Parse(Sent().Last().Body)
+            CType(form.Controls.Find("cboDate", True).Single(), OM.Common.Roundedcombobox).CBox.SelectedIndex = 1 ' Yesterday
+            oldReply("DailyReports") = JArray.Parse("[{""DT"":""2024-03-15 00:00:00"",""UN"":""Bob"",""WD"":""01:00:00"",""BD"":""00:00:00""}]")
+            oldReply("IsDone") = True
+            _module.OnReceived(ReportReply("DAILYREPORT", oldReply.ToString()))
+            Application.DoEvents()
+            Assert.Equal(0, CType(form.Controls.Find("dgvDailyReport", True).Single(), DataGridView).Rows.Count)
+        End Using
+    End Sub
+
     <Fact>
     Public Sub LogRequestAsksForTheWholeStartMonth()
         Actions.RequestDownloadLogs(New OM.Packet.Jid("9@chat.local"), New Date(2024, 3, 15), New Date(2024, 3, 20))
