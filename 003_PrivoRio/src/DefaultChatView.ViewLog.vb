@@ -181,7 +181,7 @@ Partial Public Class DefaultChatView
         Else
             lbltext = "   Announcement To: "
         End If
-        Return "<div id=""" & bgID & """ class='" & bgColor & "'><div class='bottom_8_sep'></div><span  class=""logfromnamea"">" & HtmlHelper.EmbedImageToHtmlImage(My.Resources.ann3, "ac6.png", , "bottom") & lbltext & fromName & "</span> <span class=""msg_timeannounce"">" & Modcommon.ToFullDateTimeFormat(dt) & "</span></div><br />"
+        Return "<div id=""" & bgID & """ class='" & bgColor & "'><div class='bottom_8_sep'></div><span  class=""logfromnamea"">" & HtmlHelper.EmbedImageToHtmlImage(My.Resources.ann3, "ac6.png", , "bottom") & lbltext & System.Net.WebUtility.HtmlEncode(fromName) & "</span> <span class=""msg_timeannounce"">" & Modcommon.ToFullDateTimeFormat(dt) & "</span></div><br />"
     End Function
 
     Public Function GetViewLogMailDisplayname(ByVal bgID As String, ByVal fromName As String, ByVal dt As Date, Optional ByVal ccName As String = "", Optional ByVal type As String = "") As String Implements IChatView.GetViewLogMailDisplayname
@@ -191,11 +191,11 @@ Partial Public Class DefaultChatView
         Else
             lbltext = "   Mail To: "
         End If
-        Return "<div id=""" & bgID & """><div class='bottom_8_sep'></div><span  class=""logfromnamea"">" & HtmlHelper.EmbedImageToHtmlImage(My.Resources.emaill, "ac3.png", , "bottom") & lbltext & fromName & "</span> <span class=""msg_timeannounce"">" & Modcommon.ToFullDateTimeFormat(dt) & "</span>" & IIf(Not String.IsNullOrEmpty(ccName), "<div  class=""logfromname"">   Mail CC: " & ccName & "</div>", "") & "</div><br />"
+        Return "<div id=""" & bgID & """><div class='bottom_8_sep'></div><span  class=""logfromnamea"">" & HtmlHelper.EmbedImageToHtmlImage(My.Resources.emaill, "ac3.png", , "bottom") & lbltext & System.Net.WebUtility.HtmlEncode(fromName) & "</span> <span class=""msg_timeannounce"">" & Modcommon.ToFullDateTimeFormat(dt) & "</span>" & IIf(Not String.IsNullOrEmpty(ccName), "<div  class=""logfromname"">   Mail CC: " & System.Net.WebUtility.HtmlEncode(ccName) & "</div>", "") & "</div><br />"
     End Function
 
     Public Function GetViewlogDisplaynameHTML(ByVal bgID As String, ByVal userID As Long, ByVal displayName As String) As String Implements IChatView.GetViewlogDisplaynameHTML
-        Return "<br /><div id=""" & bgID & """><div  class=""logfromname "">" & HtmlHelper.GetUserImage(UserCollection.GetUser(userID)) & "   " & displayName & "</div></div><div class='sep'></div>"
+        Return "<br /><div id=""" & bgID & """><div  class=""logfromname "">" & HtmlHelper.GetUserImage(UserCollection.GetUser(userID)) & "   " & System.Net.WebUtility.HtmlEncode(displayName) & "</div></div><div class='sep'></div>"
     End Function
 
     Public Function GetViewLogAnnouncement(ByVal bgID As String, ByVal readImg As String, ByVal messageID As String, ByVal content As String, Optional ByVal attachedFiles As String = "") As String Implements IChatView.GetViewLogAnnouncement
@@ -226,7 +226,7 @@ Partial Public Class DefaultChatView
         Dim reactedMessage = String.Empty
         Dim reactedIcon = String.Empty
         content = HtmlHelper.InjectImportantIcon(content, replyMessageID)
-        Return "<div id='" & bgID & "'>" & IIf(sameUser = False, "<span class='" & IIf(isMe, "currentusernickname", "nickname") & "' dt='" & dt.ToString("hh:mm tt", CultureInfo.InvariantCulture) & "'> " & fromName & " </span><span class=""msg_time"">" & Modcommon.ToFullDateTimeFormat(dt) & "</span><div class='sep'></div>", "") & fileSep & GetBulletMessage(messageID, readImg, editbullet & fileBullet, , , dt, , fromName) & "<div draggable='false' class='msg_body" & HtmlHelper.GetImportantCss(replyMessageID) & "' id='c_" & messageID & "' " & GetTmArg(dt) & GetUnArg(fromName) & " >" & replyMessage & content & forwardMessage & GetFileDescriptionHtml(fileDescription) & reactedMessage & "</div>" & ImportantMsges & reactedIcon & "</div><div class='sep'></div>"
+        Return "<div id='" & bgID & "'>" & IIf(sameUser = False, "<span class='" & IIf(isMe, "currentusernickname", "nickname") & "' dt='" & dt.ToString("hh:mm tt", CultureInfo.InvariantCulture) & "'> " & System.Net.WebUtility.HtmlEncode(fromName) & " </span><span class=""msg_time"">" & Modcommon.ToFullDateTimeFormat(dt) & "</span><div class='sep'></div>", "") & fileSep & GetBulletMessage(messageID, readImg, editbullet & fileBullet, , , dt, , fromName) & "<div draggable='false' class='msg_body" & HtmlHelper.GetImportantCss(replyMessageID) & "' id='c_" & messageID & "' " & GetTmArg(dt) & GetUnArg(fromName) & " >" & replyMessage & content & forwardMessage & GetFileDescriptionHtml(fileDescription) & reactedMessage & "</div>" & ImportantMsges & reactedIcon & "</div><div class='sep'></div>"
     End Function
 
     Public Function GetViewlogGroupchatDisplayname(ByVal bgID As String, ByVal logo As String, ByVal users As String) As String Implements IChatView.GetViewlogGroupchatDisplayname

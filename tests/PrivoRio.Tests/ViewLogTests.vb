@@ -92,4 +92,22 @@ Public Class ViewLogTests
         Assert.Contains("plan {draft}.png", html)
     End Sub
 
+    <Fact>
+    Public Sub ASendersNameWithMarkupCharactersIsShownAsText()
+        Dim dir = Path.Combine(Path.GetTempPath(), "pr-vl-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        Modcommon.OMLOGDB = New OMLogRepository(Path.Combine(dir, "OMLog.db3"))
+        Modcommon.ICHAT_DESIGN = New PrivoRio.DefaultChatView()
+        ExClient.Init(New XMPPClient With {.UserId = 1, .UserKey = "1@chat.local", .Displayname = "Me", .MyJid = New Jid("1@chat.local")})
+        Dim dec As New Date(2026, 12, 3, 9, 15, 0)
+        Modcommon.OMLOGDB.InsertUserLogTable(Modcommon.OMLOGDB.CTableName(dec), New UserLog With {.MessageID = "d1", .UserID = 2, .Type = "R", .FromName = "R&D <Sales>", .ToName = "Me", .Message = "budget for january", .CreatedTime = ToStandardDateString(dec)})
+
+        Dim view As New PrivoRio.ViewLog(1, "Me", Nothing)
+        view.AppendLogforDate(Modcommon.OMLOGDB.CTableName(dec), New Date(2026, 12, 1), New Date(2026, 12, 31, 23, 59, 59))
+        Dim html As String = view.GetLogList()
+
+        Assert.Contains("R&amp;D &lt;Sales&gt;", html)
+        Assert.DoesNotContain("<Sales>", html)
+    End Sub
+
 End Class
