@@ -442,6 +442,7 @@ Public Class ChatLogHelper
             Dim msg As OM.Packet.protocol.client.Message
             Dim unseenLogs As New List(Of OM.OMDB.DTO.UserLog)
             Dim saveLogs As New List(Of SaveLogDetail)
+            Dim retryLogs As New List(Of SaveLogDetail)
             Dim myDisplayName As String = ExClient.Client.Displayname
             Dim saveLog As SaveLogDetail
 
@@ -450,15 +451,16 @@ Public Class ChatLogHelper
                     msg = _elementQueue.Dequeue()
                     saveLog = Actions.ParseMessageLog(msg)
                     If saveLog IsNot Nothing Then saveLogs.Add(saveLog)
+                    If msg.HasAttribute("retry") Then retryLogs.Add(saveLog)
                 End While
                 ' Ties on CreatedTime keep the OrderId order.
                 saveLogs = saveLogs.OrderBy(Function(log) log.CreatedTime).ThenBy(Function(log) log.OrderId).ToList
                 Dim backUpLog As SaveLogDetail
                 For Each log As SaveLogDetail In saveLogs
                     Dim sMessageID As String = log.messageId
-                    ' msg is the last message dequeued above, so its retry attribute decides for
-                    ' the whole batch whether each entry is first checked against the store.
-                    If msg.HasAttribute("retry") Then
+                    ' An entry whose own message carries the retry attribute is first checked
+                    ' against the store.
+                    If retryLogs.Contains(log) Then
                         If Modcommon.OMLOGDB.CheckLogExists(log.TableName, log.UserID, log.messageId, log.CreatedTime) Then
                             Continue For
                         End If

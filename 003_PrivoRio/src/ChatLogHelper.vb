@@ -617,6 +617,7 @@ Public Class ChatLogHelper
             Dim dtoUserLogs As New List(Of UserLog)
             Dim logDetail As SaveLogDetail
             Dim saveLogDetails As New List(Of SaveLogDetail)
+            Dim retryLogDetails As New List(Of SaveLogDetail)
             Dim owner As String = ExClient.Client.Displayname
 
             If _elementQueue IsNot Nothing AndAlso _elementQueue.Count > 0 Then
@@ -627,6 +628,7 @@ Public Class ChatLogHelper
                     logDetail = Actions.ParseMessageLog(m)
                     If logDetail Is Nothing Then Continue While
                     saveLogDetails.Add(logDetail)
+                    If m.HasAttribute("retry") Then retryLogDetails.Add(logDetail)
                 End While
 
                 ' Sorting by CreatedTime then OrderId applies edits, reactions and deletions after
@@ -636,7 +638,7 @@ Public Class ChatLogHelper
                 For Each l In saveLogDetails
                     Dim messageID = l.messageId
 
-                    If m.HasAttribute("retry") Then
+                    If retryLogDetails.Contains(l) Then
                         'Yes Retry then check exists
                         If Modcommon.OMLOGDB.CheckLogExists(l.TableName, l.UserID, l.messageId, l.CreatedTime) Then
                             Continue For

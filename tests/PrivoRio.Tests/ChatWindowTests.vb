@@ -170,4 +170,32 @@ Public Class ChatWindowTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub ASyncedMessageSentAgainThatIsAlreadyLoggedOpensNoChat()
+        Dim dir = Path.Combine(Path.GetTempPath(), "pr-chat-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        SignIn(dir)
+        Modcommon.OMDB = New OMRepository(Path.Combine(dir, "OM.db3"))
+        OM.User.UserCollection.Add(7301L, New OM.User.LUser With {.UserId = 7301, .Name = "DORA", .Key = "7301@chat.local", .JKey = New Jid("7301@chat.local")})
+        OM.User.UserCollection.Add(7302L, New OM.User.LUser With {.UserId = 7302, .Name = "EVAN", .Key = "7302@chat.local", .JKey = New Jid("7302@chat.local")})
+        Dim seen As Date = Now.AddMinutes(-10)
+        ' dora's message, logged and read in an earlier session
+        Modcommon.OMLOGDB.InsertUserLogTable(Modcommon.OMLOGDB.CTableName(seen), New OM.OMDB.DTO.UserLog With {.MessageID = "y1", .UserID = 7301, .Type = "R", .FromName = "DORA", .ToName = "Me", .Message = "lunch at 12", .CreatedTime = ToStandardDateString(seen), .IsUnread = False})
+
+        ' the sign-in sync's answer: dora's message sent again (retry), then a new one from evan
+        PrivoRio.Actions.RequestCentralLogOnly()
+        For Each m In {New Message With {.Type = MessageType.chat, .From = New Jid("7301@chat.local"), .To = New Jid("1@chat.local"), .Body = "lunch at 12", .Id = "y1"},
+                       New Message With {.Type = MessageType.chat, .From = New Jid("7302@chat.local"), .To = New Jid("1@chat.local"), .Body = "report is ready", .Id = "y2"}}
+            m.SetAttribute("mt", CInt(MessageType.get_cetnralmessage))
+            m.SetAttribute("tcnt", 2)
+            m.SetAttribute("dt", PrivoRio.StringHelper.UTCFormatDate(If(m.Id = "y1", seen, Now.AddMinutes(-1))))
+            If m.Id = "y1" Then m.SetAttribute("retry", "1")
+            PrivoRio.Actions.ProcessMessage(ExClient.Client(), m)
+        Next
+        PrivoRio.ChatLogHelper.OpenChatWindows(New String() {})
+
+        Assert.True(Modcommon.ICHAT_TABS.IsChatFormExsits("7302@chat.local"))
+        Assert.False(Modcommon.ICHAT_TABS.IsChatFormExsits("7301@chat.local"))
+    End Sub
+
 End Class
