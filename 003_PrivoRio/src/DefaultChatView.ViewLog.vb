@@ -203,7 +203,7 @@ Partial Public Class DefaultChatView
     End Function
 
     Public Function GetViewLogMail(ByVal bgID As String, ByVal subject As String, ByVal readImg As String, ByVal messageID As String, ByVal content As String, Optional ByVal attachedFiles As String = "") As String Implements IChatView.GetViewLogMail
-        Return "<div id=""" & bgID & """><div id=""" & bgID & """ draggable=""false"" class=""msg_body""> Subject : " & subject & "</div><br />" & IIf(Not String.IsNullOrEmpty(attachedFiles), "<div id=""" & bgID & """ class=""msg_body""> Files Attached: " & attachedFiles & "</div><br />", "") & "<span class=""bullet"">" & readImg & "</span><span draggable=""false""  class=""msg_body"" id='c_" & messageID & "' >" & content & "</span><br /><br></div>"
+        Return "<div id=""" & bgID & """><div id=""" & bgID & """ draggable=""false"" class=""msg_body""> Subject : " & System.Net.WebUtility.HtmlEncode(subject) & "</div><br />" & IIf(Not String.IsNullOrEmpty(attachedFiles), "<div id=""" & bgID & """ class=""msg_body""> Files Attached: " & attachedFiles & "</div><br />", "") & "<span class=""bullet"">" & readImg & "</span><span draggable=""false""  class=""msg_body"" id='c_" & messageID & "' >" & content & "</span><br /><br></div>"
     End Function
 
     Public Function GetViewLogVoice(ByVal bgID As String, ByVal content As String, ByVal dt As Date) As String Implements IChatView.GetViewLogVoice

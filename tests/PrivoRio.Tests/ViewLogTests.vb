@@ -101,12 +101,14 @@ Public Class ViewLogTests
         ExClient.Init(New XMPPClient With {.UserId = 1, .UserKey = "1@chat.local", .Displayname = "Me", .MyJid = New Jid("1@chat.local")})
         Dim dec As New Date(2026, 12, 3, 9, 15, 0)
         Modcommon.OMLOGDB.InsertUserLogTable(Modcommon.OMLOGDB.CTableName(dec), New UserLog With {.MessageID = "d1", .UserID = 2, .Type = "R", .FromName = "R&D <Sales>", .ToName = "Me", .Message = "budget for january", .CreatedTime = ToStandardDateString(dec)})
+        Modcommon.OMLOGDB.InsertUserLogTable(Modcommon.OMLOGDB.CTableName(dec), New UserLog With {.MessageID = "d2", .UserID = 2, .Type = "R", .IsMail = True, .Subject = "Q1 <draft>", .FromName = "R&D <Sales>", .ToName = "Me", .Message = "see the plan", .CreatedTime = ToStandardDateString(dec.AddMinutes(1))})
 
         Dim view As New PrivoRio.ViewLog(1, "Me", Nothing)
         view.AppendLogforDate(Modcommon.OMLOGDB.CTableName(dec), New Date(2026, 12, 1), New Date(2026, 12, 31, 23, 59, 59))
         Dim html As String = view.GetLogList()
 
         Assert.Contains("R&amp;D &lt;Sales&gt;", html)
+        Assert.Contains("Q1 &lt;draft&gt;", html)
         Assert.DoesNotContain("<Sales>", html)
     End Sub
 
