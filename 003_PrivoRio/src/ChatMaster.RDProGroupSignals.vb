@@ -28,8 +28,8 @@ Partial Public Class ChatMaster
             If String.IsNullOrEmpty(group) Then Return
             Dim senderBare As String = msg.From.Bare
             ' True only for a sender in the member list of the room we host ourselves. A=1 and F=1
-            ' from anyone else are ignored, and C / A=0 from a non-member is treated as that host
-            ' stopping.
+            ' from anyone else are ignored, R from anyone else is answered with A=0, and C / A=0
+            ' from a non-member is treated as that host stopping.
             Dim isMember As Boolean = _rdProGroupHostRoom = group AndAlso _rdProGroupMembers.ContainsKey(senderBare)
 
             If msg.HasAttribute("P") Then
@@ -78,15 +78,17 @@ Partial Public Class ChatMaster
                 End If
 
             ElseIf msg.HasAttribute("R") Then
-                ' Re-request: if we are hosting this room, resend the offer.
-                If _rdProGroupHostRoom = group AndAlso _rdProGroupHostInfo IsNot Nothing Then
+                ' Re-request: if we are hosting this room and the sender is one of its members,
+                ' resend the offer.
+                If isMember AndAlso _rdProGroupHostInfo IsNot Nothing Then
                     Dim member As RdProGroupMember = Nothing
                     ' The member's stored target is updated to the resource that re-requested, so
                     ' a later C=1 reaches it.
                     If _rdProGroupMembers.TryGetValue(senderBare, member) Then member.ToJid = msg.From
                     SendRDProGroupOffer(msg.From, group, _rdProGroupHostName, _rdProGroupHostInfo, _rdProGroupHostControl)
                 Else
-                    ' A=0 tells the requester we no longer host this room.
+                    ' A=0 tells the requester there is no offer for it: we no longer host this
+                    ' room, or it is not one of the room's members.
                     SendRDProGroupSimple(msg.From, group, "A", "0")
                 End If
             End If
