@@ -613,6 +613,7 @@ Partial Public Class ChatMaster
             m.Type = xArg.MessageType
             m.To = GetSendToKey(xArg)
             m.Namespace = String.Empty
+            m.Chatstate = cState
             If xArg.IsChatRoom Then
                 m.SetAttribute("chatroom", "1")
                 If xArg.IsRemoteServer Then

@@ -652,6 +652,7 @@ Partial Class ChatMaster
             msg.Type = xArg.MessageType
             msg.To = GetSendToKey(xArg)
             msg.Namespace = String.Empty
+            msg.Chatstate = cState
             If xArg.IsChatRoom Then
                 msg.SetAttribute("chatroom", "1")
                 If xArg.IsRemoteServer Then

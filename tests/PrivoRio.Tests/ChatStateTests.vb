@@ -79,6 +79,16 @@ Public Class ChatStateTests
     End Sub
 
     <Fact>
+    Public Sub ATypingNoticeTellsTheOtherSideTheState()
+        Dim chat = OpenBobsChat()
+
+        GetType(PrivoRio.ChatMaster).GetMethod("txtsend_KeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(chat, {chat.txtSend, New KeyEventArgs(Keys.H)})
+
+        Dim notice = AtBob(Function(m) m.Body Is Nothing)
+        Assert.Equal(OM.Packet.protocol.advanced.chatstates.Chatstate.typing, notice.Chatstate)
+    End Sub
+
+    <Fact>
     Public Sub SlashAAlertsOnceOnTheUsersNextStatusChange()
         OpenBobsChat()
         PrivoRio.SystemCommands.Init()
