@@ -421,9 +421,9 @@ Partial Public Class ChatMaster
                                                     ClearRDProGroupSession(roomKey, "library stream-end -> host stopped sharing")
                                                     Return
                                                 End If
-                                                ' Every count change that reaches here restarts the
-                                                ' two-minute timer from zero.
-                                                ArmRDProGroupIdle(roomKey)
+                                                ' A count change to no viewer restarts the two-minute
+                                                ' timer from zero; a connected viewer disarms it.
+                                                If viewerCount = 0 Then ArmRDProGroupIdle(roomKey) Else DisarmRDProGroupIdle()
                                             End Sub))
         Catch ex As Exception
             Common.Func.LogData("OnRDProGroupViewersChanged", ex)
