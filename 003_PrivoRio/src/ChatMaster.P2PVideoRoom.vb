@@ -716,11 +716,12 @@ Partial Public Class ChatMaster
             If c Is Nothing OrElse c.PopupShell IsNot Nothing Then Return
             roomKey = c.Key
 
-            RunOnChatForm(roomKey, Sub() ShowP2PVideoRoomPopup(GetP2PVideoRoom(roomKey)))
+            Dim popup As New VideoPopupClosure() With {.RoomKey = roomKey}
+            RunOnChatForm(roomKey, AddressOf popup.ShowPopup)
 
             Dim popupTimer As System.Threading.Timer = Nothing
-            ' The timer fires once, disposes itself, and after 1.2 s closes the popup only if the
-            ' call is still current.
+            ' The timer fires once, disposes itself, and after 1.2 s brings the popup to the front
+            ' only if the call is still current.
             popupTimer = New System.Threading.Timer(
                 Sub(state)
                     popupTimer.Dispose()
@@ -731,7 +732,7 @@ Partial Public Class ChatMaster
 
                             If Not InP2PVideoRoomCall(current) Then Return
 
-                            CloseP2PVideoRoomPopup(current)
+                            If current.PopupShell IsNot Nothing Then current.PopupShell.RaiseP2PVideoPopup()
                         End Sub)
                 End Sub, Nothing, 1200, System.Threading.Timeout.Infinite)
 
