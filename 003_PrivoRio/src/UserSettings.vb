@@ -213,8 +213,8 @@ Friend NotInheritable Class UserSettings
   End Function
 
   ''' <summary>
-  ''' Writes every public property as one row, including unchanged ones. Exceptions are swallowed
-  ''' and True is returned either way, so the result does not show whether SaveSettings ran.
+  ''' Writes every public property as one row, including unchanged ones. An exception returns
+  ''' False; otherwise True.
   ''' </summary>
   Private Shared Function SetSettings(ByVal settingObject As Object) As Boolean
     Try
@@ -246,6 +246,7 @@ Friend NotInheritable Class UserSettings
       Next
       Modcommon.OMDB.SaveSettings(settings)
     Catch ex As Exception
+      Return False
     End Try
     Return True
   End Function

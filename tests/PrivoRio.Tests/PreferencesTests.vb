@@ -112,6 +112,18 @@ Public Class PreferencesTests
     End Sub
 
     <Fact>
+    Public Sub SavingOptionsWithNoSettingsStoreReportsFailure()
+        Dim db = Modcommon.OMDB
+        Try
+            ' no one signed in yet, so no local settings store
+            Modcommon.OMDB = Nothing
+            Assert.False(PrivoRio.UserSettings.SetGeneralOptions(New PrivoRio.GeneralOptions()))
+        Finally
+            Modcommon.OMDB = db
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub RemovingTheOnlyHiddenGroupEmptiesItsList()
         Using sv As New StandIn()
             SignIn(sv, "ann")
