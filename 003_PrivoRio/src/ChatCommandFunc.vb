@@ -47,7 +47,7 @@ Public Class ChatCommandFunc
             ' This uses the same pattern and array layout as
             ' ChatCommandListBoxArgType.ConvertToArray, so change both together. "@bob x" gives
             ' {"@", "bob", "x"}.
-            Dim pattern As String = "(<a[^>]*>([^<]+)</a>)|(""[^""|^<]*"")|([^\s]+)"
+            Dim pattern As String = "(<a[^>]*>([^<]+)</a>)|(""[^""|^<]*"")|([^\s""]+(?=""[^""|^<]*"")|[^\s]+)"
 
             Dim rg As New Regex(pattern, RegexOptions.IgnorePatternWhitespace Or RegexOptions.Multiline Or _
                                               RegexOptions.IgnoreCase Or RegexOptions.Compiled)

@@ -376,10 +376,11 @@ Public Class ChatCommandListBoxArgType
             ' "This is my chatroom"User1=>"This is my chatroom"User1
 
             ' The alternatives are tried in order: a whole anchor element, a double-quoted run,
-            ' then any non-space run. Inside the bracket class, | and ^ are literal, so a quoted
-            ' run cannot contain a double quote, |, ^ or <. IgnorePatternWhitespace drops literal
-            ' spaces added to this pattern, so use \s instead.
-            Dim pattern As String = "(<a[^>]*>([^<]+)</a>)|(""[^""|^<]*"")|([^\s]+)"
+            ' then a non-space run, which ends where a double-quoted run follows it directly.
+            ' Inside the bracket class, | and ^ are literal, so a quoted run cannot contain a
+            ' double quote, |, ^ or <. IgnorePatternWhitespace drops literal spaces added to this
+            ' pattern, so use \s instead.
+            Dim pattern As String = "(<a[^>]*>([^<]+)</a>)|(""[^""|^<]*"")|([^\s""]+(?=""[^""|^<]*"")|[^\s]+)"
             Dim rg As New Regex(pattern, RegexOptions.IgnorePatternWhitespace Or RegexOptions.Multiline Or _
                                               RegexOptions.IgnoreCase Or RegexOptions.Compiled)
             Dim match As MatchCollection = rg.Matches(message)

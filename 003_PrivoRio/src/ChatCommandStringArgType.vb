@@ -224,7 +224,7 @@ Public Class ChatCommandStringArgType
                 hasSpecialCmd = True
             End If
 
-            Dim rg As New Regex("(<a[^>]*>([^<]+)</a>)|(""[^""|^<]*"")|([^\s]+)",
+            Dim rg As New Regex("(<a[^>]*>([^<]+)</a>)|(""[^""|^<]*"")|([^\s""]+(?=""[^""|^<]*"")|[^\s]+)",
                 RegexOptions.IgnoreCase Or RegexOptions.Multiline Or RegexOptions.Compiled Or RegexOptions.IgnorePatternWhitespace)
             Dim matches As MatchCollection = rg.Matches(message)
 

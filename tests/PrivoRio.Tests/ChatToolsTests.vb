@@ -219,6 +219,11 @@ Public Class ChatToolsTests
         Assert.False(_chat.pnlReceive.Enabled)
     End Sub
 
+    <Fact>
+    Public Sub ANameTypedRightBeforeAQuotedRoomNameStaysApartFromIt()
+        Assert.Equal({"@", "bob", """Sales team"""}, PrivoRio.ChatCommandFunc.ConvertToArray("@bob""Sales team"""))
+    End Sub
+
     Public Overrides Sub Dispose()
         Try
             _chat?.Close()
