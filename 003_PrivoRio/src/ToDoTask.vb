@@ -275,10 +275,11 @@ Friend NotInheritable Class ToDoTask
                                         Dim ichat As ChatMaster = ICHAT_TABS.GetGroupChatForm(tabKey)
                                         Dim cArg As ExtendsChatArgs = ICHAT_TABS.GetExtendsArg(ichat, tabKey)
 
-                                        ' -1 means the user is not listed yet, which keeps
-                                        ' repeated commands from adding duplicates.
-                                        If ICHAT_TABS.FindGroupUserIndex(ichat, cArg, lu.Name) = -1 Then
-                                            ICHAT_TABS.AddChatRoomUser(ichat, cArg, lu, "", -1)
+                                        ' -1 means the user is not listed, so there is
+                                        ' nothing to remove.
+                                        Dim rowIndex As Integer = ICHAT_TABS.FindGroupUserIndex(ichat, cArg, lu.Name)
+                                        If rowIndex > -1 Then
+                                            ICHAT_TABS.RemoveUser(ichat, cArg, rowIndex)
                                         End If
                                     End If
                                 End If

@@ -332,6 +332,27 @@ Public Class RoomsAndCallsTests
         Assert.StartsWith("Call from ANN (63:0", note.Body)
     End Sub
 
+    <Fact>
+    Public Sub AMemberRemovedFromAnOpenRoomIsNotAddedToItsList()
+        Dim ann = _sv.SignIn("ann"), bob = _sv.SignIn("bob")
+        UseLocalDatabases(ann)
+        Dim key = "r5@conference.test.local"
+        Modcommon.OMDB.AddChatRoom(New OM.OMDB.DTO.ChatRoom With {.ChatRoomName = "Plans", .ChatRoomKey = key, .NewChatRoomName = "Plans", .NewChatRoomKey = key, .UpdatedDate = Now,
+                                                                  .ChatRoomNotification = True, .LeaveRoom = True, .AdminOnlyChat = False, .PhotoKey = ""})
+        Modcommon.ICHAT_TABS.OpenChatRoom(Modcommon.OMDB.GetChatRoom(key))
+        Dim bobJid As New Jid(bob.UserId & "@test.local")
+        OM.User.UserCollection.Add(bob.UserId, New OM.User.LUser With {.UserId = bob.UserId, .Name = "BOB", .Key = bobJid.Bare, .JKey = bobJid, .UserStatus = OM.User.UserStatus.Online})
+        ' the room's word that bob was removed, handled once the room's window is open
+        Dim removed As New Message With {.Type = MessageType.groupchat, .From = New Jid(key), .To = bobJid}
+        removed.SetAttribute("cmd", CInt(OM.Common.Commands.CAD.RemoveChatRoomUsers))
+
+        PrivoRio.ToDoTask.Add(ann, key, removed)
+        PrivoRio.ToDoTask.DoTask(key)
+
+        ' a member put in the room's list gets his colour there
+        Assert.False(PrivoRio.BrowserChatCollection.GetExtendsChatArg(key).Gcolor.ContainsKey("BOB"))
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         _sv.Dispose()
     End Sub
