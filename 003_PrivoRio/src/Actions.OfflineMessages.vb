@@ -79,8 +79,8 @@ Partial Friend NotInheritable Class Actions
                         Else
                             u = UserCollection.GetUser(offlinemsg.UserID)
                             If u Is Nothing Then
-                                ' A row whose user is no longer known is skipped but is still
-                                ' deleted with the queue.
+                                ' A row whose user is no longer known is skipped and stays
+                                ' queued.
                                 Continue For
                             End If
                             jkey = u.JKey
@@ -89,6 +89,7 @@ Partial Friend NotInheritable Class Actions
 
                             If Not String.IsNullOrEmpty(offlinemsg.Subject) Then tblname = offlinemsg.Subject
                             SendReactMessage(jkey, offlinemsg.MessageID, offlinemsg.Message, tblname, False, offlinemsg.IsChatRoom, rsid, offlinemsg.CreatedTime, True)
+                            OMLOGDB.DeleteOfflineMsg(offlinemsg)
                         ElseIf Not String.IsNullOrEmpty(offlinemsg.ActionType) Then
 
                             If Not String.IsNullOrEmpty(offlinemsg.Subject) Then tblname = offlinemsg.Subject
@@ -96,6 +97,7 @@ Partial Friend NotInheritable Class Actions
                             Select Case offlinemsg.ActionType
                                 Case "VOTED"
                                     SendVoteMessage(jkey, offlinemsg.MessageID, offlinemsg.Message, tblname, offlinemsg.IsChatRoom, rsid, offlinemsg.CreatedTime, True)
+                                    OMLOGDB.DeleteOfflineMsg(offlinemsg)
                             End Select
                         Else
 
@@ -158,6 +160,7 @@ Partial Friend NotInheritable Class Actions
                                     message.SetAttribute("mtable", OMLOGDB.CTableName(offlinemsg.CreatedTime))
                                     ExClient.Client.Send(message)
                                 End If
+                                OMLOGDB.DeleteOfflineMsg(offlinemsg)
                             Else
                                 ' Announcements and mails go to the server key, not to the
                                 ' member jid.
@@ -203,10 +206,11 @@ Partial Friend NotInheritable Class Actions
                                         message.From = ExClient.Client.MyJid
                                         ExClient.Client.Send(message)
                                     End If
+                                    OMLOGDB.DeleteOfflineMsg(offlinemsg)
                                 Else
                                     If offlinemsg.IsFile Then
-                                        ' A file that no longer exists on disk is dropped
-                                        ' without a send.
+                                        ' A file that no longer exists on disk is not sent
+                                        ' and stays queued.
                                         If IO.File.Exists(offlinemsg.FilePath) AndAlso u IsNot Nothing Then
                                             Dim f As ChatMaster = Nothing
                                             If ICHAT_TABS.IsChatFormExsits(u.Key) Then
@@ -241,6 +245,7 @@ Partial Friend NotInheritable Class Actions
                                             End If
 
                                             System.Windows.Forms.Application.DoEvents()
+                                            OMLOGDB.DeleteOfflineMsg(offlinemsg)
                                         End If
                                         ' File rows never fall through to the text send below.
                                         Continue For
@@ -268,6 +273,7 @@ Partial Friend NotInheritable Class Actions
                                             End If
                                             message.SetAttribute("mtable", OMLOGDB.CTableName(offlinemsg.CreatedTime))
                                             ExClient.Client.Send(message)
+                                            OMLOGDB.DeleteOfflineMsg(offlinemsg)
                                             System.Windows.Forms.Application.DoEvents()
                                         End If
                                     End If
@@ -281,11 +287,6 @@ Partial Friend NotInheritable Class Actions
                     ' add about 5 seconds on top of the sends.
                     System.Threading.Thread.Sleep(100)
                 Next
-                If msgList.Count > 0 Then
-                    ' This takes no arguments and clears the whole queue once any row was
-                    ' read. Rows that were skipped, not handled or that threw are not retried.
-                    OMLOGDB.DeleteOfflineMsg()
-                End If
             End If
 
             ' Peer clients do not send read, acknowledge or starred reports.

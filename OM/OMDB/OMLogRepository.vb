@@ -884,6 +884,11 @@ Namespace OMDB
             _db.Execute("DELETE FROM OfflineMessage")
         End Sub
 
+        ''' <summary>Deletes one kept message, by its ID and time (an edit or a reaction keeps the ID of its message).</summary>
+        Public Sub DeleteOfflineMsg(m As OfflineMessage)
+            _db.Execute("DELETE FROM OfflineMessage WHERE MessageID=@p0 AND CreatedTime=@p1", m.MessageID, m.CreatedTime)
+        End Sub
+
         Public Sub AddOfflineReadMessageIds(m As OfflineReadMessageIds)
             _db.Insert("OfflineReadMessageIds", m)
         End Sub

@@ -103,6 +103,19 @@ Public Class ChatJobTests
     End Sub
 
     <Fact>
+    Public Sub AtSignInTheSentOfflineMessagesLeaveTheQueueAndAnUnsentOneStays()
+        OM.User.UserCollection.Add(_bob.UserId, New OM.User.LUser With {.UserId = _bob.UserId, .Name = "BOB", .Key = BobJid.Bare, .JKey = BobJid})
+        ' written while signed out: to bob, and to user 9300, not in ann's list yet
+        PrivoRio.Actions.SaveOfflineMessage(Now, _ann.UserId, _bob.UserId, "BOB", "ANN", "o1", "are you there?", "", "", "", "", True)
+        PrivoRio.Actions.SaveOfflineMessage(Now, _ann.UserId, 9300, "DAN", "ANN", "o2", "and you?", "", "", "", "", True)
+
+        PrivoRio.Actions.SendOfflineMsgFromDB(_ann.UserId)
+
+        Assert.NotNull(AtBob(Of Message)(Function(m) m.Body = "are you there?"))
+        Assert.Equal({"o2"}, Modcommon.OMLOGDB.GetOfflineMsg(_ann.UserId).Select(Function(m) m.MessageID))
+    End Sub
+
+    <Fact>
     Public Sub AReactionGoesToTheOtherSideAsAChatEvent()
         PrivoRio.ChatMaster.ReceiveMessage(FromBob("m1", "lunch?"))
 
