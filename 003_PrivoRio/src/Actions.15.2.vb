@@ -51,6 +51,7 @@ Partial NotInheritable Class Actions
                         If msg.IsReactMessage Then
                             If Not String.IsNullOrEmpty(msg.Subject) Then strTable = msg.Subject
                             SendReactMessage(msgJid, msg.MessageID, msg.Message, strTable, False, msg.IsChatRoom, remoteserverId, msg.CreatedTime, True)
+                            Modcommon.OMLOGDB.DeleteOfflineMsg(msg)
                             Continue For
                         ElseIf Not String.IsNullOrEmpty(msg.ActionType) Then
                             If Not String.IsNullOrEmpty(msg.Subject) Then strTable = msg.Subject
@@ -58,6 +59,7 @@ Partial NotInheritable Class Actions
                             Select Case msg.ActionType
                                 Case "VOTED"
                                     SendVoteMessage(msgJid, msg.MessageID, msg.Message, strTable, msg.IsChatRoom, remoteserverId, msg.CreatedTime, True)
+                                    Modcommon.OMLOGDB.DeleteOfflineMsg(msg)
                             End Select
                             Continue For
                         Else
@@ -115,6 +117,7 @@ Partial NotInheritable Class Actions
                                     m.SetAttribute("mtable", Modcommon.OMLOGDB.CTableName(msg.CreatedTime))
                                     Client.Send(m)
                                 End If
+                                Modcommon.OMLOGDB.DeleteOfflineMsg(msg)
                             Else
                                 If msg.IsAnnouncement = True OrElse msg.IsMail = True Then
                                     If msg.IsFile = True Then
@@ -157,9 +160,10 @@ Partial NotInheritable Class Actions
                                         m.From = Client.MyJid
                                         Client.Send(m)
                                     End If
+                                    Modcommon.OMLOGDB.DeleteOfflineMsg(msg)
                                 ElseIf msg.IsFile = True Then
-                                    ' A file that no longer exists on disk is dropped without
-                                    ' notice.
+                                    ' A file that no longer exists on disk is not sent and
+                                    ' stays queued.
                                     If System.IO.File.Exists(msg.FilePath) = False Then Continue For
                                     If ui Is Nothing Then Continue For
                                     Dim ichat As ChatMaster
@@ -194,6 +198,7 @@ Partial NotInheritable Class Actions
                                         Dim worker As New FileWorker(ichat, extArgs, ft, "", False, #1/1/1900#)
                                     End If
                                     Application.DoEvents()
+                                    Modcommon.OMLOGDB.DeleteOfflineMsg(msg)
                                 ElseIf msg.IsUnread = True Then
                                     If ui Is Nothing Then Continue For
                                     Client.IsActive = True
@@ -213,6 +218,7 @@ Partial NotInheritable Class Actions
                                     End If
                                     m.SetAttribute("mtable", Modcommon.OMLOGDB.CTableName(msg.CreatedTime))
                                     Client.Send(m)
+                                    Modcommon.OMLOGDB.DeleteOfflineMsg(msg)
                                     Application.DoEvents()
                                 End If
                             End If
@@ -225,10 +231,6 @@ Partial NotInheritable Class Actions
                     ' least 5 seconds. Branches that leave through Continue For skip this pause.
                     Threading.Thread.Sleep(100)
                 Next
-                ' The whole stored list is cleared after a single pass. A message that threw, was
-                ' skipped for a missing file or unknown user, or had an unhandled action type is
-                ' not sent again by this method.
-                If lstMsg.Count > 0 Then Modcommon.OMLOGDB.DeleteOfflineMsg() 'so delete them
             End If
             ' Peer clients stop here, so their stored read IDs are neither sent nor deleted.
             If Client.IsPeerClient Then Exit Sub
