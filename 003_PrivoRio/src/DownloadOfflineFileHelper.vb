@@ -50,6 +50,7 @@ Public Class DownloadOfflineFileHelper
                             ' Rejects any name that resolves outside the target folder, such as
                             ' one containing "..\" segments.
                             If Not IsPathInsideFolder(folderPath, saveName) Then Continue For
+                            CreateDir(folderPath)
                             ' File.Copy does not overwrite, so an existing target file throws, and
                             ' the per-file handler logs it.
                             File.Copy(actualFile.FullName, saveName)

@@ -43,6 +43,26 @@ Public Class DownloadLogsTests
     End Sub
 
     <Fact>
+    Public Sub AnOfflineFileIsSavedInItsMonthsFolderEvenWhenTheFolderIsNew()
+        Using sv As New StandIn()
+            sv.UseAsProgramUser(sv.SignIn("ann"))
+            Modcommon.FILE_PATH = Path.Combine(sv.Dir, "ann")
+            ' the archive of files kept for ann: a file from bob, sent silently in March 2026, and its description in Info/
+            Dim kept = Path.Combine(sv.Dir, "kept")
+            Directory.CreateDirectory(Path.Combine(kept, "Info"))
+            File.WriteAllText(Path.Combine(kept, "h1@D@plan.txt"), "the plan")
+            File.WriteAllText(Path.Combine(kept, "Info", "h1@D@plan.txt"), "2@test.local@D@pc@D@BOB@D@True@D@@D@m9@D@False@D@@D@h1@D@False@D@2026-03-10T12:00:00.000Z")
+            Dim zip = Path.Combine(sv.Dir, "offline.zip")
+            Call New ICSharpCode.SharpZipLib.Zip.FastZip().CreateZip(zip, kept, True, "")
+
+            PrivoRio.DownloadOfflineFileHelper.ProcessDownloadOfflineFile(zip)
+
+            Dim saved = Path.Combine(Modcommon.FILE_PATH, "Received Files", "202603", "plan.txt")
+            Assert.Equal("the plan", If(File.Exists(saved), File.ReadAllText(saved), Nothing))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub WithNoLogsOnTheServerTheDialogSaysSo()
         Using sv As New StandIn()
             Dim ann = sv.SignIn("ann")
