@@ -40,7 +40,9 @@ Public Class DownloadOfflineFileHelper
                         ' The text after the first "@D@" is the file's own name. Files without the
                         ' separator are skipped.
                         Dim allUserChats As String() = Split(actualFile.Name, "@D@")
-                        Dim offlineInfo = GetOfflineFileInfo(actualFile.FullName)
+                        ' Without its description the file is still saved, in this month's folder,
+                        ' and not logged (silent mode), as its sender is unknown.
+                        Dim offlineInfo = If(GetOfflineFileInfo(actualFile.FullName), New OfflineFileInfo With {.IsSilentMode = True, .CreatedTime = OM.Packet.util.Time.ISO_8601Date(Now)})
                         If allUserChats.Length > 1 Then
                             'Filename based on createdDate
                             Dim createdDate As DateTime = StringHelper.UTCFormatDate(offlineInfo.CreatedTime).ToLocalTime

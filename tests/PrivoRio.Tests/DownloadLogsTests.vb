@@ -63,6 +63,25 @@ Public Class DownloadLogsTests
     End Sub
 
     <Fact>
+    Public Sub AnOfflineFileWithoutItsDescriptionIsStillSaved()
+        Using sv As New StandIn()
+            sv.UseAsProgramUser(sv.SignIn("ann"))
+            Modcommon.FILE_PATH = Path.Combine(sv.Dir, "ann")
+            ' the archive of files kept for ann, this one without its description in Info/
+            Dim kept = Path.Combine(sv.Dir, "kept")
+            Directory.CreateDirectory(kept)
+            File.WriteAllText(Path.Combine(kept, "h1@D@plan.txt"), "the plan")
+            Dim zip = Path.Combine(sv.Dir, "offline.zip")
+            Call New ICSharpCode.SharpZipLib.Zip.FastZip().CreateZip(zip, kept, False, "")
+
+            PrivoRio.DownloadOfflineFileHelper.ProcessDownloadOfflineFile(zip)
+
+            Dim saved = Path.Combine(Modcommon.FILE_PATH, "Received Files", Now.ToString("yyyyMM", Globalization.CultureInfo.InvariantCulture), "plan.txt")
+            Assert.Equal("the plan", If(File.Exists(saved), File.ReadAllText(saved), Nothing))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub WithNoLogsOnTheServerTheDialogSaysSo()
         Using sv As New StandIn()
             Dim ann = sv.SignIn("ann")
