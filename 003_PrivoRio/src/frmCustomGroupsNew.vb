@@ -392,8 +392,7 @@ Public Class frmCustomGroupsNew
             Dim cUsers As String
             Dim userIDs = Me.GetSelectedUserIDs()
 
-            ' GetSelectedUserIDs leaves out group entries, so only individual users go into
-            ' cUsers. For example "12|15|20".
+            ' Users go into cUsers by id and departments by name. For example "12|15|Sales".
             If userIDs.Count = 0 Then
                 MsgBox(ChangeLanguageForText("Please add users"), MsgBoxStyle.OkOnly, PRODUCT_NAME)
                 SearchUserBox.txtUser.Focus()
@@ -1023,13 +1022,16 @@ Public Class frmCustomGroupsNew
         picLoad.Visible = False
     End Sub
 
-    Private Function GetSelectedUserIDs() As List(Of Long)
+    ' The members as AddCustomGroupToServer reads them: users by id, departments by name.
+    Private Function GetSelectedUserIDs() As List(Of String)
         Try
-            Dim users As New List(Of Long)
+            Dim users As New List(Of String)
             For i As Integer = 0 To SearchUserBox.SelectedUsers.Count - 1
                 Dim u As SearchUser = SearchUserBox.SelectedUsers(i)
                 If u.IsCustomGroup = False AndAlso u.IsGroup = False Then
                     users.Add(UserID(u.UserKey))
+                ElseIf u.IsGroup Then
+                    users.Add(u.Name)
                 End If
             Next
             Return users

@@ -99,4 +99,29 @@ Public Class CustomGroupTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub SavingAnEditedGroupKeepsItsDepartment()
+        Using sv As New StandIn()
+            Dim ann = sv.SignIn("ann"), bob = sv.SignIn("bob")
+            sv.UseAsProgramUser(ann)
+            Dim atAnn = sv.Received(ann)
+            Dim host As New PrivoRio.UserHost()
+            OM.User.UserCollection.Add(bob.UserId, New OM.User.LUser With {.UserId = bob.UserId, .Name = "BOB", .Key = bob.UserId & "@test.local"})
+            ' Team on the server and in OM.db3: bob and the department Sales
+            Dim serverFile = Path.Combine(sv.Dir, "CustomGroups", ann.UserId & ".txt")
+            Directory.CreateDirectory(Path.GetDirectoryName(serverFile))
+            File.WriteAllLines(serverFile, {"1||Team||0||" & bob.UserId & "||Sales||||0"})
+            Dim team = Modcommon.OMDB.AddCustomGroup(New OM.OMDB.DTO.CustomGroup With {.ServerCustomGroupID = 1, .CustomGroupName = "Team"})
+            Modcommon.OMDB.AddCusGroupUsers(team, {New OM.OMDB.DTO.CustomGroupUser With {.ServerUserID = bob.UserId, .IsActive = True}, New OM.OMDB.DTO.CustomGroupUser With {.GroupName = "Sales", .IsActive = True}})
+            ' Preferences > Groups > Edit, then Save with its members unchanged
+            Using f As New PrivoRio.frmCustomGroupsNew(True, False)
+                f.Show()
+                f.EditCusGroup(team)
+                Click(f.lblSaveSettings)
+                Assert.NotNull(FirstReceived(Of Message)(atAnn, Function(m) m.GetAttribute("cmd") = "2", AddressOf Windows.Forms.Application.DoEvents))
+            End Using
+            Assert.Equal("1||Team||0||" & bob.UserId & "||Sales||||0", File.ReadAllLines(serverFile).Single())
+        End Using
+    End Sub
+
 End Class
