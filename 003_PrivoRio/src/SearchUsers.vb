@@ -609,7 +609,9 @@ Public Class SearchUsers
         e.Graphics.DrawLine(p, 9, pnltop.Height - 5, pnltop.Width - 9, pnltop.Height - 5)
         End Using
     End Sub
-    Private Sub dgvusers_CellMouseDoubleClick(sender As Object, e As System.Windows.Forms.DataGridViewCellMouseEventArgs) Handles dgvusers.CellMouseDoubleClick
+    ' Not wired: the first click of a double click raises CellMouseClick, which already toggles
+    ' the row; a second toggle would act on the row that moved up into its place.
+    Private Sub dgvusers_CellMouseDoubleClick(sender As Object, e As System.Windows.Forms.DataGridViewCellMouseEventArgs)
         Try
 
             AddSelectedUser(e.RowIndex)

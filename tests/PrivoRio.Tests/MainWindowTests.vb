@@ -98,6 +98,24 @@ Public Class MainWindowSearchTests
         Assert.True(PumpUntil(Function() Modcommon.ICHAT_TABS.IsChatFormExsits("team@conference.test.local")))
     End Sub
 
+    <Fact>
+    Public Sub DoubleClickInTheGroupChatsAddUsersListInvitesOnlyTheContactClicked()
+        ' ann's group chat, opened by bob's message, and its add-users list with bob and carl
+        PrivoRio.ChatMaster.ReceiveMessage(New Message With {.Type = MessageType.groupchat, .From = New Jid("team@conference.test.local/BOB"), .To = New Jid(_ann.UserId & "@test.local"), .Body = "who else?", .Id = "g2"})
+        OM.User.UserCollection.Add(9372L, New OM.User.LUser With {.UserId = 9372, .Name = "CARL", .Key = "9372@test.local", .JKey = New Jid("9372@test.local"), .Status = "Available"})
+        Using f As New PrivoRio.SearchUsers("team@conference.test.local")
+            f.Show()
+            Click(f.lbluserss)
+            Dim names = Function() f.dgvusers.Rows.Cast(Of Windows.Forms.DataGridViewRow)().Select(Function(r) CStr(r.Cells(0).Value)).ToList()
+            Dim before = names()
+
+            DoubleClick(f.dgvusers, 0)
+
+            ' the contact clicked is invited and leaves the list; the one below stays
+            Assert.Equal(before.Skip(1), names())
+        End Using
+    End Sub
+
     Private Shared Sub DoubleClick(grid As Windows.Forms.DataGridView, row As Integer)
         ' the two clicks of a double click on the found row
         Dim e As New Windows.Forms.DataGridViewCellMouseEventArgs(0, row, 10, 10, New Windows.Forms.MouseEventArgs(Windows.Forms.MouseButtons.Left, 1, 10, 10, 0))
