@@ -318,10 +318,10 @@ if (totImages > 1) { document.body.appendChild(next); }
         Try
             OM.Common.Modcommon.SetSecurityProtocol()
             strFolderPath = IO.Path.Combine(TEMP_PATH, "Received Files")
-            ' The name is the source file name plus a time stamp down to the second, then the
-            ' original extension. Downloads in the same second get the same name, so any existing
-            ' file is deleted first.
-            strFilePath = IO.Path.Combine(strFolderPath, String.Format("{0}_{1}{2}", IO.Path.GetFileNameWithoutExtension(srcPath), Now.ToString("yyyyMMddHHmmss", CultureInfo.InvariantCulture), IO.Path.GetExtension(srcPath)))
+            ' The name is the source file name (its query left out) plus a time stamp down to the
+            ' second, then the original extension. Downloads in the same second get the same name,
+            ' so any existing file is deleted first.
+            strFilePath = IO.Path.Combine(strFolderPath, String.Format("{0}_{1}{2}", IO.Path.GetFileNameWithoutExtension(srcPath.Split("?"c)(0)), Now.ToString("yyyyMMddHHmmss", CultureInfo.InvariantCulture), IO.Path.GetExtension(srcPath.Split("?"c)(0))))
 
             DeleteFile(strFilePath)
             Using client = New System.Net.WebClient()

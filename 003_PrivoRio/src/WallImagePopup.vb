@@ -187,14 +187,14 @@ Public Class WallImagePopup
     Private Function DownloadImage(ByVal srcPath As String) As String
         Try
             SetSecurityProtocol()
-            ' The name is the URL's file name plus a second-resolution timestamp, with the
-            ' extension kept. For example, ".../photo.jpg" becomes "photo_yyyyMMddHHmmss.jpg" in
-            ' "Received Files" under TEMP_PATH.
+            ' The name is the URL's file name (its query left out) plus a second-resolution
+            ' timestamp, with the extension kept. For example, ".../photo.jpg?v=2" becomes
+            ' "photo_yyyyMMddHHmmss.jpg" in "Received Files" under TEMP_PATH.
             Dim fileName As String = Path.Combine(Path.Combine(TEMP_PATH, "Received Files"),
                                                   String.Format("{0}_{1}{2}",
-                                                                Path.GetFileNameWithoutExtension(srcPath),
+                                                                Path.GetFileNameWithoutExtension(srcPath.Split("?"c)(0)),
                                                                 [Now].ToString("yyyyMMddHHmmss", CultureInfo.InvariantCulture),
-                                                                Path.GetExtension(srcPath)))
+                                                                Path.GetExtension(srcPath.Split("?"c)(0))))
             ' Two downloads of one URL within the same second get the same name, so any earlier
             ' file is removed first.
             DeleteFile(fileName)
