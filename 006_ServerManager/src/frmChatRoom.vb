@@ -162,7 +162,7 @@ Public Class frmChatRoom
     End Sub
 
     ''' <summary>
-    ''' Returns True only after AddChatRoomToDB is called; every validation failure leaves through
+    ''' Returns True only when AddChatRoomToDB saves; every validation failure leaves through
     ''' Exit Try and returns the default False.
     ''' </summary>
     Private Function SaveChatRoom() As Boolean
@@ -189,14 +189,13 @@ Public Class frmChatRoom
             End If
 
             ''Add group
-            AddChatRoomToDB(cGrpID)
-            Return True
+            Return AddChatRoomToDB(cGrpID)
 
         Catch
         End Try
     End Function
 
-    Private Sub AddChatRoomToDB(chatRoomID As Integer)
+    Private Function AddChatRoomToDB(chatRoomID As Integer) As Boolean
         Try
             Dim room As OMLSDB.DTO.ChatRoom = New OMLSDB.DTO.ChatRoom
             Dim sb As New System.Text.StringBuilder()
@@ -266,11 +265,11 @@ Public Class frmChatRoom
             If sbNames.Length > 2 Then
                 sbNames.Remove(sbNames.Length - 2, 2)
             End If
-
+            Return True
         Catch ex As Exception
-
+            MsgBox(ex.Message, , "PrivoRio")
         End Try
-    End Sub
+    End Function
 
     Private Shared Sub RemoveRemainingUser(roomKey As String, users As String)
         Dim storedUsers As List(Of OMLSDB.DTO.ChatRoomUser) = gLS.GetChatRoomUser(roomKey)

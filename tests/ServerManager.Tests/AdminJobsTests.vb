@@ -122,6 +122,31 @@ Public Class AdminJobsTests
     End Sub
 
     <Fact>
+    Public Sub AChatRoomThatFailsToSaveDoesNotCloseWithOK()
+        Dim bobID = gLS.AddUser(New User With {.CompanyID = COMPANY_ID, .DisplayName = "Bob", .LoginName = "bob", .GroupId = _salesID, .Role = "U", .Active = True})
+        Dim room = gLS.AddChatRoom(New ChatRoom With {.CompanyID = COMPANY_ID, .RoomKey = "r1@conference.x", .RoomName = "Team", .UpdatedDate = Now})
+        gLS.AddChatRoomUser(room.ChatRoomID, bobID & "|" & bobID & "@ |M;")
+        Dim frm As New frmChatRoom With {.Tag = room.ChatRoomID}
+        frm.Show()
+        ' the room is deleted elsewhere while its Edit dialog is open; OK, and the error's message box closed
+        gLS.DeleteChatRoomByRoomId(room.ChatRoomID, COMPANY_ID)
+        Dim shown = Application.OpenForms.Cast(Of Form)().ToArray()
+        Dim t As New Timer With {.Interval = 50}
+        AddHandler t.Tick, Sub()
+                               For Each f In Application.OpenForms.Cast(Of Form)().Except(shown).ToArray()
+                                   f.Close()
+                               Next
+                           End Sub
+        t.Start()
+        frm.btnOk.PerformClick()
+        t.Stop()
+        Dim result = frm.DialogResult
+        frm.Close()
+
+        Assert.NotEqual(DialogResult.OK, result)
+    End Sub
+
+    <Fact>
     Public Sub ANewAPIKeyIsSavedWithItsPermissions()
         Dim frm As New frmAPI With {.Tag = 0}
         frm.Show()
