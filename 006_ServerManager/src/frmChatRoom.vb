@@ -370,7 +370,7 @@ Public Class frmChatRoom
     End Sub
 
     Private Sub dgvGroupusers_CellMouseDown(sender As Object, e As DataGridViewCellMouseEventArgs) Handles dgvGroupusers.CellMouseDown
-        If e.Button = Windows.Forms.MouseButtons.Right Then
+        If e.Button = Windows.Forms.MouseButtons.Right AndAlso e.RowIndex >= 0 Then
             Dim cellRect = dgvGroupusers.GetCellDisplayRectangle(0, e.RowIndex, True)
             ' Rows with empty text, or roles other than "A", "O" and "M", get no menu.
             If Not DirectCast(dgvGroupusers(0, e.RowIndex), TextAndImageCell).Value.ToString.Equals("") Then

@@ -147,6 +147,17 @@ Public Class AdminJobsTests
     End Sub
 
     <Fact>
+    Public Sub ARightClickOnTheMemberListsHeaderIsNoError()
+        Dim frm As New frmChatRoom With {.Tag = 0}
+        frm.Show()
+        ' the right button pressed on the member list's column header (row -1)
+        Dim ex = Record.Exception(Sub() GetType(frmChatRoom).GetMethod("dgvGroupusers_CellMouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(frm, {frm.dgvGroupusers, New DataGridViewCellMouseEventArgs(0, -1, 5, 5, New MouseEventArgs(MouseButtons.Right, 1, 5, 5, 0))}))
+        frm.Close()
+
+        Assert.Null(ex)
+    End Sub
+
+    <Fact>
     Public Sub ANewAPIKeyIsSavedWithItsPermissions()
         Dim frm As New frmAPI With {.Tag = 0}
         frm.Show()
