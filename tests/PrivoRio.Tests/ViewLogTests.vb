@@ -20,7 +20,9 @@ Public Class ViewLogTests
         Dim nov As New Date(2026, 11, 20, 16, 0, 0)
         For Each row In {New UserLog With {.MessageID = "d1", .UserID = 2, .Type = "R", .FromName = "BOB", .ToName = "Me", .Message = "budget for january", .CreatedTime = ToStandardDateString(dec)},
                          New UserLog With {.MessageID = "d2", .UserID = 2, .Type = "S", .FromName = "Me", .ToName = "BOB", .Message = "sent it already", .CreatedTime = ToStandardDateString(dec.AddMinutes(3))},
-                         New UserLog With {.MessageID = "n1", .UserID = 2, .Type = "R", .FromName = "BOB", .ToName = "Me", .Message = "old november note", .CreatedTime = ToStandardDateString(nov)}}
+                         New UserLog With {.MessageID = "n1", .UserID = 2, .Type = "R", .FromName = "BOB", .ToName = "Me", .Message = "old november note", .CreatedTime = ToStandardDateString(nov)},
+                         New UserLog With {.MessageID = "d3", .UserID = 3, .Type = "R", .FromName = "R&D <Sales>", .ToName = "Me", .Message = "see the plan", .CreatedTime = ToStandardDateString(dec.AddMinutes(5))},
+                         New UserLog With {.MessageID = "d4", .UserID = 3, .Type = "R", .IsMail = True, .Subject = "Q1 <draft>", .FromName = "R&D <Sales>", .ToName = "Me", .Message = "the draft", .CreatedTime = ToStandardDateString(dec.AddMinutes(6))}}
             Modcommon.OMLOGDB.InsertUserLogTable(Modcommon.OMLOGDB.CTableName(ToDateTime(row.CreatedTime)), row)
         Next
 
@@ -32,6 +34,10 @@ Public Class ViewLogTests
         Assert.Contains("sent it already", html)
         Assert.DoesNotContain("old november note", html)
         Assert.True(html.IndexOf("budget for january") < html.IndexOf("sent it already"))
+        ' names and subjects are shown as text, not as markup
+        Assert.Contains("R&amp;D &lt;Sales&gt;", html)
+        Assert.Contains("Q1 &lt;draft&gt;", html)
+        Assert.DoesNotContain("<Sales>", html)
     End Sub
 
     <Fact>
@@ -90,26 +96,6 @@ Public Class ViewLogTests
 
         Assert.Contains("id='s_h7'", html)
         Assert.Contains("plan {draft}.png", html)
-    End Sub
-
-    <Fact>
-    Public Sub ASendersNameWithMarkupCharactersIsShownAsText()
-        Dim dir = Path.Combine(Path.GetTempPath(), "pr-vl-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(dir)
-        Modcommon.OMLOGDB = New OMLogRepository(Path.Combine(dir, "OMLog.db3"))
-        Modcommon.ICHAT_DESIGN = New PrivoRio.DefaultChatView()
-        ExClient.Init(New XMPPClient With {.UserId = 1, .UserKey = "1@chat.local", .Displayname = "Me", .MyJid = New Jid("1@chat.local")})
-        Dim dec As New Date(2026, 12, 3, 9, 15, 0)
-        Modcommon.OMLOGDB.InsertUserLogTable(Modcommon.OMLOGDB.CTableName(dec), New UserLog With {.MessageID = "d1", .UserID = 2, .Type = "R", .FromName = "R&D <Sales>", .ToName = "Me", .Message = "budget for january", .CreatedTime = ToStandardDateString(dec)})
-        Modcommon.OMLOGDB.InsertUserLogTable(Modcommon.OMLOGDB.CTableName(dec), New UserLog With {.MessageID = "d2", .UserID = 2, .Type = "R", .IsMail = True, .Subject = "Q1 <draft>", .FromName = "R&D <Sales>", .ToName = "Me", .Message = "see the plan", .CreatedTime = ToStandardDateString(dec.AddMinutes(1))})
-
-        Dim view As New PrivoRio.ViewLog(1, "Me", Nothing)
-        view.AppendLogforDate(Modcommon.OMLOGDB.CTableName(dec), New Date(2026, 12, 1), New Date(2026, 12, 31, 23, 59, 59))
-        Dim html As String = view.GetLogList()
-
-        Assert.Contains("R&amp;D &lt;Sales&gt;", html)
-        Assert.Contains("Q1 &lt;draft&gt;", html)
-        Assert.DoesNotContain("<Sales>", html)
     End Sub
 
 End Class
