@@ -880,10 +880,6 @@ Namespace OMDB
             Return _db.Query(Of OfflineMessage)("SELECT * FROM OfflineMessage WHERE (@p0=0 OR FromID=@p0 OR UserID=@p0) ORDER BY CreatedTime", userID)
         End Function
 
-        Public Sub DeleteOfflineMsg()
-            _db.Execute("DELETE FROM OfflineMessage")
-        End Sub
-
         ''' <summary>Deletes one kept message, by its ID and time (an edit or a reaction keeps the ID of its message).</summary>
         Public Sub DeleteOfflineMsg(m As OfflineMessage)
             _db.Execute("DELETE FROM OfflineMessage WHERE MessageID=@p0 AND CreatedTime=@p1", m.MessageID, m.CreatedTime)

@@ -43,7 +43,7 @@ Public Class DownloadLogsTests
     End Sub
 
     <Fact>
-    Public Sub AnOfflineFileIsSavedInItsMonthsFolderEvenWhenTheFolderIsNew()
+    Public Sub AnOfflineFileIsSavedInItsMonthsFolderEvenWhenTheFolderIsNewOrItsDescriptionIsMissing()
         Using sv As New StandIn()
             sv.UseAsProgramUser(sv.SignIn("ann"))
             Modcommon.FILE_PATH = Path.Combine(sv.Dir, "ann")
@@ -52,6 +52,8 @@ Public Class DownloadLogsTests
             Directory.CreateDirectory(Path.Combine(kept, "Info"))
             File.WriteAllText(Path.Combine(kept, "h1@D@plan.txt"), "the plan")
             File.WriteAllText(Path.Combine(kept, "Info", "h1@D@plan.txt"), "2@test.local@D@pc@D@BOB@D@True@D@@D@m9@D@False@D@@D@h1@D@False@D@2026-03-10T12:00:00.000Z")
+            ' and one without its description, saved in this month's folder
+            File.WriteAllText(Path.Combine(kept, "h2@D@notes.txt"), "the notes")
             Dim zip = Path.Combine(sv.Dir, "offline.zip")
             Call New ICSharpCode.SharpZipLib.Zip.FastZip().CreateZip(zip, kept, True, "")
 
@@ -59,25 +61,8 @@ Public Class DownloadLogsTests
 
             Dim saved = Path.Combine(Modcommon.FILE_PATH, "Received Files", "202603", "plan.txt")
             Assert.Equal("the plan", If(File.Exists(saved), File.ReadAllText(saved), Nothing))
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub AnOfflineFileWithoutItsDescriptionIsStillSaved()
-        Using sv As New StandIn()
-            sv.UseAsProgramUser(sv.SignIn("ann"))
-            Modcommon.FILE_PATH = Path.Combine(sv.Dir, "ann")
-            ' the archive of files kept for ann, this one without its description in Info/
-            Dim kept = Path.Combine(sv.Dir, "kept")
-            Directory.CreateDirectory(kept)
-            File.WriteAllText(Path.Combine(kept, "h1@D@plan.txt"), "the plan")
-            Dim zip = Path.Combine(sv.Dir, "offline.zip")
-            Call New ICSharpCode.SharpZipLib.Zip.FastZip().CreateZip(zip, kept, False, "")
-
-            PrivoRio.DownloadOfflineFileHelper.ProcessDownloadOfflineFile(zip)
-
-            Dim saved = Path.Combine(Modcommon.FILE_PATH, "Received Files", Now.ToString("yyyyMM", Globalization.CultureInfo.InvariantCulture), "plan.txt")
-            Assert.Equal("the plan", If(File.Exists(saved), File.ReadAllText(saved), Nothing))
+            Dim savedNotes = Path.Combine(Modcommon.FILE_PATH, "Received Files", Now.ToString("yyyyMM", Globalization.CultureInfo.InvariantCulture), "notes.txt")
+            Assert.Equal("the notes", If(File.Exists(savedNotes), File.ReadAllText(savedNotes), Nothing))
         End Using
     End Sub
 
