@@ -158,7 +158,7 @@ Public Class DriveFileWorker
                     If System.IO.File.Exists(dstFilePath) Then
                         System.IO.File.Delete(dstFilePath)
                     End If
-                    System.IO.File.Move(_fTransfer.GetFullPath(#1/1/1900#), dstFilePath)
+                    System.IO.File.Move(_fTransfer.GetFullPath(_fTransfer.CreatedTime), dstFilePath)
                     OpenFile(dstFilePath)
                 End If
             End If

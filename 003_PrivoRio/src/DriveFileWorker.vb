@@ -158,7 +158,7 @@ Public Class DriveFileWorker
                         IO.File.Delete(filePath)
                     End If
 
-                    IO.File.Move(_fTransfer.GetFullPath, filePath)
+                    IO.File.Move(_fTransfer.GetFullPath(_fTransfer.CreatedTime), filePath)
                     OpenFile(filePath)
                 End If
             End If
