@@ -432,7 +432,7 @@ Partial Public Class frmMain
         Try
             ExClient.Client().IsUsersAsFile = False
             RemoveHandler fTransfer.FileCompleted, AddressOf Me.OnUsersFileCompleted
-            Dim _filePath As String = fTransfer.GetFullPath(#1/1/1900#)
+            Dim _filePath As String = fTransfer.GetFullPath(fTransfer.CreatedTime)
             Dim _content As String
             ' The file is read as UTF-8 and deleted at once, before parsing, so a failed parse
             ' leaves no file behind. If the read throws, the file is not deleted.

@@ -478,7 +478,7 @@ Partial Public Class frmMain
             RemoveHandler fTransfer.FileCompleted, AddressOf OnUsersFileCompleted
             ' The handler is detached first, so a second FileCompleted from the same transfer does
             ' nothing, and the flag is cleared before any step that can fail.
-            Dim fullPath = fTransfer.GetFullPath(#1/1/1900#)
+            Dim fullPath = fTransfer.GetFullPath(fTransfer.CreatedTime)
             ' The file is read fully and then deleted, so the roster survives only in memory; a
             ' failed read skips the delete and falls to the Catch.
             Dim usersJson = System.IO.File.ReadAllText(fullPath, System.Text.Encoding.UTF8)
